@@ -1,0 +1,140 @@
+Imports TTDataAccess.FRW.TTDataAccess
+Imports THEMEPROCBSFRW.FRW
+Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports WELNONO.SAM
+Imports System.Data.SqlClient
+Imports System.IO
+
+Namespace DALCommon
+Public Class DAL_ImageDetl
+#Region "PRIVATE DECLARATION"
+    Dim objTxn As New DAComCon
+    Dim objTTDll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim DSobj As DataSet
+    Dim ObjIMP As New WELNONO.SAM.ClsSecurity
+    Dim ObjTHEMEPROCBS As New WELNONO.DAL_THEMEPROCBS.clsTHEMEPROCBS
+    Dim StrLclRet(2) As String
+    Dim _ScrXmlSchema As String
+    Dim _ScrXmlCaption As String
+    Dim strdetl As String
+    Dim ObjXml As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim colParam As New Collection
+    Dim colparamname As New Collection
+    Dim colnEntVar() As Collection
+    Dim ds As New DataSet
+    Dim strerrmsg As String
+    Dim strxmlstring As String
+    Dim objBr As New WELNONO.BRValidation.ClsBRValidation
+    Dim objTHEMEPROCBSGEN As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim mode As String
+    Dim strscreen As String
+    Dim strlang As String
+    Dim intResult As Integer
+    Dim strCrtdBy As String
+    Dim strCrtdDt As String
+
+#End Region
+
+
+#Region "Generate XML STRING"
+
+    Public Property ScrXmlCaption() As String
+        Get
+            Return _ScrXmlCaption
+        End Get
+
+        Set(ByVal Value As String)
+            _ScrXmlCaption = Value
+        End Set
+    End Property
+
+
+    Public Property ScrXmlSchema() As String
+        Get
+            Return _ScrXmlSchema
+        End Get
+
+        Set(ByVal Value As String)
+            _ScrXmlSchema = Value
+        End Set
+    End Property
+
+
+#End Region
+
+
+#Region "SendSignature"
+
+    Public Function SendSignature(ByVal UniqueID As String, Optional ByVal File() As Byte = Nothing, Optional ByVal FilePath As String = "") As Boolean
+        Dim Fs As FileStream
+        Dim Fi As FileInfo
+
+        Try
+            If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent.Name) = True Then
+                ObjIMP.Logon(Global_asax.MachineName)
+                Fi = New FileInfo(FilePath)
+                If Fi.Exists Then
+                    Fi.Delete()
+                End If
+                Fs = New FileStream(FilePath, FileMode.CreateNew)
+                Fs.Write(File, 0, File.Length)
+                Fs.Close()
+                ObjIMP.Logoff()
+            Else
+                Fi = New FileInfo(FilePath)
+                If Fi.Exists Then
+                    Fi.Delete()
+                End If
+                Fs = New FileStream(FilePath, FileMode.CreateNew)
+                Fs.Write(File, 0, File.Length)
+                Fs.Close()
+            End If
+            Return True
+        Catch
+            Return False
+        Finally
+
+        End Try
+    End Function
+
+    Public Function DeleteImage(ByVal UniqueID As String, Optional ByVal File() As Byte = Nothing, Optional ByVal FilePath As String = "") As Boolean
+        Dim Fs As FileStream
+        Dim Fi As FileInfo
+
+        Try
+            If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent.Name) = True Then
+                ObjIMP.Logon(Global_asax.MachineName)
+                Fi = New FileInfo(FilePath)
+                If Fi.Exists Then Fi.Delete()
+                ObjIMP.Logoff()
+            Else
+                Fi = New FileInfo(FilePath)
+                If Fi.Exists Then Fi.Delete()
+            End If
+            Return True
+        Catch
+            Return False
+        Finally
+
+        End Try
+    End Function
+
+    Public Function FnGetImgUploadPath(ByVal UniqueID As String) As String
+        Try
+            Dim ds As New DataSet
+            ds = objTxn.FuncSPRtnDS(UniqueID, "CUS_sGetImgUploadPath")
+            If ds.Tables.Count > 0 Then
+                FnGetImgUploadPath = CStr(ds.Tables(0).Rows(0).Item(0))
+            Else
+                FnGetImgUploadPath = ""
+            End If
+        Catch ex As Exception
+            Throw
+        Finally
+            DSobj = Nothing
+        End Try
+    End Function
+#End Region
+
+End Class
+End Namespace

@@ -1,0 +1,3 @@
+Public Class DAL_CacheDispose
+
+End Class

@@ -1,0 +1,43 @@
+Imports TTDataAccess.FRW
+
+Imports System.Data.OleDb
+Imports System.Data.SqlClient
+
+Imports THEMEPROCBSFRW.FRW
+
+Imports THEMEPROCBSFRW.FRW.TTErrorHandler
+Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+
+Imports TTDataAccess.FRW.TTDataAccess
+
+Imports WELNONO.SAM
+
+Public Class DAL_ExportData
+    Private P_strType As String
+    Private P_cnStr As String
+
+    Private cnSQL As New SqlConnection
+    Private cnOLE As New OleDbConnection
+
+    Dim StrRet(2) As String
+
+    Dim objErr As ErrorHandler
+    Dim objDB As New DataAccess
+    Dim objTxn As New DAComCon
+    Dim objTheDll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim DSobj As DataSet
+    Dim ObjTHEMEPROCBS As New WELNONO.DAL_THEMEPROCBS.clsTHEMEPROCBS
+
+    Public Function FnGetBusnsDt(ByVal strUnqID As String, ByVal strSPName As String) As String
+        Try
+            DSobj = New DataSet
+            DSobj = objTxn.FuncSPRtnDS(strUnqID, strSPName)
+            FnGetBusnsDt = CStr(DSobj.Tables(0).Rows(0).Item("BussDt"))
+        Catch ex As Exception
+            Throw
+        Finally
+            DSobj = Nothing
+        End Try
+    End Function
+
+End Class

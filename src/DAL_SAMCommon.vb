@@ -1,0 +1,60 @@
+Imports System
+Imports System.Web
+Imports System.Data
+Imports System.Data.SqlClient
+Imports TTDataAccess.FRW.TTDataAccess
+Imports THEMEPROCBSFRW.FRW.TTDeveloper
+Imports THEMEPROCBSFRW.FRW.CBS_Config
+''' <summary>
+''' StrRetValue is an instance field shared by both methods, so one instance should not serve calls
+''' on different threads.
+''' </summary>
+Public Class DAL_SAMCommon
+
+    Dim ObjTTdll As New StrManip
+    Dim ObjDB As New DAComCon
+    Dim ObjConfig As New CBS_Config
+    Dim drSqlRead As SqlDataReader
+    Dim RetHasRel As String
+
+    Dim StrRetValue As String
+    Dim DSobj As DataSet
+    Dim colResult() As Collection
+    Dim colDisplay As New Collection
+    Dim lngRows, lngCols, lngLoop As Long
+    ''' <summary>
+    ''' To list out the Groups in User Group 
+    ''' </summary>
+    ''' <param name="UniqueId"></param>
+    ''' <returns></returns>
+    ''' <remarks></remarks>
+    Public Function FuncUserGroups(ByVal UniqueId As String) As String
+        Try
+            Dim ds As New DataSet
+            ' UniqueId names the connection used to run SAM_sUserGroups.
+            ds = ObjDB.FuncSPRtnDS(UniqueId, "SAM_sUserGroups")
+            StrRetValue = ObjTTdll.FnDSToXML(ds)
+            Return StrRetValue
+        Catch ex As Exception
+            Throw
+        Finally
+            DSobj = Nothing
+        End Try
+    End Function
+    ''' <summary>
+    ''' Runs the same procedure as FuncUserGroups and returns the same XML. No return type is
+    ''' declared, so callers receive Object.
+    ''' </summary>
+    Public Function DynamicGridMODSel(ByVal UniqueId As String)
+        Try
+            Dim ds As New DataSet
+            ds = ObjDB.FuncSPRtnDS(UniqueId, "SAM_sUserGroups")
+            StrRetValue = ObjTTdll.FnDSToXML(ds)
+            Return StrRetValue
+        Catch ex As Exception
+            Throw
+        Finally
+            DSobj = Nothing
+        End Try
+    End Function
+End Class

@@ -1,0 +1,7 @@
+Option Strict On
+Option Explicit On
+
+
+Partial Public Class UI_HelpShortcuts
+
+End Class

@@ -1,0 +1,5 @@
+''' <summary>
+''' Declares no members. It holds no state and does nothing.
+''' </summary>
+Public Class OM_CacheDispose
+End Class

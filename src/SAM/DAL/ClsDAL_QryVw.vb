@@ -1,0 +1,325 @@
+Imports System.Web.HttpContext
+Imports THEMEPROCBSFRW.FRW.TTErrorHandler
+Imports System.Xml
+Imports WELNONO.DAL_THEMEPROCBS
+Imports THEMEPROCBSFRW.FRW.TTDeveloper
+Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports THEMEPROCBSFRW.FRW.TTReportFunctions
+Imports THEMEPROCBS.THEMEPROCBSGEN
+Namespace SAM.DAL
+Public Class ClsDAL_QryVw
+#Region " Data member "
+
+    Dim objDB As New TTDataAccess.FRW.TTDataAccess.DAComCon
+    Dim objErr As New ErrorHandler()
+    Dim ObjTHEMEPROCBS As New clsTHEMEPROCBS()
+    Dim objtdll As New StrManip
+    Dim objseq As New THEMEPROCBSFRW.FRW.TTSeqCreator.clsDAL_SeqCreator()
+    Dim objtxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
+    Dim objxml As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objTHEMEPROCBSGEN As New clsTHEMEPROCBSGEN
+    Dim CnobjSQL As New SqlClient.SqlConnection
+    Dim CnobjOLE As New OleDb.OleDbConnection
+    Dim StrRet(2) As String
+    Dim DSObj As DataSet
+    Dim objds As DataSet
+    Dim ds As New DataSet
+    Dim DRSQL As SqlClient.SqlDataReader
+    Dim DROLE As OleDb.OleDbDataReader
+  
+    Dim colResult() As Collection
+    Dim colParam As Collection
+    Dim lngRows, lngCols, lngloop As Long
+
+    Private _ScrXmlSchema As String
+    Private _ScrXmlCaption As String
+    Dim intResult As Integer
+    Dim colnEntVar() As Collection
+    Dim colparamname As Collection
+    Dim StrLclRet(2) As String
+
+    Dim strerrmsg As String ' Error message
+    Dim strscreen As String
+    Dim strCrtdBy As String
+    Dim strCrtdDt As String
+    Dim strTblName As String
+    Dim strchanges As String
+    Dim uniqueid As String
+    Dim strxmlstring As String
+    Dim dsby As DataSet
+    Dim strlang As String
+#End Region
+
+#Region " Properties "
+    Public Property ScrXmlSchema() As String
+        Get
+            Return _ScrXmlSchema
+        End Get
+        Set(ByVal value As String)
+            _ScrXmlSchema = value
+        End Set
+    End Property
+
+    Public Property ScrXmlCaption() As String
+        Get
+            Return _ScrXmlCaption
+        End Get
+        Set(ByVal value As String)
+            _ScrXmlCaption = value
+        End Set
+    End Property
+#End Region
+
+#Region "Function - FnSAM_ExecQryVw"
+    Public Function FnSAM_ExecQryVw(ByVal UniqueId As String, ByVal strXmlmsg() As String) As String()
+        Dim objdal As New TTDataAccess.FRW.TTDataAccess.DAComCon
+        Dim dsqry As DataSet
+        Dim struiname As String
+        Dim strqry As String
+        Dim strarr(2) As String
+        Dim strres As String
+        Try
+            objXMLMsg.FuncGetXMLString(strXmlmsg(1), colnEntVar, ds, strerrmsg, _ScrXmlSchema)
+            strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(colnEntVar, "evUsrBrwLang")
+            strqry = ds.Tables("TBLCONTROLDEF").Rows(0).Item("Query")
+            struiname = ds.Tables(0).Rows(0).Item("InputType")
+
+            If struiname = "V" Then
+                strqry = "SELECT * FROM " & strqry
+            End If
+
+            dsqry = objdal.FuncQryRtnDS(UniqueId, strqry)
+
+            If dsqry.Tables.Count <> 0 Then
+                If dsqry.Tables(0).Rows.Count <> 0 Then
+                    strarr(0) = "-1"
+                Else
+                    strarr(0) = "0"
+                End If
+            Else
+                strarr(0) = "0"
+            End If
+
+            If strarr(0) = "-1" Then
+                ds.Tables("TBLCONTROLDEF").Rows(0).Item("Result") = dsqry.GetXml
+            End If
+            If strarr(0) = "0" Then
+                strres = dsqry.GetXmlSchema
+                ds.Tables("TBLCONTROLDEF").Rows(0).Item("RsltSchma") = dsqry.GetXmlSchema
+                ds.Tables("TBLCONTROLDEF").Rows(0).Item("Result") = dsqry.GetXml
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V017", "Validation", objtdll.FNReadResource("V017", strlang, "MSG"), "")
+            End If
+            strarr(1) = objXMLMsg.FuncSetXMLString(colnEntVar, ds, strerrmsg)
+            Return strarr
+        Catch ex As Exception
+        End Try
+    End Function
+#End Region ' FnSAM_ExecQryVw
+
+    Public Function FuncSelectMenuOperations(ByVal XMLString As String) As String
+        Try
+
+        Catch ex As Exception
+            Throw
+        End Try
+    End Function
+
+    Public Function BuildOperationDataset()
+        Try
+            Dim ds As New DataSet
+            ds.DataSetName = "MenuOperations"
+            ds.Tables.Add("Privilages")
+
+            With ds.Tables(0).Columns
+                .Add("New", Type.GetType("System.String"))
+                .Add("Modify", Type.GetType("System.String"))
+                .Add("Confirm", Type.GetType("System.String"))
+                .Add("Clear", Type.GetType("System.String"))
+                .Add("Cancel", Type.GetType("System.String"))
+                .Add("View", Type.GetType("System.String"))
+                .Add("Print", Type.GetType("System.String"))
+                .Add("Delete", Type.GetType("System.String"))
+                .Add("Approve", Type.GetType("System.String"))
+                .Add("Reject", Type.GetType("System.String"))
+                .Add("Draft", Type.GetType("System.String"))
+                .Add("GetDrafts", Type.GetType("System.String"))
+                .Add("GetUnAuthorized", Type.GetType("System.String"))
+                .Add("GetHistory", Type.GetType("System.String"))
+                .Add("Execute", Type.GetType("System.String"))
+                .Add("IsAuditReqd", Type.GetType("System.String"))
+                .Add("IsHistReqd", Type.GetType("System.String"))
+                .Add("IsChild", Type.GetType("System.String"))
+
+            End With
+            Dim dr As DataRow
+            dr = ds.Tables(0).NewRow
+            ds.Tables(0).Rows.Add(dr)
+            With ds.Tables(0).Rows(0)
+                .Item("New") = "0"
+                .Item("Modify") = "0"
+                .Item("Confirm") = "0"
+                .Item("Clear") = "0"
+                .Item("Cancel") = "0"
+                .Item("View") = "0"
+                .Item("Print") = "0"
+                .Item("Delete") = "0"
+                .Item("Approve") = "0"
+                .Item("Reject") = "0"
+                .Item("Draft") = "0"
+                .Item("GetDrafts") = "0"
+                .Item("GetUnAuthorized") = "0"
+                .Item("GetHistory") = "0"
+                .Item("Execute") = "0"
+                .Item("IsAuditReqd") = "0"
+                .Item("IsHistReqd") = "0"
+                .Item("IsChild") = "0"
+            End With
+            Return ds
+
+        Catch ex As Exception
+            Throw
+        End Try
+    End Function
+
+    Public Function UpdateOperation(ByVal ObjEmptyDs As DataSet, ByVal ObjDataDS As DataSet)
+
+        If ObjDataDS.Tables.Count > 0 Then
+            For i As Integer = 0 To ObjDataDS.Tables(0).Rows.Count - 1
+                ObjEmptyDs.Tables(0).Rows(0).Item(ObjDataDS.Tables(0).Rows(i).Item(1)) = "1"
+            Next
+        End If
+
+        Return ObjEmptyDs.GetXml
+    End Function
+    Public Function SetTagValue(ByVal XMLStr As String, ByVal TagName As String, ByVal value As String) As String
+        Dim xmldoc As New XmlDocument
+        xmldoc.LoadXml(XMLStr)
+        Dim placeallocation As XmlElement = CType(xmldoc.GetElementsByTagName(TagName).Item(0), XmlElement)
+        placeallocation.InnerXml = value
+        Return xmldoc.InnerXml
+    End Function
+    Public Shared Function GetTagValue(ByVal Str As String, _
+                                            ByVal TagName As String) As String
+        Dim xmldoc As New XmlDocument
+        xmldoc.LoadXml(Str)
+
+        Dim n As XmlNodeList
+        n = xmldoc.GetElementsByTagName(TagName)
+
+        If n.Count > 0 Then
+            Return n(0).InnerXml
+        Else
+            Return ""
+        End If
+
+    End Function
+    Public Function DataSwapping(ByVal DS As DataSet) As DataSet
+
+        Try
+
+            Dim dsSwap As New DataSet
+            dsSwap.DataSetName = "Dataset"
+            dsSwap.Tables.Add("Table")
+            With dsSwap.Tables(0).Columns
+                .Add("Value", Type.GetType("System.String"))
+                .Add("Name", Type.GetType("System.String"))
+            End With
+
+            Dim new_row As Integer = 0
+            If DS.Tables(0).Rows.Count > 0 Then
+                For i As Integer = 0 To DS.Tables(0).Columns.Count - 1
+                    If DS.Tables(0).Rows(0).Item(i) Then
+                        Dim dr As DataRow
+                        dr = dsSwap.Tables(0).NewRow
+                        dsSwap.Tables(0).Rows.Add(dr)
+
+                        dsSwap.Tables(0).Rows(new_row).Item(0) = DS.Tables(0).Rows(0).Item(i)
+                        dsSwap.Tables(0).Rows(new_row).Item(1) = DS.Tables(0).Columns(i)
+                        new_row = new_row + 1
+                    End If
+                Next
+            End If
+            Return dsSwap
+        Catch ex As Exception
+
+        End Try
+    End Function
+
+
+    Public Function DataOthersSwapping(ByVal DS As DataSet) As DataSet
+
+        Try
+
+            Dim dsSwap As New DataSet
+            dsSwap.DataSetName = "Dataset"
+            dsSwap.Tables.Add("Table")
+            With dsSwap.Tables(0).Columns
+                .Add("Value", Type.GetType("System.String"))
+                .Add("Name", Type.GetType("System.String"))
+            End With
+
+            Dim new_row As Integer = 0
+            If DS.Tables(0).Rows.Count > 0 Then
+                For i As Integer = 0 To DS.Tables(0).Columns.Count - 1
+                    If Not DS.Tables(0).Rows(0).Item(i) Then
+                        Dim dr As DataRow
+                        dr = dsSwap.Tables(0).NewRow
+                        dsSwap.Tables(0).Rows.Add(dr)
+
+                        dsSwap.Tables(0).Rows(new_row).Item(0) = DS.Tables(0).Rows(0).Item(i)
+                        dsSwap.Tables(0).Rows(new_row).Item(1) = DS.Tables(0).Columns(i)
+                        new_row = new_row + 1
+                    End If
+                Next
+            End If
+            Return dsSwap
+        Catch ex As Exception
+
+        End Try
+    End Function
+    Public Function DataMenuOthersSwapping(ByVal DS As DataSet) As DataSet
+
+        Try
+
+            Dim dsSwap As New DataSet
+            dsSwap.DataSetName = "Dataset"
+            dsSwap.Tables.Add("Table")
+            With dsSwap.Tables(0).Columns
+                .Add("Value", Type.GetType("System.String"))
+                .Add("Name", Type.GetType("System.String"))
+            End With
+
+            Dim new_row As Integer = 0
+
+            For i As Integer = 0 To DS.Tables(0).Columns.Count - 1
+                If Not DS.Tables(0).Rows(0).Item(i) Then
+                    Dim dr As DataRow
+                    dr = dsSwap.Tables(0).NewRow
+                    dsSwap.Tables(0).Rows.Add(dr)
+
+                    dsSwap.Tables(0).Rows(new_row).Item(0) = DS.Tables(0).Rows(0).Item(i)
+                    dsSwap.Tables(0).Rows(new_row).Item(1) = DS.Tables(0).Columns(i)
+                    new_row = new_row + 1
+                End If
+            Next
+
+            Return dsSwap
+        Catch ex As Exception
+
+        End Try
+    End Function
+
+
+    Private Function FnAssignToDS(ByRef DSet As DataSet, ByVal ItmName As String, ByVal ItmVal As String)
+        Try
+            DSet.Tables(0).Columns.Add(ItmName, Type.GetType("System.String"))
+            DSet.Tables(0).Rows(0).Item(ItmName) = ItmVal.ToString()
+        Catch ex As Exception
+            Throw
+        End Try
+    End Function
+
+
+End Class
+End Namespace

@@ -1,0 +1,78 @@
+Imports WELNONO.SAM.DAL
+Namespace SAM.OM
+Public Class OM_PersonalMenu
+
+    Dim objdal As New clsDAL_PersonalMenu
+    'Const_Declaration
+    Dim strlang As String
+    Dim objBbkConfig As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
+    Dim strconn As String
+    Dim tranmode1 As Boolean
+    Dim objtxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
+    Dim strUniqueid As String
+    Dim Dsreturn As New DataSet
+    Dim objtdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim strreturn As String
+
+    Public Function FnGetMenuName(ByVal strUniqueid As String, ByVal strMainVal As String) As String
+        Try
+            strconn = objBbkConfig.GetCnStr
+            tranmode1 = objtxn.FuncCreateConnection(strUniqueid, strconn)
+            strreturn = objdal.FuncSAM_sGetMenuName(strUniqueid, strMainVal)
+            objtxn.FuncCloseConnection(strUniqueid)
+            Return strreturn
+        Catch
+            Throw
+        End Try
+    End Function
+
+    Public Function FnGetMenuDet(ByVal strUniqueid As String, ByVal strMenuID As String, ByVal strUserId As String) As String
+        Try
+            strconn = objBbkConfig.GetCnStr
+            tranmode1 = objtxn.FuncCreateConnection(strUniqueid, strconn)
+            strreturn = objdal.FuncSAM_sPersonalMenuSelect(strUniqueid, strMenuID, strUserId)
+            objtxn.FuncCloseConnection(strUniqueid)
+            Return strreturn
+        Catch
+            Throw
+        End Try
+    End Function
+
+    Public Function FnInsertDet(ByVal strUniqueid As String, ByVal strMainVal As String) As String
+        Try
+            strconn = objBbkConfig.GetCnStr
+            tranmode1 = objtxn.FuncCreateConnection(strUniqueid, strconn)
+            strreturn = CStr(objdal.FuncSAM_sPersonalMenuInsert(strUniqueid, strMainVal))
+            objtxn.FuncCloseConnection(strUniqueid)
+            Return strreturn
+        Catch
+            Throw
+        End Try
+    End Function
+
+    Public Function FnUpdateDet(ByVal strUniqueid As String, ByVal strMainVal As String) As String
+        Try
+            strconn = objBbkConfig.GetCnStr
+            tranmode1 = objtxn.FuncCreateConnection(strUniqueid, strconn)
+            strreturn = CStr(objdal.FuncSAM_sPersonalMenuUpdate(strUniqueid, strMainVal))
+            objtxn.FuncCloseConnection(strUniqueid)
+            Return strreturn
+        Catch
+            Throw
+        End Try
+    End Function
+
+    Public Function FnDeleteDet(ByVal strUniqueid As String, ByVal strUserID As String, ByVal strMenuid As String) As String
+        Try
+            strconn = objBbkConfig.GetCnStr
+            tranmode1 = objtxn.FuncCreateConnection(strUniqueid, strconn)
+            strreturn = CStr(objdal.FuncSAM_sPersonalMenuDelete(strUniqueid, strMenuid, strUserID))
+            objtxn.FuncCloseConnection(strUniqueid)
+            Return strreturn
+        Catch
+            Throw
+        End Try
+    End Function
+End Class
+
+End Namespace

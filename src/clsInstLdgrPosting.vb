@@ -1,0 +1,406 @@
+#Region "Namespaces."
+
+Imports System.Data
+Imports System.Web.HttpServerUtility
+Imports TTTools
+Imports WELNONO.DALAppropriation
+Imports TTCustomExceptionHandler
+
+Imports TTDataAccess.FRW
+Imports THEMEPROCBSFRW.FRW.TTSeqCreator
+Imports THEMEPROCBSFRW.FRW.TTDeveloper
+Imports WELNONO.DAL_THEMEPROCBS
+Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports THEMEPROCBSFRW.FRW.TTUnAuthorized
+Imports WELNONO.BRValidation
+Imports WELNONO.FAS
+Imports System.Web
+Imports System.Web.Services
+#End Region 'References
+
+#Region "Instmt_Ldg_Posting"
+
+#Region "Class clsInstLdgrPosting."
+Partial Public Class clsInstLdgrPosting
+
+#Region "Declaring Global objects of other Classes."
+    ''' <summary>
+    ''' All working state lives in instance fields. FnInsertInstLdgrEntry and its recursive
+    ''' calls share these fields on the same instance.
+    ''' </summary>
+    Dim objFAS As New clsDAL_VoucherEntry
+    Dim objTxn As New DAComCon
+    Dim objseq As New DAComCon_SeqCreator
+    Dim objTdll As New StrManip
+    Dim objEncodr As New Encoder
+    Dim objBnkSys As New clsTHEMEPROCBS
+    Dim objXMLMsg As New clsXMLMessage
+    Dim objUnAuth As New TTUnAuthorized
+    Dim objBRVld As New ClsBRValidation
+    Dim ObjApprptn As New WELNONO.DALAppropriation.clsDALAppropriation
+    Dim ObjCtoLdgr As New clsCommonToLdgr
+    Dim objDmdChrg As New clsDmdChrgCalc
+    Dim ObjCSHilp As New clsCSHInstLdgrPosting
+    Dim ObjBRSilp As New clsBRSInstLdgrPosting
+    Dim ObjDEPilp As New clsDEPInstLdgrPosting
+    Dim ObjLONilp As New clsLONInstLdgrPosting
+    Dim ObjIDHilp As New clsIDHInstLdgrPosting
+    Dim ObjIBTilp As New clsIBRInstLdgrPosting
+    Dim ObjCUSilp As New clsCUSInstLdgrPosting
+    Dim ObjINTilp As New clsINTInstLdgrPosting
+    Dim ObjFAMilp As New clsDEPInstLdgrPosting
+    Dim ObjINSilp As New clsLONInstLdgrPosting
+#End Region
+
+#Region "Declaring local Variables."
+
+    Dim DTblDet As DataTable
+    Dim dsDelHdr As New DataSet
+    Dim dsHdrDet As New DataSet
+    Dim DsFas As New DataSet
+    Dim DsML As New DataSet
+    Dim DsOppML As New DataSet
+    Dim DsOppFAS As New DataSet
+    Dim DsBO As New DataSet
+    Dim dsGLHD As New DataSet
+    Dim DsChrgXMlDS As DataSet
+    Dim DsObj As DataSet
+    Dim DsHdr As DataSet
+    Dim DsDet As DataSet
+    Dim DsODel As DataSet
+
+    Dim colParam As Collection
+    Dim colParamName As Collection
+    Dim strOppBrID As String
+    Dim intL, intInsGrpID, intBCInsGrpSlNo, intBCInsGrpID As Object
+    Dim intInsGrpSlNo, intHdrRws As Object
+    Dim intHdrID, intHdrUnqID, p_Result, intMnLdgr, intLdgrIdx, intIGrpSlNo, intIGrpIBT, intIGrpSNo As Integer
+    Dim strMnFAS, strOppFAS, IsIBT, strIBTXml, strResApp, strIBTFAS, strIBTReg, strMnOrg, strFAS As String
+    Dim strSetlmntID, strPrdID, strAutoCr, StrErrMsg, strTName, IsABB, strIBTNo, strBrID As String
+    Dim strBrDate, strFASXML, strCrtdBy, strMsgs, strMsg As String
+    Dim strActMnLdgr, StrActOprBrID As String
+    Dim strIsFAS As String
+    Dim strInstPost, strTmpVch, strOrgEntry, strResEntry, strOnTxnAmt, strIsApprove, strRealzd, strBaln As String
+    Dim strShwToHO, strShwToResBr, strTFas, strJVNo As String
+
+    Dim strOprBrID As String
+    Dim StrOprTag, strUserID As String
+    Dim strMnuId As String
+
+
+    Dim strSchemaCaptn As String
+    Dim strAPurp As String
+    Dim IsExists, IsEntryAllowd, IsChlnPrnt As String
+    Dim strIDHFetch, strTxnSrc As String
+    Dim strLang As String
+    Dim strIsCshEx As String
+    Dim objApprval As String
+    Dim strFASTxnID As String
+    Dim strAppTag As String
+    Dim strVchEntrystr As String
+    Dim strLedgr As String
+    Dim OLedgr As String
+    Dim strBrXml, strOldOprID, strLogDt As String
+    Dim strCyID As String
+    Dim strBusnDt As String
+    Dim strBOXml As String
+    Dim strAppXml, strGLHeadXML As String
+    Dim strGrdRecStatus As String
+
+    Dim strOprID As String
+    Dim strMnPrdID As String
+    Dim StrHdrXML, strDetXML, strDelXML, strHdrFlds As String
+    Dim strTxnID As String
+    Dim strOldMnLdgr As String
+    Dim strActLdgr(2), StrLclRet(2), strCshDet(2), StrRet(2), StrRst(3), StrRtnILP(4), StrRtnsILP(4), strMnLdgrDs(2) As String
+    Dim txnamt As String
+    Dim cul As New System.Globalization.CultureInfo("hi-IN", True)
+
+    ''--Declaration of Variables for the IBT Sending Part in Corp Ldgr Posting---''
+    Dim StrOppIBT As New Text.StringBuilder
+    Dim IBTOPPFlag As Boolean
+    ''-----------End of the IBT Part----------''
+    ''-- Below Line added for Validation Purpose
+    ''--- 02-Dec-2009
+    Dim DsVw As New DataSet
+    Dim DsVsel As New DataSet
+    Dim StrVOprType As String
+
+    Dim IntVi As Integer
+    Dim StrRetV(2) As String
+#End Region '--------------------End of the Variables Declaration------------------------------------------------------------------------------------
+
+    Public Property ScrXmlCaption() As String
+        Get
+            Return strSchemaCaptn
+        End Get
+        Set(ByVal value As String)
+            strSchemaCaptn = value
+        End Set
+    End Property
+
+#Region "FnInsertInstLdgrEntry function to insert data to MainLdgr table."
+    '+++++++++++++++++++++++++++++Function to Insert data into INSTMAINLDGR table.++++++++++++++++++++++++++++++++++++++++++++++++++
+    Dim PayFlg As Boolean = True '-- ((New Pair Scenario))
+    Dim flag As Integer = 0
+    ''' <summary>
+    ''' Returns three elements. Element 0 is "-1" on success or "0" on failure with the message
+    ''' in element 1. An empty strLdgrXml skips the ledger part and goes straight to vouchers.
+    ''' </summary>
+    Public Function FnInsertInstLdgrEntry(ByVal strUnqID As String, ByVal strLdgrXml As String, ByVal strDelLdgrXml As String, ByVal strFASXml As String, ByVal strDtlXml As String, ByVal strPurp As String, ByVal strLang As String, ByVal StrErrMsg As String, ByVal AllowOverride As Boolean, Optional ByVal StrMnuID As String = "", Optional ByVal Amount As String = Nothing) As String()
+        Try
+            ' New String(2) gives three elements, indices 0 to 2.
+            Dim StrRets() As String = New String(2) {}
+            Dim dsNewLdgr, dsCharges As DataSet
+            Dim intLdgr As Integer
+            Dim strLdgr As String 'to check whether the entry is a cash or instrument ledger
+            Dim DRow As DataRow
+
+            dsNewLdgr = New DataSet
+            dsCharges = New DataSet
+
+            StrRets(0) = "-1"
+
+            If Not strLdgrXml = "" Then
+                ' The fragment is wrapped in one root element so it parses as a single
+                ' document.
+                strLdgrXml = "<NewLdgrDS>" & strLdgrXml & "</NewLdgrDS>"
+                Call ObjCtoLdgr.FnInitDmdChrgXML(DsChrgXMlDS)
+                If StrRets(0) = "-1" Then
+                    dsNewLdgr = objTdll.FnXMLToDS(strLdgrXml, "")
+
+                    ' DetailLdgr is read at the same index as HeaderLdgr. Each header row
+                    ' therefore needs a detail row at the same position.
+                    For intLdgr = 0 To dsNewLdgr.Tables("HeaderLdgr").Rows.Count - 1
+
+                        strAppTag = dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("Approve")
+                        strUserID = dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("CrtdBy")
+
+                        '----Function (ON TXN DEMAND CHARGE).
+                        Dim strCharges As String
+
+                        strCharges = objBnkSys.Fn_SAM_sGetChrgs(strUnqID, StrMnuID,
+                                dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("OprID"),
+                                dsNewLdgr.Tables("DetailLdgr").Rows(intLdgr)("SetlmntID"),
+                                dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("BrID"),
+                                dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("PrdID"),
+                                dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("AcctID"), dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("BusnsDt"))
+                        dsCharges = objTdll.FnXMLToDS(strCharges, "")
+                        If (dsCharges.Tables.Count > 0) Then
+                            If (dsCharges.Tables(0).Rows.Count > 0) Then
+                                DRow = DsChrgXMlDS.Tables("ITEMDET").NewRow()
+                                DsChrgXMlDS.Tables("ITEMDET").Rows.Add(DRow)
+                                ' Row 0 is always the row just added, because the table is
+                                ' cleared right after serialising below. Only the first charge
+                                ' row returned by the lookup is used.
+                                DsChrgXMlDS.Tables("ITEMDET").Rows(0).Item("BrID") = dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("BrID")
+                                DsChrgXMlDS.Tables("ITEMDET").Rows(0).Item("PrdID") = dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("PrdID")
+                                DsChrgXMlDS.Tables("ITEMDET").Rows(0).Item("AcctID") = dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("AcctID")
+                                DsChrgXMlDS.Tables("ITEMDET").Rows(0).Item("CyID") = dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("CyFK")
+                                DsChrgXMlDS.Tables("ITEMDET").Rows(0).Item("TxnAmount") = dsCharges.Tables(0).Rows(0).Item("Amt")
+                                DsChrgXMlDS.Tables("ITEMDET").Rows(0).Item("PrdChrgID") = dsCharges.Tables(0).Rows(0).Item("PrdChrgID")
+                                strCharges = objTdll.FnDSToXML(DsChrgXMlDS)
+                                ' Clearing here keeps the next ledger row's charge from being
+                                ' written over this one.
+                                DsChrgXMlDS.Tables(0).Rows.Clear()
+                                StrLclRet = objDmdChrg.Fn_SAM_sOnTxnDmdChrg_INS(strUnqID, dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("BrID"), dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("PrdID"), dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("AcctID"), strCharges, dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("BusnsDt"), strUserID, 0, 0, 0, 0, dsCharges.Tables(0).Rows(0).Item("PrdChrgID"), "")
+                                ' A "0" from the charge insert stops the loop. It also empties
+                                ' strLdgrXml, so the ledger save is skipped and the failure is
+                                ' returned.
+                                If (StrLclRet(0) = "0") Then
+                                    strLdgrXml = ""
+                                    StrRets(0) = StrLclRet(0)
+                                    StrRets(1) = StrLclRet(1)
+                                    Exit For
+                                End If
+                            End If
+                        End If
+                        strLdgr = dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("Ldgr")
+
+                        ' Approved entries outside a main ledger group, where both group
+                        ' fields are "0", pass Amount, or "0" when Amount is Nothing. Offset
+                        ' entries posted recursively with purpose "SEI" pass Amount as given.
+                        ' Everything else passes "0".
+                        If strAppTag = "Y" And dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("MnLdgrInsGrpID") = "0" And dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("MnLdgrInsGrpSlNo") = "0" Then
+                            If Not Amount Is Nothing Then
+                                strOnTxnAmt = Amount
+                            Else
+                                strOnTxnAmt = "0"
+                            End If
+                        ElseIf strPurp = "SEI" Then
+                            strOnTxnAmt = Amount
+                        Else
+                            strOnTxnAmt = "0"
+                        End If
+                        StrLclRet = objBnkSys.Fn_SAM_sGetIntCalcPurpose(strUnqID, dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("OprType"), dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("BrID"), dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("PrdID"), dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("AcctID"), dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("BusnsDt"), dsNewLdgr.Tables("DetailLdgr").Rows(intLdgr)("ValueDt"), strUserID, strOnTxnAmt, strLang, intInsGrpID, 0)
+
+                        If StrLclRet(0) = "0" Then
+                            strLdgrXml = ""
+                            StrRets(0) = StrLclRet(0)
+                            StrRets(1) = StrLclRet(1)
+                            Exit For
+                        ElseIf Not StrLclRet(1) = "" Then
+                            Dim dsOppLdgr, dsOppDet, dsOppBo As New DataSet
+                            Dim strOppML, strOppFAS, strOppdet As String
+                            ' The recursive call below runs on this same instance and
+                            ' reassigns shared fields such as intInsGrpID, strAppTag and
+                            ' strUserID. Only intInsGrpID is saved here and put back after the
+                            ' call returns.
+                            intBCInsGrpID = intInsGrpID
+                            dsOppLdgr = objTdll.FnXMLToDS(StrLclRet(1), "")
+                            ' Each builder gets its own copy, so nothing one of them does to
+                            ' its dataset reaches the other.
+                            dsOppDet = dsOppLdgr.Copy
+                            dsOppBo = dsOppLdgr.Copy
+                            strOppFAS = FnSetLdgrPost(dsOppLdgr)
+                            strOppML = FnSetFASPost(dsOppDet)
+                            strOppdet = strDtlXml
+                            ' The result of FnSetLdgrPost is passed as the ledger XML and the
+                            ' result of FnSetFASPost as the voucher XML. When the ledger part
+                            ' is empty, no offset entry is posted.
+                            If strOppFAS <> "" Then
+                                StrRtnsILP = FnInsertInstLdgrEntry(strUnqID, strOppFAS, "", strOppML, strOppdet, "SEI", strLang, StrErrMsg, True)
+                                ' A failed offset posting empties strLdgrXml, so this entry is
+                                ' not saved. The "0" also reaches StrLclRet, so the failure is
+                                ' returned. The loop itself keeps running.
+                                If StrRtnsILP(0) = "0" Then
+                                    strLdgrXml = ""
+                                    StrRets(0) = StrRtnsILP(0)
+                                    StrLclRet(0) = StrRets(0)
+                                    StrRets(1) = StrRtnsILP(1)
+                                End If
+                                ' Puts back the group ID that the recursive call's own save
+                                ' step overwrote, so the entry being posted keeps its group.
+                                intInsGrpID = intBCInsGrpID
+                            End If
+                        End If
+                    Next
+
+                    If Not strLdgrXml = "" Then
+                        StrLclRet = objBnkSys.FnSAM_sGetAcctRVER(strUnqID, strLdgrXml, strPurp)
+
+                        ' A "0" result does not stop posting. In that case rows keep the
+                        ' RVersion they arrived with.
+                        If StrLclRet(0) <> "0" Then
+                            Dim dsODR As New DataSet
+                            dsODR = objTdll.FnXMLToDS(StrLclRet(1), "")
+                            For intLdgr = 0 To dsNewLdgr.Tables("HeaderLdgr").Rows.Count - 1
+                                For intODR As Integer = 0 To dsODR.Tables.Count - 1
+                                    ' Only the first row of each returned table is compared. A
+                                    ' header row gets a new version only when TxnID, BrID,
+                                    ' PrdID and AcctID all match.
+                                    If dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("TxnID") = dsODR.Tables(intODR).Rows(0)("TxnID") And dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("BrID") = dsODR.Tables(intODR).Rows(0)("BrID") And dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("PrdID") = dsODR.Tables(intODR).Rows(0)("PrdID") And dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("AcctID") = dsODR.Tables(intODR).Rows(0)("AcctID") Then
+                                        dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("RVersion") = dsODR.Tables(intODR).Rows(0)("RVersion")
+                                    End If
+                                Next
+                            Next
+                        End If
+
+                        ' HeaderLdgr must have at least one row, because row 0 is read here
+                        ' without a check. The XML is rebuilt in attribute format from
+                        ' dsNewLdgr so the refreshed RVersion values are what gets posted.
+                        ' Setting StrLclRet(0) to "-1" lets the save go ahead even when the
+                        ' version lookup above returned "0".
+                        intLdgr = 0 : strOprID = dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("OprID") : strLdgr = dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("Ldgr") : intInsGrpID = dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("InsGrpID") : strLdgrXml = objTdll.FnXMLInAttrFrmt(dsNewLdgr) : strLogDt = dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("CrtdDt") : strUserID = dsNewLdgr.Tables("HeaderLdgr").Rows(intLdgr)("CrtdBy") : StrLclRet(0) = "-1"
+                    End If
+                End If
+                If StrLclRet(0) = "-1" Then
+                    If strDelLdgrXml = "" Then
+                        ' An empty delete list still gets the full wrapper with an empty
+                        ' HeaderLdgr, so the post always receives the same structure.
+                        strDelLdgrXml = "<NewLdgrDS><Ledger><NewDataSet><HeaderLdgr></HeaderLdgr></NewDataSet></Ledger></NewLdgrDS>"
+                    Else
+                        strDelLdgrXml = "<NewLdgrDS>" & strDelLdgrXml & "</NewLdgrDS>"
+                    End If
+
+                    StrRets = FnSAM_sInstLdgrPost(strUnqID, strLdgrXml, strDelLdgrXml, AllowOverride)
+                    If StrRets(0) = "0" Then
+                        ' On failure, the resource text for the returned code is appended to
+                        ' the caller's BRExceptions message.
+                        StrRets(1) = objXMLMsg.FuncAppendMessage(StrErrMsg, StrRets(1), "BRExceptions", objTdll.FNReadResource(StrRets(1), strLang, "MSG"), "")
+                    End If
+                Else
+                    StrRets(0) = "0"
+                End If
+            End If
+
+            ' Vouchers are written only after the ledger posted with "-1", or when no ledger
+            ' XML was given. Branch, dates, user and FAS transaction ID come from the first
+            ' row of the detail XML.
+            If StrRets(0) = "-1" And Not strFASXml = "" Then
+                DsFas = New DataSet
+                DsFas = objTdll.FnXMLToDS(strDtlXml, "")
+                strBrID = DsFas.Tables(0).Rows(0).Item("BrID")
+                strBrDate = DsFas.Tables(0).Rows(0).Item("BusnDt")
+                strCrtdBy = DsFas.Tables(0).Rows(0).Item("CrtdBy")
+                strLogDt = DsFas.Tables(0).Rows(0).Item("CrtdDt")
+                strFASTxnID = DsFas.Tables(0).Rows(0).Item("FASTxnID")
+                StrRets = objFAS.FuncInsertVoucherEntry(strUnqID, strBrID, strBrDate, strFASXml, strCrtdBy, strLogDt, strFASTxnID)
+                If StrRets(0) = "0" Then
+                    StrErrMsg = StrRets(1)
+                Else
+                    ' Once the voucher is stored, its FAS transaction ID is linked to the
+                    ' instrument group from the ledger save.
+                    StrRets = FnSAM_sILFASTxnID_UPD(strUnqID, strFASXml, intInsGrpID, strBrDate, strFASTxnID)
+                End If
+            End If
+            '--------------------------------IBT Part Added -----------------------------------''
+
+            If StrRets(0) = "-1" Then
+                ' dsNewLdgr is filled only from the ledger XML, so this check needs that XML
+                ' to have been supplied. strAppTag holds the value from the last ledger row
+                ' processed, or from a recursive call if one ran last.
+                If FnIsIBTLedger(strUnqID, dsNewLdgr.Tables("DetailLdgr").Rows(0)("ContraOprtnID")) And strAppTag = "Y" Then
+                    ''--Defaultly at Updation in this function IBT flag
+                    '' being update to Delivery Flag.When we combined Insert
+                    ''and updation this functionality gets stopped.So this 
+                    ''functionality is added here.
+                    ''''''----------------------------------------------------------''
+                    strResApp = "N"
+                    ' BRS posting builds its IBT register with its own framing routine.
+                    If StrMnuID = "BRSMPost" Then
+                        Call FnFrameIBTRegister_BRS(strUnqID, dsNewLdgr, strIBTXml, strIBTFAS, strIBTReg, strResApp, strPurp)
+                    Else
+                        Call FnFrameIBTRegister(strUnqID, dsNewLdgr, strIBTXml, strIBTFAS, strIBTReg, strResApp, strPurp)
+                    End If
+                    Dim dsIBTReg As New DataSet
+                    ' The framed register must contain an IBTRegister row, because row 0 is
+                    ' read without a check.
+                    dsIBTReg = objTdll.FnXMLToDS(strIBTReg, "")
+                    Dim stIBTNo As String = dsIBTReg.Tables("IBTRegister").Rows(0)("IBTNo")
+                    StrRets = FnIBT_sOppRegister_INS(strUnqID, strIBTReg, "N")
+                    ''*********************End of the newly added code on 30 Oct 2004*************************
+
+                End If
+            End If
+            ' Nothing compares equal to "" in VB, so an unset number also becomes "0".
+            If strIBTNo = "" Then
+                strIBTNo = "0"
+            End If
+            ' On success, element 1 carries the instrument group ID. Element 2 carries the IBT
+            ' number only for BRSMPost and "0" for every other menu.
+            If StrMnuID = "BRSMPost" Then
+                If StrRets(0) = "-1" Then
+                    StrRets(1) = intInsGrpID
+                    StrRets(2) = strIBTNo
+                End If
+            Else
+                If StrRets(0) = "-1" Then
+                    StrRets(1) = intInsGrpID
+                    StrRets(2) = "0"
+                End If
+            End If
+            Return StrRets
+        Catch
+            Throw
+        End Try
+    End Function
+#End Region 'FnInsertInstLdgrEntry function to insert data to MainLdgr table.
+
+
+End Class
+
+
+#End Region
+
+#End Region

@@ -1,0 +1,189 @@
+Imports TTDataAccess.FRW.TTDataAccess
+Imports WELNONOFRW.FRW.CBS_Config
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports System.Data.OleDb
+Imports System.Web
+Imports System.Web.Mail
+
+''' <summary>
+''' Builds grid markup and approval splits for business screens; each grid column entry has the form
+''' "header:width:align:field".
+''' </summary>
+Public Class clsTTBusnsOptions
+
+    Private objTxn As New DAComCon
+    Private objBConfg As New CBS_Config
+    Private objTDll As New StrManip
+
+    Private strConn As String 'MainBranch Data Connection
+
+    Private p_Result As String
+    Private colParam As Collection
+    Private colParamName As Collection
+
+    Private dswaiver As DataSet
+    Private dsBusn As DataSet
+    Private dsHdrDet As DataSet
+
+    'Functions
+
+
+    Public Function FnGetAppropriation(ByVal strScrID As String, ByVal strOprID As String, ByVal strBrID As String, ByVal intAmt As Integer) As String
+        Try
+
+            Dim introws As Integer 'Applicable Approval Rows
+            dswaiver = New DataSet
+
+            ' Each approver row gets an equal share of intAmt. The / yields a Double that is
+            ' rounded back into the Integer, so 1000 across 3 rows gives 333 per row, and the
+            ' shares need not add up to the original amount.
+            If dswaiver.Tables(0).Rows.Count <> 0 Then
+                introws = dswaiver.Tables(0).Rows.Count
+            End If
+
+            'Algorithm
+            '3.Baesed on rows we need to find no of execs reqd to approve & amount each should approve
+
+            intAmt = intAmt / introws
+
+            'Add a column with amt for each row
+            Dim clmn As DataColumnCollection = dswaiver.Tables(0).Columns
+            ' Added without a type, so ApprAmount is a String column and each share is stored as
+            ' text.
+            clmn.Add("ApprAmount")
+
+            'Assign Amount to each row
+            For i As Integer = 0 To dswaiver.Tables(0).Rows.Count - 1
+                dswaiver.Tables(0).Rows(i).Item("ApprAmount") = intAmt
+            Next
+
+            Return objTDll.FnDSToXML(dswaiver)
+
+        Catch
+            Throw
+        End Try
+    End Function
+
+
+    ' Description:	Function to build column expressiom for myGrid centrally 
+    Public Function Fn_BuildClmStr(ByVal BusnsColumns As String) As String
+        ' Expands each "header:width" pair to "header:width:Left:header,"; for example
+        ' "AcctNo:100px" becomes "AcctNo:100px:Left:AcctNo,". Every entry needs a colon, or
+        ' arr2(1) raises IndexOutOfRangeException. The result ends with a comma.
+        Try
+            Dim strClms As String = ""
+            Dim arr1() As String = BusnsColumns.Split(",")
+            Dim arr2() As String
+            For counter As Integer = 0 To UBound(arr1)
+                arr2 = arr1(counter).Split(":")
+                strClms = strClms & arr2(0) & ":" & arr2(1) & ":Left:" & arr2(0) & ","
+            Next
+
+            Return strClms
+
+        Catch
+            Throw
+        End Try
+    End Function
+
+    ' Description:	Function to genrate datagrid script using comma separated column header:columnwidth string
+    Public Function Fn_BOCtrlXML(ByVal StrBOCtrl As String, ByVal StrBusnsColmns As String, ByVal StrDataSrc As String, Optional ByVal strUsrid As String = Nothing, Optional ByVal strLang As String = Nothing, Optional ByVal strCmnGrdHdng As Collection = Nothing) As String
+
+
+        ' Any error inside this block falls into the empty Catch, so the caller gets Nothing
+        ' instead of an exception. An empty column list also gives Nothing.
+        Try
+            Dim i As Integer
+            Dim objstr As New StrManip
+            Dim strLblCaption As String
+            Dim strTbl As String
+            Dim arr1() As String
+            Dim arr2() As String
+            Dim arrDtSrc() As String
+            ' This grid always gets a right-aligned LSASRefNo column at the end, so that column
+            ' counts in UBound(arr1) and takes the last-column caption rule below.
+            If StrBOCtrl = "TTBLnClosure_GrdTrans" Then
+                StrBusnsColmns = StrBusnsColmns & ",LSASRefNo:200px:Right:LSASRefNo"
+            End If
+            If StrBusnsColmns <> "" Then
+                arr1 = Split(StrBusnsColmns, ",", , vbBinaryCompare)
+                ' When captions are translated, arrDtSrc(3) supplies the resource prefix, so the
+                ' data source then needs at least four underscore-separated parts.
+                arrDtSrc = Split(StrDataSrc, "_", , vbBinaryCompare)
+
+                ' The first header cell is a fixed 20px selector column. The expression() styles,
+                ' read only by older Internet Explorer, keep the headers pinned while _GridDiv
+                ' scrolls.
+                strTbl = "<TABLE id='" & StrBOCtrl & "_GridTable' class='FGTABLE'  dataSrc='" & StrDataSrc & "' > " & _
+                         "<thead > " & _
+                         "<TR> " & _
+                         "<th class='FGTHlocked' style='WIDTH:20px; TOP: expression(document.getElementById(""" & StrBOCtrl & "_GridDiv"").scrollTop-2); LEFT: expression(document.getElementById(""" & StrBOCtrl & "_GridDiv"").scrollLeft);' > " & _
+                         "<input type=""hidden"" value=""" & StrBOCtrl & "_GridDiv"" id=""hdnCurGrd"" NAME=""hdnCurGrd"">   </th> "
+                For i = 0 To UBound(arr1)
+                    If strUsrid Is Nothing Then
+
+
+                        arr2 = Split(arr1(i), ":", , vbBinaryCompare)
+                        strTbl = strTbl & "<th  class='FGTH' style='Width:" & arr2(1) & "; TOP: expression(document.getElementById(""" & StrBOCtrl & "_GridDiv"").scrollTop-2)';>  " & arr2(0) & "</th>"
+                    Else
+                        arr2 = Split(arr1(i), ":", , vbBinaryCompare)
+                        ' A missing language also takes this branch, because Nothing compares
+                        ' equal to an empty string, not to en-US.
+                        If strLang <> "en-US" Then
+
+                            ' The first four columns and the last one use shared BOCOM_ captions;
+                            ' the others are looked up under the screen's own prefix.
+                            If i = 0 Or i = 1 Or i = 2 Or i = 3 Or i = UBound(arr1) Then
+                                strLblCaption = objstr.FNReadResource("BOCOM_" & arr2(3), strLang, "CAPTION")
+                            Else
+                                strLblCaption = objstr.FNReadResource(arrDtSrc(3) & "_" & arr2(3), strLang, "CAPTION")
+                            End If
+
+                            strTbl = strTbl & "<th  class='FGTH' style='Width:" & arr2(1) & "; TOP: expression(document.getElementById(""" & StrBOCtrl & "_GridDiv"").scrollTop-2)';>  " & strLblCaption & "</th>"
+
+                        Else
+
+
+                            strTbl = strTbl & "<th  class='FGTH' style='Width:" & arr2(1) & "; TOP: expression(document.getElementById(""" & StrBOCtrl & "_GridDiv"").scrollTop-2)';>  " & arr2(0) & "</th>"
+                        End If
+
+                    End If
+                Next
+                ' There is one template row. Each span is bound through dataFld to the fourth part
+                ' of its entry, so every entry must have four parts.
+                strTbl = strTbl & "</TR> </thead>" & _
+                         " <TBODY> <tr> <td class='FGTD' style='WIDTH:20px'><Input Type = button Value='.' onclick = selectGridRow('" & StrBOCtrl & "'); style='height: 18Px;font-size=5Pt' >  </td>"
+                For i = 0 To UBound(arr1)
+                    arr2 = Split(arr1(i), ":", , vbBinaryCompare)
+
+
+                    strTbl = strTbl & "<td class='FGTD' align=" & arr2(2) & " style='Width:" & arr2(1) & "';><span dataFld=" & arr2(3) & "></span></td> "
+                Next
+
+                strTbl = strTbl & "</tr> </TBODY>"
+                ' Footer spans get the id control_field, so a field listed twice would give two
+                ' elements with the same id.
+                strTbl = strTbl & "<tfoot>"
+                strTbl = strTbl & "<tr class='FGTRTOT'>"
+                strTbl = strTbl & "<td width='20px' class='FGBTMlocked' > </td>"
+                For i = 0 To UBound(arr1)
+
+
+                    arr2 = Split(arr1(i), ":", , vbBinaryCompare)
+                    strTbl = strTbl & "<td align=" & arr2(2) & " style ='Width:" & arr2(1) & "; PADDING-RIGHT: 5px; PADDING-LEFT: 2px; FONT-SIZE: 12px; PADDING-BOTTOM: 2px; BORDER-LEFT: silver 1px solid; PADDING-TOP: 2px; BORDER-BOTTOM: silver 1px solid; TEXT-ALIGN: right'>" & _
+                                ("<span id='" & StrBOCtrl & "_" & arr2(3) & "'>  </span></td> ")
+
+                Next
+                strTbl = strTbl & "</tr></tfoot></TABLE> "
+
+                Return strTbl
+            End If
+
+            Return strTbl
+        Catch
+
+        End Try
+
+    End Function
+
+End Class

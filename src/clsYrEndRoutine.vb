@@ -1,0 +1,99 @@
+Imports TTDataAccess.FRW
+Imports System.Data.OleDb
+Imports System.Xml
+Imports System.Data.SqlClient
+Imports THEMEPROCBSFRW.FRW
+Imports THEMEPROCBSFRW.FRW.TTErrorHandler
+Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports TTDataAccess.FRW.TTDataAccess
+Imports WELNONO.SAM
+
+Partial Public Class clsYrEndRoutine
+
+
+    Private p_Result As Integer
+    Dim intResult As Integer
+    Dim strUnqID As String
+    Dim StrErrMsg As String
+    Dim StrRet(2) As String
+    Dim StrLclRet(2) As String
+    Dim colParam As Collection
+    Dim colParamName As Collection
+    Dim strLang As String = "en-US"
+    Dim dsOM As New DataSet
+    Dim objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
+    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    'BS DLL Class
+    Dim objBSyGen As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objTTDepr As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim ObjInstLdgr As New clsInstLdgrPosting
+    Dim objTskSc As New clsTaskStatusUpdation
+
+    Public Function FnAccruEODTask(ByVal UniqueId As String, ByVal BrID As String, ByVal Busndt As String, ByVal LoginId As String, ByVal Purpose As String) As String()
+        Try
+            Dim ErrFlg As Boolean = True
+            Dim strRetMsg(2) As String
+            objTxn.FuncBeginTransaction(UniqueId, DAComCon.UdtTransactionLevel.CursorLib)
+
+            objTskSc.FnInsertTaskStatus("", "AccruPosting", "PRD", "UniqueId|BrID|Busndt|LoginId|Purpose", UniqueId & "|" & BrID & "|" & Busndt & "|" & LoginId & "|" & Purpose, 0, 0, Busndt, "Started", "", LoginId)
+            If UCase(Purpose) = "ACCRUPROPOSAL" Or UCase(Purpose) = "ODPROPOSAL" Then
+                strRetMsg = FNAccruProposalPost(UniqueId, BrID, Busndt, LoginId, Purpose)
+            ElseIf UCase(Purpose) = "ACCRUREVERSAL" Then
+                strRetMsg = FNAccruReversalPost(UniqueId, BrID, Busndt, LoginId, Purpose)
+            End If
+
+            If strRetMsg(0) = "-1" Then
+                objTskSc.FnInsertTaskStatus("", "AccruPosting", "PRD", "UniqueId|BrID|Busndt|LoginId|Purpose", UniqueId & "|" & BrID & "|" & Busndt & "|" & LoginId & "|" & Purpose, 0, 0, Busndt, "Completed", "", LoginId)
+                objTxn.FuncCommitTransaction(UniqueId)
+                strRetMsg(0) = "-1"
+                strRetMsg(1) = ""
+            Else
+                objTskSc.FnInsertTaskStatus("", "AccruPosting", "PRD", "UniqueId|BrID|Busndt|LoginId|Purpose", UniqueId & "|" & BrID & "|" & Busndt & "|" & LoginId & "|" & Purpose, 0, 0, Busndt, "Failed", "", LoginId)
+                objTxn.FuncRollbackTransaction(UniqueId)
+                strRetMsg(0) = "0"
+                strRetMsg(1) = "AccruPosting Not Completed"
+            End If
+            FnAccruEODTask = strRetMsg
+        Catch ex As Exception
+            objTskSc.FnInsertTaskStatus("", "AccruPosting", "PRD", "UniqueId|BrID|Busndt|LoginId|Purpose", UniqueId & "|" & BrID & "|" & Busndt & "|" & LoginId & "|" & Purpose, 0, 0, Busndt, "Failed", "", LoginId)
+            objTxn.FuncRollbackTransaction(UniqueId)
+        End Try
+
+    End Function
+
+    Public Function FnSetLdgrPost(ByVal DsLdgr As DataSet) As String
+
+        Dim datarel As DataRelation
+        Dim dsNEW As New DataSet
+        DsLdgr.Tables(0).TableName = "HeaderLdgr"
+        DsLdgr.Tables(1).TableName = "DetailLdgr"
+        DsLdgr.Tables.Remove(DsLdgr.Tables(2))
+        datarel = DsLdgr.Relations.Add("Ldgr", DsLdgr.Tables(0).Columns("HdrUnqID"), DsLdgr.Tables(1).Columns("HdrUnqID"))
+        datarel.Nested = True
+        Dim strXmlLdgr As String = objTTDepr.FnXMLInAttrFrmt(DsLdgr)
+        strXmlLdgr = strXmlLdgr.Replace(Char.ConvertFromUtf32(13) & Char.ConvertFromUtf32(10), "")
+        strXmlLdgr = strXmlLdgr.Replace(Char.ConvertFromUtf32(13), "")
+        strXmlLdgr = strXmlLdgr.Replace(Char.ConvertFromUtf32(10), "")
+        strXmlLdgr = strXmlLdgr.Replace("<NewDataSet>", "")
+        strXmlLdgr = strXmlLdgr.Replace("</NewDataSet>", "")
+        strXmlLdgr = strXmlLdgr.Replace("</HeaderLdgr>", "</NewDataSet></Ledger>")
+        strXmlLdgr = strXmlLdgr.Replace("<HeaderLdgr", "<Ledger><NewDataSet><HeaderLdgr")
+        strXmlLdgr = strXmlLdgr.Replace(Char.ConvertFromUtf32(34) & ">", Char.ConvertFromUtf32(34) & " />")
+        Return strXmlLdgr
+    End Function
+    Public Function FnSetFASPost(ByVal FASLdgr As DataSet) As String
+
+        Dim dsNEW As New DataSet
+        FASLdgr.Tables(0).TableName = "HeaderLdgr"
+        FASLdgr.Tables(1).TableName = "DetailLdgr"
+        FASLdgr.Tables(2).TableName = "TransactionDetails"
+        dsNEW = FASLdgr.Copy()
+        dsNEW.Tables.Remove(FASLdgr.Tables(0).TableName)
+        dsNEW.Tables.Remove(FASLdgr.Tables(1).TableName)
+        Dim strXmlLdgr As String = objTTDepr.FnXMLInAttrFrmt(dsNEW)
+        strXmlLdgr = strXmlLdgr.Replace(Char.ConvertFromUtf32(13) & Char.ConvertFromUtf32(10), "")
+        strXmlLdgr = strXmlLdgr.Replace(Char.ConvertFromUtf32(13), "")
+        strXmlLdgr = strXmlLdgr.Replace(Char.ConvertFromUtf32(10), "")
+        Return strXmlLdgr
+    End Function
+End Class
