@@ -6,11 +6,11 @@ Imports System.Globalization
 Imports System.Configuration.ConfigurationManager
 Imports TTDataAccess
 Imports TTDataAccess.FRW
-Imports THEMEPROCBSFRW.FRW
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
-Imports THEMEPROCBSFRW.FRW.CBS_Config
+Imports WELNONOFRW.FRW
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+Imports WELNONOFRW.FRW.CBS_Config
 
 
 ''' <summary>
@@ -24,11 +24,11 @@ Public Class BL_TxnEnquiry
     Dim StrRet(2), StrLclRet(2) As String
     Private _ScrXmlSchema As String
     Dim ScrCaptnSchema As String
-    Dim objBSyGen As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objBSyGen As New WELNONO.WELNONOGEN.clsWELNONOGEN
     Dim objBLVldn As New clsDALBusnValidation
     Dim objTTDepr As New StrManip
     Dim objXMLMsg As New clsXMLMessage
-    Dim objBConfg As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
+    Dim objBConfg As New WELNONOFRW.FRW.CBS_Config.CBS_Config
     Dim Cinfo As New CultureInfo("hi-IN", True)
     Dim objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
 #Region "Function - FnFieldValidation"

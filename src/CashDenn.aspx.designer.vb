@@ -10,7 +10,7 @@ Partial Public Class CashDenn
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents CashDenom1 As Global.TTCashDenom
+    Protected WithEvents CashDenom1 As Global.WELNONO.TTCashDenom
 
     '''<summary>
     '''hdnCD control.

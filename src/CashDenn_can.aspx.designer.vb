@@ -10,7 +10,7 @@ Partial Public Class CashDenn_can
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents CashDenom1 As Global.TTCashDenom_can
+    Protected WithEvents CashDenom1 As Global.WELNONO.TTCashDenom_can
 
     '''<summary>
     '''hdnCD control.

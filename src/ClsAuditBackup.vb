@@ -8,8 +8,8 @@ Imports System.Transactions
 Imports System.IO
 Imports TTDataAccess.FRW
 Imports TTDataAccess
-Imports THEMEPROCBSFRW.FRW
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW
+Imports WELNONOFRW.FRW.TTDeveloper
 
 ''' <summary>
 ''' End-of-day job. It writes every audit row to a dated text file and then purges the rows, logging
@@ -29,7 +29,7 @@ Public Class ClsAuditBackup
         Try
             Dim BlnRtnValue As Boolean = True
             Dim ObjDb As New TTDataAccess.FRW.TTDataAccess.DAComCon
-            Dim BCnfgr As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
+            Dim BCnfgr As New WELNONOFRW.FRW.CBS_Config.CBS_Config
             ObjDb.FuncBeginTransaction(UniqueId, TTDataAccess.FRW.TTDataAccess.DAComCon.UdtTransactionLevel.ReadUnCommited)
             Dim RecordCount As Integer
 

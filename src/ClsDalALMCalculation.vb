@@ -1,4 +1,4 @@
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 Imports TTDataAccess.FRW.TTDataAccess
 Imports System.Transactions
 Imports TTText

@@ -5,7 +5,7 @@ Imports System.DateTime
 Imports System.Collections.ArrayList
 Imports TTDataAccess.FRW.TTDataAccess
 Imports System.DirectoryServices
-Imports WELNONO.DAL_THEMEPROCBS
+Imports WELNONO.DAL_WELNONO
 
 Public Class ClsEventLogBackup
     ''' <summary>

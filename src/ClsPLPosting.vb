@@ -1,7 +1,7 @@
 Imports System.Text
 Imports System.Data
 Imports System.Data.SqlClient
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTDeveloper
 Imports TTDataAccess.FRW.TTDataAccess
 
 Partial Public Class ClsPLPosting

@@ -1,5 +1,5 @@
 Imports System.Web.UI
-Imports THEMEPROCBSFRW.FRW.TTDenomination
+Imports WELNONOFRW.FRW.TTDenomination
 Public Class CyDenom_can
     Inherits System.Web.UI.UserControl
 
@@ -30,9 +30,9 @@ Public Class CyDenom_can
     Dim intHgt As Int32
     Dim intWdth As Int32
     Dim dsDen As DataSet
-    Dim objBConfg As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
+    Dim objBConfg As New WELNONOFRW.FRW.CBS_Config.CBS_Config
     Dim objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon()
-    Dim objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip()
+    Dim objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip()
     Dim objTTCy As New clsDenomination()
 
 

@@ -3,10 +3,10 @@ Imports TTDataAccess.FRW
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
 
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 
-Imports THEMEPROCBSFRW.FRW.TTErrorHandler
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTErrorHandler
+Imports WELNONOFRW.FRW.TTXMLMessage
 
 Imports TTDataAccess.FRW.TTDataAccess
 
@@ -25,9 +25,9 @@ Partial Public Class DAL_Address
     Dim objErr As ErrorHandler
     Dim objDB As New DataAccess
     Dim objTxn As New DAComCon
-    Dim objTheDll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim objTheDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim DSobj As DataSet
-    Dim ObjTHEMEPROCBS As New WELNONO.DAL_THEMEPROCBS.clsTHEMEPROCBS
+    Dim ObjTHEMEPROCBS As New WELNONO.DAL_WELNONO.clsWELNONO
 
     Public Function FuncFetchID(ByVal strUnqID As String) As DataSet
         Try

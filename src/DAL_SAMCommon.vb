@@ -3,8 +3,8 @@ Imports System.Web
 Imports System.Data
 Imports System.Data.SqlClient
 Imports TTDataAccess.FRW.TTDataAccess
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBSFRW.FRW.CBS_Config
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.CBS_Config
 ''' <summary>
 ''' StrRetValue is an instance field shared by both methods, so one instance should not serve calls
 ''' on different threads.
@@ -28,11 +28,13 @@ Public Class DAL_SAMCommon
     ''' <param name="UniqueId"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function FuncUserGroups(ByVal UniqueId As String) As String
+    Public Function FuncUserGroups(ByVal UniqueId As String, ByVal UserId As String) As String
         Try
             Dim ds As New DataSet
+            Dim ColParam As New Collection
+            ColParam.Add(UserId)
             ' UniqueId names the connection used to run SAM_sUserGroups.
-            ds = ObjDB.FuncSPRtnDS(UniqueId, "SAM_sUserGroups")
+            ds = ObjDB.FuncSPRtnDS(UniqueId, "SAM_sUserGroups", ColParam)
             StrRetValue = ObjTTdll.FnDSToXML(ds)
             Return StrRetValue
         Catch ex As Exception
@@ -57,4 +59,28 @@ Public Class DAL_SAMCommon
             DSobj = Nothing
         End Try
     End Function
+    ''' <summary>
+    ''' The marquee texts for the user (SAM_sUserMarquee), as XML.
+    ''' </summary>
+    Public Function FuncUserMarquee(ByVal UniqueID As String, ByVal UserId As String) As String
+        Dim ColParam As New Collection
+        ColParam.Add(UserId)
+        Return ObjTTdll.FnDSToXML(ObjDB.FuncSPRtnDS(UniqueID, "SAM_sUserMarquee", ColParam))
+    End Function
+    ''' <summary>
+    ''' The user's default group (SAM_sGetUsrDefaultGrp).
+    ''' </summary>
+    Public Function FuncgetUsrDefaultGrp(ByVal UniqueId As String, ByVal UserId As String) As String
+        Dim ColParam As New Collection
+        ColParam.Add(UserId)
+        Return ObjDB.FuncSPRtnDS(UniqueId, "SAM_sGetUsrDefaultGrp", ColParam).Tables(0).Rows(0)(0)
+    End Function
+    ''' <summary>
+    ''' Records the user's logout (SAM_sLogoutUser).
+    ''' </summary>
+    Public Sub FuncLogoutUser(ByVal UniqueId As String, ByVal UserId As String)
+        Dim ColParam As New Collection
+        ColParam.Add(UserId)
+        ObjDB.FuncSPRtnDS(UniqueId, "SAM_sLogoutUser", ColParam)
+    End Sub
 End Class

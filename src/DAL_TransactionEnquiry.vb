@@ -2,9 +2,9 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Data.OleDb
 Imports TTDataAccess.FRW.TTDataAccess
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBS.THEMEPROCBSGEN
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONO.WELNONOGEN
 Public Class DAL_TransactionEnquiry
 #Region "Declaration Part"
     Dim P_CnStr As String
@@ -23,10 +23,10 @@ Public Class DAL_TransactionEnquiry
     Dim strLang As String
     Dim _ScrXmlSchema As String
     Dim colnEntVar() As Collection
-    Dim objBSyGen As New clsTHEMEPROCBSGEN
-    Dim objUnAuth As New THEMEPROCBSFRW.FRW.TTUnAuthorized.TTUnAuthorized
+    Dim objBSyGen As New clsWELNONOGEN
+    Dim objUnAuth As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
     Dim objTTDepr As New StrManip
-    Dim objBConfg As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
+    Dim objBConfg As New WELNONOFRW.FRW.CBS_Config.CBS_Config
     Dim objXMLMsg As New clsXMLMessage
     Dim objdb As New DataAccess
     Dim objTxn As New DAComCon

@@ -1,9 +1,9 @@
 Imports System.Web
 Imports System.Data
 Imports TTDataAccess.FRW.TTDataAccess
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports THEMEPROCBS.THEMEPROCBSGEN
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONO.WELNONOGEN
+Imports WELNONOFRW.FRW.TTDeveloper
 ''' <summary>
 ''' Holds only field declarations. Each instance creates its own DAComCon, XML message and helper
 ''' objects.
@@ -19,7 +19,7 @@ Public Class DmdChrgCalc
     Dim dsOM As DataSet = New DataSet
     Dim objTxn As New DAComCon
     Dim objXMLMsg As New clsXMLMessage
-    Dim objBSyGen As New clsTHEMEPROCBSGEN
+    Dim objBSyGen As New clsWELNONOGEN
     Dim objTTDepr As New StrManip
 
 End Class

@@ -97,12 +97,12 @@ Public Class Global_asax
         Dim oDAComCon As New DAComCon     '''''''This is used by TTDA Layer
 
         'InsertAudit
-        Dim objAudit As New THEMEPROCBSFRW.FRW.TTAuditTrail.DAL_AuditTrial
+        Dim objAudit As New WELNONOFRW.FRW.TTAuditTrail.DAL_AuditTrial
 
         Dim ActvCon As String
         Try
             Dim objQry As New OM_SAMCommon
-            Dim objcon As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
+            Dim objcon As New WELNONOFRW.FRW.CBS_Config.CBS_Config
 
             ' The connection name is built from the session id, so sessions ending at the same
             ' time do not share a named connection.

@@ -6,9 +6,9 @@ Imports System.Web.Mail
 Imports System.Web.UI
 Imports System.Web.UI.Page
 Imports TTDataAccess.FRW.TTDataAccess
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBS.THEMEPROCBSGEN
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONO.WELNONOGEN
 Public Class IRC_IntRoutine
 #Region "Declaration Part"
     '-----Error Level Flag Value--
@@ -21,7 +21,7 @@ Public Class IRC_IntRoutine
     Dim dsOM As DataSet = New DataSet
     Dim objTxn As New DAComCon
     Dim objXMLMsg As New clsXMLMessage
-    Dim objBSyGen As New clsTHEMEPROCBSGEN
+    Dim objBSyGen As New clsWELNONOGEN
     Dim objTTDepr As New StrManip
 #End Region
 

@@ -7,10 +7,10 @@ Imports System.Web
 Imports System
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
-Imports WELNONO.DAL_THEMEPROCBS
-Imports THEMEPROCBSFRW.FRW.CBS_Config
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports WELNONO.DAL_WELNONO
+Imports WELNONOFRW.FRW.CBS_Config
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTXMLMessage
 Imports TTDataAccess.FRW.TTDataAccess
 Imports TTtext.FRW
 
@@ -36,7 +36,7 @@ Partial Class IntParam
     Dim objXmlMsg As New clsXMLMessage
     Dim ObjTHEMEPROCBS As New CBS_Config
     Dim objdb As New TTDataAccess.FRW.TTDataAccess.DataAccess
-    Dim objcls As New DAL_THEMEPROCBS.clsTHEMEPROCBS
+    Dim objcls As New DAL_WELNONO.clsWELNONO
     Dim CnobjSQL As SqlConnection
     Dim CnobjOLE As OleDbConnection
     Dim colPurpose As Collection

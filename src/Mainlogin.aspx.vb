@@ -8,14 +8,14 @@ Imports System.Web.UI.WebControls.DataGridColumn
 Imports System.Web.HttpServerUtility
 Imports System.DirectoryServices
 Imports System.Security.Principal
-Imports THEMEPROCBSFRW.FRW.TTDirectoryServices
+Imports WELNONOFRW.FRW.TTDirectoryServices
 Imports WELNONO.SAM.OM
 Imports WELNONO.SAM
 
 Partial Public Class Mainlogin
     Inherits System.Web.UI.Page
-    Dim ObjAudit As New THEMEPROCBSFRW.FRW.TTAuditTrail.DAL_AuditTrial
-    Dim LgIn As New THEMEPROCBSFRW.FRW.TTDirectoryServices.TTDirectoryServicesComponent()
+    Dim ObjAudit As New WELNONOFRW.FRW.TTAuditTrail.DAL_AuditTrial
+    Dim LgIn As New WELNONOFRW.FRW.TTDirectoryServices.TTDirectoryServicesComponent()
     Dim ObjIMP As New WELNONO.SAM.ClsSecurity
     Dim ObjDb As New TTDataAccess.FRW.TTDataAccess.DAComCon
 
@@ -99,7 +99,7 @@ Partial Public Class Mainlogin
     ''' </summary>
     Function VerifyUser(ByVal Username As String, ByVal Password As String)
 
-        Dim Str As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+        Dim Str As New WELNONOFRW.FRW.TTDeveloper.StrManip
         Dim LgInVU As New WELNONO.SAM.OM.OM_Login
 
         Dim strAudit As String
@@ -191,7 +191,7 @@ Partial Public Class Mainlogin
         Catch ex As Exception
 
             lblErrorMsg.Text = ReadErrorMessage("V122")
-            THEMEPROCBSFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
         Finally
             ' This also runs after the Exit Function paths and the redirect, so the connection is
             ' always closed.
@@ -242,8 +242,8 @@ Partial Public Class Mainlogin
     ''' </summary>
     Function ReadErrorMessage(ByVal ErrorCode As String) As String
         ' Start point: Reading Error message 
-        Dim clsxml As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage()
-        Dim Str As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+        Dim clsxml As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage()
+        Dim Str As New WELNONOFRW.FRW.TTDeveloper.StrManip
         Dim StrError As String
         Dim ds As New Data.DataSet
         Try

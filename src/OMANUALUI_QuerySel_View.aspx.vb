@@ -1,6 +1,6 @@
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports THEMEPROCBSFRW
+Imports WELNONOFRW
 
 Partial Public Class UL_QuerySelPage_View
     Inherits System.Web.UI.Page

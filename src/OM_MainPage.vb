@@ -12,9 +12,9 @@ Public Class OM_MainPage
     Dim strPKID As String
     Dim strKeyFld As String
     Dim ObjTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
-    Dim ObjTTConfig As New THEMEPROCBSFRW.FRW.TTConfig.clsConfiguration
+    Dim ObjTTConfig As New WELNONOFRW.FRW.TTConfig.clsConfiguration
     Dim objDalMainPg As New DAL_MainPage
-    Dim ObjConfig As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
+    Dim ObjConfig As New WELNONOFRW.FRW.CBS_Config.CBS_Config
     Public Function FnGetMenuDetl(ByVal strUniqID As String, ByVal Mnulvl As String, ByVal strId As String, ByVal strRoleId As String, ByVal strMdlid As String) As DataSet
         'Fetch menu
         Try

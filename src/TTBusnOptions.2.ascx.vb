@@ -5,8 +5,8 @@ Imports System.Data
 Imports System.Web.UI
 
 Imports TTDataAccess.FRW
-Imports THEMEPROCBSFRW.FRW
-Imports WELNONO.DAL_THEMEPROCBS
+Imports WELNONOFRW.FRW
+Imports WELNONO.DAL_WELNONO
 
 Imports System.Web.HttpContext
 Imports System.Globalization
@@ -40,7 +40,7 @@ Partial Class TTBusnOptions
     Dim dsHdrDet As New DataSet
 
     Dim FlgSetlmntCnt As Boolean = False
-    Dim objErr As New THEMEPROCBSFRW.FRW.TTErrorHandler.ErrorHandler
+    Dim objErr As New WELNONOFRW.FRW.TTErrorHandler.ErrorHandler
 
     ''' <summary>
     ''' All of these helper objects are created with every instance of the control, whether or not a
@@ -48,19 +48,19 @@ Partial Class TTBusnOptions
     ''' </summary>
     Dim objDB As New TTDataAccess.FRW.TTDataAccess.DataAccess
     Dim objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
-    Dim objConfig As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
+    Dim objConfig As New WELNONOFRW.FRW.CBS_Config.CBS_Config
 
-    Dim objTDll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim objSeq As New TTSeqCreator.DAComCon_SeqCreator
-    Dim objBConfg As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
+    Dim objBConfg As New WELNONOFRW.FRW.CBS_Config.CBS_Config
 
     Dim objApprop As New DALAppropriation.clsDALAppropriation
-    Dim objBSyGen As New THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objBSyGen As New WELNONOGEN.clsWELNONOGEN
 
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim objBusnOptn As New clsTTBusnsOptions
-    Dim objTTDepr As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Dim objDALBSy As New WELNONO.DAL_THEMEPROCBS.clsTHEMEPROCBS
+    Dim objTTDepr As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Dim objDALBSy As New WELNONO.DAL_WELNONO.clsWELNONO
     ''' <summary>
     ''' This starts as an empty ERRMSG element, so it is already well-formed XML even when no
     ''' message has been added.

@@ -6,8 +6,8 @@ Imports System.Web.UI.HtmlControls
 Imports Microsoft.VisualBasic
 Imports System.Web.SessionState
 Imports System.Security.Cryptography
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBSFRW
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW
 
 Partial Public Class TTBusnOptions
     Inherits System.Web.UI.UserControl

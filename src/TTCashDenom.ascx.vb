@@ -1,4 +1,4 @@
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 
 Public MustInherit Class TTCashDenom
     Inherits System.Web.UI.UserControl

@@ -1,10 +1,10 @@
 Partial Class TTCashDenom_can
     Inherits System.Web.UI.UserControl
 
-    Dim objTTDenom As New THEMEPROCBSFRW.FRW.TTDenomination.clsDenomination
+    Dim objTTDenom As New WELNONOFRW.FRW.TTDenomination.clsDenomination
     Dim objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
-    Dim objBConfg As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
-    Dim objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim objBConfg As New WELNONOFRW.FRW.CBS_Config.CBS_Config
+    Dim objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim StrRet(2) As String
     Dim i As Integer
     Dim j As Integer

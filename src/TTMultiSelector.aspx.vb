@@ -3,8 +3,8 @@ Imports System.Web.UI
 Partial Public Class UI_TTMultiSelector
     Inherits System.Web.UI.Page
 
-    Private objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Private objBnkSys As New WELNONO.DAL_THEMEPROCBS.clsTHEMEPROCBS
+    Private objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Private objBnkSys As New WELNONO.DAL_WELNONO.clsWELNONO
     Dim ds As DataSet
     Dim SPName As String
 

@@ -4,8 +4,8 @@ Imports TTSelector.TTSelector
 Partial Public Class UI_TTSelector
     Inherits System.Web.UI.Page
 
-    Private objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Private objBnkSys As New WELNONO.DAL_THEMEPROCBS.clsTHEMEPROCBS
+    Private objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Private objBnkSys As New WELNONO.DAL_WELNONO.clsWELNONO
     Dim ds As DataSet
     Dim SPName As String
 
@@ -87,8 +87,8 @@ Partial Public Class UI_TTSelector
                 HdnErrMsgvalue.Value = "1"
             End If
         Catch ex As Exception
-            THEMEPROCBSFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
-            Session.Item("TTErrMsg") = THEMEPROCBSFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, strlang, ex)
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
+            Session.Item("TTErrMsg") = WELNONOFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, strlang, ex)
             Response.Redirect("/Includes/TTErrPage.aspx")
 
         End Try
@@ -103,8 +103,8 @@ Partial Public Class UI_TTSelector
             RegisterStartupScript("OnProcessEnd", strScript)
 
         Catch ex As Exception
-            THEMEPROCBSFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
-            Session.Item("TTErrMsg") = THEMEPROCBSFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, strlang, ex)
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
+            Session.Item("TTErrMsg") = WELNONOFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, strlang, ex)
             Response.Redirect("/Includes/TTErrPage.aspx")
 
         End Try
@@ -130,8 +130,8 @@ Partial Public Class UI_TTSelector
                 HdnErrMsgvalue.Value = "1"
             End If
         Catch ex As Exception
-            THEMEPROCBSFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
-            Session.Item("TTErrMsg") = THEMEPROCBSFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, strlang, ex)
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
+            Session.Item("TTErrMsg") = WELNONOFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, strlang, ex)
             Response.Redirect("/Includes/TTErrPage.aspx")
 
         End Try

@@ -1,15 +1,15 @@
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports THEMEPROCBSFRW.FRW.TTAuditTrail.DAL_AuditTrial
-Imports THEMEPROCBSFRW.FRW.TTDirectoryServices.TTDirectoryServicesComponent
+Imports WELNONOFRW.FRW.TTAuditTrail.DAL_AuditTrial
+Imports WELNONOFRW.FRW.TTDirectoryServices.TTDirectoryServicesComponent
 Imports WELNONO.SAM.ClsSecurity
 Imports WELNONO.CES.DAL.clsDal_CESLogin
 Imports TTDataAccess.FRW.TTDataAccess
 
 Partial Class UI_CES_Login
     Inherits System.Web.UI.Page
-    Dim ObjAudit As New THEMEPROCBSFRW.FRW.TTAuditTrail.DAL_AuditTrial
-    Dim LgIn As New THEMEPROCBSFRW.FRW.TTDirectoryServices.TTDirectoryServicesComponent
+    Dim ObjAudit As New WELNONOFRW.FRW.TTAuditTrail.DAL_AuditTrial
+    Dim LgIn As New WELNONOFRW.FRW.TTDirectoryServices.TTDirectoryServicesComponent
     Dim ObjIMP As New WELNONO.SAM.ClsSecurity
     Dim ObjDb As New TTDataAccess.FRW.TTDataAccess.DAComCon
     Dim ds, ds1 As New DataSet
@@ -73,7 +73,7 @@ Partial Class UI_CES_Login
         Dim VsSessionConsID, strAudSessionconId, sMessage, VsScript, strServername As String
         Try
             Dim StrPWD As String
-            Dim objString As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+            Dim objString As New WELNONOFRW.FRW.TTDeveloper.StrManip
             Dim OM As New WELNONO.CES.OM.OM_CESLogin
             Dim DAL As New WELNONO.CES.DAL.clsDal_CESLogin
             strServername = Global_asax.strserver
@@ -140,7 +140,7 @@ Partial Class UI_CES_Login
         Catch exp As Exception
             lblErrorMsg.Text = (ReadErrorMessage("V122"))
 
-            THEMEPROCBSFRW.FRW.TTErrorHandler.ExceptionManager.Publish(exp)
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(exp)
         Finally
             'dispose the Components
             ObjDb.FuncCloseConnection(VsSessionConsID)
@@ -177,8 +177,8 @@ Partial Class UI_CES_Login
     End Function
     Public Function ReadErrorMessage(ByVal ErrorCode As String) As String
 
-        Dim objString As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-        Dim objError As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+        Dim objString As New WELNONOFRW.FRW.TTDeveloper.StrManip
+        Dim objError As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
         Dim ds As New DataSet
 
         Try

@@ -7,7 +7,7 @@ Imports System.Globalization
 Public Class UI_ChangeDate
     Inherits System.Web.UI.Page
     Private ObjIMP As New SAM.ClsSecurity
-    Private ObjAudit As New THEMEPROCBSFRW.FRW.TTAuditTrail.DAL_AuditTrial
+    Private ObjAudit As New WELNONOFRW.FRW.TTAuditTrail.DAL_AuditTrial
 
     'Server name
     Private ReadOnly ServerName As Object = "WinNT://" & System.Environment.MachineName & ",computer"

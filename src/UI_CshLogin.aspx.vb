@@ -6,7 +6,7 @@ Public Class UI_CshLogin
     Inherits System.Web.UI.Page
 
     Dim ObjIMP As New WELNONO.SAM.ClsSecurity
-    Dim ObjAudit As New THEMEPROCBSFRW.FRW.TTAuditTrail.DAL_AuditTrial
+    Dim ObjAudit As New WELNONOFRW.FRW.TTAuditTrail.DAL_AuditTrial
 
     Private ReadOnly ServerName = "WinNT://" & System.Environment.MachineName & ",computer"
 

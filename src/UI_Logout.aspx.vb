@@ -1,6 +1,6 @@
 Imports System.Net.Mail
-Imports THEMEPROCBSFRW.FRW.TTErrorHandler.ExceptionManager
-Imports THEMEPROCBSFRW.FRW.CBS_Config
+Imports WELNONOFRW.FRW.TTErrorHandler.ExceptionManager
+Imports WELNONOFRW.FRW.CBS_Config
 Imports TTDataAccess.FRW.TTDataAccess
 Imports WELNONO.SAM.OM
 
@@ -8,7 +8,7 @@ Partial Public Class UI_Logout
     Inherits System.Web.UI.Page
 
     Private designerPlaceholderDeclaration As System.Object
-    Dim ObjAudit As New THEMEPROCBSFRW.FRW.TTAuditTrail.DAL_AuditTrial
+    Dim ObjAudit As New WELNONOFRW.FRW.TTAuditTrail.DAL_AuditTrial
     Dim ObjCon As New DAComCon
     Dim strlang As String
 
@@ -83,8 +83,8 @@ Partial Public Class UI_Logout
 
         Catch ex As Exception
             ObjDA.FuncRollbackTransaction(strSID)
-            THEMEPROCBSFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
-            Session("TTErrMsg") = THEMEPROCBSFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, strlang)
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
+            Session("TTErrMsg") = WELNONOFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, strlang)
             Response.Redirect("/Includes/TTErrPage.aspx")
         Finally
             ' This runs on success and on failure, including after the redirect in the catch

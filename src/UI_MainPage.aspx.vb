@@ -9,13 +9,13 @@ Partial Public Class UI_MainPage
     Dim ObjOmMgr As New OM_MainPage
     Dim strlang As String
 #Region "Error Handler"
-    Dim ObjTTErr As New THEMEPROCBSFRW.FRW.TTErrorHandler.ErrorHandler
+    Dim ObjTTErr As New WELNONOFRW.FRW.TTErrorHandler.ErrorHandler
     Dim ObjErrMsg As New TTErrMsgPage
-    Private ObjTTMsg As THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Private ObjTTMsg As WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
 #End Region
 
-    Dim ObjTHEMEPROCBS As New WELNONO.DAL_THEMEPROCBS.clsTHEMEPROCBS
-    Private objBnkSysGen As New THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim ObjTHEMEPROCBS As New WELNONO.DAL_WELNONO.clsWELNONO
+    Private objBnkSysGen As New WELNONOGEN.clsWELNONOGEN
     Dim ColnEntVar() As Microsoft.VisualBasic.Collection
 
     Dim StrErrMsg As String = "<ERRMSG></ERRMSG>"
@@ -43,7 +43,7 @@ Partial Public Class UI_MainPage
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            Dim Objstr As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+            Dim Objstr As New WELNONOFRW.FRW.TTDeveloper.StrManip
             'Put user code to initialize the page here
             Dim strSessionExp As String
             strSessionExp = "<script language=javascript> window.setTimeout ('FnSessionEnded()'," & Session.Timeout * 60 * 1000 & ")</script>"
@@ -84,8 +84,8 @@ Partial Public Class UI_MainPage
             ProcLoadMenu()
         Catch ex As Exception
             '// Error Processing Routine 
-            THEMEPROCBSFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
-            Session("TTErrMsg") = THEMEPROCBSFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, strlang)
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
+            Session("TTErrMsg") = WELNONOFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, strlang)
             Response.Redirect("/Includes/TTErrPage.aspx")
 
         End Try
@@ -95,8 +95,8 @@ Partial Public Class UI_MainPage
             FnGetIt()
         Catch ex As Exception
             '// Error Processing Routine 
-            THEMEPROCBSFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
-            Session("TTErrMsg") = THEMEPROCBSFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, strlang)
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
+            Session("TTErrMsg") = WELNONOFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, strlang)
             Response.Redirect("/Includes/TTErrPage.aspx")
 
         End Try
@@ -339,7 +339,7 @@ Partial Public Class UI_MainPage
 #End Region
 
     Sub Fnspanis1()
-        Dim stringTML As THEMEPROCBSFRW.FRW.TTDeveloper.StrManip = New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+        Dim stringTML As WELNONOFRW.FRW.TTDeveloper.StrManip = New WELNONOFRW.FRW.TTDeveloper.StrManip
         Dim val As String
 
         val = stringTML.FNReadResource("MainPage", Session("evUsrBrwLang"), "CAPTION")

@@ -9,7 +9,7 @@ Imports System.Web.Services
 Imports System.ComponentModel
 Imports Microsoft.VisualBasic
 Imports System.Web.Security
-Imports THEMEPROCBSFRW
+Imports WELNONOFRW
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 
@@ -18,7 +18,7 @@ Public Class UL_AccountEnquiry
     Inherits System.Web.Services.WebService
 
     Dim objUIDAl As New clsUIFunctions
-    Dim objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim objImg As New DALCommon.DAL_ImageDetl
     Public Sub New()
         MyBase.New()
@@ -513,7 +513,7 @@ Public Class UL_AccountEnquiry
 
     <WebMethod()> Public Function FnImageDetl(ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String) As String
         Dim CustomerID As String
-        Dim oCBS_Config As THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
+        Dim oCBS_Config As WELNONOFRW.FRW.CBS_Config.CBS_Config
         Dim oDAComCon As TTDataAccess.FRW.TTDataAccess.DAComCon
         Dim objRandom As New System.Random
         Dim strrandom As String = objRandom.Next.ToString
@@ -521,7 +521,7 @@ Public Class UL_AccountEnquiry
         Dim ImgPath As String
         ImgPath = ConfigurationSettings.AppSettings.Get("ImgUpPath")
         oDAComCon = New TTDataAccess.FRW.TTDataAccess.DAComCon
-        oCBS_Config = New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
+        oCBS_Config = New WELNONOFRW.FRW.CBS_Config.CBS_Config
         Dim arrstring(2) As String
         Dim strHTML As String = ""
         arrstring = objUIDAl.FnSelCustID(strrandom, BranchId, ProductId, AccountId)

@@ -1,13 +1,13 @@
-Imports THEMEPROCBSFRW.FRW.TypeConversion
+Imports WELNONOFRW.FRW.TypeConversion
 Imports TTtext.FRW
 Imports TTFC.FRW.TTMultiSelector
-Imports THEMEPROCBSFRW.FRW.TTErrorHandler
+Imports WELNONOFRW.FRW.TTErrorHandler
 Imports TTDataAccess.FRW
 Imports TTFC.FRW
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Web.UI.HtmlControls
-Imports THEMEPROCBSFRW.Global_asax
+Imports WELNONOFRW.Global_asax
 Imports System.Drawing
 Imports TThelper
 Imports System.Xml
@@ -38,10 +38,10 @@ Public Class UL_Address
     Protected WithEvents Txtcountry As TTtext.FRW.TTtext
     Protected WithEvents LTxtEmailid As System.Web.UI.WebControls.Label
     Protected WithEvents TTFTXTPincode As System.Web.UI.HtmlControls.HtmlInputButton
-    Private objErr As New THEMEPROCBSFRW.FRW.TTErrorHandler.ErrorHandler
+    Private objErr As New WELNONOFRW.FRW.TTErrorHandler.ErrorHandler
     Dim objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
-    Dim ObjTheDLL As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Dim objBConfg As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
+    Dim ObjTheDLL As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Dim objBConfg As New WELNONOFRW.FRW.CBS_Config.CBS_Config
     Dim objADD As New DAL_Address
     Protected WithEvents LTXTAddType As System.Web.UI.WebControls.Label
     Protected WithEvents ChkAddrForCommn As System.Web.UI.WebControls.CheckBox
@@ -134,9 +134,9 @@ Public Class UL_Address
                 Hdnadddesc.Value = strdata
             End If
 
-        Catch TTex As THEMEPROCBSFRW.FRW.TTErrorHandler.TTException
-            THEMEPROCBSFRW.FRW.TTErrorHandler.ExceptionManager.Publish(TTex)
-            Session("TTErrMsg") = THEMEPROCBSFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, language)
+        Catch TTex As WELNONOFRW.FRW.TTErrorHandler.TTException
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(TTex)
+            Session("TTErrMsg") = WELNONOFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, language)
             ' Redirect ends the current response, so nothing after this line runs.
             Response.Redirect("TTErrPage.aspx")
         End Try
@@ -147,9 +147,9 @@ Public Class UL_Address
             ' error page.
             MyBase.OnPreRender(e)
 
-        Catch TTex As THEMEPROCBSFRW.FRW.TTErrorHandler.TTException
-            THEMEPROCBSFRW.FRW.TTErrorHandler.ExceptionManager.Publish(TTex)
-            Session("TTErrMsg") = THEMEPROCBSFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, language)
+        Catch TTex As WELNONOFRW.FRW.TTErrorHandler.TTException
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(TTex)
+            Session("TTErrMsg") = WELNONOFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, language)
             Response.Redirect("TTErrPage.aspx")
         End Try
     End Sub

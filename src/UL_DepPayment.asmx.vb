@@ -7,7 +7,7 @@ Imports System.Data
 <System.Web.Services.WebService(Namespace:="http://tempuri.org/THEMEPROCBS/UL_DepPayment")> Public Class UL_DepPayment
     Inherits System.Web.Services.WebService
     Dim objClsDepPayment As New clsDepPayment()
-    Dim objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim strlang As String = CStr(Session("evUsrBrwLang"))
 
 

@@ -19,7 +19,7 @@ Imports System.Web.UI
 Imports System.Web.UI.HtmlControls
 Imports System.Web.UI.WebControls
 Imports System.Web.UI.WebControls.Style
-Imports THEMEPROCBSFRW
+Imports WELNONOFRW
 #End Region
 
 Partial Public Class UL_QuerySelPage_View

@@ -2,7 +2,7 @@ Imports System.Web.UI
 Imports System.Web.UI.HtmlControls
 Imports System.Web.UI.WebControls
 Imports System.Xml
-Imports THEMEPROCBSFRW
+Imports WELNONOFRW
 
 Partial Public Class UL_QuerySelPage_View
     Inherits System.Web.UI.Page

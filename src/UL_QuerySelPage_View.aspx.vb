@@ -3,9 +3,9 @@ Imports System.Data
 Imports System.Xml
 Imports System.Web.UI.HtmlControls
 Imports System.Web.UI.WebControls
-Imports WELNONO.DAL_THEMEPROCBS
+Imports WELNONO.DAL_WELNONO
 Imports THEMEPROCBS.Authorization.Components
-Imports THEMEPROCBSFRW.Utility
+Imports WELNONOFRW.Utility
 Imports THEMEPROCBS.Queue.Components
 Imports System.Data.SqlClient
 
@@ -140,25 +140,25 @@ Partial Public Class UL_QuerySelPage_View
     ''' assigned.
     ''' </summary>
     Dim dsFlds, dsQry As DataSet
-    Dim objAudTrl As New THEMEPROCBSFRW.FRW.TTAuditTrail.DAL_AuditTrial
+    Dim objAudTrl As New WELNONOFRW.FRW.TTAuditTrail.DAL_AuditTrial
     Dim objSecurity As New SAM.ClsSecurity
-    Dim ObjTHEMEPROCBS As New DAL_THEMEPROCBS.clsTHEMEPROCBS
-    Dim objXmlMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim ObjTHEMEPROCBS As New DAL_WELNONO.clsWELNONO
+    Dim objXmlMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim ObjOmMgr As New OM_MainPage
     ''' <summary>
     ''' This array has no size, so it is Nothing until it is ReDim'd or assigned.
     ''' </summary>
     Dim ColnEntVar() As Collection
     Dim objdb As New Global.TTDataAccess.FRW.TTDataAccess.DAComCon
-    Dim objCnStr As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
+    Dim objCnStr As New WELNONOFRW.FRW.CBS_Config.CBS_Config
     ''' <summary>
     ''' A SqlDataReader keeps its connection busy until it is closed. Another command on that
     ''' connection cannot run while a reader held here is still open.
     ''' </summary>
     Dim dar As SqlDataReader
-    Dim objErr As New THEMEPROCBSFRW.FRW.TTErrorHandler.ErrorHandler
+    Dim objErr As New WELNONOFRW.FRW.TTErrorHandler.ErrorHandler
     Dim IsChildPage As Boolean
-    Dim objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim objOMan As New SAM.OM.OM_QryVw
     Dim blnHasChildPage As Boolean = False
     ''' <summary>

@@ -4,11 +4,11 @@ Imports System.Web.UI.HtmlControls
 Imports System.Web.SessionState
 Imports System.Data.SqlClient
 Imports System.Xml
-Imports THEMEPROCBSFRW
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW
+Imports WELNONOFRW.FRW
 Imports WELNONO.SAM
 Imports TTSelector
-Imports WELNONO.DAL_THEMEPROCBS
+Imports WELNONO.DAL_WELNONO
 Imports System.Web.Services
 Imports System.Web
 Imports TTtext.TTText
@@ -23,7 +23,7 @@ Partial Public Class UL_TxnEnquiry_Rpt
 #Region " Enquiry Screen Declarations "
 
     'Security Variables
-    Dim ObjTHEMEPROCBS As clsTHEMEPROCBS
+    Dim ObjTHEMEPROCBS As clsWELNONO
 
     'Declare Page Level Variables for each Command and field in the screen
 #End Region

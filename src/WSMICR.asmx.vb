@@ -4,10 +4,10 @@ Imports System.ComponentModel
 Imports System.ComponentModel.Design
 Imports System.Data
 Imports System.Data.SqlClient
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBSFRW.FRW.TTCollection
-Imports THEMEPROCBSFRW.FRW.FRMWORK
-Imports WELNONO.DAL_THEMEPROCBS.clsTHEMEPROCBS
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTCollection
+Imports WELNONOFRW.FRW.FRMWORK
+Imports WELNONO.DAL_WELNONO.clsWELNONO
 
 <System.Web.Services.WebService(Namespace:="http://tempuri.org/THEMEPROCBS/WSMICR/")> _
 <System.Web.Services.WebServiceBinding(ConformsTo:=WsiProfiles.BasicProfile1_1)> _
@@ -16,7 +16,7 @@ Public Class WSMICR
     Inherits System.Web.Services.WebService
 
     Dim objCmnCls As New clsUIFunctions
-    Dim objBnkSys As New DAL_THEMEPROCBS.clsTHEMEPROCBS
+    Dim objBnkSys As New DAL_WELNONO.clsWELNONO
     Dim objTdll As New StrManip
 
     <WebMethod()> _

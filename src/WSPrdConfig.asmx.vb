@@ -7,7 +7,7 @@ Imports System.Xml.Serialization
 Imports System.Data
 Imports System.Web.Mail
 
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 
 
 <System.Web.Services.WebService(Namespace:="http://tempuri.org/THEMEPROCBS/WSPrdConfig")> _
@@ -15,9 +15,9 @@ Public Class WSPrdConfig
     Inherits System.Web.Services.WebService
     Private objUIDAl As New clsUIFunctions
     Private objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
-    Private objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Private objBConfg As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
-    Private oSeqCret As New THEMEPROCBSFRW.FRW.TTSeqCreator.DAComCon_SeqCreator
+    Private objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Private objBConfg As New WELNONOFRW.FRW.CBS_Config.CBS_Config
+    Private oSeqCret As New WELNONOFRW.FRW.TTSeqCreator.DAComCon_SeqCreator
 #Region " Web Services Designer Generated Code "
 
     Public Sub New()

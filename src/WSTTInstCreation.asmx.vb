@@ -8,7 +8,7 @@ Imports System
     Inherits System.Web.Services.WebService
 
     Dim objCmnCls As New clsUIFunctions
-    Dim objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
 
     Public Sub New()
         MyBase.New()

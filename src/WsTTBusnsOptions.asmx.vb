@@ -11,8 +11,8 @@ Public Class WsTTBusnsOptions
     Inherits System.Web.Services.WebService
 
     Dim objBusnOptn As New clsTTBusnsOptions
-    Dim objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim objBOCtrl As New TTBusnOptions
 
 #Region " Web Services Designer Generated Code "
@@ -67,7 +67,7 @@ Public Class WsTTBusnsOptions
             Return CheckRes
 
         Catch ex As Exception
-            THEMEPROCBSFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
             Return "<CatchMsg>" + ex.Message + "</CatchMsg>"
         End Try
     End Function
@@ -102,7 +102,7 @@ Public Class WsTTBusnsOptions
             Return strOP
 
         Catch ex As Exception
-            THEMEPROCBSFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
             Return "<CatchMsg>" + ex.Message + "</CatchMsg>"
         End Try
     End Function
@@ -122,7 +122,7 @@ Public Class WsTTBusnsOptions
             Return strOP
 
         Catch ex As Exception
-            THEMEPROCBSFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
             Return "<CatchMsg>" + ex.Message + "</CatchMsg>"
         End Try
     End Function

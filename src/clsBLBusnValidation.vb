@@ -4,7 +4,7 @@ Imports System.Web.UI.WebControls
 Imports System.Web.UI.HtmlControls
 Imports System.Configuration.ConfigurationManager
 Imports System.Web.UI
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 Imports TTDataAccess.FRW
 Imports System.Web
 

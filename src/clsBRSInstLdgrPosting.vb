@@ -1,5 +1,5 @@
 Imports WELNONO.FAS
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 Imports TTDataAccess.FRW
 Imports System.Xml
 Imports System.Data
@@ -14,16 +14,16 @@ Partial Public Class clsBRSInstLdgrPosting
     ''' private helpers read them, so calls made on one instance share and overwrite the same
     ''' fields.
     ''' </summary>
-    Dim objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim objVchEntry As New clsDAL_VoucherEntry
-    Dim objseq As New THEMEPROCBSFRW.FRW.TTSeqCreator.DAComCon_SeqCreator
+    Dim objseq As New WELNONOFRW.FRW.TTSeqCreator.DAComCon_SeqCreator
     Dim objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
-    Dim objApprval As New THEMEPROCBSFRW.FRW.TTUnAuthorized.TTUnAuthorized
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
-    Dim objEncodr As New THEMEPROCBSFRW.FRW.TTDeveloper.Encoder
+    Dim objApprval As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objEncodr As New WELNONOFRW.FRW.TTDeveloper.Encoder
     Dim objBRVld As New BRValidation.ClsBRValidation
     Dim ObjApprptn As New DALAppropriation.clsDALAppropriation
-    Dim objBnkSys As New DAL_THEMEPROCBS.clsTHEMEPROCBS
+    Dim objBnkSys As New DAL_WELNONO.clsWELNONO
     ''' <summary>
     ''' Dates written to detail and voucher rows are converted to text with this culture.
     ''' </summary>
@@ -152,7 +152,7 @@ Partial Public Class clsBRSInstLdgrPosting
                     ' One voucher fragment is appended per business row: the value GetTagValue
                     ' returns for the NewDataSet tag of that row's voucher XML. FnInitDSForFAS
                     ' runs first so that each row's voucher lines start from an empty table.
-                    strVchEntry = strVchEntry & THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.GetTagValue(FnBuildFASRecs(i), "NewDataSet")
+                    strVchEntry = strVchEntry & WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.GetTagValue(FnBuildFASRecs(i), "NewDataSet")
                 End If
                 DsBRS = objTdll.FnXMLToDS(StrXMLHdr, "")
                 DsBRSLdgr = objTdll.FnXMLToDS(StrXMLDet, "")
@@ -269,7 +269,7 @@ Partial Public Class clsBRSInstLdgrPosting
                 Dim StrXMLDet As String = FnAssignDetlDS(DsHdr.Tables(0).Rows(0).Item("BrID"))
                 If Apprv = "Y" Then
                     FnInitDSForFAS(DsFas)
-                    strVchEntry = strVchEntry & THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.GetTagValue(FnBuildFASRecs(i), "NewDataSet")
+                    strVchEntry = strVchEntry & WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.GetTagValue(FnBuildFASRecs(i), "NewDataSet")
                 End If
                 DsBRS = objTdll.FnXMLToDS(StrXMLHdr, "")
                 DsBRSLdgr = objTdll.FnXMLToDS(StrXMLDet, "")
@@ -385,7 +385,7 @@ Partial Public Class clsBRSInstLdgrPosting
                 Dim StrXMLDet As String = FnAssignDetlDS(DsHdr.Tables(0).Rows(0).Item("BrID"))
                 ' On this path, voucher lines are built whatever Apprv holds.
                 FnInitDSForFAS(DsFas)
-                strVchEntry = strVchEntry & THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.GetTagValue(FnBuildFASRecs(i), "NewDataSet")
+                strVchEntry = strVchEntry & WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.GetTagValue(FnBuildFASRecs(i), "NewDataSet")
                 DsBRS = objTdll.FnXMLToDS(StrXMLHdr, "")
                 DsBRSLdgr = objTdll.FnXMLToDS(StrXMLDet, "")
                 dtBRSLdgr = DsBRSLdgr.Tables(0).Copy

@@ -1,5 +1,5 @@
 Imports System.Data.SqlClient
-Imports THEMEPROCBSFRW
+Imports WELNONOFRW
 
 Imports System.Globalization
 
@@ -23,7 +23,7 @@ Partial Public Class clsCUSInstLdgrPosting
     Dim ObjApprptn As New DALAppropriation.clsDALAppropriation
     Dim ObjCtoLdgr As New clsCommonToLdgr
     Dim objDmdChrg As New clsDmdChrgCalc
-    Dim objBnkSys As New DAL_THEMEPROCBS.clsTHEMEPROCBS
+    Dim objBnkSys As New DAL_WELNONO.clsWELNONO
     ''' <summary>
     ''' Dates below are turned into text with the hi-IN culture. User overrides on the machine apply
     ''' when hi-IN is also the current user culture.

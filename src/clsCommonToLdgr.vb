@@ -1,18 +1,18 @@
 Imports System.Math
 Imports TTDataAccess.FRW.TTDataAccess
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBSFRW.FRW.TTEncoderDecoder.Encoder_Decoder
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports WELNONO.DAL_THEMEPROCBS
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTEncoderDecoder.Encoder_Decoder
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONO.DAL_WELNONO
 Imports WELNONO.BRValidation
 
 Partial Public Class clsCommonToLdgr
-    Dim objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim objBRVld As New BRValidation.ClsBRValidation
-    Dim objEncodr As New THEMEPROCBSFRW.FRW.TTDeveloper.Encoder
-    Dim objBnkSys As New DAL_THEMEPROCBS.clsTHEMEPROCBS
+    Dim objEncodr As New WELNONOFRW.FRW.TTDeveloper.Encoder
+    Dim objBnkSys As New DAL_WELNONO.clsWELNONO
 
     Dim colParam As Collection
     Dim colParamName As Collection

@@ -5,12 +5,12 @@ Imports TTDataAccess.FRW.TTDataAccess
 ''' <remarks></remarks>
 Public Class clsDALBusnValidation
 #Region "Declaration of variables"
-    Private objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Private objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     ''' <summary>
     ''' Each instance creates its own DAComCon and configuration objects.
     ''' </summary>
     Private objDB As New DAComCon
-    Private objBnkSysConfig As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
+    Private objBnkSysConfig As New WELNONOFRW.FRW.CBS_Config.CBS_Config
     Dim colParam As Collection
     Private colParamName As Collection
     Dim DSObj As DataSet

@@ -5,19 +5,19 @@ Imports System
 Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Globalization
-Imports THEMEPROCBSFRW.FRW.TTUnAuthorized
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports WELNONO.DAL_THEMEPROCBS
+Imports WELNONOFRW.FRW.TTUnAuthorized
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONO.DAL_WELNONO
 Imports WELNONO.FAS
 Imports WELNONO.DALAppropriation
-Imports THEMEPROCBSFRW.FRW.TTSeqCreator
+Imports WELNONOFRW.FRW.TTSeqCreator
 Imports TTDataAccess.FRW.TTDataAccess
 #End Region
 
 Partial Public Class clsDEPInstLdgrPosting
 
-    Private objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Private objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Private objVchEntry As New FAS.clsDAL_VoucherEntry
     Private objseq As New DAComCon_SeqCreator
     Private objTxn As New DAComCon
@@ -28,7 +28,7 @@ Partial Public Class clsDEPInstLdgrPosting
     Private ObjApprptn As New DALAppropriation.clsDALAppropriation
     Private ObjCtoLdgr As New clsCommonToLdgr
     Private objDmdChrg As New clsDmdChrgCalc
-    Private objBnkSys As New DAL_THEMEPROCBS.clsTHEMEPROCBS
+    Private objBnkSys As New DAL_WELNONO.clsWELNONO
     ''' <summary>
     ''' Dates written into ledger and voucher XML are formatted with this culture. Because user
     ''' overrides are on, the formats follow the machine's settings when its user culture is hi-IN.

@@ -3,9 +3,9 @@ Imports System.String
 Imports System.DateTime
 Imports System.Math
 Imports TTDataAccess.FRW.TTDataAccess
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports WELNONO.DAL_THEMEPROCBS
-Imports THEMEPROCBSFRW.FRW.CBS_Config
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONO.DAL_WELNONO
+Imports WELNONOFRW.FRW.CBS_Config
 
 ''' <summary>
 ''' Working state for deposit payment. Each instance creates its own string, config and data access
@@ -13,9 +13,9 @@ Imports THEMEPROCBSFRW.FRW.CBS_Config
 ''' </summary>
 Public Class clsDepPayment
 
-    Dim objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Dim objTTDepr As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Dim ObjTHEMEPROCBS As New clsTHEMEPROCBS
+    Dim objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Dim objTTDepr As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Dim ObjTHEMEPROCBS As New clsWELNONO
     Dim objBConfg As New CBS_Config
     Dim ObjTxn As New DAComCon
 

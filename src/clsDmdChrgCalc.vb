@@ -3,10 +3,10 @@ Imports System.Data
 Imports System.String
 Imports System.DateTime
 Imports TTDataAccess.FRW.TTDataAccess
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTXMLMessage
 
-Imports THEMEPROCBS.THEMEPROCBSGEN
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
+Imports WELNONO.WELNONOGEN
+Imports WELNONOFRW.FRW.TTDeveloper
 Imports System.Math
 
 ''' <summary>
@@ -34,7 +34,7 @@ Public Class clsDmdChrgCalc
 
     Dim objTxn As New DAComCon
     Dim objXMLMsg As New clsXMLMessage
-    Dim objBSyGen As New clsTHEMEPROCBSGEN
+    Dim objBSyGen As New clsWELNONOGEN
 
     Dim objTTDepr As New StrManip
 

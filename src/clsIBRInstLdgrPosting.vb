@@ -3,15 +3,15 @@ Partial Public Class clsIBRInstLdgrPosting
     ''' The methods below share these instance fields as working state, so one instance runs one
     ''' posting at a time, and the order of helper calls inside each loop matters.
     ''' </summary>
-    Dim objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Private objBnkSysConfig As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
-    Private objBnkSys As New DAL_THEMEPROCBS.clsTHEMEPROCBS
+    Dim objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Private objBnkSysConfig As New WELNONOFRW.FRW.CBS_Config.CBS_Config
+    Private objBnkSys As New DAL_WELNONO.clsWELNONO
     Private objVchEntry As New FAS.clsDAL_VoucherEntry
-    Private objseq As New THEMEPROCBSFRW.FRW.TTSeqCreator.DAComCon_SeqCreator
+    Private objseq As New WELNONOFRW.FRW.TTSeqCreator.DAComCon_SeqCreator
     Private ObjBusnComp As New clsBusnsOprtnComp
     Private objtxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
-    Private objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
-    Private objEncodr As New THEMEPROCBSFRW.FRW.TTDeveloper.Encoder
+    Private objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+    Private objEncodr As New WELNONOFRW.FRW.TTDeveloper.Encoder
     Private objBRVld As New BRValidation.ClsBRValidation
     Private ObjApprptn As New DALAppropriation.clsDALAppropriation
     ''' <summary>

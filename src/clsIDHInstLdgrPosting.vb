@@ -8,7 +8,7 @@ Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Web.UI.WebControls.WebControl
 Imports System.Web.UI.HtmlControls
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 Imports TTDataAccess.FRW
 Imports System.Globalization
 
@@ -19,18 +19,18 @@ Partial Public Class clsIDHInstLdgrPosting
     ''' independent and must not overlap. Each public posting method rebuilds the datasets before
     ''' use.
     ''' </summary>
-    Dim objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim objVchEntry As New WELNONO.FAS.clsDAL_VoucherEntry
-    Dim objseq As New THEMEPROCBSFRW.FRW.TTSeqCreator.DAComCon_SeqCreator
+    Dim objseq As New WELNONOFRW.FRW.TTSeqCreator.DAComCon_SeqCreator
     Dim objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
-    Dim objApprval As New THEMEPROCBSFRW.FRW.TTUnAuthorized.TTUnAuthorized
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
-    Dim objEncodr As New THEMEPROCBSFRW.FRW.TTDeveloper.Encoder
+    Dim objApprval As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objEncodr As New WELNONOFRW.FRW.TTDeveloper.Encoder
     Dim objBRVld As New WELNONO.BRValidation.ClsBRValidation
     Dim ObjApprptn As New WELNONO.DALAppropriation.clsDALAppropriation
     Dim ObjCtoLdgr As New clsCommonToLdgr
     Dim objDmdChrg As New clsDmdChrgCalc
-    Dim objBnkSys As New WELNONO.DAL_THEMEPROCBS.clsTHEMEPROCBS
+    Dim objBnkSys As New WELNONO.DAL_WELNONO.clsWELNONO
     ''' <summary>
     ''' Dates held as DateTime are written in this culture's day-first format. String values pass
     ''' through Convert.ToString unchanged.

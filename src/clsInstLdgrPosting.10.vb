@@ -1,4 +1,4 @@
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 Imports TTDACCTBAL
 Imports Microsoft.VisualBasic
 Imports System.Xml.XPath
@@ -12,10 +12,10 @@ Imports System.Data
 Imports System.Data.OleDb
 Imports System.Data.Common
 Imports System.Web.Mail
-Imports WELNONO.DAL_THEMEPROCBS
+Imports WELNONO.DAL_WELNONO
 Imports TTDTXNRTV
 Imports TTDDLACC.clsDDLoanAccount
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTXMLMessage
 
 
 Partial Public Class clsInstLdgrPosting

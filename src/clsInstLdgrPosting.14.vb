@@ -8,7 +8,7 @@ Imports Microsoft.VisualBasic.DateAndTime
 
 #End Region
 
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 
 Partial Public Class clsInstLdgrPosting
 #Region "Variable Declaration"
@@ -86,7 +86,7 @@ Partial Public Class clsInstLdgrPosting
     Private Function FnAsgnXMLToStrVar(ByVal strUnqID As String, ByVal strXML As String, ByVal LdgrType As String, Optional ByVal strPurp As String = "")
         Dim vColl() As Collection
         Try
-            Dim obj As New THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+            Dim obj As New WELNONOGEN.clsWELNONOGEN
             Dim ds As New DataSet
             Dim i As Integer
             Dim strControl(2) As String

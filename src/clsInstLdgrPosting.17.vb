@@ -1,5 +1,5 @@
 Imports System
-Imports THEMEPROCBSFRW
+Imports WELNONOFRW
 Imports Microsoft.VisualBasic
 Imports System.Data
 Imports System.Math

@@ -2,7 +2,7 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Math
 Imports System.DateTime
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 Partial Public Class clsInstLdgrPosting
 
     ''' <summary>

@@ -1,9 +1,9 @@
 Imports THEMEPROCBS.Biz
 Imports THEMEPROCBS.Biz.clsBO
 Imports TTDataAccess
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTXMLMessage
 Imports WELNONO.FAS
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTDeveloper
 
 Partial Public Class clsInstLdgrPosting
 

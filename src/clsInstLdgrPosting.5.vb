@@ -1,5 +1,5 @@
 Imports System.Data.SqlClient
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 Imports TTDataAccess.CSTWrapper
 
 Partial Public Class clsInstLdgrPosting

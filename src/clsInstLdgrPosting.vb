@@ -7,11 +7,11 @@ Imports WELNONO.DALAppropriation
 Imports TTCustomExceptionHandler
 
 Imports TTDataAccess.FRW
-Imports THEMEPROCBSFRW.FRW.TTSeqCreator
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports WELNONO.DAL_THEMEPROCBS
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports THEMEPROCBSFRW.FRW.TTUnAuthorized
+Imports WELNONOFRW.FRW.TTSeqCreator
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONO.DAL_WELNONO
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTUnAuthorized
 Imports WELNONO.BRValidation
 Imports WELNONO.FAS
 Imports System.Web
@@ -33,7 +33,7 @@ Partial Public Class clsInstLdgrPosting
     Dim objseq As New DAComCon_SeqCreator
     Dim objTdll As New StrManip
     Dim objEncodr As New Encoder
-    Dim objBnkSys As New clsTHEMEPROCBS
+    Dim objBnkSys As New clsWELNONO
     Dim objXMLMsg As New clsXMLMessage
     Dim objUnAuth As New TTUnAuthorized
     Dim objBRVld As New ClsBRValidation

@@ -1,8 +1,8 @@
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTXMLMessage
 Imports TTDataAccess.FRW.TTDataAccess
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBSFRW.FRW
-Imports THEMEPROCBSFRW.FRW.TranxDataAccessLayer
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW
+Imports WELNONOFRW.FRW.TranxDataAccessLayer
 
 Public Class clsUIFunctions
     'TTDataAccess reference holder
@@ -16,9 +16,9 @@ Public Class clsUIFunctions
     Private ColnEntVar() As Collection
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
     'THEMEPROCBSclass Reference for Instance
-    Private ObjTHEMEPROCBS As New DAL_THEMEPROCBS.clsTHEMEPROCBS
+    Private ObjTHEMEPROCBS As New DAL_WELNONO.clsWELNONO
     'Instance of FRW.CBS_Config
-    Private objBConfg As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
+    Private objBConfg As New WELNONOFRW.FRW.CBS_Config.CBS_Config
     'Local Int variable for loop index
     Private intI As Integer
 

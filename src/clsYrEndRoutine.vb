@@ -2,9 +2,9 @@ Imports TTDataAccess.FRW
 Imports System.Data.OleDb
 Imports System.Xml
 Imports System.Data.SqlClient
-Imports THEMEPROCBSFRW.FRW
-Imports THEMEPROCBSFRW.FRW.TTErrorHandler
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW
+Imports WELNONOFRW.FRW.TTErrorHandler
+Imports WELNONOFRW.FRW.TTXMLMessage
 Imports TTDataAccess.FRW.TTDataAccess
 Imports WELNONO.SAM
 
@@ -22,10 +22,10 @@ Partial Public Class clsYrEndRoutine
     Dim strLang As String = "en-US"
     Dim dsOM As New DataSet
     Dim objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     'BS DLL Class
-    Dim objBSyGen As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
-    Dim objTTDepr As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim objBSyGen As New WELNONO.WELNONOGEN.clsWELNONOGEN
+    Dim objTTDepr As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim ObjInstLdgr As New clsInstLdgrPosting
     Dim objTskSc As New clsTaskStatusUpdation
 

@@ -1,7 +1,7 @@
 Imports System.Web
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 Imports WELNONO.DALCommon
 Imports System.Data
 Imports TTSelector
@@ -26,7 +26,7 @@ Public Class BL_Image
     Dim StrLclRet(2) As String
     Dim StrtblNm, StrFldNm, StrMsgParam, strerrmsg1 As String
     Dim StrCusId As String
-    Dim objTHEMEPROCBSGEN As New THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objTHEMEPROCBSGEN As New WELNONOGEN.clsWELNONOGEN
     Dim StrPurpose As String
     Dim StrImageType As String
 

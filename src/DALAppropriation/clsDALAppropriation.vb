@@ -1,4 +1,4 @@
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 Imports TTDataAccess.FRW.TTDataAccess
 Imports System.Transactions
 Namespace DALAppropriation
@@ -15,8 +15,8 @@ Namespace DALAppropriation
         Private colparam As Collection
         Private colParamName As Collection
         Private i As Integer
-        Private objBConfg As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
-        Private objTheDll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+        Private objBConfg As New WELNONOFRW.FRW.CBS_Config.CBS_Config
+        Private objTheDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
         Private objdb As New DAComCon
 #End Region
 

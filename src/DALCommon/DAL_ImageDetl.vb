@@ -1,6 +1,6 @@
 Imports TTDataAccess.FRW.TTDataAccess
-Imports THEMEPROCBSFRW.FRW
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW
+Imports WELNONOFRW.FRW.TTXMLMessage
 Imports WELNONO.SAM
 Imports System.Data.SqlClient
 Imports System.IO
@@ -9,15 +9,15 @@ Namespace DALCommon
 Public Class DAL_ImageDetl
 #Region "PRIVATE DECLARATION"
     Dim objTxn As New DAComCon
-    Dim objTTDll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim objTTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim DSobj As DataSet
     Dim ObjIMP As New WELNONO.SAM.ClsSecurity
-    Dim ObjTHEMEPROCBS As New WELNONO.DAL_THEMEPROCBS.clsTHEMEPROCBS
+    Dim ObjTHEMEPROCBS As New WELNONO.DAL_WELNONO.clsWELNONO
     Dim StrLclRet(2) As String
     Dim _ScrXmlSchema As String
     Dim _ScrXmlCaption As String
     Dim strdetl As String
-    Dim ObjXml As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim ObjXml As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim colParam As New Collection
     Dim colparamname As New Collection
     Dim colnEntVar() As Collection
@@ -25,7 +25,7 @@ Public Class DAL_ImageDetl
     Dim strerrmsg As String
     Dim strxmlstring As String
     Dim objBr As New WELNONO.BRValidation.ClsBRValidation
-    Dim objTHEMEPROCBSGEN As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objTHEMEPROCBSGEN As New WELNONO.WELNONOGEN.clsWELNONOGEN
     Dim mode As String
     Dim strscreen As String
     Dim strlang As String

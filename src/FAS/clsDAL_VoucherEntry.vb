@@ -12,12 +12,12 @@ Partial Public Class clsDAL_VoucherEntry
     Dim strJulienDate As String
     Dim cnSQL As New System.Data.SqlClient.SqlConnection
     Dim cnOLE As New System.Data.OleDb.OleDbConnection
-    Dim objBnkSys As New DAL_THEMEPROCBS.clsTHEMEPROCBS
-    Dim objErr As New THEMEPROCBSFRW.FRW.TTErrorHandler.ErrorHandler
+    Dim objBnkSys As New DAL_WELNONO.clsWELNONO
+    Dim objErr As New WELNONOFRW.FRW.TTErrorHandler.ErrorHandler
     Dim objDB As New TTDataAccess.FRW.TTDataAccess.DAComCon
-    Dim objSeq As New THEMEPROCBSFRW.FRW.TTSeqCreator.DAComCon_SeqCreator
-    Dim objTTDev As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objSeq As New WELNONOFRW.FRW.TTSeqCreator.DAComCon_SeqCreator
+    Dim objTTDev As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
 
     ''' <summary>
     ''' Returns the day of the year as three digits. Example: 15 March 2023 gives 31 for January

@@ -1,15 +1,15 @@
-Imports WELNONO.DAL_THEMEPROCBS
+Imports WELNONO.DAL_WELNONO
 Imports System.Data.SqlClient
-Imports THEMEPROCBSFRW.FRW
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW
+Imports WELNONOFRW.FRW.TTDeveloper
 Imports TTDataAccess.FRW
 Imports TTDataAccess.FRW.TTDataAccess
-Imports THEMEPROCBS.THEMEPROCBSGEN
+Imports WELNONO.WELNONOGEN
 Imports WELNONO.BLCommon
 Imports WELNONO.DALCommon
 Imports System.Configuration
-Imports THEMEPROCBSFRW.FRW.CBS_Config
-Imports THEMEPROCBSFRW.FRW.CBS_Compression
+Imports WELNONOFRW.FRW.CBS_Config
+Imports WELNONOFRW.FRW.CBS_Compression
 Imports System.IO
 
 Namespace OMCommon
@@ -27,9 +27,9 @@ Public Class OM_Image
 #Region "Global Declarations"
 
     Private objBbkConfig As New CBS_Config
-    Private ObjTHEMEPROCBS As New DAL_THEMEPROCBS.clsTHEMEPROCBS
+    Private ObjTHEMEPROCBS As New DAL_WELNONO.clsWELNONO
     Private objTDll As New StrManip
-    Private objTHEMEPROCBSGEN As New THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Private objTHEMEPROCBSGEN As New WELNONOGEN.clsWELNONOGEN
     Private objXMLMsg As New TTXMLMessage.clsXMLMessage
     Private objSys As New StrManip
     Private objtxn As New DAComCon

@@ -1,13 +1,13 @@
-Imports THEMEPROCBS.THEMEPROCBSGEN
+Imports WELNONO.WELNONOGEN
 Namespace OMCommon
     Public Class OM_ImageDetl
 #Region "Global Constant"
-        Dim objBbkConfig As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
-        Dim ObjTHEMEPROCBS As New DAL_THEMEPROCBS.clsTHEMEPROCBS
-        Dim objTDll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-        Dim objTHEMEPROCBSGEN As New THEMEPROCBSGEN.clsTHEMEPROCBSGEN
-        Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
-        Dim objSys As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+        Dim objBbkConfig As New WELNONOFRW.FRW.CBS_Config.CBS_Config
+        Dim ObjTHEMEPROCBS As New DAL_WELNONO.clsWELNONO
+        Dim objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+        Dim objTHEMEPROCBSGEN As New WELNONOGEN.clsWELNONOGEN
+        Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+        Dim objSys As New WELNONOFRW.FRW.TTDeveloper.StrManip
         Dim objtxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
         Dim objBL As New BLCommon.BL_ImageDetl
         Dim objdal As New DALCommon.DAL_ImageDetl

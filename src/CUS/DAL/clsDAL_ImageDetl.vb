@@ -7,8 +7,8 @@ Public Class clsDAL_ImageDetl
     Dim colParam, colparamname As Collection
     Dim DSObj As DataSet
     Dim objtxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
-    Dim objtdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Dim objxml As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objtdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Dim objxml As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     ''' <summary>
     ''' Declared without a size, so it stays Nothing until it is dimensioned.
     ''' </summary>

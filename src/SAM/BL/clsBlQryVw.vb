@@ -10,10 +10,10 @@ Imports System.EnterpriseServices
 Imports System.Transactions
 Imports TTDataAccess.FRW
 Imports TTDataAccess
-Imports THEMEPROCBSFRW.FRW
+Imports WELNONOFRW.FRW
 Imports WELNONO.SAM.DAL
 Imports WELNONO.CES.DAL
-Imports THEMEPROCBS.THEMEPROCBSGEN
+Imports WELNONO.WELNONOGEN
 Imports System.Web.UI.Page
 Imports System.Linq
 Imports System.Xml
@@ -34,12 +34,12 @@ Public Class clsBlQryVw
     ''' </summary>
     Dim strRtnValue As String
     Dim ObjDalQry As New WELNONO.SAM.DAL.ClsDAL_QryVw
-    Dim objTDll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim objTDll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim StrBrId, strQry, strInpType, strResult, strPurp As String
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim ColnEntVar() As Collection
     Dim ds As DataSet
-    Dim objTHEMEPROCBSGEN As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
+    Dim objTHEMEPROCBSGEN As New WELNONO.WELNONOGEN.clsWELNONOGEN
     Private _ScrXmlSchema As String
     Private _ScrXmlCaption As String
     Dim ObjDALComm As New DAL_SAMCommon

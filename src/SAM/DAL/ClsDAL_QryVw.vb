@@ -1,24 +1,24 @@
 Imports System.Web.HttpContext
-Imports THEMEPROCBSFRW.FRW.TTErrorHandler
+Imports WELNONOFRW.FRW.TTErrorHandler
 Imports System.Xml
-Imports WELNONO.DAL_THEMEPROCBS
-Imports THEMEPROCBSFRW.FRW.TTDeveloper
-Imports THEMEPROCBSFRW.FRW.TTXMLMessage
-Imports THEMEPROCBSFRW.FRW.TTReportFunctions
-Imports THEMEPROCBS.THEMEPROCBSGEN
+Imports WELNONO.DAL_WELNONO
+Imports WELNONOFRW.FRW.TTDeveloper
+Imports WELNONOFRW.FRW.TTXMLMessage
+Imports WELNONOFRW.FRW.TTReportFunctions
+Imports WELNONO.WELNONOGEN
 Namespace SAM.DAL
 Public Class ClsDAL_QryVw
 #Region " Data member "
 
     Dim objDB As New TTDataAccess.FRW.TTDataAccess.DAComCon
     Dim objErr As New ErrorHandler()
-    Dim ObjTHEMEPROCBS As New clsTHEMEPROCBS()
+    Dim ObjTHEMEPROCBS As New clsWELNONO()
     Dim objtdll As New StrManip
-    Dim objseq As New THEMEPROCBSFRW.FRW.TTSeqCreator.clsDAL_SeqCreator()
+    Dim objseq As New WELNONOFRW.FRW.TTSeqCreator.clsDAL_SeqCreator()
     Dim objtxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
-    Dim objxml As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
-    Dim objTHEMEPROCBSGEN As New clsTHEMEPROCBSGEN
+    Dim objxml As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objTHEMEPROCBSGEN As New clsWELNONOGEN
     Dim CnobjSQL As New SqlClient.SqlConnection
     Dim CnobjOLE As New OleDb.OleDbConnection
     Dim StrRet(2) As String

@@ -116,7 +116,7 @@ Public Class clsDAL_PersonalMenu
     Dim colParam, colparamname As Collection
     Dim dsobj As New DataSet
     Dim objtxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
-    Dim objtdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim objtdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim dsDet As New DataSet
 End Class
 End Namespace

@@ -14,16 +14,16 @@ Namespace SAM.OM
             Dim BLObj As New OM_Login
             Dim Ds As New DataSet
             Dim DAObj As New TTDataAccess.FRW.TTDataAccess.DAComCon
-            Dim objCBSConfig As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
-            Dim objDWS As New THEMEPROCBSFRW.FRW.TTDirectoryServices.TTDirectoryServicesComponent
+            Dim objCBSConfig As New WELNONOFRW.FRW.CBS_Config.CBS_Config
+            Dim objDWS As New WELNONOFRW.FRW.TTDirectoryServices.TTDirectoryServicesComponent
             Dim fnPreAuth As Boolean
             Dim StrMsg As String
-            Dim objStrmanip As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-            Dim AuditTr As New THEMEPROCBSFRW.FRW.TTAuditTrail.DAL_AuditTrial
+            Dim objStrmanip As New WELNONOFRW.FRW.TTDeveloper.StrManip
+            Dim AuditTr As New WELNONOFRW.FRW.TTAuditTrail.DAL_AuditTrial
             Dim objSec As New ClsSecurity
             Dim strIPAdd As String
             Dim StrRetLogin(2) As String
-            Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+            Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
             Try
                 StrRetLogin(0) = "-1"
                 StrMsg = "<ERRMSG></ERRMSG>"
@@ -61,7 +61,7 @@ Namespace SAM.OM
                     Return StrRetLogin
                 End If
             Catch ex As Exception
-                THEMEPROCBSFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
+                WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
                 StrMsg = objXMLMsg.FuncAppendMessage(StrMsg, "V020", "PROCESS", objStrmanip.FNReadResource("V020", "en-US", "MSG"), "")
                 StrRetLogin(0) = "0"
                 StrRetLogin(1) = StrMsg

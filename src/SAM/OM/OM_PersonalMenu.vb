@@ -5,13 +5,13 @@ Public Class OM_PersonalMenu
     Dim objdal As New clsDAL_PersonalMenu
     'Const_Declaration
     Dim strlang As String
-    Dim objBbkConfig As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
+    Dim objBbkConfig As New WELNONOFRW.FRW.CBS_Config.CBS_Config
     Dim strconn As String
     Dim tranmode1 As Boolean
     Dim objtxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
     Dim strUniqueid As String
     Dim Dsreturn As New DataSet
-    Dim objtdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
+    Dim objtdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim strreturn As String
 
     Public Function FnGetMenuName(ByVal strUniqueid As String, ByVal strMainVal As String) As String

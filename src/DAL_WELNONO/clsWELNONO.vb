@@ -5,20 +5,20 @@ Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Web
 Imports System.Web.Services.WebService
-Namespace DAL_THEMEPROCBS
-Partial Public Class clsTHEMEPROCBS
+Namespace DAL_WELNONO
+Partial Public Class clsWELNONO
     Dim objBRVld As New WELNONO.BRValidation.ClsBRValidation
-    Dim objBConfg As New THEMEPROCBSFRW.FRW.CBS_Config.CBS_Config
-    Dim objApprval As New THEMEPROCBSFRW.FRW.TTUnAuthorized.TTUnAuthorized
-    Dim objBnkSysGen As New WELNONO.THEMEPROCBSGEN.clsTHEMEPROCBSGEN
-    Dim objXMLMsg As New THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage
+    Dim objBConfg As New WELNONOFRW.FRW.CBS_Config.CBS_Config
+    Dim objApprval As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
+    Dim objBnkSysGen As New WELNONO.WELNONOGEN.clsWELNONOGEN
+    Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim strConn As String
-    Dim objTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
-    Dim objConfig As New THEMEPROCBSFRW.FRW.TTConfig.clsConfiguration
+    Dim objTdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
+    Dim objConfig As New WELNONOFRW.FRW.TTConfig.clsConfiguration
     Dim objDB As New TTDataAccess.FRW.TTDataAccess.DataAccess
-    Dim objErr As New THEMEPROCBSFRW.FRW.TTErrorHandler.ErrorHandler
+    Dim objErr As New WELNONOFRW.FRW.TTErrorHandler.ErrorHandler
     Dim ObjTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
-    Dim objSeq As New THEMEPROCBSFRW.FRW.TTSeqCreator.DAComCon_SeqCreator()
+    Dim objSeq As New WELNONOFRW.FRW.TTSeqCreator.DAComCon_SeqCreator()
 
     Dim CnobjSQL As SqlConnection
     Dim CnobjOLE As OleDbConnection
@@ -61,7 +61,7 @@ Partial Public Class clsTHEMEPROCBS
 
     Public Function FuncInitComp()
         Try
-            objErr = New THEMEPROCBSFRW.FRW.TTErrorHandler.ErrorHandler
+            objErr = New WELNONOFRW.FRW.TTErrorHandler.ErrorHandler
             P_CnStr = GetCnStr
             P_strType = GetDBType
             objDB = New TTDataAccess.FRW.TTDataAccess.DataAccess

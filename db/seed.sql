@@ -1,0 +1,14 @@
+-- Reference rows the program needs to start: the bank, its branch and business date, and one user
+-- of each kind. Passwords are stored as the program hashes them: MD5(password + Global_asax.Salt).
+
+INSERT INTO SAM_tInitVar (Version) VALUES ('1');
+
+INSERT INTO SAM_tBank (BnkID, BnkName, CmpName) VALUES ('WB', 'Welnono Bank', 'Welnono Banking Ltd');
+
+INSERT INTO SAM_tBranch (BrID, BnkID, BrName, BrLCy, BussDt) VALUES ('1', 'WB', 'Head Office', 'INR', CURDATE());
+
+INSERT INTO SAM_tBrURL (BrID, URL) VALUES ('1', '127.0.0.1'), ('1', 'localhost');
+
+-- Staff user "admin", password "Welnono@1".
+INSERT INTO SAM_tUser (UserID, Pwd, PwdStatus, PwdExpDt, UserGroupId, BrID, Lang)
+VALUES ('admin', MD5(CONCAT('Welnono@1', 'YOUR_SALT_HERE')), 'A', DATE_ADD(CURDATE(), INTERVAL 1 YEAR), 'ADMIN', '1', 'en-US');

@@ -1,0 +1,14 @@
+Imports System.Configuration
+
+Namespace Global.WELNONOFRW.FRW.CBS_Config
+    ''' <summary>
+    ''' The framework's database settings: the COMMON connection string of Web.config.
+    ''' </summary>
+    Public Class CBS_Config
+        Public ReadOnly Property GetCnStr() As String
+            Get
+                Return ConfigurationManager.ConnectionStrings("COMMON").ConnectionString
+            End Get
+        End Property
+    End Class
+End Namespace

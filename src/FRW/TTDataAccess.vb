@@ -1,0 +1,106 @@
+Imports System.Collections.Generic
+Imports System.Configuration
+Imports System.Web
+Imports MySqlConnector
+
+Namespace Global.TTDataAccess.FRW.TTDataAccess
+    ''' <summary>
+    ''' The framework's data access: one open MariaDB connection per id that the caller names, shared
+    ''' by every DAComCon instance, with at most one transaction on it. A procedure runs as
+    ''' CALL name(?, ...) with the Collection's values in order; each result set becomes one DataTable.
+    ''' </summary>
+    Public Class DAComCon
+        Private Shared ReadOnly Connections As New Dictionary(Of String, MySqlConnection)
+        Private Shared ReadOnly Transactions As New Dictionary(Of String, MySqlTransaction)
+
+        ''' <summary>
+        ''' Opens a connection under strUnqID and returns True. strconn is the name of a connection
+        ''' string in Web.config ("COMMON") or a connection string itself. An id that is already open
+        ''' is kept as it is, and False is returned.
+        ''' </summary>
+        Public Function FuncCreateConnection(ByVal strUnqID As String, ByVal strconn As String) As Boolean
+            SyncLock Connections
+                If Connections.ContainsKey(strUnqID) Then Return False
+                Dim cnSetting As ConnectionStringSettings = ConfigurationManager.ConnectionStrings(strconn)
+                Dim cn As New MySqlConnection(If(cnSetting Is Nothing, strconn, cnSetting.ConnectionString))
+                cn.Open()
+                Connections(strUnqID) = cn
+                Return True
+            End SyncLock
+        End Function
+
+        ''' <summary>
+        ''' Closes the connection of strUnqID; a transaction still open on it is rolled back.
+        ''' </summary>
+        Public Sub FuncCloseConnection(ByVal strUnqID As String)
+            If strUnqID Is Nothing Then Exit Sub
+            Dim cn As MySqlConnection = Nothing
+            SyncLock Connections
+                If Not Connections.TryGetValue(strUnqID, cn) Then Exit Sub
+                Connections.Remove(strUnqID)
+                Transactions.Remove(strUnqID)
+            End SyncLock
+            cn.Dispose()
+        End Sub
+
+        ''' <summary>
+        ''' Runs a stored procedure on the connection of UniqueId and returns its result sets.
+        ''' </summary>
+        Public Function FuncSPRtnDS(ByVal UniqueId As String, ByVal strSPName As String, Optional ByVal ColParam As Collection = Nothing) As DataSet
+            Dim marks As New List(Of String)
+            If ColParam IsNot Nothing Then
+                For Each value As Object In ColParam
+                    marks.Add("?")
+                Next
+            End If
+            Return FnRun(UniqueId, "CALL `" & strSPName.Replace("`", "``") & "`(" & String.Join(", ", marks) & ")", ColParam)
+        End Function
+
+        ''' <summary>
+        ''' Runs strSQL with the values of ColParam for its ? marks. An id with no open connection
+        ''' gets one (COMMON) for this call only.
+        ''' </summary>
+        Private Function FnRun(ByVal UniqueId As String, ByVal strSQL As String, ByVal ColParam As Collection) As DataSet
+            Dim blnOwnConnection As Boolean = FuncCreateConnection(UniqueId, "COMMON")
+            Try
+                Dim cmd As MySqlCommand
+                SyncLock Connections
+                    Dim txn As MySqlTransaction = Nothing
+                    Transactions.TryGetValue(UniqueId, txn)
+                    cmd = New MySqlCommand(strSQL, Connections(UniqueId), txn)
+                End SyncLock
+                If ColParam IsNot Nothing Then
+                    For Each value As Object In ColParam
+                        cmd.Parameters.Add(New MySqlParameter With {.Value = If(value, DBNull.Value)})
+                    Next
+                End If
+                Dim ds As New DataSet
+                Using da As New MySqlDataAdapter(cmd)
+                    da.Fill(ds)
+                End Using
+                Return ds
+            Finally
+                If blnOwnConnection Then FuncCloseConnection(UniqueId)
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Loads the bank's administration settings (FRW_sGetAdminInfo, one row) into the
+        ''' application state, one entry per column, e.g. ApplicationBankID.
+        ''' </summary>
+        Public Sub FnLoadAdminInfo()
+            Dim ds As DataSet = FuncSPRtnDS("ADMIN_" & Guid.NewGuid().ToString(), "FRW_sGetAdminInfo")
+            For Each col As DataColumn In ds.Tables(0).Columns
+                HttpContext.Current.Application(col.ColumnName) = ds.Tables(0).Rows(0)(col)
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' The settings this would decode are encrypted with a key that is not part of this
+        ''' program, so nothing is decoded here.
+        ''' </summary>
+        Public Function TripleDESDecode(ByVal password As String, ByVal strKey As String) As String
+            Throw New NotSupportedException("Encrypted settings cannot be decoded: the key is not available.")
+        End Function
+    End Class
+End Namespace

@@ -1,0 +1,35 @@
+Imports System.Globalization
+Imports System.IO
+Imports System.Resources
+
+Namespace Global.WELNONOFRW.FRW.TTDeveloper
+    ''' <summary>
+    ''' Moves data between DataSets and their XML text, and reads the program's message and caption
+    ''' texts.
+    ''' </summary>
+    Public Class StrManip
+        Private Shared ReadOnly Resources As New ResourceManager("WELNONO.Messages", GetType(StrManip).Assembly)
+
+        ''' <summary>
+        ''' Reads a DataSet from its XML; strSchema, when given, is read first as the XML schema.
+        ''' </summary>
+        Public Function FnXMLToDS(ByVal strBsnsXML As String, Optional ByVal strSchema As String = "") As DataSet
+            Dim ds As New DataSet
+            If strSchema <> "" Then ds.ReadXmlSchema(New StringReader(strSchema))
+            ds.ReadXml(New StringReader(strBsnsXML))
+            Return ds
+        End Function
+
+        Public Function FnDSToXML(ByVal ds As DataSet) As String
+            Return ds.GetXml()
+        End Function
+
+        ''' <summary>
+        ''' The text of a message (strPurpose "MSG") or caption ("CAPTION") in the language strlang,
+        ''' or Nothing when there is none.
+        ''' </summary>
+        Public Function FNReadResource(ByVal strCode As String, ByVal strlang As String, ByVal strPurpose As String) As String
+            Return Resources.GetString(strPurpose & "_" & strCode, New CultureInfo(strlang))
+        End Function
+    End Class
+End Namespace

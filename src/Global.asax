@@ -1,0 +1,1 @@
+<%@ Application Language="vb" Inherits="WELNONO.Global_asax" %>
