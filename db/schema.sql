@@ -42,8 +42,23 @@ CREATE TABLE SAM_tUser (
 CREATE TABLE SAM_tAudit (
     AuditID    INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
     AccessType VARCHAR(20)  NOT NULL,
-    UserId     VARCHAR(200) NOT NULL,
+    UserId     VARCHAR(200) NULL,
     ResId      VARCHAR(100) NOT NULL,
     OprnTime   VARCHAR(30)  NOT NULL,
     Oprn       VARCHAR(200) NOT NULL
+);
+
+-- Passwords a staff user had before, which may not be chosen again.
+CREATE TABLE SAM_tPwdHist (
+    UserID VARCHAR(20) NOT NULL REFERENCES SAM_tUser (UserID),
+    Pwd    CHAR(32)    NOT NULL,
+    ChgDt  DATETIME    NOT NULL
+);
+
+-- Customers who log in to the customer (CES) pages. Pwd is the framework's stored form of the
+-- password (StrManip.Encrypt), or '' until the customer sets a first password.
+CREATE TABLE CES_tUser (
+    CusID VARCHAR(20) NOT NULL PRIMARY KEY,
+    Pwd   VARCHAR(64) NOT NULL,
+    BrID  VARCHAR(10) NOT NULL REFERENCES SAM_tBranch (BrID)
 );

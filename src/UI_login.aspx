@@ -4,6 +4,7 @@
 <html>
 <head>
     <title>WELNONO - Login</title>
+    <script type="text/javascript" src="/Scripts/Common.js"></script>
 </head>
 <body>
     <form id="Form1" method="post" runat="server">

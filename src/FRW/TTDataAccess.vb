@@ -14,6 +14,13 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         Private Shared ReadOnly Transactions As New Dictionary(Of String, MySqlTransaction)
 
         ''' <summary>
+        ''' Isolation levels of FuncBeginTransaction, numbered as System.Data.IsolationLevel.
+        ''' </summary>
+        Public Enum UdtTransactionLevel
+            ReadCommitted = IsolationLevel.ReadCommitted
+        End Enum
+
+        ''' <summary>
         ''' Opens a connection under strUnqID and returns True. strconn is the name of a connection
         ''' string in Web.config ("COMMON") or a connection string itself. An id that is already open
         ''' is kept as it is, and False is returned.
@@ -42,6 +49,37 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
             End SyncLock
             cn.Dispose()
         End Sub
+
+        ''' <summary>
+        ''' Starts the transaction of strUnqID's connection; the procedures run on it until it is
+        ''' committed or rolled back.
+        ''' </summary>
+        Public Function FuncBeginTransaction(ByVal strUnqID As String, ByVal udtTransactionLevel As UdtTransactionLevel) As Boolean
+            SyncLock Connections
+                Transactions(strUnqID) = Connections(strUnqID).BeginTransaction(CType(udtTransactionLevel, IsolationLevel))
+            End SyncLock
+            Return True
+        End Function
+
+        Public Sub FuncCommitTransaction(ByVal strUnqID As String)
+            FnEndTransaction(strUnqID).Commit()
+        End Sub
+
+        ''' <summary>
+        ''' Rolls back the transaction of strUnqID, when there is one.
+        ''' </summary>
+        Public Sub FuncRollbackTransaction(ByVal strUnqID As String)
+            Dim txn As MySqlTransaction = FnEndTransaction(strUnqID)
+            If txn IsNot Nothing Then txn.Rollback()
+        End Sub
+
+        Private Function FnEndTransaction(ByVal strUnqID As String) As MySqlTransaction
+            Dim txn As MySqlTransaction = Nothing
+            SyncLock Connections
+                If strUnqID IsNot Nothing AndAlso Transactions.TryGetValue(strUnqID, txn) Then Transactions.Remove(strUnqID)
+            End SyncLock
+            Return txn
+        End Function
 
         ''' <summary>
         ''' Runs a stored procedure on the connection of UniqueId and returns its result sets.

@@ -1,6 +1,8 @@
 Imports System.Globalization
 Imports System.IO
 Imports System.Resources
+Imports System.Security.Cryptography
+Imports System.Text
 
 Namespace Global.WELNONOFRW.FRW.TTDeveloper
     ''' <summary>
@@ -18,6 +20,18 @@ Namespace Global.WELNONOFRW.FRW.TTDeveloper
             If strSchema <> "" Then ds.ReadXmlSchema(New StringReader(strSchema))
             ds.ReadXml(New StringReader(strBsnsXML))
             Return ds
+        End Function
+
+        ''' <summary>
+        ''' The stored form of a password: its SHA-256 digest in lower-case hex. It cannot be turned
+        ''' back into the password.
+        ''' </summary>
+        Public Function Encrypt(ByVal Password As String) As String
+            Dim strResult As String = ""
+            For Each b As Byte In SHA256.Create().ComputeHash(Encoding.UTF8.GetBytes(Password))
+                strResult &= b.ToString("x2")
+            Next
+            Return strResult
         End Function
 
         Public Function FnDSToXML(ByVal ds As DataSet) As String

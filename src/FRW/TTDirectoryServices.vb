@@ -1,7 +1,28 @@
+Imports System.DirectoryServices
+
 Namespace Global.WELNONOFRW.FRW.TTDirectoryServices
     ''' <summary>
-    ''' Checks users against the directory named by the DAP and servername settings.
+    ''' Checks users against the directory at the path the DAP and servername settings make.
     ''' </summary>
     Public Class TTDirectoryServicesComponent
+        ''' <summary>
+        ''' True when the directory holds a user (objectClass user) with this account name and
+        ''' accepts the password for it: the user's entry is looked up, then bound to with it.
+        ''' </summary>
+        Public Function FindUser(ByVal strPath As String, ByVal Username As String, ByVal Password As String, ByVal strDomain As String) As Boolean
+            Dim searcher As New DirectorySearcher(New DirectoryEntry(strPath), "(&(objectClass=user)(sAMAccountName=" & FnEscape(Username) & "))")
+            Dim result As SearchResult = searcher.FindOne()
+            If result Is Nothing OrElse Password = "" Then Return False
+            Dim entry As New DirectoryEntry(result.Path, result.Properties("distinguishedName")(0).ToString(), Password, AuthenticationTypes.None)
+            Try
+                Return entry.NativeObject IsNot Nothing
+            Catch ex As Exception
+                Return False
+            End Try
+        End Function
+
+        Private Function FnEscape(ByVal strValue As String) As String
+            Return strValue.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29").Replace(Chr(0), "\00")
+        End Function
     End Class
 End Namespace

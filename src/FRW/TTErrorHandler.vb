@@ -7,4 +7,15 @@ Namespace Global.WELNONOFRW.FRW.TTErrorHandler
             EventLog.WriteEntry("WELNONO", ex.ToString(), EventLogEntryType.Error)
         End Sub
     End Class
+
+    ''' <summary>
+    ''' The program's exceptions, and the text the error page shows for an error.
+    ''' </summary>
+    Public Class TTException
+        Inherits Exception
+
+        Public Shared Function GetErrMsg(ByVal Number As Integer, ByVal Description As String, ByVal strlang As String, Optional ByVal ex As Exception = Nothing) As Object
+            Return "Error " & Number & ": " & Description
+        End Function
+    End Class
 End Namespace
