@@ -99,4 +99,109 @@ BEGIN
     SELECT CusID FROM CES_tUser WHERE CusID = p_CusID;
 END //
 
+-- The user's roles: id and name.
+CREATE OR REPLACE PROCEDURE SAM_sUserGroups(IN p_UserID VARCHAR(20))
+BEGIN
+    SELECT g.GrpID, g.GrpName
+      FROM SAM_tUserRole r JOIN SAM_tUserGroup g ON g.GrpID = r.GrpID
+     WHERE r.UserID = p_UserID
+     ORDER BY g.GrpName;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sGetUsrDefaultGrp(IN p_UserID VARCHAR(20))
+BEGIN
+    SELECT UserGroupId FROM SAM_tUser WHERE UserID = p_UserID;
+END //
+
+-- The messages for the user's branch, oldest first.
+CREATE OR REPLACE PROCEDURE SAM_sUserMarquee(IN p_UserID VARCHAR(20))
+BEGIN
+    SELECT m.Msg
+      FROM SAM_tMarquee m
+     WHERE m.BrID IS NULL OR m.BrID = (SELECT BrID FROM SAM_tUser WHERE UserID = p_UserID)
+     ORDER BY m.MarqueeID;
+END //
+
+-- Level 'M': the modules the role may open. Otherwise the menu tree of module p_MdlID: its groups
+-- (MnuID first), then their screens (the group's MnuID first, then the screen's). Names are the
+-- user's own where the user has set one.
+CREATE OR REPLACE PROCEDURE SAM_sFetchMenu(IN p_Lvl VARCHAR(1), IN p_UserID VARCHAR(20), IN p_RoleID VARCHAR(20), IN p_MdlID VARCHAR(10))
+BEGIN
+    IF p_Lvl = 'M' THEN
+        SELECT m.MnuID, COALESCE(pm.Det, m.MnuName) AS MnuName
+          FROM SAM_tMenu m
+          JOIN SAM_tRoleMenu r ON r.MnuID = m.MnuID AND r.GrpID = p_RoleID
+          LEFT JOIN SAM_tPersonalMenu pm ON pm.MenuID = m.MnuID AND pm.UserID = p_UserID
+         WHERE m.MnuLevel = 1
+         ORDER BY m.MenuSlNo;
+    ELSE
+        SELECT g.MnuID, COALESCE(pm.Det, g.MnuName) AS MnuName
+          FROM SAM_tMenu g
+          JOIN SAM_tRoleMenu r ON r.MnuID = g.MnuID AND r.GrpID = p_RoleID
+          LEFT JOIN SAM_tPersonalMenu pm ON pm.MenuID = g.MnuID AND pm.UserID = p_UserID
+         WHERE g.ParentID = p_MdlID
+         ORDER BY g.MenuSlNo;
+        SELECT s.ParentID, s.MnuID, COALESCE(pm.Det, s.MnuName) AS MnuName, s.ProgramName, s.ScreenID,
+               CONCAT(md.MnuName, ' > ', g.MnuName, ' > ', s.MnuName) AS MenuPath, r.AccessRights, 'N' AS IsChild
+          FROM SAM_tMenu s
+          JOIN SAM_tRoleMenu r ON r.MnuID = s.MnuID AND r.GrpID = p_RoleID
+          JOIN SAM_tMenu g ON g.MnuID = s.ParentID
+          JOIN SAM_tRoleMenu rg ON rg.MnuID = g.MnuID AND rg.GrpID = p_RoleID
+          JOIN SAM_tMenu md ON md.MnuID = g.ParentID
+          LEFT JOIN SAM_tPersonalMenu pm ON pm.MenuID = s.MnuID AND pm.UserID = p_UserID
+         WHERE g.ParentID = p_MdlID
+         ORDER BY g.MenuSlNo, s.MenuSlNo;
+    END IF;
+END //
+
+-- The screen with this GetIt acronym, when the role may open it.
+CREATE OR REPLACE PROCEDURE SAM_sGetMenuPage(IN p_Acronym VARCHAR(20), IN p_UserID VARCHAR(20), IN p_RoleID VARCHAR(20))
+BEGIN
+    SELECT s.ProgramName, s.MnuLevel AS Hlevel, s.MnuID, COALESCE(pm.Det, s.MnuName) AS MnuName, s.MenuSlNo, s.HelpPath,
+           r.AccessRights, s.ScreenID, CONCAT(md.MnuName, ' > ', g.MnuName, ' > ', s.MnuName) AS MenuPath, 'N' AS IsChild
+      FROM SAM_tMenu s
+      JOIN SAM_tRoleMenu r ON r.MnuID = s.MnuID AND r.GrpID = p_RoleID
+      JOIN SAM_tMenu g ON g.MnuID = s.ParentID
+      JOIN SAM_tMenu md ON md.MnuID = g.ParentID
+      LEFT JOIN SAM_tPersonalMenu pm ON pm.MenuID = s.MnuID AND pm.UserID = p_UserID
+     WHERE s.Acronym = p_Acronym;
+END //
+
+-- The query text or procedure of a list purpose (column 0) and its kind (column 2).
+CREATE OR REPLACE PROCEDURE FRW_SSELQUERY(IN p_Purpose VARCHAR(30))
+BEGIN
+    SELECT Query, Purpose, QryType FROM FRW_tSelQuery WHERE Purpose = p_Purpose;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sGetMenuName(IN p_MenuID VARCHAR(10))
+BEGIN
+    SELECT MnuName FROM SAM_tMenu WHERE MnuID = p_MenuID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sPersonalMenuSelect(IN p_MenuID VARCHAR(10), IN p_UserID VARCHAR(20))
+BEGIN
+    SELECT Det AS UserDefnMenuName FROM SAM_tPersonalMenu WHERE MenuID = p_MenuID AND UserID = p_UserID;
+END //
+
+-- p_Xml holds one Table1 row: UserID, MenuID, Det, CrtdDt, CrtdBy.
+CREATE OR REPLACE PROCEDURE SAM_sPersonalMenuInsert(IN p_Xml TEXT)
+BEGIN
+    INSERT INTO SAM_tPersonalMenu (UserID, MenuID, Det, CrtdDt, CrtdBy)
+    VALUES (ExtractValue(p_Xml, '//Table1/UserID'), ExtractValue(p_Xml, '//Table1/MenuID'), ExtractValue(p_Xml, '//Table1/Det'),
+            ExtractValue(p_Xml, '//Table1/CrtdDt'), ExtractValue(p_Xml, '//Table1/CrtdBy'));
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sPersonalMenuUpdate(IN p_Xml TEXT)
+BEGIN
+    UPDATE SAM_tPersonalMenu
+       SET Det = ExtractValue(p_Xml, '//Table1/Det'), CrtdDt = ExtractValue(p_Xml, '//Table1/CrtdDt'),
+           CrtdBy = ExtractValue(p_Xml, '//Table1/CrtdBy')
+     WHERE UserID = ExtractValue(p_Xml, '//Table1/UserID') AND MenuID = ExtractValue(p_Xml, '//Table1/MenuID');
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sPersonalMenuDelete(IN p_MenuID VARCHAR(10), IN p_UserID VARCHAR(20))
+BEGIN
+    DELETE FROM SAM_tPersonalMenu WHERE MenuID = p_MenuID AND UserID = p_UserID;
+END //
+
 DELIMITER ;

@@ -62,3 +62,67 @@ CREATE TABLE CES_tUser (
     Pwd   VARCHAR(64) NOT NULL,
     BrID  VARCHAR(10) NOT NULL REFERENCES SAM_tBranch (BrID)
 );
+
+-- Roles (user groups) and the roles each user may work in.
+CREATE TABLE SAM_tUserGroup (
+    GrpID   VARCHAR(20)  NOT NULL PRIMARY KEY,
+    GrpName VARCHAR(100) NOT NULL
+);
+
+CREATE TABLE SAM_tUserRole (
+    UserID VARCHAR(20) NOT NULL REFERENCES SAM_tUser (UserID),
+    GrpID  VARCHAR(20) NOT NULL REFERENCES SAM_tUserGroup (GrpID),
+    PRIMARY KEY (UserID, GrpID)
+);
+
+-- Menus: modules (level 1), their groups (2) and screens (3). A screen has its page, its screen
+-- id and the acronym that opens it from the GetIt box.
+CREATE TABLE SAM_tMenu (
+    MnuID       VARCHAR(10)  NOT NULL PRIMARY KEY,
+    ParentID    VARCHAR(10)  NULL REFERENCES SAM_tMenu (MnuID),
+    MnuLevel    INT          NOT NULL,
+    MnuName     VARCHAR(100) NOT NULL,
+    ProgramName VARCHAR(100) NOT NULL DEFAULT '',
+    ScreenID    VARCHAR(20)  NOT NULL DEFAULT '',
+    Acronym     VARCHAR(20)  NULL UNIQUE,
+    MenuSlNo    INT          NOT NULL,
+    HelpPath    VARCHAR(100) NOT NULL DEFAULT ''
+);
+
+-- The menus a role may open, with its access rights on each.
+CREATE TABLE SAM_tRoleMenu (
+    GrpID        VARCHAR(20) NOT NULL REFERENCES SAM_tUserGroup (GrpID),
+    MnuID        VARCHAR(10) NOT NULL REFERENCES SAM_tMenu (MnuID),
+    AccessRights VARCHAR(10) NOT NULL,
+    PRIMARY KEY (GrpID, MnuID)
+);
+
+-- A user's own names for menus.
+CREATE TABLE SAM_tPersonalMenu (
+    UserID VARCHAR(20)  NOT NULL REFERENCES SAM_tUser (UserID),
+    MenuID VARCHAR(10)  NOT NULL REFERENCES SAM_tMenu (MnuID),
+    Det    VARCHAR(100) NOT NULL,
+    CrtdDt VARCHAR(30)  NOT NULL,
+    CrtdBy VARCHAR(20)  NOT NULL,
+    PRIMARY KEY (UserID, MenuID)
+);
+
+-- Messages shown on the home page, to every branch (BrID NULL) or to one.
+CREATE TABLE SAM_tMarquee (
+    MarqueeID INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    BrID      VARCHAR(10)  NULL REFERENCES SAM_tBranch (BrID),
+    Msg       VARCHAR(500) NOT NULL
+);
+
+CREATE TABLE SAM_tLang (
+    LangID   VARCHAR(10) NOT NULL PRIMARY KEY,
+    LangName VARCHAR(50) NOT NULL
+);
+
+-- The lists of the program, by purpose: query text (QryType 'Q') or a procedure that is called
+-- with the purpose.
+CREATE TABLE FRW_tSelQuery (
+    Purpose VARCHAR(30)  NOT NULL PRIMARY KEY,
+    Query   VARCHAR(500) NOT NULL,
+    QryType CHAR(1)      NOT NULL
+);

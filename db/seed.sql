@@ -19,3 +19,21 @@ VALUES ('mem999', '', 'A', DATE_ADD(CURDATE(), INTERVAL 10 YEAR), 'MEMBER', '1',
 
 -- Customer "CUS001", password "Welnono@1" (stored as StrManip.Encrypt makes it: SHA-256 in hex).
 INSERT INTO CES_tUser (CusID, Pwd, BrID) VALUES ('CUS001', SHA2('Welnono@1', 256), '1');
+
+INSERT INTO SAM_tUserGroup (GrpID, GrpName) VALUES ('ADMIN', 'Administrator'), ('TELLER', 'Teller'), ('MEMBER', 'Member');
+INSERT INTO SAM_tUserRole (UserID, GrpID) VALUES ('admin', 'ADMIN'), ('admin', 'TELLER'), ('mem999', 'MEMBER');
+
+-- Modules, groups and screens, and what each role may open.
+INSERT INTO SAM_tMenu (MnuID, ParentID, MnuLevel, MnuName, ProgramName, ScreenID, Acronym, MenuSlNo) VALUES
+    ('SAM', NULL, 1, 'Security', '', '', NULL, 1),
+    ('SAMUSR', 'SAM', 2, 'User', '', '', NULL, 1),
+    ('SAMPWD', 'SAMUSR', 3, 'Change Password', 'UI_ChangePassword.aspx', 'SAMPWD', 'CHPWD', 1),
+    ('SAMDAY', 'SAMUSR', 3, 'Change Working Date', 'UI_ChangeDate.aspx', 'SAMDAY', 'CHDT', 2);
+INSERT INTO SAM_tRoleMenu (GrpID, MnuID, AccessRights) VALUES
+    ('ADMIN', 'SAM', 'ADEV'), ('ADMIN', 'SAMUSR', 'ADEV'), ('ADMIN', 'SAMPWD', 'ADEV'), ('ADMIN', 'SAMDAY', 'ADEV'),
+    ('TELLER', 'SAM', 'V'), ('TELLER', 'SAMUSR', 'V'), ('TELLER', 'SAMPWD', 'V');
+
+INSERT INTO SAM_tMarquee (BrID, Msg) VALUES (NULL, 'Welcome to Welnono Bank');
+
+INSERT INTO SAM_tLang (LangID, LangName) VALUES ('en-US', 'English'), ('es-ES', 'Espanol');
+INSERT INTO FRW_tSelQuery (Purpose, Query, QryType) VALUES ('Lang', 'SELECT LangName, LangID FROM SAM_tLang ORDER BY LangName', 'Q');

@@ -164,6 +164,55 @@ CStr(DsTxn.Tables("HeaderLdgr").Rows(0).Item("CrtdBy")), "BO", CStr(DsTxn.Tables
         End Try
     End Function
 
+    ''' <summary>
+    ''' The record versions of the accounts in a ledger XML (SAM_sGetAcctRVER): "-1" and the XML of
+    ''' one table per account (TxnID, BrID, PrdID, AcctID, RVersion), or "0" when there is none.
+    ''' </summary>
+    Public Function FnSAM_sGetAcctRVER(ByVal StrUnqID As String, ByVal strIBTXml As String, ByVal strPurp As String) As String()
+        colParam = New Collection
+        colParam.Add(strIBTXml)
+        colParam.Add(strPurp)
+        DSObj = ObjTxn.FuncSPRtnDS(StrUnqID, "SAM_sGetAcctRVER", colParam)
+        If DSObj.Tables.Count = 0 Then Return New String() {"0", ""}
+        Return New String() {"-1", objTdll.FnDSToXML(DSObj)}
+    End Function
+
+    ''' <summary>
+    ''' The screen that a GetIt acronym opens for the user's role (SAM_sGetMenuPage): "-1", then
+    ''' ProgramName, Hlevel, MnuId, MnuName, MenuSlNo, HelpPath, AccessRights, ScreenId, MenuPath
+    ''' and IsChild; "0" when the role has no such screen.
+    ''' </summary>
+    Public Function FnGetMenuPage(ByVal strUniqID As String, ByVal strAcronym As String, ByVal UsrId As String, ByVal strRoleId As String) As String()
+        Dim MnuTbl(10) As String
+        colParam = New Collection
+        colParam.Add(strAcronym)
+        colParam.Add(UsrId)
+        colParam.Add(strRoleId)
+        DSObj = ObjTxn.FuncSPRtnDS(strUniqID, "SAM_sGetMenuPage", colParam)
+        MnuTbl(0) = "0"
+        If DSObj.Tables(0).Rows.Count > 0 Then
+            MnuTbl(0) = "-1"
+            For inti = 1 To 10
+                MnuTbl(inti) = CStr(DSObj.Tables(0).Rows(0)(inti - 1))
+            Next
+        End If
+        Return MnuTbl
+    End Function
+
+    ''' <summary>
+    ''' The list of a purpose. FRW_SSELQUERY gives the query text or the procedure (column 0) and
+    ''' its kind (column 2): "Q" runs the text; a procedure is called with the purpose.
+    ''' </summary>
+    Public Function FnRtnListItem(ByVal strUnqID As String, ByVal strPurpose As String, ByVal ColChoice As Collection, ByVal ColCondtn As Collection) As DataSet
+        colPurpose = New Collection
+        colPurpose.Add(strPurpose)
+        DSObj = ObjTxn.FuncSPRtnDS(strUnqID, "FRW_SSELQUERY", colPurpose)
+        If DSObj.Tables(0).Rows(0).Item(2) = "Q" Then
+            Return ObjTxn.FuncQryRtnDS(strUnqID, DSObj.Tables(0).Rows(0).Item(0))
+        End If
+        Return ObjTxn.FuncSPRtnDS(strUnqID, DSObj.Tables(0).Rows(0).Item(0), colPurpose)
+    End Function
+
     Public Function FuncGetJulienDate(ByVal strJulienDt As String) As String
         Try
             Dim varDate As Date

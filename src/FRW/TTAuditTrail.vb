@@ -15,5 +15,12 @@ Namespace Global.WELNONOFRW.FRW.TTAuditTrail
             Dim objDB As New DAComCon
             objDB.FuncSPRtnDS(UniqueId, "SAM_sAuditInsert", colParam)
         End Sub
+
+        ''' <summary>
+        ''' The audit row of a screen action: UNQID names the screen's connection.
+        ''' </summary>
+        Public Sub FnCallFrmUIInsertAudit(ByVal UNQID As String, ByVal AccessType As String, ByVal evUsrId As String, ByVal StrMnuId As String, ByVal OprnTime As String, ByVal Oprn As String)
+            InsertAudit(UNQID, AccessType, evUsrId, StrMnuId, OprnTime, Oprn)
+        End Sub
     End Class
 End Namespace

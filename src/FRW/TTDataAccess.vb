@@ -95,6 +95,13 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         End Function
 
         ''' <summary>
+        ''' Runs query text (a configured query or view) on the connection of UniqueId.
+        ''' </summary>
+        Public Function FuncQryRtnDS(ByVal UniqueId As String, ByVal strqry As String) As DataSet
+            Return FnRun(UniqueId, strqry, Nothing)
+        End Function
+
+        ''' <summary>
         ''' Runs strSQL with the values of ColParam for its ? marks. An id with no open connection
         ''' gets one (COMMON) for this call only.
         ''' </summary>
@@ -140,5 +147,20 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         Public Function TripleDESDecode(ByVal password As String, ByVal strKey As String) As String
             Throw New NotSupportedException("Encrypted settings cannot be decoded: the key is not available.")
         End Function
+    End Class
+
+    ''' <summary>
+    ''' Data access over a connection object that the caller holds.
+    ''' </summary>
+    Public Class DataAccess
+        ''' <summary>
+        ''' The kind of the caller's connection object: 0 SqlClient, 1 OLE DB (the DBType setting).
+        ''' </summary>
+        Public Enum UdtDataAccessType
+            SqlClient = 0
+            OleDb = 1
+        End Enum
+
+        Public Property propDBType As UdtDataAccessType
     End Class
 End Namespace

@@ -34,6 +34,19 @@ Namespace Global.WELNONOFRW.FRW.TTDeveloper
             Return strResult
         End Function
 
+        ''' <summary>
+        ''' The XML of a copy of ds in which every column is written as an attribute.
+        ''' </summary>
+        Public Function FnXMLInAttrFrmt(ByVal DsFas As DataSet) As String
+            Dim ds As DataSet = DsFas.Copy()
+            For Each dt As DataTable In ds.Tables
+                For Each col As DataColumn In dt.Columns
+                    col.ColumnMapping = MappingType.Attribute
+                Next
+            Next
+            Return ds.GetXml()
+        End Function
+
         Public Function FnDSToXML(ByVal ds As DataSet) As String
             Return ds.GetXml()
         End Function

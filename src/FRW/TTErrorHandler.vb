@@ -9,6 +9,12 @@ Namespace Global.WELNONOFRW.FRW.TTErrorHandler
     End Class
 
     ''' <summary>
+    ''' Held by pages and classes that report their errors through ExceptionManager.
+    ''' </summary>
+    Public Class ErrorHandler
+    End Class
+
+    ''' <summary>
     ''' The program's exceptions, and the text the error page shows for an error.
     ''' </summary>
     Public Class TTException

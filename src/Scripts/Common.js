@@ -44,3 +44,8 @@ if (!window.showModalDialog) {
         return window.open(url, '_blank', 'width=400,height=320');
     };
 }
+
+// Opens a screen in a new window with its menu, screen, path and rights.
+function FnNewWindow(url, strKeys, strMnuId, strMnuName, strRights, strTitle, strParam, strHelp, strScrId, strMnuPath, strType) {
+    window.open(url + '?ACR=' + strRights + '&MID=' + strMnuId + '&SCR=' + strScrId + '&MPT=' + encodeURIComponent(strMnuPath), strMnuId);
+}

@@ -10,6 +10,8 @@ Imports MySqlConnector
 ''' </summary>
 Public Class Browser
     Public Const Site As String = "http://127.0.0.1:8080"
+    ' The attributes of a tag, whose quoted values may hold ">".
+    Private Const Attributes As String = "(?:[^>""']|""[^""]*""|'[^']*')*"
     Private ReadOnly Client As HttpClient
     Public Property Address As Uri
     Public Property Page As String
@@ -32,14 +34,14 @@ Public Class Browser
     ''' </summary>
     Public Function Submit(ByVal ParamArray fields() As String) As String
         Dim form As New Dictionary(Of String, String)
-        For Each input As Match In Regex.Matches(Page, "<input\b[^>]*>", RegexOptions.IgnoreCase)
+        For Each input As Match In Regex.Matches(Page, "<input\b" & Attributes & ">", RegexOptions.IgnoreCase)
             Dim name As String = Attribute(input.Value, "name")
             Dim type As String = If(Attribute(input.Value, "type"), "text").ToLower()
             If name Is Nothing OrElse {"image", "button", "submit", "reset"}.Contains(type) Then Continue For
             If (type = "checkbox" OrElse type = "radio") AndAlso Not Regex.IsMatch(input.Value, "\bchecked\b") Then Continue For
             form(name) = WebUtility.HtmlDecode(If(Attribute(input.Value, "value"), ""))
         Next
-        For Each sel As Match In Regex.Matches(Page, "<select\b[^>]*>(.*?)</select>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        For Each sel As Match In Regex.Matches(Page, "<select\b" & Attributes & ">(.*?)</select>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim chosen As Match = Regex.Match(sel.Groups(1).Value, "<option\b[^>]*\bselected\b[^>]*>", RegexOptions.IgnoreCase)
             If Not chosen.Success Then chosen = Regex.Match(sel.Groups(1).Value, "<option\b[^>]*>", RegexOptions.IgnoreCase)
             If chosen.Success Then form(Attribute(sel.Value, "name")) = WebUtility.HtmlDecode(Attribute(chosen.Value, "value"))
@@ -56,7 +58,7 @@ Public Class Browser
     ''' The text inside the element with this id, or the value of the input with this id.
     ''' </summary>
     Public Function Text(ByVal id As String) As String
-        Dim element As Match = Regex.Match(Page, "<(\w+)\b[^>]*\bid=""" & id & """[^>]*>", RegexOptions.IgnoreCase)
+        Dim element As Match = Regex.Match(Page, "<(\w+)\b" & Attributes & "\bid=""" & id & """" & Attributes & ">", RegexOptions.IgnoreCase)
         If Not element.Success Then Return Nothing
         If element.Groups(1).Value.ToLower() = "input" Then Return WebUtility.HtmlDecode(If(Attribute(element.Value, "value"), ""))
         Dim rest As String = Page.Substring(element.Index + element.Length)

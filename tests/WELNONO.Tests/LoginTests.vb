@@ -15,10 +15,13 @@ Public Class LoginTests
     End Sub
 
     <Fact>
-    Public Sub StartUpShowsTheBankOnTheLoginPage()
+    Public Sub StartUpLoadsTheBankAndTheVersion()
         Dim web As New Browser
         web.Open("/UI_login.aspx")
         Assert.Equal("WB", web.Text("TXTBank"))
+        web.LogIn("admin", "Welnono@1")
+        web.Open("/UL_HomePage.aspx")
+        Assert.Equal("Theme Pro Home FIN  - [4.0.1.1]", web.Text("tdPrdDesc"))
     End Sub
 
     <Fact>

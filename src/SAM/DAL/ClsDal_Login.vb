@@ -118,5 +118,45 @@ Public Class clsDAL_PersonalMenu
     Dim objtxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
     Dim objtdll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim dsDet As New DataSet
+
+    ''' <summary>
+    ''' The menu's standard name, MnuName (SAM_sGetMenuName), as XML.
+    ''' </summary>
+    Public Function FuncSAM_sGetMenuName(ByVal strUniqueid As String, ByVal strMainVal As String) As String
+        Return FnRun(strUniqueid, "SAM_sGetMenuName", strMainVal)
+    End Function
+
+    ''' <summary>
+    ''' The user's own name for the menu, UserDefnMenuName (SAM_sPersonalMenuSelect), as XML with no
+    ''' table when there is none.
+    ''' </summary>
+    Public Function FuncSAM_sPersonalMenuSelect(ByVal strUniqueid As String, ByVal strMenuID As String, ByVal strUserId As String) As String
+        Return FnRun(strUniqueid, "SAM_sPersonalMenuSelect", strMenuID, strUserId)
+    End Function
+
+    ''' <summary>
+    ''' Saves a user's name for a menu from the XML of its Table1 row (UserID, MenuID, Det,
+    ''' CrtdDt, CrtdBy).
+    ''' </summary>
+    Public Function FuncSAM_sPersonalMenuInsert(ByVal strUniqueid As String, ByVal strMainVal As String) As String
+        Return FnRun(strUniqueid, "SAM_sPersonalMenuInsert", strMainVal)
+    End Function
+
+    Public Function FuncSAM_sPersonalMenuUpdate(ByVal strUniqueid As String, ByVal strMainVal As String) As String
+        Return FnRun(strUniqueid, "SAM_sPersonalMenuUpdate", strMainVal)
+    End Function
+
+    Public Function FuncSAM_sPersonalMenuDelete(ByVal strUniqueid As String, ByVal strMenuid As String, ByVal strUserID As String) As String
+        Return FnRun(strUniqueid, "SAM_sPersonalMenuDelete", strMenuid, strUserID)
+    End Function
+
+    Private Function FnRun(ByVal strUniqueid As String, ByVal strSPName As String, ByVal ParamArray Values() As String) As String
+        colParam = New Collection
+        For Each strValue As String In Values
+            colParam.Add(strValue)
+        Next
+        dsobj = objtxn.FuncSPRtnDS(strUniqueid, strSPName, colParam)
+        Return objtdll.FnDSToXML(dsobj)
+    End Function
 End Class
 End Namespace

@@ -1,0 +1,35 @@
+Imports TTDataAccess.FRW.TTDataAccess
+
+Namespace Global.WELNONOFRW.FRW.TTSeqCreator
+    ''' <summary>
+    ''' Number series per purpose and branch. GetNextValue proposes the next number; SetNextValue
+    ''' takes a number, or the next free one when it is already taken. Both answer with the XML of
+    ''' one row.
+    ''' </summary>
+    Public Class DAComCon_SeqCreator
+        Dim objDB As New DAComCon
+
+        ''' <summary>
+        ''' Value, ClientVal (the number as shown, with the series' prefix and suffix) and ErrMsg
+        ''' (FRW_sSeqGetNext). The branch is strBranchID when given, else strBrID.
+        ''' </summary>
+        Public Function GetNextValue(ByVal UniqueId As String, ByVal strPurpose As String, ByVal strBrID As String, Optional ByVal strSufix As String = "", Optional ByVal strBranchID As String = "") As String
+            Dim colParam As New Collection
+            colParam.Add(strPurpose)
+            colParam.Add(If(strBranchID <> "", strBranchID, strBrID))
+            Return objDB.FuncSPRtnDS(UniqueId, "FRW_sSeqGetNext", colParam).GetXml()
+        End Function
+
+        ''' <summary>
+        ''' Value and Changed ("1" when strTranID was taken and Value is the next free number)
+        ''' (FRW_sSeqSetNext). The branch is strBranchID when given, else strBrID.
+        ''' </summary>
+        Public Function SetNextValue(ByVal UniqueId As String, ByVal strTranID As String, ByVal strPurpose As String, ByVal strBrID As String, ByVal strBranchID As String) As String
+            Dim colParam As New Collection
+            colParam.Add(strTranID)
+            colParam.Add(strPurpose)
+            colParam.Add(If(strBranchID <> "", strBranchID, strBrID))
+            Return objDB.FuncSPRtnDS(UniqueId, "FRW_sSeqSetNext", colParam).GetXml()
+        End Function
+    End Class
+End Namespace
