@@ -204,4 +204,16 @@ BEGIN
     DELETE FROM SAM_tPersonalMenu WHERE MenuID = p_MenuID AND UserID = p_UserID;
 END //
 
+-- The branch of a user who logs in through the directory.
+CREATE OR REPLACE PROCEDURE SAM_sGetBrIDForADSUsr(IN p_UserID VARCHAR(20))
+BEGIN
+    SELECT BrID FROM SAM_tUser WHERE UserID = p_UserID;
+END //
+
+-- Look-up list of the branches whose name holds the text (TTSelector.aspx?VN=SAM_sSelBranch:<text>).
+CREATE OR REPLACE PROCEDURE SAM_sSelBranch(IN p_BrName VARCHAR(100))
+BEGIN
+    SELECT BrID, BrName FROM SAM_tBranch WHERE BrName LIKE CONCAT('%', p_BrName, '%') ORDER BY BrID;
+END //
+
 DELIMITER ;

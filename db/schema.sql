@@ -126,3 +126,8 @@ CREATE TABLE FRW_tSelQuery (
     Query   VARCHAR(500) NOT NULL,
     QryType CHAR(1)      NOT NULL
 );
+
+CREATE TABLE SAM_tAddressType (
+    AddType VARCHAR(10)  NOT NULL PRIMARY KEY,
+    AddDesc VARCHAR(100) NOT NULL
+);

@@ -37,3 +37,13 @@ INSERT INTO SAM_tMarquee (BrID, Msg) VALUES (NULL, 'Welcome to Welnono Bank');
 
 INSERT INTO SAM_tLang (LangID, LangName) VALUES ('en-US', 'English'), ('es-ES', 'Espanol');
 INSERT INTO FRW_tSelQuery (Purpose, Query, QryType) VALUES ('Lang', 'SELECT LangName, LangID FROM SAM_tLang ORDER BY LangName', 'Q');
+
+-- Staff user "diruser" logs in through the directory (db/directory.ldif) with "Welnono@1"; its row
+-- holds the password as Mainlogin checks it: MD5(StrManip.Encrypt(password) + salt).
+INSERT INTO SAM_tUser (UserID, Pwd, PwdStatus, PwdExpDt, UserGroupId, BrID, Lang)
+VALUES ('diruser', MD5(CONCAT(SHA2('Welnono@1', 256), 'YOUR_SALT_HERE')), 'A', DATE_ADD(CURDATE(), INTERVAL 1 YEAR), 'TELLER', '1', 'en-US');
+INSERT INTO SAM_tUserRole (UserID, GrpID) VALUES ('diruser', 'TELLER');
+
+INSERT INTO SAM_tAddressType (AddType, AddDesc) VALUES ('RES', 'Residence'), ('OFF', 'Office'), ('PER', 'Permanent');
+INSERT INTO FRW_tSelQuery (Purpose, Query, QryType)
+VALUES ('AddressType', 'SELECT AddDesc AS ADDDESC, AddType AS ADDTYPE FROM SAM_tAddressType ORDER BY AddType', 'Q');

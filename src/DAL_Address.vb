@@ -18,7 +18,7 @@ Partial Public Class DAL_Address
     Private P_cnStr As String
 
     Private cnSQL As New SqlConnection
-    Private cnOLE As New OleDbConnection
+    Private cnOLE As OleDbConnection
 
     Dim StrRet(2) As String
 
@@ -39,6 +39,13 @@ Partial Public Class DAL_Address
         Finally
             DSobj = Nothing
         End Try
+    End Function
+
+    ''' <summary>
+    ''' The address types (list purpose tbltype): ADDDESC and ADDTYPE.
+    ''' </summary>
+    Public Function FuncFetchAddtype(ByVal CurrentHandle As String, ByVal tbltype As String) As DataSet
+        Return ObjTHEMEPROCBS.FnRtnListItem(CurrentHandle, tbltype, Nothing, Nothing)
     End Function
 
     Public Function FuncListAddtype(ByVal strUnqID As String, ByVal tbltype As String) As Collection()

@@ -136,7 +136,7 @@ Public Class UL_Address
 
         Catch TTex As WELNONOFRW.FRW.TTErrorHandler.TTException
             WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(TTex)
-            Session("TTErrMsg") = WELNONOFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, language)
+            Session("TTErrMsg") = WELNONOFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, Global_asax.language)
             ' Redirect ends the current response, so nothing after this line runs.
             Response.Redirect("TTErrPage.aspx")
         End Try
@@ -149,7 +149,7 @@ Public Class UL_Address
 
         Catch TTex As WELNONOFRW.FRW.TTErrorHandler.TTException
             WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(TTex)
-            Session("TTErrMsg") = WELNONOFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, language)
+            Session("TTErrMsg") = WELNONOFRW.FRW.TTErrorHandler.TTException.GetErrMsg(Err.Number, Err.Description, Global_asax.language)
             Response.Redirect("TTErrPage.aspx")
         End Try
     End Sub

@@ -1,11 +1,12 @@
 # Shared by tools/start, tools/stop and tools/test: installs what the program needs and runs its
-# services on this machine: a private MariaDB on 127.0.0.1:3307 and Mono's FastCGI server behind
-# nginx on http://127.0.0.1:8080/. Everything they write goes under run/.
+# services on this machine: a private MariaDB on 127.0.0.1:3307, the directory (slapd) on
+# 127.0.0.1:3389 and Mono's FastCGI server behind nginx on http://127.0.0.1:8080/. Everything
+# they write goes under run/.
 set -euo pipefail
 ROOT=$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)
 RUN=$ROOT/run
 SRC=$ROOT/src
-PACKAGES="mono-complete mono-fastcgi-server4 nginx mariadb-server mariadb-client"
+PACKAGES="mono-complete mono-fastcgi-server4 nginx mariadb-server mariadb-client slapd"
 export MONO_IOMAP=all
 export MONO_EVENTLOG_TYPE=local:$RUN/eventlog
 
@@ -52,6 +53,24 @@ start_db() {
     sql welnono < "$ROOT/db/procedures.sql"
 }
 
+# Starts the directory; a new data folder gets the entries of db/directory.ldif.
+start_ldap() {
+    mkdir -p "$RUN/log"
+    sed -e "s#@RUN@#$RUN#g" -e "s#@ROOT@#$ROOT#g" "$ROOT/conf/slapd.conf" > "$RUN/slapd.conf"
+    if [ ! -d "$RUN/ldap" ]; then
+        mkdir -p "$RUN/ldap"
+        slapadd -f "$RUN/slapd.conf" -l "$ROOT/db/directory.ldif" >"$RUN/log/slapadd.log" 2>&1
+    fi
+    [ -f "$RUN/slapd.pid" ] && kill -0 "$(cat "$RUN/slapd.pid")" 2>/dev/null && return 0
+    slapd -f "$RUN/slapd.conf" -h "ldap://127.0.0.1:3389/"
+    for _ in $(seq 30); do [ -f "$RUN/slapd.pid" ] && break; sleep 1; done
+}
+
+stop_ldap() {
+    [ -f "$RUN/slapd.pid" ] && kill "$(cat "$RUN/slapd.pid")" 2>/dev/null || true
+    for _ in $(seq 30); do [ -f "$RUN/slapd.pid" ] || break; sleep 1; done
+}
+
 start_web() {
     mkdir -p "$RUN/log" "$RUN/nginx" "$RUN/eventlog"
     stop_web
@@ -70,8 +89,13 @@ start_web() {
 }
 
 stop_web() {
-    [ -f "$RUN/nginx.pid" ] && nginx -c "$RUN/nginx.conf" -s stop 2>/dev/null || true
-    [ -f "$RUN/fastcgi.pid" ] && kill "$(cat "$RUN/fastcgi.pid")" 2>/dev/null || true
+    local pids=""
+    [ -f "$RUN/nginx.pid" ] && pids="$(cat "$RUN/nginx.pid")"
+    [ -f "$RUN/fastcgi.pid" ] && pids="$pids $(cat "$RUN/fastcgi.pid")"
+    for pid in $pids; do kill "$pid" 2>/dev/null || true; done
+    for pid in $pids; do
+        for _ in $(seq 30); do kill -0 "$pid" 2>/dev/null || break; sleep 1; done
+    done
     rm -f "$RUN/nginx.pid" "$RUN/fastcgi.pid"
 }
 

@@ -213,6 +213,18 @@ CStr(DsTxn.Tables("HeaderLdgr").Rows(0).Item("CrtdBy")), "BO", CStr(DsTxn.Tables
         Return ObjTxn.FuncSPRtnDS(strUnqID, DSObj.Tables(0).Rows(0).Item(0), colPurpose)
     End Function
 
+    ''' <summary>
+    ''' The branch of a directory user (SAM_sGetBrIDForADSUsr): "-1" and the branch, or "0" and ""
+    ''' when the user has no account here.
+    ''' </summary>
+    Public Function FnSAM_sGetBrIDForADSUsr(ByVal StrUnqID As Object, ByVal strUserID As Object) As Object()
+        colParam = New Collection
+        colParam.Add(strUserID)
+        DSObj = ObjTxn.FuncSPRtnDS(StrUnqID, "SAM_sGetBrIDForADSUsr", colParam)
+        If DSObj.Tables(0).Rows.Count = 0 Then Return New Object() {"0", ""}
+        Return New Object() {"-1", DSObj.Tables(0).Rows(0)(0)}
+    End Function
+
     Public Function FuncGetJulienDate(ByVal strJulienDt As String) As String
         Try
             Dim varDate As Date

@@ -12,10 +12,14 @@ Namespace Global.WELNONOFRW.FRW.TTDirectoryServices
         Public Function FindUser(ByVal strPath As String, ByVal Username As String, ByVal Password As String, ByVal strDomain As String) As Boolean
             Dim searcher As New DirectorySearcher(New DirectoryEntry(strPath), "(&(objectClass=user)(sAMAccountName=" & FnEscape(Username) & "))")
             Dim result As SearchResult = searcher.FindOne()
+            ' An empty password would bind anonymously.
             If result Is Nothing OrElse Password = "" Then Return False
-            Dim entry As New DirectoryEntry(result.Path, result.Properties("distinguishedName")(0).ToString(), Password, AuthenticationTypes.None)
+            ' The entry's name follows the server in its path: ldap://server:port/cn=...
+            Dim strDN As String = result.Path.Substring(result.Path.IndexOf("/", "ldap://".Length) + 1)
+            Dim entry As New DirectoryEntry(result.Path, strDN, Password, AuthenticationTypes.None)
             Try
-                Return entry.NativeObject IsNot Nothing
+                entry.RefreshCache()
+                Return True
             Catch ex As Exception
                 Return False
             End Try

@@ -91,6 +91,8 @@ Public Class SessionTests
         Assert.Equal("Please Select The Date.", web.Text("lblErrorMsg"))
         web.Submit("TTDDate", Date.Today.AddDays(-1).ToString("dd/MM/yyyy"), "__EVENTTARGET", "BtnSubmit")
         Assert.Contains("CloseMe()", web.Page)
+        web.Open("/UL_HomePage.aspx")
+        Assert.Equal(Date.Today.AddDays(-1).ToString("dd/MM/yyyy"), web.Text("tdBusDt"))
     End Sub
 
     <Fact>
