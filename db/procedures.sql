@@ -217,3 +217,138 @@ BEGIN
 END //
 
 DELIMITER ;
+
+-- Screen framework, query view and business look-ups
+DELIMITER //
+
+-- The number of approvals the entries of a menu need; 0 when they need none.
+CREATE OR REPLACE PROCEDURE FRW_sChkApprv(IN p_MnuID VARCHAR(10))
+BEGIN
+    SELECT COALESCE((SELECT ApprvLvl FROM FRW_tApprvLvl WHERE MnuID = p_MnuID), 0) AS ApprvLvl;
+END //
+
+CREATE OR REPLACE PROCEDURE FRW_sUnAuthFetch(IN p_MnuID VARCHAR(10), IN p_ScrMVal VARCHAR(100), IN p_OprBrID VARCHAR(10))
+BEGIN
+    SELECT XmlStr, PKID FROM FRW_tUnAuth WHERE MnuID = p_MnuID AND ScrMVal = p_ScrMVal AND OprBrID = p_OprBrID;
+END //
+
+CREATE OR REPLACE PROCEDURE FRW_sUnAuthGet(IN p_PKID VARCHAR(20))
+BEGIN
+    SELECT XmlStr, PKID FROM FRW_tUnAuth WHERE PKID = p_PKID;
+END //
+
+-- Removes a screen's waiting entries for a key at a branch; the number removed.
+CREATE OR REPLACE PROCEDURE FRW_sUnAuthDelRecs(IN p_ScrID VARCHAR(20), IN p_ScrMVal VARCHAR(100), IN p_OprBrID VARCHAR(10))
+BEGIN
+    DELETE FROM FRW_tUnAuth WHERE ScrID = p_ScrID AND ScrMVal = p_ScrMVal AND OprBrID = p_OprBrID;
+    SELECT ROW_COUNT() AS Deleted;
+END //
+
+CREATE OR REPLACE PROCEDURE FRW_sGetUnAuthId(IN p_ScrID VARCHAR(20), IN p_ScrMVal VARCHAR(100))
+BEGIN
+    SELECT PKID FROM FRW_tUnAuth WHERE ScrID = p_ScrID AND ScrMVal = p_ScrMVal;
+END //
+
+-- The approvals still pending for a ledger transaction; p_Xml holds its HeaderDetail row (ScrID,
+-- BrID, InsGrpID, ...).
+CREATE OR REPLACE PROCEDURE SAM_sSelPenApprvLvl(IN p_Xml TEXT)
+BEGIN
+    SELECT COALESCE(MAX(PendLvl), 0) AS PendLvl FROM FRW_tUnAuth
+     WHERE ScrID = ExtractValue(p_Xml, '//HeaderDetail/ScrID') AND ScrMVal = ExtractValue(p_Xml, '//HeaderDetail/InsGrpID')
+       AND OprBrID = ExtractValue(p_Xml, '//HeaderDetail/BrID');
+END //
+
+-- The approvals still pending for the entry p_MainVal of a menu at a branch.
+CREATE OR REPLACE PROCEDURE SAM_sSelPenApprvLvlEnt(IN p_MnuID VARCHAR(10), IN p_MainVal VARCHAR(100), IN p_OprBrID VARCHAR(10))
+BEGIN
+    SELECT COALESCE(MAX(PendLvl), 0) AS PendLvl FROM FRW_tUnAuth
+     WHERE MnuID = p_MnuID AND ScrMVal = p_MainVal AND OprBrID = p_OprBrID;
+END //
+
+-- Keeps a draft; its id.
+CREATE OR REPLACE PROCEDURE FRW_sDraftInsert(IN p_MnuID VARCHAR(10), IN p_ScrMVal VARCHAR(100), IN p_OprBrID VARCHAR(10), IN p_ScrID VARCHAR(20),
+                                             IN p_Xml LONGTEXT, IN p_UserID VARCHAR(20), IN p_LogDt VARCHAR(30))
+BEGIN
+    INSERT INTO FRW_tDraft (MnuID, ScrID, ScrMVal, OprBrID, XmlStr, CrtdBy, CrtdDt)
+    VALUES (p_MnuID, p_ScrID, p_ScrMVal, p_OprBrID, p_Xml, p_UserID, p_LogDt);
+    SELECT LAST_INSERT_ID() AS PKID;
+END //
+
+CREATE OR REPLACE PROCEDURE FRW_sDraftGet(IN p_PKID VARCHAR(20))
+BEGIN
+    SELECT XmlStr, PKID FROM FRW_tDraft WHERE PKID = p_PKID;
+END //
+
+CREATE OR REPLACE PROCEDURE FRW_sDraftDelete(IN p_PKID VARCHAR(20))
+BEGIN
+    DELETE FROM FRW_tDraft WHERE PKID = p_PKID;
+    SELECT ROW_COUNT() AS Deleted;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelBrName(IN p_BrID VARCHAR(10))
+BEGIN
+    SELECT BrName FROM SAM_tBranch WHERE BrID = p_BrID;
+END //
+
+-- A row when the branch is on file.
+CREATE OR REPLACE PROCEDURE SAM_sIsValidBrId(IN p_BrID VARCHAR(10), IN p_OprBrID VARCHAR(10), IN p_MnuID VARCHAR(10))
+BEGIN
+    SELECT BrID FROM SAM_tBranch WHERE BrID = p_BrID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sFetchAcronym(IN p_MnuID VARCHAR(10))
+BEGIN
+    SELECT Acronym FROM SAM_tMenu WHERE MnuID = p_MnuID AND Acronym IS NOT NULL;
+END //
+
+-- The input type and query of a query view purpose.
+CREATE OR REPLACE PROCEDURE SAM_SelPurp(IN p_Purp VARCHAR(20))
+BEGIN
+    SELECT InputType, Query FROM SAM_tQryVw WHERE Purp = p_Purp;
+END //
+
+-- Look-up list of the query view's queries (TTSelector.aspx?VN=SAM_sSelQryVw).
+CREATE OR REPLACE PROCEDURE SAM_sSelQryVw()
+BEGIN
+    SELECT Purp, QryName, InputType, Query FROM SAM_tQryVw ORDER BY Purp;
+END //
+
+-- The query view's example procedure: the staff users of a branch.
+CREATE OR REPLACE PROCEDURE SAM_sQryBrUsers(IN p_BrId VARCHAR(10))
+BEGIN
+    SELECT UserID, UserGroupId, Lang FROM SAM_tUser WHERE BrID = p_BrId ORDER BY UserID;
+END //
+
+CREATE OR REPLACE PROCEDURE sSelPrdHeadID(IN p_PrdID VARCHAR(10))
+BEGIN
+    SELECT PrdHeadID FROM SAM_tProduct WHERE PrdID = p_PrdID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelProductName(IN p_PrdID VARCHAR(10))
+BEGIN
+    SELECT PrdName FROM SAM_tProduct WHERE PrdID = p_PrdID;
+END //
+
+CREATE OR REPLACE PROCEDURE sCSHSelCashierName(IN p_CashierID VARCHAR(20))
+BEGIN
+    SELECT CashierName FROM CSH_tCashier WHERE CashierID = p_CashierID;
+END //
+
+CREATE OR REPLACE PROCEDURE sSelCustName(IN p_CusID VARCHAR(20))
+BEGIN
+    SELECT CusName FROM CUS_tCusMst WHERE CusID = p_CusID;
+END //
+
+-- The customer who holds a loan account.
+CREATE OR REPLACE PROCEDURE LON_sSelCustName(IN p_LnNo VARCHAR(20))
+BEGIN
+    SELECT c.CusName FROM LON_tLoan l JOIN CUS_tCusMst c ON c.CusID = l.CusID WHERE l.LnNo = p_LnNo;
+END //
+
+-- The account number when the account is on file at the branch under the product.
+CREATE OR REPLACE PROCEDURE SAM_sSelAcctID(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT AcctID FROM SAM_tAcct WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID;
+END //
+
+DELIMITER ;

@@ -131,3 +131,79 @@ CREATE TABLE SAM_tAddressType (
     AddType VARCHAR(10)  NOT NULL PRIMARY KEY,
     AddDesc VARCHAR(100) NOT NULL
 );
+
+-- Screen framework, query view and business look-ups
+-- Screen entries that wait for approval (by menu, screen, key value and branch), with the number
+-- of approvals they still need.
+CREATE TABLE FRW_tUnAuth (
+    PKID    INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    MnuID   VARCHAR(10)  NOT NULL,
+    ScrID   VARCHAR(20)  NOT NULL,
+    ScrMVal VARCHAR(100) NOT NULL,
+    OprBrID VARCHAR(10)  NOT NULL,
+    PendLvl INT          NOT NULL,
+    XmlStr  LONGTEXT     NOT NULL,
+    CrtdBy  VARCHAR(20)  NOT NULL,
+    CrtdDt  VARCHAR(30)  NOT NULL
+);
+
+-- Screen entries that users keep as drafts.
+CREATE TABLE FRW_tDraft (
+    PKID    INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    MnuID   VARCHAR(10)  NOT NULL,
+    ScrID   VARCHAR(20)  NOT NULL,
+    ScrMVal VARCHAR(100) NOT NULL,
+    OprBrID VARCHAR(10)  NOT NULL,
+    XmlStr  LONGTEXT     NOT NULL,
+    CrtdBy  VARCHAR(20)  NOT NULL,
+    CrtdDt  VARCHAR(30)  NOT NULL
+);
+
+-- The number of approvals the entries of a menu need (none when the menu has no row).
+CREATE TABLE FRW_tApprvLvl (
+    MnuID    VARCHAR(10) NOT NULL PRIMARY KEY REFERENCES SAM_tMenu (MnuID),
+    ApprvLvl INT         NOT NULL
+);
+
+-- The queries of the query view, by purpose: InputType 'S' a procedure called with the branch,
+-- 'Q' query text, 'V' a view.
+CREATE TABLE SAM_tQryVw (
+    Purp      VARCHAR(20)   NOT NULL PRIMARY KEY,
+    QryName   VARCHAR(100)  NOT NULL,
+    InputType CHAR(1)       NOT NULL,
+    Query     VARCHAR(1000) NOT NULL
+);
+
+-- Products, cashiers, customers, accounts and loans, as far as the look-ups read them.
+CREATE TABLE SAM_tProduct (
+    PrdID     VARCHAR(10)  NOT NULL PRIMARY KEY,
+    PrdName   VARCHAR(100) NOT NULL,
+    PrdHeadID VARCHAR(10)  NOT NULL
+);
+
+CREATE TABLE CSH_tCashier (
+    CashierID   VARCHAR(20)  NOT NULL PRIMARY KEY,
+    CashierName VARCHAR(100) NOT NULL
+);
+
+CREATE TABLE CUS_tCusMst (
+    CusID   VARCHAR(20)  NOT NULL PRIMARY KEY,
+    BrID    VARCHAR(10)  NOT NULL REFERENCES SAM_tBranch (BrID),
+    CusName VARCHAR(100) NOT NULL
+);
+
+CREATE TABLE SAM_tAcct (
+    BrID   VARCHAR(10) NOT NULL REFERENCES SAM_tBranch (BrID),
+    PrdID  VARCHAR(10) NOT NULL REFERENCES SAM_tProduct (PrdID),
+    AcctID VARCHAR(20) NOT NULL,
+    CusID  VARCHAR(20) NOT NULL REFERENCES CUS_tCusMst (CusID),
+    PRIMARY KEY (BrID, PrdID, AcctID)
+);
+
+CREATE TABLE LON_tLoan (
+    LnNo  VARCHAR(20) NOT NULL PRIMARY KEY,
+    CusID VARCHAR(20) NOT NULL REFERENCES CUS_tCusMst (CusID)
+);
+
+-- The query view's example view: the staff users of every branch.
+CREATE VIEW SAM_vBrUsers AS SELECT BrID, UserID, UserGroupId FROM SAM_tUser;

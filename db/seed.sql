@@ -47,3 +47,14 @@ INSERT INTO SAM_tUserRole (UserID, GrpID) VALUES ('diruser', 'TELLER');
 INSERT INTO SAM_tAddressType (AddType, AddDesc) VALUES ('RES', 'Residence'), ('OFF', 'Office'), ('PER', 'Permanent');
 INSERT INTO FRW_tSelQuery (Purpose, Query, QryType)
 VALUES ('AddressType', 'SELECT AddDesc AS ADDDESC, AddType AS ADDTYPE FROM SAM_tAddressType ORDER BY AddType', 'Q');
+
+-- Screen framework, query view and business look-ups
+-- The query view screen (GetIt shortcut QRYVW) and one query of each kind.
+INSERT INTO SAM_tMenu (MnuID, ParentID, MnuLevel, MnuName, ProgramName, ScreenID, Acronym, MenuSlNo) VALUES
+    ('SAMENQ', 'SAM', 2, 'Enquiry', '', '', NULL, 2),
+    ('SAMQRYVW', 'SAMENQ', 3, 'Query View', 'UL_QuerySelPage_View.aspx', 'SAMQRYVW', 'QRYVW', 1);
+INSERT INTO SAM_tRoleMenu (GrpID, MnuID, AccessRights) VALUES ('ADMIN', 'SAMENQ', 'V'), ('ADMIN', 'SAMQRYVW', 'V');
+INSERT INTO SAM_tQryVw (Purp, QryName, InputType, Query) VALUES
+    ('BRUSR', 'Users of the branch', 'S', 'SAM_sQryBrUsers'),
+    ('BRLST', 'Branches', 'Q', 'SELECT BrID, BrName, BussDt FROM SAM_tBranch ORDER BY BrID'),
+    ('USRVW', 'Users of every branch', 'V', 'SAM_vBrUsers');

@@ -83,4 +83,15 @@ Public Class DAL_SAMCommon
         ColParam.Add(UserId)
         ObjDB.FuncSPRtnDS(UniqueId, "SAM_sLogoutUser", ColParam)
     End Sub
+    ''' <summary>
+    ''' True when the branch BrID is on file (SAM_sIsValidBrId); the operating branch and the menu
+    ''' name the screen that asks.
+    ''' </summary>
+    Public Function FnIsValidBrId(ByVal UniqueId As String, ByVal BrID As String, ByVal OprBrID As String, ByVal MnuID As String) As Boolean
+        Dim ColParam As New Collection
+        ColParam.Add(BrID)
+        ColParam.Add(OprBrID)
+        ColParam.Add(MnuID)
+        Return ObjDB.FuncSPRtnDS(UniqueId, "SAM_sIsValidBrId", ColParam).Tables(0).Rows.Count > 0
+    End Function
 End Class

@@ -440,4 +440,17 @@ Public Class clsUIFunctions
         End Try
     End Function
 
+    ''' <summary>
+    ''' The id of the entry of screen ScrId with the key fields KeyFields that waits for approval
+    ''' (FRW_sGetUnAuthId), on the connection StrTblName: "-1" and the id, or "0" when none waits.
+    ''' </summary>
+    Public Function FnGetUnAuthorizedId(ByVal StrTblName As String, ByVal ScrId As String, ByVal KeyFields As String) As String()
+        Dim ColParam As New Collection
+        ColParam.Add(ScrId)
+        ColParam.Add(KeyFields)
+        Dim DsUnAuth As DataSet = objTxn.FuncSPRtnDS(StrTblName, "FRW_sGetUnAuthId", ColParam)
+        If DsUnAuth.Tables(0).Rows.Count = 0 Then Return New String() {"0", ""}
+        Return New String() {"-1", CStr(DsUnAuth.Tables(0).Rows(0)(0))}
+    End Function
+
 End Class

@@ -32,7 +32,7 @@ Namespace Global.TTSelector
         End Property
 
         Protected Overrides Sub RenderContents(ByVal writer As HtmlTextWriter)
-            SelectorGrid.Render(writer, DataSource, CStr(Hidden), "Grid_SelText('" & ClientID & "', event)", False)
+            SelectorGrid.Render(writer, DataSource, CStr(Hidden), If(GetFnName <> "", GetFnName, "Grid_SelText") & "('" & ClientID & "', event)", False)
         End Sub
 
         Public Overrides Sub RenderEndTag(ByVal writer As HtmlTextWriter)
@@ -42,6 +42,19 @@ Namespace Global.TTSelector
 
         Public Sub RaisePostBackEvent(ByVal eventArgument As String) Implements IPostBackEventHandler.RaisePostBackEvent
             RaiseEvent Reload(Me, EventArgs.Empty)
+        End Sub
+
+        ''' <summary>
+        ''' The client function that a row click calls, as Grid_SelText, instead of returning the
+        ''' row to the opener (for a page that shows the list itself).
+        ''' </summary>
+        Public Property GetFnName As String
+
+        ''' <summary>
+        ''' Binds the list to a DataSource that the page set after its own load.
+        ''' </summary>
+        Public Sub ExternalDataBind()
+            DataBind()
         End Sub
     End Class
 

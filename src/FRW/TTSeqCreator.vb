@@ -32,4 +32,11 @@ Namespace Global.WELNONOFRW.FRW.TTSeqCreator
             Return objDB.FuncSPRtnDS(UniqueId, "FRW_sSeqSetNext", colParam).GetXml()
         End Function
     End Class
+
+    ''' <summary>
+    ''' The number series' data layer, held by data classes that take their numbers through
+    ''' DAComCon_SeqCreator.
+    ''' </summary>
+    Public Class clsDAL_SeqCreator
+    End Class
 End Namespace

@@ -29,5 +29,55 @@ Namespace Global.WELNONOFRW.FRW.TTUnAuthorized
             colParam.Add(StrOprBrID)
             Return New String() {"-1", CStr(objDB.FuncSPRtnDS(strUniqueId, "SAM_sSelPenApprvLvlEnt", colParam).Tables(0).Rows(0)(0))}
         End Function
+        Public Sub FuncInitComp()
+            objDB = New DAComCon
+        End Sub
+
+        ''' <summary>
+        ''' The approval levels of a menu (FRW_sChkApprv): "0" when its entries need no approval,
+        ''' else "-1" and the number of levels.
+        ''' </summary>
+        Public Function FnChkApprv(ByVal strUnqID As String, ByVal strMnuID As String) As String()
+            Dim colParam As New Collection
+            colParam.Add(strMnuID)
+            Dim strLvl As String = CStr(objDB.FuncSPRtnDS(strUnqID, "FRW_sChkApprv", colParam).Tables(0).Rows(0)(0))
+            Return New String() {If(strLvl = "0", "0", "-1"), strLvl}
+        End Function
+
+        ''' <summary>
+        ''' The entry strScrMVal of a menu that waits for approval at the branch
+        ''' (FRW_sUnAuthFetch): "-1" and the XML of its row (the screen XML first, then its id), or
+        ''' "0" when none waits.
+        ''' </summary>
+        Public Function FnFetchFrmUnAuth(ByVal UnqID As String, ByVal strMnuID As String, ByVal strScrMVal As String, ByVal strOprBrID As String) As String()
+            Dim colParam As New Collection
+            colParam.Add(strMnuID)
+            colParam.Add(strScrMVal)
+            colParam.Add(strOprBrID)
+            Dim ds As DataSet = objDB.FuncSPRtnDS(UnqID, "FRW_sUnAuthFetch", colParam)
+            Return New String() {If(ds.Tables(0).Rows.Count = 0, "0", "-1"), ds.GetXml()}
+        End Function
+
+        ''' <summary>
+        ''' The waiting entry with the id strKeyID (FRW_sUnAuthGet), as FnFetchFrmUnAuth.
+        ''' </summary>
+        Public Function FnGETUnAuth(ByVal strUnqID As String, ByVal strKeyID As String) As String()
+            Dim colParam As New Collection
+            colParam.Add(strKeyID)
+            Dim ds As DataSet = objDB.FuncSPRtnDS(strUnqID, "FRW_sUnAuthGet", colParam)
+            Return New String() {If(ds.Tables(0).Rows.Count = 0, "0", "-1"), ds.GetXml()}
+        End Function
+
+        ''' <summary>
+        ''' Removes the waiting entries of a screen for the key strUniqueKey at the branch
+        ''' (FRW_sUnAuthDelRecs): "-1" and the number removed.
+        ''' </summary>
+        Public Function FnDelUnAuthRecs(ByVal struniqueid As String, ByVal StrScrId As String, ByVal strUniqueKey As String, ByVal StrBrId As String) As String()
+            Dim colParam As New Collection
+            colParam.Add(StrScrId)
+            colParam.Add(strUniqueKey)
+            colParam.Add(StrBrId)
+            Return New String() {"-1", CStr(objDB.FuncSPRtnDS(struniqueid, "FRW_sUnAuthDelRecs", colParam).Tables(0).Rows(0)(0))}
+        End Function
     End Class
 End Namespace

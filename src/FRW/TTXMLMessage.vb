@@ -1,3 +1,4 @@
+Imports System.IO
 Imports System.Xml
 
 Namespace Global.WELNONOFRW.FRW.TTXMLMessage
@@ -14,6 +15,90 @@ Namespace Global.WELNONOFRW.FRW.TTXMLMessage
             xeMsg.AppendChild(xmlDoc.CreateElement("MSGVALUE")).InnerText = strMsgValue
             xeMsg.AppendChild(xmlDoc.CreateElement("MSGCTRL")).InnerText = strCtrlID
             Return xmlDoc.OuterXml
+        End Function
+        ''' <summary>
+        ''' The screen XML that the page, OM, BL and DAL hand on to each other: under SCRXML, the
+        ''' entity variables (ENTITY, one element per variable: its NAME and INNERTEXT), the screen's
+        ''' DataSet with its schema (DATA) and the messages (ERRMSG).
+        ''' </summary>
+        Public Function FuncSetXMLString(ByVal ColnEntVar() As Collection, ByVal ds As DataSet, ByVal strerrmsg As String) As String
+            Dim xmlDoc As New XmlDocument
+            Dim xeRoot As XmlElement = xmlDoc.AppendChild(xmlDoc.CreateElement("SCRXML"))
+            Dim xeEnt As XmlElement = xeRoot.AppendChild(xmlDoc.CreateElement("ENTITY"))
+            If ColnEntVar IsNot Nothing Then
+                For Each colVar As Collection In ColnEntVar
+                    If colVar IsNot Nothing Then
+                        xeEnt.AppendChild(xmlDoc.CreateElement(XmlConvert.EncodeLocalName(CStr(colVar("NAME"))))).InnerText = CStr(colVar("INNERTEXT"))
+                    End If
+                Next
+            End If
+            Dim xeData As XmlElement = xeRoot.AppendChild(xmlDoc.CreateElement("DATA"))
+            If ds IsNot Nothing Then
+                Dim sw As New StringWriter
+                ds.WriteXml(sw, XmlWriteMode.WriteSchema)
+                xeData.InnerXml = sw.ToString()
+            End If
+            Dim xmlMsg As New XmlDocument
+            xmlMsg.LoadXml(If(strerrmsg = "", "<ERRMSG></ERRMSG>", strerrmsg))
+            xeRoot.AppendChild(xmlDoc.ImportNode(xmlMsg.DocumentElement, True))
+            Return xmlDoc.OuterXml
+        End Function
+
+        ''' <summary>
+        ''' Reads the screen XML of FuncSetXMLString back: the entity variables as collections of
+        ''' NAME and INNERTEXT, the DataSet, and the messages. A DataSet written without its schema
+        ''' is read with _ScrXmlSchema when one is given.
+        ''' </summary>
+        Public Sub FuncGetXMLString(ByVal strXml As String, ByRef ColnEntVar() As Collection, ByRef ds As DataSet, ByRef StrErrMsg As String, ByVal _ScrXmlSchema As String)
+            Dim xmlDoc As New XmlDocument
+            xmlDoc.LoadXml(strXml)
+            Dim xnVars As XmlNodeList = xmlDoc.SelectNodes("SCRXML/ENTITY/*")
+            ReDim ColnEntVar(xnVars.Count - 1)
+            For i As Integer = 0 To xnVars.Count - 1
+                ColnEntVar(i) = New Collection
+                ColnEntVar(i).Add(xnVars(i).InnerText, "INNERTEXT")
+                ColnEntVar(i).Add(XmlConvert.DecodeName(xnVars(i).Name), "NAME")
+            Next
+            ds = FnReadDataSet(xmlDoc, _ScrXmlSchema)
+            Dim xnMsg As XmlNode = xmlDoc.SelectSingleNode("SCRXML/ERRMSG")
+            StrErrMsg = If(xnMsg Is Nothing, "<ERRMSG></ERRMSG>", xnMsg.OuterXml)
+        End Sub
+
+        ''' <summary>
+        ''' Reads the screen XML with its entity variables as the one row of a table ENTITY in ObjDS
+        ''' (a column per variable), and the screen's DataSet in ObjDS1.
+        ''' </summary>
+        Public Sub FuncGetXMLString(ByVal strXml As String, ByRef ObjDS As DataSet, ByRef ObjDS1 As DataSet, ByRef _CControl As String)
+            Dim ColnEntVar() As Collection = Nothing
+            FuncGetXMLString(strXml, ColnEntVar, ObjDS1, _CControl, "")
+            Dim dtEnt As New DataTable("ENTITY")
+            Dim drEnt As DataRow = dtEnt.NewRow()
+            For Each colVar As Collection In ColnEntVar
+                If Not dtEnt.Columns.Contains(colVar("NAME")) Then
+                    dtEnt.Columns.Add(colVar("NAME"), GetType(String))
+                    drEnt(colVar("NAME")) = colVar("INNERTEXT")
+                End If
+            Next
+            dtEnt.Rows.Add(drEnt)
+            If ObjDS Is Nothing Then ObjDS = New DataSet
+            ObjDS.Tables.Add(dtEnt)
+        End Sub
+
+        Private Function FnReadDataSet(ByVal xmlDoc As XmlDocument, ByVal strSchema As String) As DataSet
+            Dim ds As New DataSet
+            Dim xnData As XmlNode = xmlDoc.SelectSingleNode("SCRXML/DATA/*")
+            If xnData Is Nothing Then Return ds
+            Dim nsMgr As New XmlNamespaceManager(xmlDoc.NameTable)
+            nsMgr.AddNamespace("xs", "http://www.w3.org/2001/XMLSchema")
+            If xnData.SelectSingleNode("xs:schema", nsMgr) IsNot Nothing Then
+                ds.ReadXml(New StringReader(xnData.OuterXml), XmlReadMode.ReadSchema)
+            ElseIf strSchema <> "" Then
+                ds.ReadXmlSchema(New StringReader(strSchema))
+                ds.ReadXml(New StringReader(xnData.OuterXml), XmlReadMode.IgnoreSchema)
+            Else
+                ds.ReadXml(New StringReader(xnData.OuterXml), XmlReadMode.InferSchema)
+            End If
+            Return ds
         End Function
     End Class
 End Namespace

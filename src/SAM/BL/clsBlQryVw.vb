@@ -67,6 +67,7 @@ Public Class clsBlQryVw
     '@Fn_sSelBrName
     Public Function Fn_sSelBrName(ByVal strUniqueID As String, ByVal strBrID As String) As String
         Try
+            strRtnValue = objDALBsnVal.Fn_SAM_sSelBrName(strUniqueID, strBrID)
             If strRtnValue <> "" Then
                 Return strRtnValue
             Else

@@ -20,7 +20,7 @@ Public Class ClsDAL_QryVw
     Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim objTHEMEPROCBSGEN As New clsWELNONOGEN
     Dim CnobjSQL As New SqlClient.SqlConnection
-    Dim CnobjOLE As New OleDb.OleDbConnection
+    Dim CnobjOLE As OleDb.OleDbConnection
     Dim StrRet(2) As String
     Dim DSObj As DataSet
     Dim objds As DataSet
@@ -320,6 +320,76 @@ Public Class ClsDAL_QryVw
         End Try
     End Function
 
+
+    ''' <summary>
+    ''' The name of the screen's branch BrId (SAM_sSelBrName), put as XML in the Result column:
+    ''' "-1" and the screen XML, or "0" when there is no such branch.
+    ''' </summary>
+    Public Function Fn_SAM_sSelBrName(ByVal UniqueId As String, ByVal strXmlmsg() As String) As String()
+        Dim strarr(2) As String
+        objXMLMsg.FuncGetXMLString(strXmlmsg(1), colnEntVar, ds, strerrmsg, _ScrXmlSchema)
+        colParam = New Collection
+        colParam.Add(ds.Tables("TBLCONTROLDEF").Rows(0).Item("BrId"))
+        DSObj = objDB.FuncSPRtnDS(UniqueId, "SAM_sSelBrName", colParam)
+        strarr(0) = If(DSObj.Tables(0).Rows.Count = 0, "0", "-1")
+        ds.Tables("TBLCONTROLDEF").Rows(0).Item("Result") = DSObj.GetXml
+        strarr(1) = objXMLMsg.FuncSetXMLString(colnEntVar, ds, strerrmsg)
+        Return strarr
+    End Function
+
+    ''' <summary>
+    ''' The GetIt acronym of the menu (SAM_sFetchAcronym): "-1" and the acronym, or "0".
+    ''' </summary>
+    Public Function Fn_SAM_sFetchAcronym(ByVal UniqueId As String, ByVal MnuId As String) As String()
+        colParam = New Collection
+        colParam.Add(MnuId)
+        DSObj = objDB.FuncSPRtnDS(UniqueId, "SAM_sFetchAcronym", colParam)
+        If DSObj.Tables(0).Rows.Count = 0 Then Return New String() {"0", ""}
+        Return New String() {"-1", CStr(DSObj.Tables(0).Rows(0)(0))}
+    End Function
+
+    ''' <summary>
+    ''' The input type and query configured for the screen's purpose Purp (SAM_SelPurp), put in
+    ''' the InputType and Query columns: "-1" and the screen XML, or "0" when none is configured.
+    ''' </summary>
+    Public Function FnSAM_SelPurp(ByVal UniqueId As String, ByVal strXmlmsg() As String) As String()
+        Dim strarr(2) As String
+        objXMLMsg.FuncGetXMLString(strXmlmsg(1), colnEntVar, ds, strerrmsg, _ScrXmlSchema)
+        colParam = New Collection
+        colParam.Add(ds.Tables("TBLCONTROLDEF").Rows(0).Item("Purp"))
+        DSObj = objDB.FuncSPRtnDS(UniqueId, "SAM_SelPurp", colParam)
+        strarr(0) = "0"
+        If DSObj.Tables(0).Rows.Count <> 0 Then
+            strarr(0) = "-1"
+            ds.Tables("TBLCONTROLDEF").Rows(0).Item("InputType") = DSObj.Tables(0).Rows(0).Item("InputType")
+            ds.Tables("TBLCONTROLDEF").Rows(0).Item("Query") = DSObj.Tables(0).Rows(0).Item("Query")
+        End If
+        strarr(1) = objXMLMsg.FuncSetXMLString(colnEntVar, ds, strerrmsg)
+        Return strarr
+    End Function
+
+    ''' <summary>
+    ''' Runs the configured procedure Query with the screen's branch (@p_BrId) and puts its rows as
+    ''' XML in Result: "-1" and the screen XML, or "0" with V017 when it gives no rows.
+    ''' </summary>
+    Public Function FnSAM_ExecSP(ByVal UniqueId As String, ByVal strXmlmsg() As String) As String()
+        Dim strarr(2) As String
+        objXMLMsg.FuncGetXMLString(strXmlmsg(1), colnEntVar, ds, strerrmsg, _ScrXmlSchema)
+        strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(colnEntVar, "evUsrBrwLang")
+        colParam = New Collection
+        colParam.Add(ds.Tables("TBLCONTROLDEF").Rows(0).Item("BrId"))
+        DSObj = objDB.FuncSPRtnDS(UniqueId, ds.Tables("TBLCONTROLDEF").Rows(0).Item("Query"), colParam)
+        ds.Tables("TBLCONTROLDEF").Rows(0).Item("Result") = DSObj.GetXml
+        If DSObj.Tables.Count <> 0 AndAlso DSObj.Tables(0).Rows.Count <> 0 Then
+            strarr(0) = "-1"
+        Else
+            strarr(0) = "0"
+            ds.Tables("TBLCONTROLDEF").Rows(0).Item("RsltSchma") = DSObj.GetXmlSchema
+            strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V017", "Validation", objtdll.FNReadResource("V017", strlang, "MSG"), "")
+        End If
+        strarr(1) = objXMLMsg.FuncSetXMLString(colnEntVar, ds, strerrmsg)
+        Return strarr
+    End Function
 
 End Class
 End Namespace
