@@ -157,4 +157,29 @@ Partial Public Class TTBusnOptions
             Throw
         End Try
     End Function
+
+    ''' <summary>
+    ''' Works out one charge of the product on an amount (SAM_sChrgRoutine): one row with ChrgAmt, the
+    ''' charge, and OptnTypeID, the option type that carries it.
+    ''' </summary>
+    Public Function FnChrgRoutine(ByVal StrUnqID As String, ByVal GetPrdID As String, ByVal PrdChrgID As Object, ByVal Amt As Object, ByVal Yrs As Object, ByVal Mnths As Object, ByVal Days As Object, ByVal CalcDays As Object) As DataSet
+        Return FnChrgRoutineForAJAX(StrUnqID, GetPrdID, PrdChrgID, Amt, Yrs, Mnths, Days, CalcDays, BrID, GetAcctID)
+    End Function
+
+    ''' <summary>
+    ''' FnChrgRoutine for a branch and account that the caller names.
+    ''' </summary>
+    Public Function FnChrgRoutineForAJAX(ByVal StrUnqID As String, ByVal GetPrdID As String, ByVal PrdChrgID As Object, ByVal Amt As Object, ByVal Yrs As Object, ByVal Mnths As Object, ByVal Days As Object, ByVal CalcDays As Object, ByVal BrID As Object, ByVal GetAcctID As String) As DataSet
+        Dim colChrg As New Collection
+        colChrg.Add(GetPrdID)
+        colChrg.Add(PrdChrgID)
+        colChrg.Add(Amt)
+        colChrg.Add(Yrs)
+        colChrg.Add(Mnths)
+        colChrg.Add(Days)
+        colChrg.Add(CalcDays)
+        colChrg.Add(BrID)
+        colChrg.Add(GetAcctID)
+        Return objTxn.FuncSPRtnDS(StrUnqID, "SAM_sChrgRoutine", colChrg)
+    End Function
 End Class

@@ -17,6 +17,7 @@ Partial Public Class TTBusnOptions
         Try
             FnBuildPendingTable()
             Dim intj As Integer
+            Dim Ctr As Integer
             ' Postbacks always rebuild the controls. Dynamic controls must be recreated on every
             ' request, or their posted values and view state are not restored to them.
             If strStatus <> "1" Or Page.IsPostBack = True Then
@@ -30,7 +31,6 @@ Partial Public Class TTBusnOptions
                     ' The share is 100 divided by the number of heads. For example, 4 heads give
                     ' 25.
                     intCnt = 100 / intCnt
-                    Dim Ctr As Integer
                     Dim result As String
                     Dim resultant As String
                     Dim ctrllabel As Label

@@ -32,7 +32,11 @@ Public Class clsTTBusnsOptions
         Try
 
             Dim introws As Integer 'Applicable Approval Rows
-            dswaiver = New DataSet
+            colParam = New Collection
+            colParam.Add(strScrID)
+            colParam.Add(strOprID)
+            colParam.Add(strBrID)
+            dswaiver = objTxn.FuncSPRtnDS("BOPT_" & Guid.NewGuid().ToString(), "SAM_sSelApprvLvl", colParam)
 
             ' Each approver row gets an equal share of intAmt. The / yields a Double that is
             ' rounded back into the Integer, so 1000 across 3 rows gives 333 per row, and the
@@ -184,6 +188,165 @@ Public Class clsTTBusnsOptions
 
         End Try
 
+    End Function
+
+    ''' <summary>
+    ''' The settlement options of an operation at a branch and menu (SAM_sSelOprsSetlmntOptns), as the
+    ''' XML of their rows: SetlmntID, SetlmntName, GLHeadIdCD, GLHeadID, GLHeadGrp, AutoCr, IDHID, VchType.
+    ''' </summary>
+    Public Function Fn_SAM_sSelOprsSetlmntOptns(ByVal StrSessionID As String, ByVal Operation As String, ByVal BrID As String, ByVal GetMnuID As String) As String
+        colParam = New Collection
+        colParam.Add(Operation)
+        colParam.Add(BrID)
+        colParam.Add(GetMnuID)
+        Return objTxn.FuncSPRtnDS(StrSessionID, "SAM_sSelOprsSetlmntOptns", colParam).GetXml()
+    End Function
+
+    ''' <summary>
+    ''' One settlement option of the operation and menu (SAM_sSelOptionName), as the XML of its row
+    ''' with the columns of Fn_SAM_sSelOprsSetlmntOptns.
+    ''' </summary>
+    Public Function Func_SAM_sSelOptionName(ByVal StrSessionID As String, ByVal StlOption As String, ByVal Operation As String, ByVal GetMnuID As String) As String
+        colParam = New Collection
+        colParam.Add(StlOption)
+        colParam.Add(Operation)
+        colParam.Add(GetMnuID)
+        Return objTxn.FuncSPRtnDS(StrSessionID, "SAM_sSelOptionName", colParam).GetXml()
+    End Function
+
+    ''' <summary>
+    ''' "Y" when the option is open for entry on the menu, else "N" (SAM_sSelEntryAllowed).
+    ''' </summary>
+    Public Function Fn_SAM_sSelEntryAllowed(ByVal StrSessionID As String, ByVal Operation As String, ByVal GetMnuID As String, ByVal StlOption As String) As String
+        colParam = New Collection
+        colParam.Add(Operation)
+        colParam.Add(GetMnuID)
+        colParam.Add(StlOption)
+        Return CStr(objTxn.FuncSPRtnDS(StrSessionID, "SAM_sSelEntryAllowed", colParam).Tables(0).Rows(0)(0))
+    End Function
+
+    ''' <summary>
+    ''' True when the option is mapped to the screen's own fields (SAM_sSelOptnFrmUIMap).
+    ''' </summary>
+    Public Function FnSAM_sSelOptnFrmUIMap(ByVal StrSessionID As String, ByVal GetMnuID As String, ByVal Operation As String, ByVal StlOption As String) As Boolean
+        colParam = New Collection
+        colParam.Add(GetMnuID)
+        colParam.Add(Operation)
+        colParam.Add(StlOption)
+        Return objTxn.FuncSPRtnDS(StrSessionID, "SAM_sSelOptnFrmUIMap", colParam).Tables(0).Rows.Count > 0
+    End Function
+
+    ''' <summary>
+    ''' The general-ledger heads of the operation (SAM_sSelOprsOptions for every option): GLHeadName,
+    ''' MainHead, WaiveAllowed, Default, OptnTypeID.
+    ''' </summary>
+    Public Function Fn_SAM_sSelOprsOptions(ByVal StrSessionID As String, ByVal Operation As String) As DataSet
+        colParam = New Collection
+        colParam.Add(Operation)
+        colParam.Add("")
+        Return objTxn.FuncSPRtnDS(StrSessionID, "SAM_sSelOprsOptions", colParam)
+    End Function
+
+    ''' <summary>
+    ''' The grid and header definition of the operation on the menu (SAM_sGetGridXML): XMLDet1,
+    ''' XMLDet2 and XMLDet3, the parts of its XML, and XMLID, the id of its data island.
+    ''' </summary>
+    Public Function Fn_SAM_sGetGridXML(ByVal StrSessionID As String, ByVal Operation As String, ByVal GetMnuID As String) As DataSet
+        colParam = New Collection
+        colParam.Add(Operation)
+        colParam.Add(GetMnuID)
+        Return objTxn.FuncSPRtnDS(StrSessionID, "SAM_sGetGridXML", colParam)
+    End Function
+
+    ''' <summary>
+    ''' "Y" when the operation on the menu posts to a write-off account, else "N" (SAM_sSelWOAcct).
+    ''' </summary>
+    Public Function Fn_SAM_sSelWOAcct(ByVal StrSessionID As String, ByVal Operation As String, ByVal GetMnuID As String) As String
+        colParam = New Collection
+        colParam.Add(Operation)
+        colParam.Add(GetMnuID)
+        Return CStr(objTxn.FuncSPRtnDS(StrSessionID, "SAM_sSelWOAcct", colParam).Tables(0).Rows(0)(0))
+    End Function
+
+    ''' <summary>
+    ''' The charges of the option for the account (SAM_sGetChrgs), as the XML of their rows: PrdChrgID,
+    ''' Amt, Yrs, Mnths, Days, CalcDays, IsAdjChrg, AllowSingleTime, ChrgBOID, OprtnName, PrdID, AcctID.
+    ''' </summary>
+    Public Function Fn_SAM_sGetChrgs(ByVal StrUnqID As String, ByVal GetMnuID As String, ByVal Operation As String, ByVal StlOption As String, ByVal BrID As String, ByVal GetPrdID As String, ByVal GetAcctID As String, ByVal GetBusnsDt As String, ByVal TxnAmount As String) As String
+        colParam = New Collection
+        colParam.Add(GetMnuID)
+        colParam.Add(Operation)
+        colParam.Add(StlOption)
+        colParam.Add(BrID)
+        colParam.Add(GetPrdID)
+        colParam.Add(GetAcctID)
+        colParam.Add(GetBusnsDt)
+        Return objTxn.FuncSPRtnDS(StrUnqID, "SAM_sGetChrgs", colParam).GetXml()
+    End Function
+
+    ''' <summary>
+    ''' The charges of Fn_SAM_sGetChrgs, with the transaction amount as the amount that percentage
+    ''' charges are worked on (SAM_sGetChrgs1).
+    ''' </summary>
+    Public Function Fn_SAM_sGetChrgs1(ByVal StrSessionID As String, ByVal GetMnuID As String, ByVal Operation As String, ByVal StlOption As String, ByVal BrID As String, ByVal GetPrdID As String, ByVal GetAcctID As String, ByVal GetBusnsDt As String, ByVal TxnAmount As String) As String
+        colParam = New Collection
+        colParam.Add(GetMnuID)
+        colParam.Add(Operation)
+        colParam.Add(StlOption)
+        colParam.Add(BrID)
+        colParam.Add(GetPrdID)
+        colParam.Add(GetAcctID)
+        colParam.Add(GetBusnsDt)
+        colParam.Add(TxnAmount)
+        Return objTxn.FuncSPRtnDS(StrSessionID, "SAM_sGetChrgs1", colParam).GetXml()
+    End Function
+
+    ''' <summary>
+    ''' The balance type of a product (SAM_sSelPrdBalnType), or "" for an unknown product.
+    ''' </summary>
+    Public Function Fn_SAM_sSelPrdBalnType(ByVal StrSessionID As String, ByVal GetPrdID As String) As String
+        colParam = New Collection
+        colParam.Add(GetPrdID)
+        dsBusn = objTxn.FuncSPRtnDS(StrSessionID, "SAM_sSelPrdBalnType", colParam)
+        If dsBusn.Tables(0).Rows.Count = 0 Then Return ""
+        Return CStr(dsBusn.Tables(0).Rows(0)(0))
+    End Function
+
+    ''' <summary>
+    ''' The product of the operation and its type (SAM_sSelOprtnPrdID): PrdID, PrdType. strPrdID, when
+    ''' given, picks one of the operation's products.
+    ''' </summary>
+    Public Function Fn_SAM_sSelOprtnPrdID(ByVal StrSessionID As String, ByVal Operation As String, ByVal strPrdID As String) As DataSet
+        colParam = New Collection
+        colParam.Add(Operation)
+        colParam.Add(strPrdID)
+        Return objTxn.FuncSPRtnDS(StrSessionID, "SAM_sSelOprtnPrdID", colParam)
+    End Function
+
+    ''' <summary>
+    ''' Where an inter-department (IDH) entry stands (SAM_sSelIDHParam): HdrPK, InsGrpID, InsGrpSlNo
+    ''' of the entry strIDHPK, of the account strAcctID when one is given.
+    ''' </summary>
+    Public Function Fn_SAM_sSelIDHParam(ByVal strAcctID As String, ByVal strIDHPK As String) As DataSet
+        colParam = New Collection
+        colParam.Add(strAcctID)
+        colParam.Add(strIDHPK)
+        Return objTxn.FuncSPRtnDS("BOPT_" & Guid.NewGuid().ToString(), "SAM_sSelIDHParam", colParam)
+    End Function
+
+    ''' <summary>
+    ''' The legs of an IDH entry (SAM_sSelIDHDetails), as the XML of one row per general-ledger head
+    ''' with the entry's transfer, instrument and option fields.
+    ''' </summary>
+    Public Function Fn_SAM_sSelIDHDetails(ByVal StrSessionID As String, ByVal GetMnuID As String, ByVal Operation As String, ByVal strHdrID As String, ByVal strInsGrpID As String, ByVal strInsGrpSlNo As String, ByVal GetAcctID As String) As String
+        colParam = New Collection
+        colParam.Add(GetMnuID)
+        colParam.Add(Operation)
+        colParam.Add(strHdrID)
+        colParam.Add(strInsGrpID)
+        colParam.Add(strInsGrpSlNo)
+        colParam.Add(GetAcctID)
+        Return objTxn.FuncSPRtnDS(StrSessionID, "SAM_sSelIDHDetails", colParam).GetXml()
     End Function
 
 End Class

@@ -15,5 +15,13 @@ Namespace Global.WELNONOFRW.FRW.TTXMLMessage
             xeMsg.AppendChild(xmlDoc.CreateElement("MSGCTRL")).InnerText = strCtrlID
             Return xmlDoc.OuterXml
         End Function
+
+        ''' <summary>
+        ''' The text of the message strMsgID in strLang, with its {0}, {1} and {2} filled by the three
+        ''' values that follow.
+        ''' </summary>
+        Public Function FnGetMsg(ByVal strMsgID As String, ByVal strLang As String, ByVal strVal1 As String, ByVal strVal2 As String, ByVal strVal3 As String) As String
+            Return String.Format(New TTDeveloper.StrManip().FNReadResource(strMsgID, strLang, "MSG"), strVal1, strVal2, strVal3)
+        End Function
     End Class
 End Namespace
