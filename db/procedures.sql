@@ -216,4 +216,132 @@ BEGIN
     SELECT BrID, BrName FROM SAM_tBranch WHERE BrName LIKE CONCAT('%', p_BrName, '%') ORDER BY BrID;
 END //
 
+-- business options
+-- The settlement options of an operation at a branch and on a menu.
+CREATE OR REPLACE PROCEDURE SAM_sSelOprsSetlmntOptns(IN p_OprID VARCHAR(10), IN p_BrID VARCHAR(10), IN p_MnuID VARCHAR(10))
+BEGIN
+    SELECT o.SetlmntID, o.SetlmntName, o.GLHeadIdCD, o.GLHeadID, o.GLHeadGrp, o.AutoCr, o.IDHID, o.VchType
+      FROM SAM_tOprSetlmnt s JOIN SAM_tSetlmntOptn o ON o.SetlmntID = s.SetlmntID
+     WHERE s.OprID = p_OprID AND (s.BrID IS NULL OR s.BrID = p_BrID) AND (s.MnuID IS NULL OR s.MnuID = p_MnuID)
+     ORDER BY o.SetlmntID;
+END //
+
+-- One option of the operation on the menu, with the columns of SAM_sSelOprsSetlmntOptns.
+CREATE OR REPLACE PROCEDURE SAM_sSelOptionName(IN p_SetlmntID VARCHAR(10), IN p_OprID VARCHAR(10), IN p_MnuID VARCHAR(10))
+BEGIN
+    SELECT o.SetlmntID, o.SetlmntName, o.GLHeadIdCD, o.GLHeadID, o.GLHeadGrp, o.AutoCr, o.IDHID, o.VchType
+      FROM SAM_tOprSetlmnt s JOIN SAM_tSetlmntOptn o ON o.SetlmntID = s.SetlmntID
+     WHERE s.OprID = p_OprID AND s.SetlmntID = p_SetlmntID AND (s.MnuID IS NULL OR s.MnuID = p_MnuID)
+     LIMIT 1;
+END //
+
+-- 'Y' when the option of the operation is open for entry on the menu, else 'N'.
+CREATE OR REPLACE PROCEDURE SAM_sSelEntryAllowed(IN p_OprID VARCHAR(10), IN p_MnuID VARCHAR(10), IN p_SetlmntID VARCHAR(10))
+BEGIN
+    SELECT IF(EXISTS (SELECT 1 FROM SAM_tOptnEntry WHERE OprID = p_OprID AND MnuID = p_MnuID AND SetlmntID = p_SetlmntID),
+              'Y', 'N') AS EntryAllowed;
+END //
+
+-- A row when the screen's own fields stand for the option.
+CREATE OR REPLACE PROCEDURE SAM_sSelOptnFrmUIMap(IN p_MnuID VARCHAR(10), IN p_OprID VARCHAR(10), IN p_SetlmntID VARCHAR(10))
+BEGIN
+    SELECT SetlmntID FROM SAM_tOprSetlmnt
+     WHERE OprID = p_OprID AND SetlmntID = p_SetlmntID AND (MnuID IS NULL OR MnuID = p_MnuID) AND UIMap = 'Y';
+END //
+
+-- The general-ledger heads of the operation, in order; they are the same for each of its options
+-- (p_SetlmntID '' for all).
+CREATE OR REPLACE PROCEDURE SAM_sSelOprsOptions(IN p_OprID VARCHAR(10), IN p_SetlmntID VARCHAR(10))
+BEGIN
+    SELECT h.GLHeadName, h.OptnTypeID, h.MainHead, h.WaiveAllowed, h.`Default`
+      FROM SAM_tOprHead h
+     WHERE h.OprID = p_OprID
+       AND (IFNULL(p_SetlmntID, '') = '' OR EXISTS (SELECT 1 FROM SAM_tOprSetlmnt s WHERE s.OprID = p_OprID AND s.SetlmntID = p_SetlmntID))
+     ORDER BY h.SlNo;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sGetGridXML(IN p_OprID VARCHAR(10), IN p_MnuID VARCHAR(10))
+BEGIN
+    SELECT XMLDet1, XMLDet2, XMLDet3, XMLID FROM SAM_tGridXML WHERE OprID = p_OprID AND MnuID = p_MnuID;
+END //
+
+-- 'Y' when the operation posts, on the menu, to a write-off account, else 'N'.
+CREATE OR REPLACE PROCEDURE SAM_sSelWOAcct(IN p_OprID VARCHAR(10), IN p_MnuID VARCHAR(10))
+BEGIN
+    SELECT IF(EXISTS (SELECT 1 FROM SAM_tWOAcct WHERE OprID = p_OprID AND MnuID = p_MnuID), 'Y', 'N') AS WOAcct;
+END //
+
+-- The charges taken with the option of the operation, the amount each is worked on (Amt) and the
+-- account it is credited to (PrdID, AcctID).
+CREATE OR REPLACE PROCEDURE SAM_sGetChrgs(IN p_MnuID VARCHAR(10), IN p_OprID VARCHAR(10), IN p_SetlmntID VARCHAR(10), IN p_BrID VARCHAR(10),
+                                          IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_BusnsDt VARCHAR(10))
+BEGIN
+    SELECT c.PrdChrgID, c.Amt, c.Yrs, c.Mnths, c.Days, c.CalcDays, c.IsAdjChrg, c.AllowSingleTime, c.ChrgBOID,
+           o.OprName AS OprtnName, c.ChrgPrdID AS PrdID, c.ChrgAcctID AS AcctID
+      FROM SAM_tOprChrg c JOIN SAM_tOprtn o ON o.OprID = c.ChrgBOID
+     WHERE c.OprID = p_OprID AND c.SetlmntID = p_SetlmntID
+     ORDER BY c.PrdChrgID;
+END //
+
+-- SAM_sGetChrgs, where a percentage charge is worked on the transaction amount.
+CREATE OR REPLACE PROCEDURE SAM_sGetChrgs1(IN p_MnuID VARCHAR(10), IN p_OprID VARCHAR(10), IN p_SetlmntID VARCHAR(10), IN p_BrID VARCHAR(10),
+                                           IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_BusnsDt VARCHAR(10), IN p_TxnAmount DECIMAL(18,2))
+BEGIN
+    SELECT c.PrdChrgID, IF(c.Pct > 0, p_TxnAmount, c.Amt) AS Amt, c.Yrs, c.Mnths, c.Days, c.CalcDays, c.IsAdjChrg,
+           c.AllowSingleTime, c.ChrgBOID, o.OprName AS OprtnName, c.ChrgPrdID AS PrdID, c.ChrgAcctID AS AcctID
+      FROM SAM_tOprChrg c JOIN SAM_tOprtn o ON o.OprID = c.ChrgBOID
+     WHERE c.OprID = p_OprID AND c.SetlmntID = p_SetlmntID
+     ORDER BY c.PrdChrgID;
+END //
+
+-- One charge worked on an amount: the percentage of it for a percentage charge, else the amount.
+CREATE OR REPLACE PROCEDURE SAM_sChrgRoutine(IN p_PrdID VARCHAR(10), IN p_PrdChrgID VARCHAR(10), IN p_Amt DECIMAL(18,2), IN p_Yrs INT,
+                                             IN p_Mnths INT, IN p_Days INT, IN p_CalcDays INT, IN p_BrID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT IF(Pct > 0, ROUND(p_Amt * Pct / 100, 2), p_Amt) AS ChrgAmt, OptnTypeID
+      FROM SAM_tOprChrg WHERE PrdChrgID = p_PrdChrgID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelPrdBalnType(IN p_PrdID VARCHAR(10))
+BEGIN
+    SELECT BalnType FROM SAM_tPrdType WHERE PrdID = p_PrdID;
+END //
+
+-- The product of the operation and its type; p_PrdID, when given, must be that product.
+CREATE OR REPLACE PROCEDURE SAM_sSelOprtnPrdID(IN p_OprID VARCHAR(10), IN p_PrdID VARCHAR(10))
+BEGIN
+    SELECT o.PrdID, p.PrdType
+      FROM SAM_tOprtn o JOIN SAM_tPrdType p ON p.PrdID = o.PrdID
+     WHERE o.OprID = p_OprID AND (IFNULL(p_PrdID, '') = '' OR o.PrdID = p_PrdID);
+END //
+
+-- Where the IDH entry stands; p_AcctID, when given, must be its account.
+CREATE OR REPLACE PROCEDURE SAM_sSelIDHParam(IN p_AcctID VARCHAR(20), IN p_IDHPK VARCHAR(20))
+BEGIN
+    SELECT HdrPK, InsGrpID, InsGrpSlNo FROM IDH_tParam
+     WHERE IDHPK = p_IDHPK AND (IFNULL(p_AcctID, '') = '' OR AcctID = p_AcctID);
+END //
+
+-- The legs of an IDH entry of the operation, one per general-ledger head, with its option's fields.
+CREATE OR REPLACE PROCEDURE SAM_sSelIDHDetails(IN p_MnuID VARCHAR(10), IN p_OprID VARCHAR(10), IN p_HdrPK VARCHAR(20),
+                                               IN p_InsGrpID VARCHAR(20), IN p_InsGrpSlNo INT, IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT e.GLHeadName, e.TxnAmt, e.TxnBrID, e.LSASRefNo AS TXTLSASRefNo, e.TxnPrdID, e.TxnAcctNo, e.AOprtnID, e.TxnJVNo,
+           e.InstrSlNo AS instrslno, e.InstrNo, IFNULL(e.InstrDt, '') AS InstrDt, e.DrawnBnk, e.DrawnBr, o.GLHeadIdCD,
+           o.GLHeadID AS GLHead, IFNULL(e.ValueDt, '') AS ValueDt, IFNULL(e.AvailDt, '') AS AvailDt, e.Narration,
+           e.SetlmntID AS SetGLHeadID, e.PKID AS PK_ID, o.IDHID, o.AutoCr, o.GLHeadGrp, o.VchType, e.InsGrpSlNo, e.TokenNo, e.TmpVch
+      FROM IDH_tEntry e JOIN SAM_tSetlmntOptn o ON o.SetlmntID = e.SetlmntID
+      LEFT JOIN SAM_tOprHead h ON h.OprID = e.OprID AND h.GLHeadName = e.GLHeadName
+     WHERE e.HdrPK = p_HdrPK AND e.InsGrpID = p_InsGrpID AND e.InsGrpSlNo = p_InsGrpSlNo AND e.OprID = p_OprID
+     ORDER BY h.SlNo;
+END //
+
+-- The approval levels the screen's operation needs at the branch.
+CREATE OR REPLACE PROCEDURE SAM_sSelApprvLvl(IN p_ScrID VARCHAR(20), IN p_OprID VARCHAR(10), IN p_BrID VARCHAR(10))
+BEGIN
+    SELECT ApprvLvl, GrpID FROM SAM_tApprvLvl
+     WHERE ScrID = p_ScrID AND OprID = p_OprID AND BrID = p_BrID
+     ORDER BY ApprvLvl;
+END //
+
 DELIMITER ;

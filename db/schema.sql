@@ -131,3 +131,150 @@ CREATE TABLE SAM_tAddressType (
     AddType VARCHAR(10)  NOT NULL PRIMARY KEY,
     AddDesc VARCHAR(100) NOT NULL
 );
+
+-- business options
+-- Business operations (OprID) with the product they work on, and the types of products.
+CREATE TABLE SAM_tOprtn (
+    OprID   VARCHAR(10)  NOT NULL PRIMARY KEY,
+    OprName VARCHAR(100) NOT NULL,
+    PrdID   VARCHAR(10)  NULL
+);
+
+-- PrdType: LON loan, DEP deposit; BalnType: the side its balance is kept on (D debit, C credit).
+CREATE TABLE SAM_tPrdType (
+    PrdID    VARCHAR(10) NOT NULL PRIMARY KEY,
+    PrdType  VARCHAR(3)  NOT NULL,
+    BalnType CHAR(1)     NOT NULL
+);
+
+-- Settlement options: the general-ledger head the other side of an operation goes to (GLHeadID,
+-- of kind GLHeadIdCD), its group of entry fields (CSHINFO cash, TFRINFO transfer, INSTRUINFO
+-- instrument), whether it is credited on its own (AutoCr), its IDH and voucher type.
+CREATE TABLE SAM_tSetlmntOptn (
+    SetlmntID   VARCHAR(10)  NOT NULL PRIMARY KEY,
+    SetlmntName VARCHAR(100) NOT NULL,
+    GLHeadIdCD  VARCHAR(10)  NOT NULL,
+    GLHeadID    VARCHAR(20)  NOT NULL,
+    GLHeadGrp   VARCHAR(10)  NOT NULL,
+    AutoCr      CHAR(1)      NOT NULL,
+    IDHID       VARCHAR(10)  NOT NULL,
+    VchType     VARCHAR(10)  NOT NULL
+);
+
+-- The options of an operation, at a branch and on a menu (NULL: all); UIMap 'Y' when the screen's
+-- own fields stand for the option.
+CREATE TABLE SAM_tOprSetlmnt (
+    OprID     VARCHAR(10) NOT NULL REFERENCES SAM_tOprtn (OprID),
+    SetlmntID VARCHAR(10) NOT NULL REFERENCES SAM_tSetlmntOptn (SetlmntID),
+    BrID      VARCHAR(10) NULL,
+    MnuID     VARCHAR(10) NULL,
+    UIMap     CHAR(1)     NOT NULL DEFAULT 'N'
+);
+
+-- The options open for entry on a menu; the others are shown read-only.
+CREATE TABLE SAM_tOptnEntry (
+    OprID     VARCHAR(10) NOT NULL,
+    MnuID     VARCHAR(10) NOT NULL,
+    SetlmntID VARCHAR(10) NOT NULL,
+    PRIMARY KEY (OprID, MnuID, SetlmntID)
+);
+
+-- The general-ledger heads an operation's amount is split into, in order (SlNo): MainHead 'Y'
+-- carries charges, WaiveAllowed 'N' keeps the amount read-only, Default 'N' hides an empty head.
+CREATE TABLE SAM_tOprHead (
+    OprID        VARCHAR(10) NOT NULL REFERENCES SAM_tOprtn (OprID),
+    SlNo         INT         NOT NULL,
+    GLHeadName   VARCHAR(50) NOT NULL,
+    OptnTypeID   VARCHAR(10) NOT NULL,
+    MainHead     CHAR(1)     NOT NULL,
+    WaiveAllowed CHAR(1)     NOT NULL,
+    `Default`    CHAR(1)     NOT NULL,
+    PRIMARY KEY (OprID, SlNo)
+);
+
+-- The grid and header definition of an operation on a menu: the XML of its fields in three
+-- parts, and the id of the data island that holds it.
+CREATE TABLE SAM_tGridXML (
+    OprID   VARCHAR(10)   NOT NULL,
+    MnuID   VARCHAR(10)   NOT NULL,
+    XMLID   VARCHAR(50)   NOT NULL,
+    XMLDet1 VARCHAR(2000) NOT NULL,
+    XMLDet2 VARCHAR(2000) NOT NULL,
+    XMLDet3 VARCHAR(2000) NOT NULL,
+    PRIMARY KEY (OprID, MnuID)
+);
+
+-- Charges taken with an option of an operation: a flat amount (Amt) or a percentage (Pct) of the
+-- amount it is worked on, credited through operation ChrgBOID to ChrgPrdID/ChrgAcctID.
+CREATE TABLE SAM_tOprChrg (
+    PrdChrgID       VARCHAR(10)   NOT NULL PRIMARY KEY,
+    OprID           VARCHAR(10)   NOT NULL REFERENCES SAM_tOprtn (OprID),
+    SetlmntID       VARCHAR(10)   NOT NULL,
+    Amt             DECIMAL(18,2) NOT NULL,
+    Pct             DECIMAL(9,4)  NOT NULL DEFAULT 0,
+    Yrs             INT           NOT NULL DEFAULT 0,
+    Mnths           INT           NOT NULL DEFAULT 0,
+    Days            INT           NOT NULL DEFAULT 0,
+    CalcDays        INT           NOT NULL DEFAULT 0,
+    IsAdjChrg       CHAR(1)       NOT NULL,
+    AllowSingleTime CHAR(1)       NOT NULL,
+    OptnTypeID      VARCHAR(10)   NOT NULL,
+    ChrgBOID        VARCHAR(10)   NOT NULL REFERENCES SAM_tOprtn (OprID),
+    ChrgPrdID       VARCHAR(10)   NOT NULL,
+    ChrgAcctID      VARCHAR(20)   NOT NULL
+);
+
+-- Operations that post, on a menu, to a write-off account.
+CREATE TABLE SAM_tWOAcct (
+    OprID  VARCHAR(10) NOT NULL,
+    MnuID  VARCHAR(10) NOT NULL,
+    AcctID VARCHAR(20) NOT NULL,
+    PRIMARY KEY (OprID, MnuID)
+);
+
+-- Inter-department (IDH) entries waiting to be taken up: where each stands (IDH_tParam) and its
+-- legs, one per general-ledger head (IDH_tEntry).
+CREATE TABLE IDH_tParam (
+    IDHPK      VARCHAR(20) NOT NULL PRIMARY KEY,
+    AcctID     VARCHAR(20) NOT NULL,
+    HdrPK      VARCHAR(20) NOT NULL,
+    InsGrpID   VARCHAR(20) NOT NULL,
+    InsGrpSlNo INT         NOT NULL
+);
+
+CREATE TABLE IDH_tEntry (
+    HdrPK      VARCHAR(20)   NOT NULL,
+    InsGrpID   VARCHAR(20)   NOT NULL,
+    InsGrpSlNo INT           NOT NULL,
+    GLHeadName VARCHAR(50)   NOT NULL,
+    TxnAmt     DECIMAL(18,2) NOT NULL,
+    OprID      VARCHAR(10)   NOT NULL,
+    SetlmntID  VARCHAR(10)   NOT NULL,
+    TxnBrID    VARCHAR(10)   NOT NULL,
+    TxnPrdID   VARCHAR(10)   NOT NULL,
+    TxnAcctNo  VARCHAR(20)   NOT NULL,
+    AOprtnID   VARCHAR(10)   NOT NULL,
+    TxnJVNo    VARCHAR(20)   NOT NULL,
+    LSASRefNo  VARCHAR(20)   NOT NULL,
+    InstrSlNo  VARCHAR(20)   NOT NULL,
+    InstrNo    VARCHAR(20)   NOT NULL,
+    InstrDt    VARCHAR(10)   NULL,
+    DrawnBnk   VARCHAR(50)   NOT NULL,
+    DrawnBr    VARCHAR(50)   NOT NULL,
+    ValueDt    VARCHAR(10)   NULL,
+    AvailDt    VARCHAR(10)   NULL,
+    Narration  VARCHAR(200)  NOT NULL,
+    PKID       VARCHAR(20)   NOT NULL,
+    TokenNo    INT           NOT NULL,
+    TmpVch     CHAR(1)       NOT NULL
+);
+
+-- The approval levels a screen's operation needs at a branch.
+CREATE TABLE SAM_tApprvLvl (
+    ScrID    VARCHAR(20) NOT NULL,
+    OprID    VARCHAR(10) NOT NULL,
+    BrID     VARCHAR(10) NOT NULL,
+    ApprvLvl INT         NOT NULL,
+    GrpID    VARCHAR(20) NOT NULL,
+    PRIMARY KEY (ScrID, OprID, BrID, ApprvLvl)
+);

@@ -47,3 +47,41 @@ INSERT INTO SAM_tUserRole (UserID, GrpID) VALUES ('diruser', 'TELLER');
 INSERT INTO SAM_tAddressType (AddType, AddDesc) VALUES ('RES', 'Residence'), ('OFF', 'Office'), ('PER', 'Permanent');
 INSERT INTO FRW_tSelQuery (Purpose, Query, QryType)
 VALUES ('AddressType', 'SELECT AddDesc AS ADDDESC, AddType AS ADDTYPE FROM SAM_tAddressType ORDER BY AddType', 'Q');
+
+-- business options
+-- Loan repayment (LNREC) on the loan receipt menu (LNRCPT): paid in cash, by transfer or by cheque
+-- (not open for entry there), split over principal, interest and charges; cash takes a handling
+-- charge. A write-off recovery (LNWO) has one option and posts to a write-off account.
+INSERT INTO SAM_tPrdType (PrdID, PrdType, BalnType) VALUES ('LN01', 'LON', 'D'), ('SB01', 'DEP', 'C');
+INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES
+    ('LNREC', 'Loan Repayment', 'LN01'), ('LNWO', 'Write-off Recovery', 'LN01'), ('SBDEP', 'Savings Deposit', 'SB01'),
+    ('CHGINC', 'Charge Income', NULL);
+INSERT INTO SAM_tSetlmntOptn (SetlmntID, SetlmntName, GLHeadIdCD, GLHeadID, GLHeadGrp, AutoCr, IDHID, VchType) VALUES
+    ('CASH', 'Cash', 'GL', 'CSH001', 'CSHINFO', 'Y', 'N', 'CVR'),
+    ('TRF', 'Transfer', 'AC', 'TFR001', 'TFRINFO', 'N', 'N', 'JV'),
+    ('CHQ', 'Cheque', 'GL', 'CLG001', 'INSTRUINFO', 'Y', 'N', 'CHQ');
+INSERT INTO SAM_tOprSetlmnt (OprID, SetlmntID, BrID, MnuID) VALUES
+    ('LNREC', 'CASH', NULL, NULL), ('LNREC', 'TRF', NULL, NULL), ('LNREC', 'CHQ', NULL, NULL),
+    ('LNWO', 'TRF', NULL, NULL), ('SBDEP', 'CASH', NULL, NULL), ('SBDEP', 'TRF', NULL, NULL);
+INSERT INTO SAM_tOptnEntry (OprID, MnuID, SetlmntID) VALUES
+    ('LNREC', 'LNRCPT', 'CASH'), ('LNREC', 'LNRCPT', 'TRF'), ('LNWO', 'LNRCPT', 'TRF'), ('SBDEP', 'SBRCPT', 'CASH');
+INSERT INTO SAM_tOprHead (OprID, SlNo, GLHeadName, OptnTypeID, MainHead, WaiveAllowed, `Default`) VALUES
+    ('LNREC', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('LNREC', 2, 'Interest', '2', 'N', 'Y', 'Y'),
+    ('LNREC', 3, 'Other_Charges', '3', 'N', 'Y', 'N'), ('LNWO', 1, 'Principal', '1', 'Y', 'N', 'Y');
+INSERT INTO SAM_tGridXML (OprID, MnuID, XMLID, XMLDet1, XMLDet2, XMLDet3) VALUES
+    ('LNREC', 'LNRCPT', 'OPRTN__LNREC', '<ITEMDET><HeadName/><TxnAmount/>', '<Principal/><Interest/><Other_Charges/>', '</ITEMDET>'),
+    ('LNWO', 'LNRCPT', 'OPRTN__LNWO', '<ITEMDET><HeadName/><TxnAmount/>', '<Principal/>', '</ITEMDET>');
+INSERT INTO SAM_tOprChrg (PrdChrgID, OprID, SetlmntID, Amt, Pct, IsAdjChrg, AllowSingleTime, OptnTypeID, ChrgBOID, ChrgPrdID, ChrgAcctID)
+VALUES ('CH01', 'LNREC', 'CASH', 25, 0, 'N', 'Y', '3', 'CHGINC', 'GL01', '40001');
+INSERT INTO SAM_tWOAcct (OprID, MnuID, AcctID) VALUES ('LNWO', 'LNRCPT', '49001');
+-- An IDH entry of loan account LN0001 waiting to be taken up: 400 principal and 100 interest.
+INSERT INTO IDH_tParam (IDHPK, AcctID, HdrPK, InsGrpID, InsGrpSlNo) VALUES ('IDH0001', 'LN0001', 'H0001', 'G0001', 1);
+INSERT INTO IDH_tEntry (HdrPK, InsGrpID, InsGrpSlNo, GLHeadName, TxnAmt, OprID, SetlmntID, TxnBrID, TxnPrdID, TxnAcctNo, AOprtnID,
+                        TxnJVNo, LSASRefNo, InstrSlNo, InstrNo, InstrDt, DrawnBnk, DrawnBr, ValueDt, AvailDt, Narration, PKID, TokenNo, TmpVch)
+VALUES ('H0001', 'G0001', 1, 'Principal', 400, 'LNREC', 'TRF', '1', 'SB01', 'SB0001', 'SBDEP', 'JV0001', 'LS0001', '', '', NULL, '', '',
+        NULL, NULL, 'Repayment from savings', 'P0001', 0, 'N'),
+       ('H0001', 'G0001', 1, 'Interest', 100, 'LNREC', 'TRF', '1', 'SB01', 'SB0001', 'SBDEP', 'JV0001', 'LS0001', '', '', NULL, '', '',
+        NULL, NULL, 'Repayment from savings', 'P0001', 0, 'N');
+-- Loan repayments at the head office are approved at three levels.
+INSERT INTO SAM_tApprvLvl (ScrID, OprID, BrID, ApprvLvl, GrpID) VALUES
+    ('LNRCPT', 'LNREC', '1', 1, 'TELLER'), ('LNRCPT', 'LNREC', '1', 2, 'ADMIN'), ('LNRCPT', 'LNREC', '1', 3, 'ADMIN');

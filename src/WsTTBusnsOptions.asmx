@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="WsTTBusnsOptions.asmx.vb" Class="WELNONO.WsTTBusnsOptions" %>
