@@ -352,3 +352,131 @@ BEGIN
 END //
 
 DELIMITER ;
+
+-- Product configuration
+DELIMITER //
+
+-- The next number of a series (Value, ClientVal with the series' prefix and suffix, ErrMsg); 1 for a new series.
+CREATE OR REPLACE PROCEDURE FRW_sSeqGetNext(IN p_Purpose VARCHAR(30), IN p_BrID VARCHAR(10))
+BEGIN
+    SELECT COALESCE(MAX(LastValue), 0) + 1 AS Value,
+           CONCAT(COALESCE(MAX(Prefix), ''), COALESCE(MAX(LastValue), 0) + 1, COALESCE(MAX(Suffix), '')) AS ClientVal, '' AS ErrMsg
+      FROM FRW_tSeq WHERE Purpose = p_Purpose AND BrID = p_BrID;
+END //
+
+-- Takes number p_Value of a series, or the next free one when it is taken (Changed '1').
+CREATE OR REPLACE PROCEDURE FRW_sSeqSetNext(IN p_Value VARCHAR(20), IN p_Purpose VARCHAR(30), IN p_BrID VARCHAR(10))
+BEGIN
+    DECLARE v_Last INT DEFAULT 0;
+    DECLARE v_Value INT;
+    SELECT COALESCE(MAX(LastValue), 0) INTO v_Last FROM FRW_tSeq WHERE Purpose = p_Purpose AND BrID = p_BrID FOR UPDATE;
+    SET v_Value = IF(CAST(p_Value AS INT) > v_Last, CAST(p_Value AS INT), v_Last + 1);
+    INSERT INTO FRW_tSeq (Purpose, BrID, LastValue) VALUES (p_Purpose, p_BrID, v_Value)
+        ON DUPLICATE KEY UPDATE LastValue = v_Value;
+    SELECT v_Value AS Value, IF(v_Value = CAST(p_Value AS INT), '0', '1') AS Changed;
+END //
+
+-- The items of a list purpose: text, value.
+CREATE OR REPLACE PROCEDURE SAM_sListItem(IN p_Purpose VARCHAR(30))
+BEGIN
+    SELECT ItemText, ItemValue FROM SAM_tListItem WHERE Purpose = p_Purpose ORDER BY SlNo;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sGetPrdDefault(IN p_PrdCtgy VARCHAR(10))
+BEGIN
+    SELECT XmlStr AS xmlstr FROM SAM_tPrdDefault WHERE PrdCtgy = p_PrdCtgy;
+END //
+
+-- The configurations kept and not yet sent for approval.
+CREATE OR REPLACE PROCEDURE SAM_sGet_PrdConfigXML()
+BEGIN
+    SELECT PkID AS pkid, PrdID AS `Product Id`, ExtractValue(XmlStr, '//General/@prdName') AS `Product Name`,
+           CrtdBy AS `Created By`, CrtdDt AS `Create Date`
+      FROM SAM_tPrdConfig WHERE Status = 'Saved' ORDER BY PkID;
+END //
+
+-- The configurations in a status: Approve (sent for approval) or Approved.
+CREATE OR REPLACE PROCEDURE SAM_sGet_PrdConfigFor(IN p_Status VARCHAR(10))
+BEGIN
+    SELECT PkID AS pkid, PrdID AS `Product Id`, ExtractValue(XmlStr, '//General/@prdName') AS `Product Name`,
+           CrtdBy AS `Created By`, CrtdDt AS `Create Date`
+      FROM SAM_tPrdConfig WHERE Status = p_Status ORDER BY PkID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sGet_PrdConfigXMLID(IN p_PkID VARCHAR(20))
+BEGIN
+    SELECT PkID AS pkid, XmlStr AS xmlstr FROM SAM_tPrdConfig WHERE PkID = p_PkID;
+END //
+
+-- The latest configuration of a product id.
+CREATE OR REPLACE PROCEDURE SAM_sChkPrdConfigPrdID(IN p_PrdID VARCHAR(20))
+BEGIN
+    SELECT PkID FROM SAM_tPrdConfig WHERE PrdID = p_PrdID ORDER BY PkID DESC LIMIT 1;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sPrdConfigIns(IN p_PrdID VARCHAR(20), IN p_Xml MEDIUMTEXT, IN p_User VARCHAR(20))
+BEGIN
+    INSERT INTO SAM_tPrdConfig (PrdID, XmlStr, Status, CrtdBy, CrtdDt)
+    VALUES (p_PrdID, p_Xml, 'Saved', p_User, DATE_FORMAT(NOW(), '%d/%m/%Y'));
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sPrdConfigUpd(IN p_PkID VARCHAR(20), IN p_PrdID VARCHAR(20), IN p_Xml MEDIUMTEXT, IN p_User VARCHAR(20))
+BEGIN
+    UPDATE SAM_tPrdConfig SET PrdID = p_PrdID, XmlStr = p_Xml WHERE PkID = p_PkID;
+END //
+
+-- Sends a configuration for approval; one without an id is kept first.
+CREATE OR REPLACE PROCEDURE SAM_sPrdConfigSndAprov(IN p_PkID VARCHAR(20), IN p_PrdID VARCHAR(20), IN p_Xml MEDIUMTEXT, IN p_User VARCHAR(20))
+BEGIN
+    IF COALESCE(p_PkID, '') = '' THEN
+        INSERT INTO SAM_tPrdConfig (PrdID, XmlStr, Status, CrtdBy, CrtdDt)
+        VALUES (p_PrdID, p_Xml, 'Approve', p_User, DATE_FORMAT(NOW(), '%d/%m/%Y'));
+    ELSE
+        UPDATE SAM_tPrdConfig SET PrdID = p_PrdID, XmlStr = p_Xml, Status = 'Approve' WHERE PkID = p_PkID;
+    END IF;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sPrdConfigAprv(IN p_PkID VARCHAR(20), IN p_Xml MEDIUMTEXT, IN p_ApprvdBy VARCHAR(20), IN p_ApprvdDt VARCHAR(30))
+BEGIN
+    UPDATE SAM_tPrdConfig SET XmlStr = p_Xml, Status = 'Approved', ApprvdBy = p_ApprvdBy, ApprvdDt = p_ApprvdDt WHERE PkID = p_PkID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sPrdCreate(IN p_PrdID VARCHAR(10), IN p_PrdName VARCHAR(100), IN p_PrdCtgy VARCHAR(10))
+BEGIN
+    INSERT INTO SAM_tProduct (PrdID, PrdName, PrdHeadID) VALUES (p_PrdID, p_PrdName, p_PrdCtgy);
+END //
+
+-- A modified product: its fields, and its interest rates cleared for the new ones.
+CREATE OR REPLACE PROCEDURE SAM_sPrdUpdate(IN p_PrdID VARCHAR(10), IN p_PrdName VARCHAR(100), IN p_PrdCtgy VARCHAR(10))
+BEGIN
+    UPDATE SAM_tProduct SET PrdName = p_PrdName, PrdHeadID = p_PrdCtgy WHERE PrdID = p_PrdID;
+    DELETE FROM SAM_tPrdIntRate WHERE PrdID = p_PrdID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sPrdIntRateIns(IN p_PrdID VARCHAR(20), IN p_EffDate VARCHAR(10), IN p_Type VARCHAR(10),
+    IN p_DurSlabType VARCHAR(10), IN p_DurSlabLower VARCHAR(20), IN p_DurSlabUpper VARCHAR(20),
+    IN p_AmtSlabType VARCHAR(10), IN p_AmtSlabLower VARCHAR(20), IN p_AmtSlabUpper VARCHAR(20),
+    IN p_AmtPercentSlabType VARCHAR(10), IN p_AmtPercentSlabLower VARCHAR(20), IN p_AmtPercentSlabUpper VARCHAR(20),
+    IN p_ROI VARCHAR(20), IN p_PenalROI VARCHAR(20), IN p_Penalty VARCHAR(20), IN p_ExpiryROI VARCHAR(20), IN p_PreClsROI VARCHAR(20))
+BEGIN
+    INSERT INTO SAM_tPrdIntRate (PrdID, EffDate, Type, DurSlabType, DurSlabLower, DurSlabUpper, AmtSlabType, AmtSlabLower, AmtSlabUpper,
+                                 AmtPercentSlabType, AmtPercentSlabLower, AmtPercentSlabUpper, ROI, PenalROI, Penalty, ExpiryROI, PreClsROI)
+    VALUES (p_PrdID, p_EffDate, p_Type, p_DurSlabType, p_DurSlabLower, p_DurSlabUpper, p_AmtSlabType, p_AmtSlabLower, p_AmtSlabUpper,
+            p_AmtPercentSlabType, p_AmtPercentSlabLower, p_AmtPercentSlabUpper, p_ROI, p_PenalROI, p_Penalty, p_ExpiryROI, p_PreClsROI);
+END //
+
+-- The interest rates of a product.
+CREATE OR REPLACE PROCEDURE LON_SPFetchIntDetl(IN p_PrdID VARCHAR(20))
+BEGIN
+    SELECT EffDate, Type, DurSlabType, DurSlabLower, DurSlabUpper, AmtSlabType, AmtSlabLower, AmtSlabUpper,
+           AmtPercentSlabType, AmtPercentSlabLower, AmtPercentSlabUpper, ROI, PenalROI, Penalty, ExpiryROI, PreClsROI
+      FROM SAM_tPrdIntRate WHERE PrdID = p_PrdID ORDER BY SlNo;
+END //
+
+-- A row when the product has interest rates.
+CREATE OR REPLACE PROCEDURE LON_SPchkIntPrdid(IN p_PrdID VARCHAR(20))
+BEGIN
+    SELECT PrdID FROM SAM_tPrdIntRate WHERE PrdID = p_PrdID LIMIT 1;
+END //
+
+DELIMITER ;

@@ -207,3 +207,64 @@ CREATE TABLE LON_tLoan (
 
 -- The query view's example view: the staff users of every branch.
 CREATE VIEW SAM_vBrUsers AS SELECT BrID, UserID, UserGroupId FROM SAM_tUser;
+
+-- Product configuration
+-- Number series by purpose and branch (FRW_sSeqGetNext / FRW_sSeqSetNext): the last number taken.
+CREATE TABLE FRW_tSeq (
+    Purpose   VARCHAR(30) NOT NULL,
+    BrID      VARCHAR(10) NOT NULL DEFAULT '',
+    LastValue INT         NOT NULL DEFAULT 0,
+    Prefix    VARCHAR(10) NOT NULL DEFAULT '',
+    Suffix    VARCHAR(10) NOT NULL DEFAULT '',
+    PRIMARY KEY (Purpose, BrID)
+);
+
+-- The items of the lists whose purpose runs SAM_sListItem.
+CREATE TABLE SAM_tListItem (
+    Purpose   VARCHAR(30)  NOT NULL,
+    ItemValue VARCHAR(20)  NOT NULL,
+    ItemText  VARCHAR(100) NOT NULL,
+    SlNo      INT          NOT NULL,
+    PRIMARY KEY (Purpose, ItemValue)
+);
+
+-- The default configuration XML of a product category.
+CREATE TABLE SAM_tPrdDefault (
+    PrdCtgy VARCHAR(10) NOT NULL PRIMARY KEY,
+    XmlStr  TEXT        NOT NULL
+);
+
+-- Product configurations as their XML. Status: Saved, Approve (sent for approval), Approved (its
+-- product is in SAM_tProduct).
+CREATE TABLE SAM_tPrdConfig (
+    PkID     INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    PrdID    VARCHAR(20)  NOT NULL,
+    XmlStr   MEDIUMTEXT   NOT NULL,
+    Status   VARCHAR(10)  NOT NULL,
+    CrtdBy   VARCHAR(20)  NOT NULL,
+    CrtdDt   VARCHAR(30)  NOT NULL,
+    ApprvdBy VARCHAR(20)  NULL,
+    ApprvdDt VARCHAR(30)  NULL
+);
+
+-- The interest rates of the products that approved configurations created.
+CREATE TABLE SAM_tPrdIntRate (
+    SlNo                INT         NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    PrdID               VARCHAR(10) NOT NULL REFERENCES SAM_tProduct (PrdID),
+    EffDate             VARCHAR(10) NOT NULL,
+    Type                VARCHAR(10) NOT NULL,
+    DurSlabType         VARCHAR(10) NOT NULL,
+    DurSlabLower        VARCHAR(20) NOT NULL,
+    DurSlabUpper        VARCHAR(20) NOT NULL,
+    AmtSlabType         VARCHAR(10) NOT NULL,
+    AmtSlabLower        VARCHAR(20) NOT NULL,
+    AmtSlabUpper        VARCHAR(20) NOT NULL,
+    AmtPercentSlabType  VARCHAR(10) NOT NULL,
+    AmtPercentSlabLower VARCHAR(20) NOT NULL,
+    AmtPercentSlabUpper VARCHAR(20) NOT NULL,
+    ROI                 VARCHAR(20) NOT NULL,
+    PenalROI            VARCHAR(20) NOT NULL,
+    Penalty             VARCHAR(20) NOT NULL,
+    ExpiryROI           VARCHAR(20) NOT NULL,
+    PreClsROI           VARCHAR(20) NOT NULL
+);

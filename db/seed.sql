@@ -58,3 +58,81 @@ INSERT INTO SAM_tQryVw (Purp, QryName, InputType, Query) VALUES
     ('BRUSR', 'Users of the branch', 'S', 'SAM_sQryBrUsers'),
     ('BRLST', 'Branches', 'Q', 'SELECT BrID, BrName, BussDt FROM SAM_tBranch ORDER BY BrID'),
     ('USRVW', 'Users of every branch', 'V', 'SAM_vBrUsers');
+
+-- Product configuration
+-- The product configuration screen (GetIt shortcut PRDCFG) under the Products module.
+INSERT INTO SAM_tMenu (MnuID, ParentID, MnuLevel, MnuName, ProgramName, ScreenID, Acronym, MenuSlNo) VALUES
+    ('PRD', NULL, 1, 'Products', '', '', NULL, 2),
+    ('PRDSET', 'PRD', 2, 'Set-up', '', '', NULL, 1),
+    ('PRDCFG', 'PRDSET', 3, 'Product Configuration', 'PrdConfig.aspx', 'PRDCFG', 'PRDCFG', 1);
+INSERT INTO SAM_tRoleMenu (GrpID, MnuID, AccessRights) VALUES ('ADMIN', 'PRD', 'ADEV'), ('ADMIN', 'PRDSET', 'ADEV'), ('ADMIN', 'PRDCFG', 'ADEV');
+-- The lists of the product screens and popups; the bank list comes from the banks.
+INSERT INTO FRW_tSelQuery (Purpose, Query, QryType) VALUES
+    ('CofigPrCat', 'SAM_sListItem', 'P'),
+    ('CY', 'SAM_sListItem', 'P'),
+    ('txnEnt', 'SAM_sListItem', 'P'),
+    ('IRT', 'SAM_sListItem', 'P'),
+    ('ICType', 'SAM_sListItem', 'P'),
+    ('ICT', 'SAM_sListItem', 'P'),
+    ('CMP', 'SAM_sListItem', 'P'),
+    ('RPF', 'SAM_sListItem', 'P'),
+    ('ICF', 'SAM_sListItem', 'P'),
+    ('ICAPF', 'SAM_sListItem', 'P'),
+    ('IACRF', 'SAM_sListItem', 'P'),
+    ('IDMF', 'SAM_sListItem', 'P'),
+    ('RFT', 'SAM_sListItem', 'P'),
+    ('IntPrdTyp', 'SAM_sListItem', 'P'),
+    ('PDCT', 'SAM_sListItem', 'P'),
+    ('IUT', 'SAM_sListItem', 'P'),
+    ('RPYT', 'SAM_sListItem', 'P'),
+    ('GLOptType', 'SAM_sListItem', 'P'),
+    ('TYPE', 'SAM_sListItem', 'P'),
+    ('DST', 'SAM_sListItem', 'P'),
+    ('AST', 'SAM_sListItem', 'P'),
+    ('PST', 'SAM_sListItem', 'P'),
+    ('ChrgTyp', 'SAM_sListItem', 'P'),
+    ('SPLRATES', 'SAM_sListItem', 'P'),
+    ('PrdOprName', 'SAM_sListItem', 'P'),
+    ('Chrge', 'SAM_sListItem', 'P'),
+    ('ApplAccts', 'SAM_sListItem', 'P'),
+    ('SlabFlds', 'SAM_sListItem', 'P'),
+    ('PrdSplRates', 'SAM_sListItem', 'P'),
+    ('ChrgMth', 'SAM_sListItem', 'P'),
+    ('ChrgColMth', 'SAM_sListItem', 'P'),
+    ('bankname', 'SELECT BnkName, BnkID FROM SAM_tBank ORDER BY BnkName', 'Q');
+INSERT INTO SAM_tListItem (Purpose, ItemValue, ItemText, SlNo) VALUES
+    ('CofigPrCat', 'DEP', 'Deposit', 1), ('CofigPrCat', 'LON', 'Loan', 2), ('CY', 'INR', 'Indian Rupee', 1),
+    ('CY', 'USD', 'US Dollar', 2), ('txnEnt', 'PIC', 'Principal, Interest, Charges', 1),
+    ('txnEnt', 'CIP', 'Charges, Interest, Principal', 2), ('IRT', 'FIX', 'Fixed', 1),
+    ('IRT', 'FLT', 'Floating', 2), ('ICType', 'S', 'Simple', 1), ('ICType', 'C', 'Compound', 2),
+    ('ICT', 'S', 'Simple', 1), ('ICT', 'C', 'Compound', 2), ('CMP', 'MLY', 'Monthly', 1),
+    ('CMP', 'QLY', 'Quarterly', 2), ('CMP', 'HLY', 'Half-yearly', 3), ('CMP', 'YLY', 'Yearly', 4),
+    ('RPF', 'MLY', 'Monthly', 1), ('RPF', 'QLY', 'Quarterly', 2), ('RPF', 'HLY', 'Half-yearly', 3),
+    ('RPF', 'YLY', 'Yearly', 4), ('ICF', 'MLY', 'Monthly', 1), ('ICF', 'QLY', 'Quarterly', 2),
+    ('ICF', 'HLY', 'Half-yearly', 3), ('ICF', 'YLY', 'Yearly', 4), ('ICAPF', 'MLY', 'Monthly', 1),
+    ('ICAPF', 'QLY', 'Quarterly', 2), ('ICAPF', 'HLY', 'Half-yearly', 3), ('ICAPF', 'YLY', 'Yearly', 4),
+    ('IACRF', 'DLY', 'Daily', 1), ('IACRF', 'MLY', 'Monthly', 2), ('IACRF', 'QLY', 'Quarterly', 3),
+    ('IDMF', 'MLY', 'Monthly', 1), ('IDMF', 'QLY', 'Quarterly', 2), ('IDMF', 'HLY', 'Half-yearly', 3),
+    ('IDMF', 'YLY', 'Yearly', 4), ('RFT', 'CAL', 'Calendar', 1), ('RFT', 'ANV', 'Anniversary', 2),
+    ('IntPrdTyp', '365', '365 days', 1), ('IntPrdTyp', '360', '360 days', 2),
+    ('PDCT', 'ACT', 'Actual days', 1), ('PDCT', '30', '30-day months', 2),
+    ('IUT', 'CR', 'Credit to account', 1), ('IUT', 'CAP', 'Capitalise', 2),
+    ('RPYT', 'EFI', 'Equated instalments', 1), ('RPYT', 'DBM', 'Diminishing balance', 2),
+    ('RPYT', 'EFIFR', 'Equated, flat rate', 3), ('GLOptType', 'DR', 'Debit', 1),
+    ('GLOptType', 'CR', 'Credit', 2), ('TYPE', 'GEN', 'General', 1), ('TYPE', 'SNR', 'Senior citizen', 2),
+    ('DST', 'D', 'Days', 1), ('DST', 'M', 'Months', 2), ('AST', 'A', 'Amount', 1),
+    ('PST', 'P', 'Percentage', 1), ('ChrgTyp', 'FIX', 'Fixed amount', 1), ('ChrgTyp', 'PER', 'Percentage', 2),
+    ('SPLRATES', 'ADD', 'Add', 1), ('SPLRATES', 'SUB', 'Subtract', 2),
+    ('PrdOprName', 'OPN', 'Account opening', 1), ('PrdOprName', 'WDL', 'Withdrawal', 2),
+    ('PrdOprName', 'CLS', 'Closure', 3), ('Chrge', 'SRV', 'Service charge', 1),
+    ('Chrge', 'CHQ', 'Cheque book', 2), ('ApplAccts', 'ALL', 'All accounts', 1),
+    ('ApplAccts', 'NEW', 'New accounts', 2), ('SlabFlds', 'BAL', 'Balance', 1),
+    ('SlabFlds', 'TXN', 'Transaction amount', 2), ('PrdSplRates', 'SNR', 'Senior citizen', 1),
+    ('PrdSplRates', 'STF', 'Staff', 2), ('ChrgMth', 'TXN', 'Per transaction', 1),
+    ('ChrgMth', 'PRD', 'Periodic', 2), ('ChrgColMth', 'ACC', 'Debit to account', 1),
+    ('ChrgColMth', 'CSH', 'Cash', 2);
+-- The defaults of each product category; product ids are numbered by the series PRDID.
+INSERT INTO SAM_tPrdDefault (PrdCtgy, XmlStr) VALUES
+    ('DEP', "<PrdConfig><General prdName='Term Deposit' PrdShrtDesc='TD' PrdDesc='Term deposit' PrdCtgy='DEP' PrdId='' PrdCurrency='INR' TranSeq='PIC' IntCalReq='True' BnkName='WB' /><InterestParameter IsIntDev='False' MinIntSpread='0' MaxIntSpread='0' IsReqMinIntDue='False' MinIntDueDay='0' LoanOnDep='0' IntRateType='FIX' IntRateTypeOvrRide='False' IntCalType='C' IntCalTypeOvrRide='False' DisRate='False' CompFreq='QLY' CompFreqOvrRide='False' CompFreqType='CAL' CompFreqTypeOvrRide='False' IntPayFreq='QLY' IntPayFreqOvrRide='False' IntPayFreqType='CAL' IntPayFreqTypeOvrRide='False' IntProdType='365' IntAppMet='CR' RepayPay='EFI' IntAccFreq='MLY' /><TenureInformation DefTenureDays='0' DefTenureMon='12' DefTenYear='0' Accntlevelchangeable='True' MinimumPeriodDays='7' MinimumPeriodMonths='0' MinimumPeriodYears='0' MaximumPeriodDays='0' MaximumPeriodMonths='0' MaximumPeriodYears='10' /><SpecialFeatures IsOverDraftAllowed='False' NoOfWithDrawl='0' IsMinBalMainReq='False' MinBalAmt='0' MonBalReq='False' StartMonDays='0' OverDueGracePer='False' DepRecReq='False' PreClosureDev='1' RenewalReq='True' NoOfRenewal='0' OverDueAllowPer='0' DepPrdIdforLOD='' /></PrdConfig>"),
+    ('LON', "<PrdConfig><General prdName='Term Loan' PrdShrtDesc='TL' PrdDesc='Term loan' PrdCtgy='LON' PrdId='' PrdCurrency='INR' TranSeq='PIC' IntCalReq='True' BnkName='WB' /><InterestParameter IsIntDev='False' MinIntSpread='0' MaxIntSpread='0' IsReqMinIntDue='False' MinIntDueDay='0' LoanOnDep='0' IntRateType='FIX' IntRateTypeOvrRide='False' IntCalType='S' IntCalTypeOvrRide='False' DisRate='False' CompFreq='QLY' CompFreqOvrRide='False' CompFreqType='CAL' CompFreqTypeOvrRide='False' IntPayFreq='MLY' IntPayFreqOvrRide='False' IntPayFreqType='CAL' IntPayFreqTypeOvrRide='False' IntProdType='365' IntAppMet='CR' RepayPay='EFI' IntAccFreq='MLY' /><TenureInformation DefTenureDays='0' DefTenureMon='36' DefTenYear='0' Accntlevelchangeable='True' MinimumPeriodDays='7' MinimumPeriodMonths='0' MinimumPeriodYears='0' MaximumPeriodDays='0' MaximumPeriodMonths='0' MaximumPeriodYears='10' /><SpecialFeatures IsOverDraftAllowed='False' NoOfWithDrawl='0' IsMinBalMainReq='False' MinBalAmt='0' MonBalReq='False' StartMonDays='0' OverDueGracePer='False' DepRecReq='False' PreClosureDev='1' RenewalReq='False' NoOfRenewal='0' OverDueAllowPer='0' DepPrdIdforLOD='' /></PrdConfig>");
+INSERT INTO FRW_tSeq (Purpose, BrID, LastValue) VALUES ('PRDID', '', 100);

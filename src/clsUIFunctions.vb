@@ -453,4 +453,299 @@ Public Class clsUIFunctions
         Return New String() {"-1", CStr(DsUnAuth.Tables(0).Rows(0)(0))}
     End Function
 
+    '************************************************************************************************************************
+    '*Product configuration: the configurations are kept as their XML (SAM_tPrdConfig) until an approver creates the product
+    '************************************************************************************************************************
+    ''' <summary>
+    ''' The default configuration of a product category (SAM_sGetPrdDefault): its XML with the
+    ''' General, InterestParameter, TenureInformation and SpecialFeatures elements.
+    ''' </summary>
+    Public Function FnPrdGetDefault(ByVal strPrdCtgy As String) As String
+        Dim colParam As New Collection
+        colParam.Add(strPrdCtgy)
+        Return CStr(objTxn.FuncSPRtnDS(New System.Random().Next(999999).ToString, "SAM_sGetPrdDefault", colParam).Tables(0).Rows(0).Item("xmlstr"))
+    End Function
+
+    ''' <summary>
+    ''' One saved configuration (SAM_sGet_PrdConfigXMLID): "-1" and the XML of its row (pkid,
+    ''' xmlstr), or "0" and "" when there is none.
+    ''' </summary>
+    Public Function FnPrdConfigFetchFromDB(ByVal strPkID As String) As String()
+        Dim colParam As New Collection
+        colParam.Add(strPkID)
+        Return FnRtnRows(objTxn.FuncSPRtnDS(New System.Random().Next(999999).ToString, "SAM_sGet_PrdConfigXMLID", colParam))
+    End Function
+
+    ''' <summary>
+    ''' The configurations whose status is the purpose (SAM_sGet_PrdConfigFor): "Approve" those sent
+    ''' for approval, "Approved" those whose product exists. "-1" and their XML, or "0" and "".
+    ''' </summary>
+    Public Function FnPrdConfigForPur(ByVal Purpose As String) As String()
+        Dim colParam As New Collection
+        colParam.Add(Purpose)
+        Return FnRtnRows(objTxn.FuncSPRtnDS(New System.Random().Next(999999).ToString, "SAM_sGet_PrdConfigFor", colParam))
+    End Function
+
+    Private Function FnRtnRows(ByVal ds As DataSet) As String()
+        If ds.Tables.Count = 0 OrElse ds.Tables(0).Rows.Count = 0 Then Return New String() {"0", ""}
+        Return New String() {"-1", objTTDepr.FnDSToXML(ds)}
+    End Function
+
+    ''' <summary>
+    ''' Keeps a new configuration (SAM_sPrdConfigIns); "0" when it is kept, else the error text.
+    ''' </summary>
+    Public Function FnPrdConFigSave(ByVal strXML As String, ByVal user As String) As String
+        Try
+            FnPrdConfigCall("SAM_sPrdConfigIns", FnPrdGetPrdID(strXML), strXML, user)
+            Return "0"
+        Catch ex As Exception
+            Return ex.Message
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Replaces the XML of saved configuration id (SAM_sPrdConfigUpd): "-1", or "0" when it fails.
+    ''' </summary>
+    Public Function FnPrdConfigModSave(ByVal strXML As String, ByVal user As String, ByVal id As String) As String
+        Try
+            FnPrdConfigCall("SAM_sPrdConfigUpd", FnPrdGetPrdID(strXML), strXML, user, id)
+            Return "-1"
+        Catch ex As Exception
+            Return "0"
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Sends a configuration for approval (SAM_sPrdConfigSndAprov), keeping it first when it has no
+    ''' id yet; "0" when it is sent, else the error text.
+    ''' </summary>
+    Public Function FnSaveFrApprov(ByVal strXML As String, ByVal user As String, ByVal id As String) As String
+        Try
+            FnPrdConfigCall("SAM_sPrdConfigSndAprov", FnPrdGetPrdID(strXML), strXML, user, id)
+            Return "0"
+        Catch ex As Exception
+            Return ex.Message
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Approves configuration id: creates its product (SAM_sPrdCreate, its category as the product
+    ''' head) with its interest rates and marks the configuration approved, in one transaction. "0" and the product id, or "1" and
+    ''' the error text (a product id already on file, say).
+    ''' </summary>
+    Public Function FnProdCnfgDetails(ByVal strUnqID As String, ByVal strXML As String, ByVal CrtdBy As String, ByVal CrtdDt As String, ByVal ApprvdBy As String, ByVal ApprvdDt As String, ByVal id As String) As String()
+        Try
+            Return New String() {"0", FnPrdApprove(strUnqID, "SAM_sPrdCreate", strXML, ApprvdBy, ApprvdDt, id)}
+        Catch ex As Exception
+            Return New String() {"1", ex.Message}
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Approves the modification of an existing product (SAM_sPrdUpdate), as FnProdCnfgDetails does
+    ''' for a new one: "-1", or "0" when it fails.
+    ''' </summary>
+    Public Function FnApprvProductMod(ByVal strXML As String, ByVal user As String, ByVal id As String) As String
+        Try
+            FnPrdApprove(New System.Random().Next(999999).ToString, "SAM_sPrdUpdate", strXML, user, Now.ToString("dd/MM/yyyy"), id)
+            Return "-1"
+        Catch ex As Exception
+            Return "0"
+        End Try
+    End Function
+
+    Private Function FnPrdApprove(ByVal strUnqID As String, ByVal strSP As String, ByVal strXML As String, ByVal ApprvdBy As String, ByVal ApprvdDt As String, ByVal id As String) As String
+        Dim ds As DataSet = objTTDepr.FnXMLToDS(strXML, "")
+        Dim drGen As DataRow = ds.Tables("General").Rows(0)
+        Dim colParam As New Collection
+        Dim strPrdID As String = FnFldValue(drGen, "PrdId")
+        objTxn.FuncCreateConnection(strUnqID, objBConfg.GetCnStr)
+        Try
+            objTxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.ReadCommitted)
+            For Each strFld As String In New String() {"PrdId", "prdName", "PrdCtgy"}
+                colParam.Add(FnFldValue(drGen, strFld))
+            Next
+            objTxn.FuncSPRtnDS(strUnqID, strSP, colParam)
+            If ds.Tables.Contains("InterestRateDetails") Then
+                For Each dr As DataRow In ds.Tables("InterestRateDetails").Rows
+                    If FnFldValue(dr, "ROI") <> "" Then
+                        colParam = New Collection
+                        colParam.Add(strPrdID)
+                        For Each strFld As String In New String() {"EffDate", "Type", "DurSlabType", "DurSlabLower", "DurSlabUpper", "AmtSlabType", "AmtSlabLower", "AmtSlabUpper", _
+                                                                   "AmtPercentSlabType", "AmtPercentSlabLower", "AmtPercentSlabUpper", "ROI", "PenalROI", "Penalty", "ExpiryROI", "PreClsROI"}
+                            colParam.Add(FnFldValue(dr, strFld))
+                        Next
+                        objTxn.FuncSPRtnDS(strUnqID, "SAM_sPrdIntRateIns", colParam)
+                    End If
+                Next
+            End If
+            colParam = New Collection
+            colParam.Add(id)
+            colParam.Add(strXML)
+            colParam.Add(ApprvdBy)
+            colParam.Add(ApprvdDt)
+            objTxn.FuncSPRtnDS(strUnqID, "SAM_sPrdConfigAprv", colParam)
+            objTxn.FuncCommitTransaction(strUnqID)
+            Return strPrdID
+        Catch
+            objTxn.FuncRollbackTransaction(strUnqID)
+            Throw
+        Finally
+            objTxn.FuncCloseConnection(strUnqID)
+        End Try
+    End Function
+
+    Private Sub FnPrdConfigCall(ByVal strSP As String, ByVal strPrdID As String, ByVal strXML As String, ByVal user As String, Optional ByVal id As String = Nothing)
+        Dim colParam As New Collection
+        If id IsNot Nothing Then colParam.Add(id)
+        colParam.Add(strPrdID)
+        colParam.Add(strXML)
+        colParam.Add(user)
+        objTxn.FuncSPRtnDS(New System.Random().Next(999999).ToString, strSP, colParam)
+    End Sub
+
+    Private Function FnPrdGetPrdID(ByVal strXML As String) As String
+        Return FnFldValue(objTTDepr.FnXMLToDS(strXML, "").Tables("General").Rows(0), "PrdId")
+    End Function
+
+    Private Function FnFldValue(ByVal dr As DataRow, ByVal strFld As String) As String
+        If Not dr.Table.Columns.Contains(strFld) OrElse dr.IsNull(strFld) Then Return ""
+        Return CStr(dr(strFld))
+    End Function
+
+    '************************************************************************************************************************
+    '*Product configuration workbooks (the sheets of PrdConfigExcel.ashx), read through NPOI
+    '************************************************************************************************************************
+    ''' <summary>
+    ''' The configuration of a workbook as its XML: the sheets General, InterestParameter,
+    ''' TenureInformation and SpecialFeatures hold one name and value a row; GeneralLedgerLink,
+    ''' InterestRateDetails, ChargeDetails and SpecialRate one record a row under their headings.
+    ''' "-1" and the XML.
+    ''' </summary>
+    Public Function FnPrdFetchFromExcel(ByVal strpath As String) As Object()
+        Dim strXml As String = "<PrdConfig>"
+        Dim book As NPOI.SS.UserModel.IWorkbook = FnOpenWorkbook(strpath)
+        For Each strSheet As String In New String() {"General", "InterestParameter", "TenureInformation", "SpecialFeatures"}
+            strXml &= FnCreateXmlElement(FnReadSheet(book, strSheet))
+        Next
+        For Each strSheet As String In New String() {"GeneralLedgerLink", "InterestRateDetails", "ChargeDetails", "SpecialRate"}
+            strXml &= FnCreateXmlElementForMulti(FnReadSheet(book, strSheet))
+        Next
+        Return New Object() {"-1", strXml & "</PrdConfig>"}
+    End Function
+
+    ''' <summary>
+    ''' Whether the product id of a workbook's General sheet has a configuration on file
+    ''' (SAM_sChkPrdConfigPrdID): "-1" and that configuration's id, or "0" and "".
+    ''' </summary>
+    Public Function FnPrdExcelPrdidCheck(ByVal strpath As String) As String()
+        Dim strPrdID As String = ""
+        For Each dr As DataRow In FnReadSheet(FnOpenWorkbook(strpath), "General").Rows
+            If CStr(dr(0)) = "PrdId" Then strPrdID = CStr(dr(1))
+        Next
+        Dim colParam As New Collection
+        colParam.Add(strPrdID)
+        Dim ds As DataSet = objTxn.FuncSPRtnDS(New System.Random().Next(999999).ToString, "SAM_sChkPrdConfigPrdID", colParam)
+        If ds.Tables(0).Rows.Count = 0 Then Return New String() {"0", ""}
+        Return New String() {"-1", CStr(ds.Tables(0).Rows(0)(0))}
+    End Function
+
+    ''' <summary>
+    ''' The InterestRateDetails sheet of a workbook: "", then "-1" and its XML, or "0" and "" when
+    ''' the sheet has no record.
+    ''' </summary>
+    Public Function FnPrdGetIRDetl(ByVal strPath As String) As String()
+        Dim dt As DataTable = FnReadSheet(FnOpenWorkbook(strPath), "InterestRateDetails")
+        If dt.Rows.Count = 0 Then Return New String() {"", "0", ""}
+        Return New String() {"", "-1", "<PrdConfig>" & FnCreateXmlElementForMulti(dt) & "</PrdConfig>"}
+    End Function
+
+    Private Function FnOpenWorkbook(ByVal strpath As String) As NPOI.SS.UserModel.IWorkbook
+        Using file As New System.IO.FileStream(strpath, System.IO.FileMode.Open, System.IO.FileAccess.Read)
+            Return NPOI.SS.UserModel.WorkbookFactory.Create(file)
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' A sheet as a table named after it: the first row gives the columns, each other row a record.
+    ''' </summary>
+    Private Function FnReadSheet(ByVal book As NPOI.SS.UserModel.IWorkbook, ByVal strSheet As String) As DataTable
+        Dim dt As New DataTable(strSheet)
+        Dim sheet As NPOI.SS.UserModel.ISheet = book.GetSheet(strSheet)
+        Dim fmt As New NPOI.SS.UserModel.DataFormatter()
+        If sheet Is Nothing OrElse sheet.GetRow(0) Is Nothing Then Return dt
+        Dim header As NPOI.SS.UserModel.IRow = sheet.GetRow(0)
+        For intI = 0 To header.LastCellNum - 1
+            dt.Columns.Add(fmt.FormatCellValue(header.GetCell(intI)))
+        Next
+        For intRow As Integer = 1 To sheet.LastRowNum
+            Dim row As NPOI.SS.UserModel.IRow = sheet.GetRow(intRow)
+            If row IsNot Nothing Then
+                Dim dr As DataRow = dt.NewRow()
+                For intI = 0 To dt.Columns.Count - 1
+                    dr(intI) = fmt.FormatCellValue(row.GetCell(intI))
+                Next
+                dt.Rows.Add(dr)
+            End If
+        Next
+        Return dt
+    End Function
+
+    '************************************************************************************************************************
+    '*Interest of a new instrument
+    '************************************************************************************************************************
+    ''' <summary>
+    ''' The interest of an instrument of the product for DeptAmt over PerInMonths months and
+    ''' PerInDays days from AccEffDate (dd/MM/yyyy). The rate is the ROI of the product's latest
+    ''' rate row (LON_SPFetchIntDetl) in force on AccOpDate whose duration slab (in days "D" or months
+    ''' "M") and amount slab hold the period and the amount, plus InterestDevPer when IntDeviation
+    ''' allows it and plus SplRates. IntCalType "S" is simple interest over IntProdDays days a year;
+    ''' "C" compounds at IntRepayFreq (MLY, QLY, HLY, YLY). "0" when no rate row fits.
+    ''' </summary>
+    Public Function FnGetInterestPayment(ByVal ProductId As String, ByVal AccOpDate As String, ByVal AccEffDate As String, ByVal DeptAmt As String, ByVal PerInMonths As String, ByVal PerInDays As String, _
+                                         ByVal InterestDevPer As String, ByVal IntRepayFreq As String, ByVal IntCalType As String, ByVal IntProdDays As String, ByVal IntDeviation As String, ByVal SplRates As String) As String
+        Dim culture As System.Globalization.CultureInfo = System.Globalization.CultureInfo.InvariantCulture
+        Dim dtOpen As Date = Date.ParseExact(AccOpDate, "dd/MM/yyyy", culture)
+        Dim dtEff As Date = Date.ParseExact(AccEffDate, "dd/MM/yyyy", culture)
+        Dim dtMat As Date = dtEff.AddMonths(CInt(Val(PerInMonths))).AddDays(Val(PerInDays))
+        Dim dblDays As Double = (dtMat - dtEff).TotalDays
+        Dim dblAmt As Double = Val(DeptAmt)
+        Dim colParam As New Collection
+        colParam.Add(ProductId)
+        Dim dtRates As DataTable = objTxn.FuncSPRtnDS(New System.Random().Next(999999).ToString, "LON_SPFetchIntDetl", colParam).Tables(0)
+        Dim drRate As DataRow = Nothing
+        For Each dr As DataRow In dtRates.Rows
+            Dim dblPeriod As Double = If(FnFldValue(dr, "DurSlabType") = "M", Val(PerInMonths) + Val(PerInDays) / 30, dblDays)
+            If FnFldValue(dr, "EffDate") <> "" AndAlso Date.ParseExact(FnFldValue(dr, "EffDate"), "dd/MM/yyyy", culture) > dtOpen Then Continue For
+            If Not FnInSlab(dblPeriod, FnFldValue(dr, "DurSlabLower"), FnFldValue(dr, "DurSlabUpper")) Then Continue For
+            If Not FnInSlab(dblAmt, FnFldValue(dr, "AmtSlabLower"), FnFldValue(dr, "AmtSlabUpper")) Then Continue For
+            drRate = dr
+        Next
+        If drRate Is Nothing Then Return "0"
+        Dim dblROI As Double = Val(FnFldValue(drRate, "ROI")) + Val(SplRates)
+        If IntDeviation = "Y" OrElse IntDeviation = "1" OrElse UCase(IntDeviation) = "TRUE" Then dblROI += Val(InterestDevPer)
+        Dim dblYears As Double = dblDays / Val(IntProdDays)
+        Dim dblInterest As Double
+        If IntCalType = "C" Then
+            Dim intPerYear As Integer = FnPeriodsAYear(IntRepayFreq)
+            dblInterest = dblAmt * Math.Pow(1 + dblROI / 100 / intPerYear, intPerYear * dblYears) - dblAmt
+        Else
+            dblInterest = dblAmt * dblROI / 100 * dblYears
+        End If
+        Return Math.Round(dblInterest, 2).ToString(culture)
+    End Function
+
+    Private Function FnInSlab(ByVal dblValue As Double, ByVal strLower As String, ByVal strUpper As String) As Boolean
+        Return (strLower = "" OrElse dblValue >= Val(strLower)) AndAlso (strUpper = "" OrElse dblValue <= Val(strUpper))
+    End Function
+
+    Private Function FnPeriodsAYear(ByVal strFreq As String) As Integer
+        Select Case strFreq
+            Case "MLY" : Return 12
+            Case "QLY" : Return 4
+            Case "HLY" : Return 2
+            Case Else : Return 1
+        End Select
+    End Function
+
 End Class

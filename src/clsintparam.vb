@@ -14,7 +14,7 @@ Public Class clsintparam
     Private P_strType, P_cnStr, P_strApp, P_strpath As String
     Private P_blnlog As Boolean
     Private cnSQL As New SqlConnection
-    Private cnOLE As New OleDbConnection
+    Private cnOLE As OleDbConnection
     Private drSqlRead As SqlDataReader
     Private droleRead As OleDbDataReader
     Private drSqlReaddel As SqlDataReader

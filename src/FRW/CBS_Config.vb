@@ -10,5 +10,14 @@ Namespace Global.WELNONOFRW.FRW.CBS_Config
                 Return ConfigurationManager.ConnectionStrings("COMMON").ConnectionString
             End Get
         End Property
+
+        ''' <summary>
+        ''' The kind of database connection the callers hold: the DBType setting (0 SqlClient, 1 OLE DB).
+        ''' </summary>
+        Public ReadOnly Property GetDBType() As String
+            Get
+                Return ConfigurationManager.AppSettings("DBType")
+            End Get
+        End Property
     End Class
 End Namespace

@@ -162,5 +162,38 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         End Enum
 
         Public Property propDBType As UdtDataAccessType
+
+        Private strConnection As String
+
+        ''' <summary>
+        ''' Takes the connection string for the caller's connection handle and returns True. Each call
+        ''' below then runs on its own MariaDB connection, opened and closed around it.
+        ''' </summary>
+        Public Function FuncOpenConnection(ByVal P_cnStr As String, ByVal cn As IDbConnection) As Boolean
+            strConnection = P_cnStr
+            Return True
+        End Function
+
+        Public Function FuncSPRtnDS(ByVal cn As IDbConnection, ByVal Strsql As String, ByVal colParam As Collection) As DataSet
+            Dim id As String = "DA_" & Guid.NewGuid().ToString()
+            Dim db As New DAComCon
+            db.FuncCreateConnection(id, strConnection)
+            Try
+                Return db.FuncSPRtnDS(id, Strsql, colParam)
+            Finally
+                db.FuncCloseConnection(id)
+            End Try
+        End Function
+
+        Public Function FuncReturnDataset(ByVal Strsql As String, ByVal cn As IDbConnection) As DataSet
+            Dim id As String = "DA_" & Guid.NewGuid().ToString()
+            Dim db As New DAComCon
+            db.FuncCreateConnection(id, strConnection)
+            Try
+                Return db.FuncQryRtnDS(id, Strsql)
+            Finally
+                db.FuncCloseConnection(id)
+            End Try
+        End Function
     End Class
 End Namespace
