@@ -1,3 +1,4 @@
+Imports System.Web.UI
 Imports System.Web.UI.WebControls
 
 Namespace Global.TTtext.FRW
@@ -6,5 +7,25 @@ Namespace Global.TTtext.FRW
     ''' </summary>
     Public Class TTtext
         Inherits TextBox
+
+        ''' <summary>
+        ''' What the box takes: 0 digits, 1 an amount and 2 a rate (digits and a point), 3, 4 and 5
+        ''' any text. The browser refuses other keys.
+        ''' </summary>
+        Public Property TTTxtType As Integer
+            Get
+                Return If(ViewState("TTTxtType"), 3)
+            End Get
+            Set(ByVal value As Integer)
+                ViewState("TTTxtType") = value
+            End Set
+        End Property
+
+        Protected Overrides Sub AddAttributesToRender(ByVal writer As HtmlTextWriter)
+            MyBase.AddAttributesToRender(writer)
+            If TTTxtType <= 2 Then
+                writer.AddAttribute("onkeypress", "return /[0-9" & If(TTTxtType = 0, "", ".") & "]/.test(String.fromCharCode(event.which || event.keyCode));")
+            End If
+        End Sub
     End Class
 End Namespace
