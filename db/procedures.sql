@@ -217,3 +217,14 @@ BEGIN
 END //
 
 DELIMITER ;
+
+-- Cash denominations
+DELIMITER //
+
+-- The notes and coins of a currency, highest value first.
+CREATE OR REPLACE PROCEDURE FRW_sGetDenomValues(IN p_CyID VARCHAR(5))
+BEGIN
+    SELECT DenomID, DenomName, DenomVal FROM FRW_tDenomination WHERE CyID = p_CyID ORDER BY DenomVal DESC;
+END //
+
+DELIMITER ;

@@ -131,3 +131,17 @@ CREATE TABLE SAM_tAddressType (
     AddType VARCHAR(10)  NOT NULL PRIMARY KEY,
     AddDesc VARCHAR(100) NOT NULL
 );
+
+-- Cash denominations
+CREATE TABLE SAM_tCurrency (
+    CyID   VARCHAR(5)  NOT NULL PRIMARY KEY,
+    CyName VARCHAR(50) NOT NULL
+);
+
+-- The notes and coins of each currency.
+CREATE TABLE FRW_tDenomination (
+    DenomID   VARCHAR(10)   NOT NULL PRIMARY KEY,
+    CyID      VARCHAR(5)    NOT NULL REFERENCES SAM_tCurrency (CyID),
+    DenomName VARCHAR(30)   NOT NULL,
+    DenomVal  DECIMAL(12,2) NOT NULL
+);

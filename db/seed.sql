@@ -47,3 +47,13 @@ INSERT INTO SAM_tUserRole (UserID, GrpID) VALUES ('diruser', 'TELLER');
 INSERT INTO SAM_tAddressType (AddType, AddDesc) VALUES ('RES', 'Residence'), ('OFF', 'Office'), ('PER', 'Permanent');
 INSERT INTO FRW_tSelQuery (Purpose, Query, QryType)
 VALUES ('AddressType', 'SELECT AddDesc AS ADDDESC, AddType AS ADDTYPE FROM SAM_tAddressType ORDER BY AddType', 'Q');
+
+-- Cash denominations
+INSERT INTO SAM_tCurrency (CyID, CyName) VALUES ('INR', 'Indian Rupee'), ('USD', 'US Dollar');
+INSERT INTO FRW_tDenomination (DenomID, CyID, DenomName, DenomVal) VALUES
+    ('INR500', 'INR', '500', 500), ('INR200', 'INR', '200', 200), ('INR100', 'INR', '100', 100),
+    ('INR50', 'INR', '50', 50), ('INR20', 'INR', '20', 20), ('INR10', 'INR', '10', 10),
+    ('INR5', 'INR', '5 (coin)', 5), ('INR1', 'INR', '1 (coin)', 1),
+    ('USD100', 'USD', '100', 100), ('USD50', 'USD', '50', 50), ('USD20', 'USD', '20', 20),
+    ('USD10', 'USD', '10', 10), ('USD5', 'USD', '5', 5), ('USD1', 'USD', '1', 1),
+    ('USD025', 'USD', '25 cents', 0.25);

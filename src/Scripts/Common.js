@@ -89,3 +89,98 @@ function FnReturnToOpener(value, rtnControl) {
     }
     window.close();
 }
+
+// Cash denominations (CashDenn.aspx, CashDenn_can.aspx and the CyDenom control).
+
+// A denomination box: on focus its text is selected and a 0 is cleared; left empty it is 0 again.
+function fnDnOnFocus(ctl, evt) {
+    ctl.select();
+}
+
+function fnIfoClear(ctl, evt) {
+    if (ctl.value == '0') ctl.value = '';
+}
+
+function fnDnOnLostFocus(ctl, evt) {
+    if (ctl.value == '') ctl.value = '0';
+}
+
+// Only digits go into a denomination box.
+function funcDnkeypress(row, count, evt) {
+    if (!/[0-9]/.test(String.fromCharCode(evt.which || evt.keyCode))) evt.preventDefault();
+}
+
+// Enter moves on to the next box, as Tab does.
+function funcDnkeydown(ctl, count, evt) {
+    if (evt.keyCode != 13) return;
+    evt.preventDefault();
+    var boxes = document.querySelectorAll('#DenomTableN input[type=text]');
+    for (var i = 0; i < boxes.length; i++) {
+        if (boxes[i].tabIndex == ctl.tabIndex + 1) boxes[i].focus();
+    }
+}
+
+// Amount of each row (count x value) and the totals; Den. Amt is received less issued, or issued
+// less received for a debit (hdnCD 'D').
+function CalcDnTotal(evt) {
+    var rows = document.getElementById('DenomTableN').rows, tot = { R: [0, 0], I: [0, 0] };
+    for (var i = 0; i < rows.length; i++) {
+        var value = parseFloat(rows[i].cells[0].getAttribute('value'));
+        [['R', 'DR', 'R'], ['I', 'DI', 'T']].forEach(function (c) {
+            var box = document.getElementById(c[1] + i);
+            if (!box) return;
+            var count = parseInt(box.value, 10) || 0;
+            document.getElementById(c[2] + i).textContent = count * value;
+            tot[c[0]][0] += count;
+            tot[c[0]][1] += count * value;
+        });
+    }
+    document.getElementById('txtTotRCnt').textContent = tot.R[0];
+    document.getElementById('txtTotRAmt').textContent = tot.R[1];
+    document.getElementById('txtTotICnt').textContent = tot.I[0];
+    document.getElementById('txtTotIAmt').textContent = tot.I[1];
+    var debit = (document.getElementById('hdnCD') || {}).value == 'D';
+    document.getElementById('txtTotAmt').value = Math.round((debit ? tot.I[1] - tot.R[1] : tot.R[1] - tot.I[1]) * 100) / 100;
+}
+
+// OK: the counts as XML (one ITEM a denomination with a count) and Den. Amt go back to the
+// window that opened the popup (fnDenomReturn), and the popup closes.
+function BuildDnXMLString() {
+    var rows = document.getElementById('DenomTableN').rows, xml = '<Denomination>';
+    for (var i = 0; i < rows.length; i++) {
+        var issued = document.getElementById('DI' + i);
+        var r = parseInt(document.getElementById('DR' + i).value, 10) || 0, n = issued ? parseInt(issued.value, 10) || 0 : 0;
+        if (r + n == 0) continue;
+        xml += "<ITEM DenomID='" + rows[i].cells[0].id + "' DenomVal='" + rows[i].cells[0].getAttribute('value') +
+            "' Received='" + r + "' Issued='" + n + "' />";
+    }
+    xml += '</Denomination>';
+    var total = document.getElementById('txtTotAmt').value;
+    window.returnValue = xml;
+    if (window.opener && !window.opener.closed && window.opener.fnDenomReturn) window.opener.fnDenomReturn(xml, total);
+    window.close();
+}
+
+function fnDnClose(evt) {
+    window.close();
+}
+
+// The Denomination button of a CyDenom row: opens the popup for the row's currency and amount;
+// fnDenomReturn puts what it returns into the row and the control's hidden fields. Nothing opens
+// in view mode (HdnGetDenMode 'V').
+function fnCallDenom(txtCy, txtAmt, txtDenAmt, hdnMode, hdnGetDenTot, hdnGetDenomXML, hdnDenXml, hdnDenTot, hdnDenomDet, hdnAmtDen, hdnCshEx) {
+    if (hdnMode.value == 'V') return;
+    window.fnDenomReturn = function (xml, total) {
+        txtDenAmt.value = total;
+        hdnGetDenomXML.value = xml;
+        hdnGetDenTot.value = total;
+        // Amount and DenAmt of every row, as numbers, so the server can compare them.
+        var det = '<DenomDet>', table = txtCy.closest('table');
+        for (var i = 0; table.querySelector('#txtCy' + i); i++) {
+            det += "<ITEMDET CyID='" + table.querySelector('#txtCy' + i).value + "' Amount='" + (parseFloat(table.querySelector('#txtAmt' + i).value) || 0) +
+                "' DenAmt='" + (parseFloat(table.querySelector('#txtDenAmt' + i).value) || 0) + "' />";
+        }
+        hdnAmtDen.value = hdnDenomDet.value = det + '</DenomDet>';
+    };
+    window.open('/CashDenn.aspx?Cy=' + encodeURIComponent(txtCy.value) + '&Amt=' + encodeURIComponent(txtAmt.value), 'CashDenn', 'width=420,height=520');
+}

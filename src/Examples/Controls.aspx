@@ -1,0 +1,19 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Controls.aspx.vb" Inherits="WELNONO.Examples.Controls" ValidateRequest="false" %>
+<%@ Register TagPrefix="uc1" TagName="CyDenom" Src="~/CyDenom.ascx" %>
+<!DOCTYPE html>
+<html>
+<head>
+    <title>WELNONO - Example of the user controls</title>
+    <script type="text/javascript" src="/Scripts/Common.js"></script>
+</head>
+<body>
+    <!-- Hosts the user controls that no page of the program hosts, each with a little data. -->
+    <form id="Form1" method="post" runat="server">
+        <h3>Currency-wise denominations (CyDenom)</h3>
+        <uc1:CyDenom id="CyDenom1" runat="server" />
+        Result: <asp:Label id="LblCyDenomResult" runat="server" />
+
+        <p><input id="BtnPost" type="submit" value="Post back" /></p>
+    </form>
+</body>
+</html>
