@@ -58,10 +58,9 @@ Partial Class TTMultiControl
     ''' <remarks></remarks>
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If Page.IsPostBack Then
-            ' On postback the hidden field is read by its posted name, the control ID followed by
-            ' ":HdnMultiCtrlXmlString". This replaces any value set before Load, so the form is
-            ' rebuilt from what the browser sent back.
-            XMLString = Request.Form(ID & ":HdnMultiCtrlXmlString")
+            ' On postback the hidden field is read by its posted name. This replaces any value set
+            ' before Load, so the form is rebuilt from what the browser sent back.
+            XMLString = Request.Form(HdnMultiCtrlXmlString.UniqueID)
         End If
     End Sub
     ''' <summary>
@@ -76,7 +75,7 @@ Partial Class TTMultiControl
             Dim strReader As New StringReader(SourceXML)
             ' Input of three characters or fewer adds no rows.
             If Len(SourceXML) > 3 Then
-                Dim strCtrlHdnObj As String = Me.ID & ":HdnMultiCtrlXmlString"
+                Dim strCtrlHdnObj As String = HdnMultiCtrlXmlString.UniqueID
                 strCtrlXmlData = "<Control>"
                 ' The DataSet lives as long as the control, so rows from an earlier call are
                 ' cleared first.

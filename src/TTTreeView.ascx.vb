@@ -164,7 +164,7 @@ Public Class TTTreeView
 		If Not IsPostBack Then
 			TreeXMLData.Value = XMLData
 		Else
-			XMLData = Request.Form(ID & ":TreeXMLData")
+			XMLData = Request.Form(TreeXMLData.UniqueID)
 			TreeXMLData.Value = XMLData
 		End If
 

@@ -184,3 +184,150 @@ function fnCallDenom(txtCy, txtAmt, txtDenAmt, hdnMode, hdnGetDenTot, hdnGetDeno
     };
     window.open('/CashDenn.aspx?Cy=' + encodeURIComponent(txtCy.value) + '&Amt=' + encodeURIComponent(txtAmt.value), 'CashDenn', 'width=420,height=520');
 }
+
+// The text of s, escaped for XML.
+function fnXmlText(s) {
+    return String(s).replace(/&/g, '&amp;').replace(/</g, '&lt;').replace(/>/g, '&gt;').replace(/"/g, '&quot;').replace(/'/g, '&apos;');
+}
+
+// The grid control (GRID.ascx). Browsers no longer bind a table to an XML data island (dataSrc,
+// dataFld), so on load the grid's body row is repeated here for each record of its XML: the
+// grid's hidden XML (GetGridXml), or at first the island named by dataSrc (a
+// <script type="text/xml"> element).
+window.addEventListener('load', function () {
+    document.querySelectorAll('table.FGTABLE').forEach(function (table) {
+        fnBindGrid(table.id.replace(/_GridTable$/, ''));
+    });
+});
+
+function fnBindGrid(id) {
+    var hdn = document.getElementById(id + '_hdnXmlString'), table = document.getElementById(id + '_GridTable');
+    var island = document.getElementById(document.getElementById(id + '_hdnXmlId').value);
+    if (!hdn.value && island) hdn.value = island.textContent.trim();
+    var body = table.tBodies[0];
+    if (!table.gridRow) table.gridRow = body.rows[0];
+    while (body.rows.length) body.deleteRow(0);
+    var records = hdn.value ? new DOMParser().parseFromString(hdn.value, 'text/xml').documentElement.children : [];
+    var totals = {};
+    for (var r = 0; r < records.length; r++) {
+        var row = table.gridRow.cloneNode(true);
+        row.querySelectorAll('[datafld]').forEach(function (span) {
+            var field = span.getAttribute('datafld'), value = '';
+            for (var c = 0; c < records[r].children.length; c++) {
+                if (records[r].children[c].localName.toLowerCase() == field.toLowerCase()) value = records[r].children[c].textContent;
+            }
+            span.textContent = value;
+            totals[field] = (totals[field] || 0) + (parseFloat(value) || 0);
+        });
+        body.appendChild(row);
+    }
+    document.getElementById(id + '_hdnRecordCount').value = records.length;
+    document.getElementById(id + '_hdnTotalColumns').value.split(',').forEach(function (field) {
+        var span = document.getElementById(id + '_' + field);
+        if (span) span.textContent = totals[field] || 0;
+    });
+}
+
+// The row button of a grid: selects its row and opens the Update/Delete/Cancel buttons.
+function selectGridRow(id) {
+    var row = window.event.target.closest('tr');
+    cancelGridRow(id);
+    document.getElementById(id + '_hdnRecNo').value = row.sectionRowIndex;
+    row.style.backgroundColor = '#ffe4b5';
+    fnGridEditMode(id, true);
+}
+
+// Deletes the selected row: its record leaves the grid's XML and is added to the deleted rows
+// (GetDelRows).
+function deleteGridRow(id) {
+    var hdn = document.getElementById(id + '_hdnXmlString'), recNo = document.getElementById(id + '_hdnRecNo').value;
+    if (recNo === '') return;
+    var doc = new DOMParser().parseFromString(hdn.value, 'text/xml'), record = doc.documentElement.children[recNo];
+    document.getElementById(id + '_hdnDelRec').value += new XMLSerializer().serializeToString(record);
+    doc.documentElement.removeChild(record);
+    hdn.value = new XMLSerializer().serializeToString(doc);
+    cancelGridRow(id);
+    fnBindGrid(id);
+}
+
+function cancelGridRow(id) {
+    var rows = document.getElementById(id + '_GridTable').tBodies[0].rows;
+    for (var r = 0; r < rows.length; r++) rows[r].style.backgroundColor = '';
+    document.getElementById(id + '_hdnRecNo').value = '';
+    fnGridEditMode(id, false);
+}
+
+// Edit mode (a row selected) opens the buttons; hdnBtnStatus keeps the mode over a post back.
+function fnGridEditMode(id, edit) {
+    ['btnUpdate', 'btnDelete', 'btnCancel'].forEach(function (b) { document.getElementById(id + '_' + b).disabled = !edit; });
+    document.getElementById(id + '_hdnBtnStatus').value = edit ? 'false' : 'true';
+}
+
+// The assign-value control (TTAssignValue.ascx): options move between the two lists, and both
+// lists go as XML into the hidden fields that it reads back (sourcegroupCode, groupCode).
+function addGroup() {
+    fnMoveOptions('source', 'destination');
+}
+
+function removeGroup() {
+    fnMoveOptions('destination', 'source');
+}
+
+function fnMoveOptions(from, to) {
+    var target = document.getElementById(to);
+    Array.prototype.slice.call(document.getElementById(from).selectedOptions).forEach(function (o) { target.appendChild(o); });
+    updateGroupCodeValue();
+}
+
+function updateGroupCodeValue() {
+    [['source', 'sourcegroupCode'], ['destination', 'groupCode']].forEach(function (list) {
+        var xml = '<Options>', options = document.getElementById(list[0]).options;
+        for (var i = 0; i < options.length; i++) xml += '<Option Value="' + fnXmlText(options[i].value) + '" Text="' + fnXmlText(options[i].text) + '" />';
+        document.getElementsByName(list[1])[0].value = xml + '</Options>';
+    });
+}
+
+// The multi-control (TTMultiControl.ascx): what is typed into a box becomes the Value after the
+// box's caption in the control's hidden XML, which it reads back on post back.
+function fnOnFocusTTDynCtrl(ctl) {
+    ctl.select();
+}
+
+function fnOnLostFocusTTDynCtrl(ctl, hdnName, caption) {
+    var hdn = document.getElementsByName(hdnName)[0], xml = hdn.value, at = xml.indexOf(caption);
+    if (at < 0) return;
+    at += caption.length;
+    hdn.value = xml.substring(0, at) + fnXmlText(ctl.value) + xml.substring(xml.indexOf('</Value>', at));
+}
+
+// A mandatory box left empty: its error label says so.
+function fnRequiredField(ctl, errLabel, caption) {
+    errLabel.textContent = ctl.value == '' ? caption + ' is required' : '';
+}
+
+// The tree view control (TTTreeView.ascx with TTTreeView.xsl): a click selects a root or a node
+// (the hidden TXTXMLSelectedID, -Caption, -Value and its path TXTXMLTreePath, read back on post
+// back); restoreStructure opens the path again after a post back.
+function fnTreeSelect(link) {
+    var path = [];
+    for (var d = link.closest('details'); d; d = d.parentElement.closest('details')) path.unshift(d.id.substring(3));
+    document.getElementById('TXTXMLSelectedID').value = link.dataset.id;
+    document.getElementById('TXTXMLSelectedCaption').value = link.dataset.caption;
+    document.getElementById('TXTXMLSelectedValue').value = link.dataset.value;
+    document.getElementById('TXTXMLTreePath').value = path.join('/');
+    fnTreeMark();
+    return false;
+}
+
+function restoreStructure(path) {
+    path.split('/').forEach(function (id) {
+        var d = document.getElementById('TV_' + id);
+        if (d) d.open = true;
+    });
+    fnTreeMark();
+}
+
+function fnTreeMark() {
+    var selected = document.getElementById('TXTXMLSelectedID').value;
+    document.querySelectorAll('a[data-id]').forEach(function (a) { a.style.fontWeight = a.dataset.id == selected ? 'bold' : ''; });
+}

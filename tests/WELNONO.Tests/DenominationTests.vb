@@ -38,7 +38,8 @@ Public Class DenominationTests
     Private Shared Function PostDenominated(ByVal inr As String, ByVal usd As String) As Browser
         Dim web As New Browser
         web.Open("/Examples/Controls.aspx")
-        web.Submit("CyDenom1$HdnAmtDen", "<DenomDet><ITEMDET CyID='INR' Amount='1500' DenAmt='" & inr & "' /><ITEMDET CyID='USD' Amount='20' DenAmt='" & usd & "' /></DenomDet>")
+        ' CtrlWidth: the page's TTAssignValue writes it unquoted, as a browser posts it.
+        web.Submit("CtrlWidth", "400", "CyDenom1$HdnAmtDen", "<DenomDet><ITEMDET CyID='INR' Amount='1500' DenAmt='" & inr & "' /><ITEMDET CyID='USD' Amount='20' DenAmt='" & usd & "' /></DenomDet>")
         Return web
     End Function
 
