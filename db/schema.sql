@@ -132,6 +132,20 @@ CREATE TABLE SAM_tAddressType (
     AddDesc VARCHAR(100) NOT NULL
 );
 
+-- Cash denominations
+CREATE TABLE SAM_tCurrency (
+    CyID   VARCHAR(5)  NOT NULL PRIMARY KEY,
+    CyName VARCHAR(50) NOT NULL
+);
+
+-- The notes and coins of each currency.
+CREATE TABLE FRW_tDenomination (
+    DenomID   VARCHAR(10)   NOT NULL PRIMARY KEY,
+    CyID      VARCHAR(5)    NOT NULL REFERENCES SAM_tCurrency (CyID),
+    DenomName VARCHAR(30)   NOT NULL,
+    DenomVal  DECIMAL(12,2) NOT NULL
+);
+
 -- business options
 -- Business operations (OprID) with the product they work on, and the types of products.
 CREATE TABLE SAM_tOprtn (
