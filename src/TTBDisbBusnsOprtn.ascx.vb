@@ -207,6 +207,7 @@ Partial Class TTBusnOptions
 
     Private Sub TXTTxnAmount_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TXTTxnAmount.TextChanged
         Try
+            FnAppropriate()
         Catch ex As Exception
             TTErrorHandler.ExceptionManager.Publish(ex)
             Session("TTErrMsg") = TTException.GetErrMsg(Err.Number, Err.Description, _Language)

@@ -184,3 +184,49 @@ function fnCallDenom(txtCy, txtAmt, txtDenAmt, hdnMode, hdnGetDenTot, hdnGetDeno
     };
     window.open('/CashDenn.aspx?Cy=' + encodeURIComponent(txtCy.value) + '&Amt=' + encodeURIComponent(txtAmt.value), 'CashDenn', 'width=420,height=520');
 }
+
+// The business-options control (TTBusnOptions.ascx). Its find button opens the pick list of the
+// operation's settlement options; the picked row comes back into TXTOption and clicks
+// btnHdnTTSel, which keeps the option's id (the row's first value) and posts back.
+function FnBOOptionSel(btn) {
+    var id = btn.id.replace(/BTXTOption$/, '');
+    var vn = 'SAM_sSelOprsSetlmntOptns:' + document.getElementById(id + 'hdnOperation').value + '.' +
+        document.getElementById(id + 'hdnBrID').value + '.' + document.getElementById(id + 'hdnMnuID').value;
+    window.open('/TTSelector.aspx?VN=' + encodeURIComponent(vn) + '&HD=Settlement%20Option&RTN=' + id + 'TXTOption&BTN=' + id + 'btnHdnTTSel', 'TTSel', 'width=500,height=400');
+}
+
+function FnBOTakeOption(btn) {
+    var txt = document.getElementById(btn.id.replace(/btnHdnTTSel$/, 'TXTOption'));
+    txt.value = txt.value.split('|')[0];
+}
+
+// Shows the control's legs (the grid's XML) in its grid: the grid's body row is repeated for each
+// record, each field (an attribute or element of the record) in the cell bound to it (dataFld).
+function gridLoad(gridId) {
+    if (document.readyState != 'complete') return window.addEventListener('load', function () { gridLoad(gridId); });
+    var xml = document.getElementById(gridId + '_hdnXmlString').value, table = document.getElementById(gridId + '_GridTable');
+    if (!table) return;
+    var body = table.tBodies[0];
+    if (!table.legRow) table.legRow = body.rows[0];
+    while (body.rows.length) body.deleteRow(0);
+    var records = xml ? new DOMParser().parseFromString(xml, 'text/xml').documentElement.children : [];
+    for (var r = 0; r < records.length; r++) {
+        var row = table.legRow.cloneNode(true);
+        row.querySelectorAll('[datafld]').forEach(function (span) {
+            var field = span.getAttribute('datafld'), el = records[r].getElementsByTagName(field)[0];
+            span.textContent = records[r].hasAttribute(field) ? records[r].getAttribute(field) : (el ? el.textContent : '');
+        });
+        body.appendChild(row);
+    }
+}
+
+// After an appropriation: each head's amount box gets the amount appropriated to it (OptnAmt of
+// its row in hdnPendingApp).
+function FnAssignAppropAmt(id) {
+    var xml = document.getElementById(id + '_hdnPendingApp').value;
+    if (!xml) return;
+    new DOMParser().parseFromString(xml, 'text/xml').querySelectorAll('[GLHeadName]').forEach(function (row) {
+        var box = document.getElementById(id + '_TXT' + row.getAttribute('GLHeadName'));
+        if (box) box.value = row.getAttribute('OptnAmt');
+    });
+}

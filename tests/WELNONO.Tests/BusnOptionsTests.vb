@@ -53,4 +53,79 @@ Public Class BusnOptionsTests
         Dim failed As String = CallService("FnAutoSetlmntSel", "StrSessionID", "BOPT_ws", "Operation", "NOSUCHOPERATION", "GetMnuID", "LNRCPT", "BrID", "1")
         Assert.Contains("<CatchMsg>Data too long for column 'p_OprID'", failed)
     End Sub
+
+    Private Const Control As String = "TTBusnOptions1"
+
+    Private Shared Function Disabled(ByVal web As Browser, ByVal id As String) As Boolean
+        Return Text.RegularExpressions.Regex.IsMatch(web.Page, "<input[^>]*\bdisabled=""disabled""[^>]*id=""" & Control & "_" & id & """")
+    End Function
+
+    <Fact>
+    Public Sub ControlTakesAnOptionAndShowsItsHeadsLegsAndCharges()
+        Dim web As New Browser
+        web.Open("/Examples/Controls.aspx")
+        Assert.Equal("Principal", web.Text(Control & "_LBLPrincipal"))
+        Assert.Equal("Other Charges", web.Text(Control & "_LBLOther_Charges"))
+        Assert.Equal("", web.Text(Control & "_TXTOption"))
+        web.Submit(Control & "$TXTOption", "CASH", "__EVENTTARGET", Control & "$TXTOption")
+        Assert.Equal("Cash", web.Text(Control & "_TXTOptionName"))
+        Assert.Equal("CSHINFO", web.Text(Control & "_hdnGLHeadGrp"))
+        Dim legs As String = web.Text(Control & "_GrdTrans_hdnXmlString")
+        Assert.Contains("TxnAmount=""25.00"" AOprtnID=""CHGINC""", legs)
+        Assert.Contains("ChargeID=""CH01""", legs)
+        Assert.Contains("Principal=""25.00"" Interest=""0"" Other_Charges=""0"" HostRef=""EXAMPLE""", legs)
+        Assert.False(Disabled(web, "TXTCHQNo"))
+
+        web.Submit(Control & "$TXTOption", "CHQ", "__EVENTTARGET", Control & "$TXTOption")
+        Assert.Equal("Cheque", web.Text(Control & "_TXTOptionName"))
+        Assert.True(Disabled(web, "TXTCHQNo"))
+        Assert.False(Disabled(web, "TXTOption"))
+
+        web.Submit(Control & "$HDNIDHPK", "IDH0001")
+        Assert.Equal("TRF", web.Text(Control & "_TXTOption"))
+        Assert.Equal("SB0001", web.Text(Control & "_TXTTrnACNo"))
+        Assert.Equal("500", web.Text(Control & "_TXTTxnAmount"))
+        Assert.Contains("document.getElementById('" & Control & "_TXTInterest').value = 100", web.Page)
+    End Sub
+
+    <Fact>
+    Public Sub ControlChoosesASingleOptionAtOnceAndShowsTheWriteOffMessage()
+        Dim web As New Browser
+        web.Open("/Examples/Controls.aspx?BOOprtn=LNWO")
+        Assert.Equal("TRF", web.Text(Control & "_TXTOption"))
+        Assert.Equal("Transfer", web.Text(Control & "_TXTOptionName"))
+        Assert.True(Disabled(web, "TXTOption"))
+        Assert.Equal("", web.Text(Control & "_LTXTMsg"))
+        web.Submit()
+        Assert.Equal("This operation posts to a write-off account.", web.Text(Control & "_LTXTMsg"))
+    End Sub
+
+    ''' <summary>
+    ''' 150 over the overdue interest (100) and principal (80) of the example's account: interest is
+    ''' paid in full, principal takes the remaining 50 and keeps 30 pending.
+    ''' </summary>
+    <Fact>
+    Public Sub ReceiptIsAppropriatedOverTheOverdueHeadsInOrder()
+        Dim web As New Browser
+        web.Open("/Examples/Controls.aspx")
+        Assert.Contains("<th>Due</th><th>Proposed Due</th>", web.Text(Control & "_DivPend"))
+        web.Submit(Control & "$TXTTxnAmount", "150", "__EVENTTARGET", Control & "$TXTTxnAmount")
+        Dim pending As String = web.Text(Control & "_hdnPendingApp")
+        Assert.Contains("GLHeadName=""Interest"" OverDueAmt=""100"" PendAmt=""0"" OptnAmt=""100""", pending)
+        Assert.Contains("GLHeadName=""Principal"" OverDueAmt=""80"" PendAmt=""30"" OptnAmt=""50""", pending)
+        Assert.Contains("FnAssignAppropAmt('" & Control & "')", web.Page)
+        web.Open("/Examples/Controls.aspx?BOOprtn=SBDEP")
+        Assert.Contains("<th>Clear</th><th>Proposed</th>", web.Text(Control & "_DivPend"))
+    End Sub
+
+    ''' <summary>
+    ''' 1000 over the three approval levels of a loan repayment at the head office: 333 each (the
+    ''' share is kept whole, so the shares need not add up to the amount).
+    ''' </summary>
+    <Fact>
+    Public Sub AppropriationIsSplitEquallyOverTheApprovalLevels()
+        Dim xml As String = New Global.WELNONO.clsTTBusnsOptions().FnGetAppropriation("LNRCPT", "LNREC", "1", 1000)
+        Assert.Equal(3, Text.RegularExpressions.Regex.Matches(xml, "<ApprAmount>333</ApprAmount>").Count)
+        Assert.Contains("<GrpID>TELLER</GrpID>", xml)
+    End Sub
 End Class
