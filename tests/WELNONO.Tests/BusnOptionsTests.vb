@@ -1,3 +1,4 @@
+Imports System.Collections.Generic
 Imports System.Net
 Imports Xunit
 
@@ -60,6 +61,15 @@ Public Class BusnOptionsTests
         Return Text.RegularExpressions.Regex.IsMatch(web.Page, "<input[^>]*\bdisabled=""disabled""[^>]*id=""" & Control & "_" & id & """")
     End Function
 
+    ''' <summary>
+    ''' Posts the example page back, with the width that the script of its assign-value control posts.
+    ''' </summary>
+    Private Shared Sub PostBack(ByVal web As Browser, ByVal ParamArray fields() As String)
+        Dim all As New List(Of String)(fields)
+        all.AddRange({"CtrlWidth", "400"})
+        web.Submit(all.ToArray())
+    End Sub
+
     <Fact>
     Public Sub ControlTakesAnOptionAndShowsItsHeadsLegsAndCharges()
         Dim web As New Browser
@@ -67,7 +77,7 @@ Public Class BusnOptionsTests
         Assert.Equal("Principal", web.Text(Control & "_LBLPrincipal"))
         Assert.Equal("Other Charges", web.Text(Control & "_LBLOther_Charges"))
         Assert.Equal("", web.Text(Control & "_TXTOption"))
-        web.Submit(Control & "$TXTOption", "CASH", "__EVENTTARGET", Control & "$TXTOption")
+        PostBack(web, Control & "$TXTOption", "CASH", "__EVENTTARGET", Control & "$TXTOption")
         Assert.Equal("Cash", web.Text(Control & "_TXTOptionName"))
         Assert.Equal("CSHINFO", web.Text(Control & "_hdnGLHeadGrp"))
         Dim legs As String = web.Text(Control & "_GrdTrans_hdnXmlString")
@@ -76,12 +86,12 @@ Public Class BusnOptionsTests
         Assert.Contains("Principal=""25.00"" Interest=""0"" Other_Charges=""0"" HostRef=""EXAMPLE""", legs)
         Assert.False(Disabled(web, "TXTCHQNo"))
 
-        web.Submit(Control & "$TXTOption", "CHQ", "__EVENTTARGET", Control & "$TXTOption")
+        PostBack(web, Control & "$TXTOption", "CHQ", "__EVENTTARGET", Control & "$TXTOption")
         Assert.Equal("Cheque", web.Text(Control & "_TXTOptionName"))
         Assert.True(Disabled(web, "TXTCHQNo"))
         Assert.False(Disabled(web, "TXTOption"))
 
-        web.Submit(Control & "$HDNIDHPK", "IDH0001")
+        PostBack(web, Control & "$HDNIDHPK", "IDH0001")
         Assert.Equal("TRF", web.Text(Control & "_TXTOption"))
         Assert.Equal("SB0001", web.Text(Control & "_TXTTrnACNo"))
         Assert.Equal("500", web.Text(Control & "_TXTTxnAmount"))
@@ -96,7 +106,7 @@ Public Class BusnOptionsTests
         Assert.Equal("Transfer", web.Text(Control & "_TXTOptionName"))
         Assert.True(Disabled(web, "TXTOption"))
         Assert.Equal("", web.Text(Control & "_LTXTMsg"))
-        web.Submit()
+        PostBack(web)
         Assert.Equal("This operation posts to a write-off account.", web.Text(Control & "_LTXTMsg"))
     End Sub
 
@@ -109,7 +119,7 @@ Public Class BusnOptionsTests
         Dim web As New Browser
         web.Open("/Examples/Controls.aspx")
         Assert.Contains("<th>Due</th><th>Proposed Due</th>", web.Text(Control & "_DivPend"))
-        web.Submit(Control & "$TXTTxnAmount", "150", "__EVENTTARGET", Control & "$TXTTxnAmount")
+        PostBack(web, Control & "$TXTTxnAmount", "150", "__EVENTTARGET", Control & "$TXTTxnAmount")
         Dim pending As String = web.Text(Control & "_hdnPendingApp")
         Assert.Contains("GLHeadName=""Interest"" OverDueAmt=""100"" PendAmt=""0"" OptnAmt=""100""", pending)
         Assert.Contains("GLHeadName=""Principal"" OverDueAmt=""80"" PendAmt=""30"" OptnAmt=""50""", pending)
