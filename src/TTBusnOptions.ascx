@@ -2,7 +2,6 @@
 <%@ Register TagPrefix="dt" Namespace="TTDateWeb.TTControl" Assembly="WELNONO" %>
 <%@ Register TagPrefix="uc1" TagName="GRID" Src="~/GRID.ascx" %>
 <div id="BusnsOprtn" runat="server" style="display:none"></div>
-<div id="CtrlVal" runat="server"></div>
 <asp:Label id="LTXTMsg" runat="server" CssClass="message" />
 <asp:Label id="LBLValidate" runat="server" />
 <table id="MainTable" runat="server">
@@ -112,6 +111,7 @@
     </tr>
 </table>
 <table id="CtrlTable" runat="server"></table>
+<div id="CtrlVal" runat="server"></div>
 <table id="GrdTable" runat="server">
     <tr id="Tr1" runat="server">
         <td id="Td2" runat="server">Account Transfer Details</td>

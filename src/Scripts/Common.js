@@ -376,3 +376,11 @@ function FnAssignAppropAmt(id) {
         if (box) box.value = row.getAttribute('OptnAmt');
     });
 }
+
+// Disables (blnDisable true) or enables the control's amount boxes of the heads (hdnTotCtrls).
+function FnEnableAmtFlds(id, blnDisable) {
+    document.getElementById(id + '_hdnTotCtrls').value.split(',').forEach(function (ctl) {
+        var box = document.getElementById(ctl);
+        if (box) box.disabled = blnDisable;
+    });
+}

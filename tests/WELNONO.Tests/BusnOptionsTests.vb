@@ -90,6 +90,7 @@ Public Class BusnOptionsTests
         Assert.Equal("Cheque", web.Text(Control & "_TXTOptionName"))
         Assert.True(Disabled(web, "TXTCHQNo"))
         Assert.False(Disabled(web, "TXTOption"))
+        Assert.Contains("FnEnableAmtFlds('" & Control & "',true)", web.Page)
 
         PostBack(web, Control & "$HDNIDHPK", "IDH0001")
         Assert.Equal("TRF", web.Text(Control & "_TXTOption"))
