@@ -77,7 +77,10 @@ Public Class BusnOptionsTests
         Assert.Equal("Principal", web.Text(Control & "_LBLPrincipal"))
         Assert.Equal("Other Charges", web.Text(Control & "_LBLOther_Charges"))
         Assert.Equal("", web.Text(Control & "_TXTOption"))
-        PostBack(web, Control & "$TXTOption", "CASH", "__EVENTTARGET", Control & "$TXTOption")
+        Dim selector As New Browser
+        selector.Open("/TTSelector.aspx?VN=SAM_sSelOprsSetlmntOptns%3ALNREC.1.LNRCPT&RTN=" & Control & "_TXTOption&BTN=" & Control & "_btnHdnTTSel")
+        Assert.Contains("<td>CHQ</td><td>Cheque</td>", selector.Page)
+        PostBack(web, Control & "$TXTOption", "CASH", "__EVENTTARGET", Control & "$btnHdnTTSel")
         Assert.Equal("Cash", web.Text(Control & "_TXTOptionName"))
         Assert.Equal("CSHINFO", web.Text(Control & "_hdnGLHeadGrp"))
         Dim legs As String = web.Text(Control & "_GrdTrans_hdnXmlString")
