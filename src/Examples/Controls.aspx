@@ -4,6 +4,7 @@
 <%@ Register TagPrefix="uc1" TagName="TTAssignValue" Src="~/TTAssignValue.ascx" %>
 <%@ Register TagPrefix="uc1" TagName="TTMultiControl" Src="~/TTMultiControl.ascx" %>
 <%@ Register TagPrefix="uc1" TagName="TTTreeView" Src="~/TTTreeView.ascx" %>
+<%@ Register TagPrefix="uc1" TagName="TTBusnOptions" Src="~/TTBusnOptions.ascx" %>
 <!DOCTYPE html>
 <html>
 <head>
@@ -35,6 +36,10 @@
         <h3>Tree (TTTreeView)</h3>
         <uc1:TTTreeView id="Tree1" runat="server" />
         Selected: <asp:Label id="LblTreeSelected" runat="server" />
+
+        <h3>Settlement option, charges and legs (TTBusnOptions)</h3>
+        <input id="HdnBOHostRef" type="hidden" runat="server" value="EXAMPLE" />
+        <uc1:TTBusnOptions id="TTBusnOptions1" runat="server" />
 
         <p><input id="BtnPost" type="submit" value="Post back" /></p>
     </form>

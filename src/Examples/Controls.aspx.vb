@@ -21,6 +21,8 @@ Namespace Examples
         Protected WithEvents LblMultiValues As Label
         Protected WithEvents Tree1 As Global.WELNONO.TTTreeView
         Protected WithEvents LblTreeSelected As Label
+        Protected WithEvents TTBusnOptions1 As Global.WELNONO.TTBusnOptions
+        Protected WithEvents HdnBOHostRef As System.Web.UI.HtmlControls.HtmlInputHidden
 
         ''' <summary>
         ''' CyDenom: an amount in two currencies; after a post back, whether each is denominated.
@@ -100,6 +102,26 @@ Namespace Examples
 
         Private Sub Tree1_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Tree1.Load
             If IsPostBack Then LblTreeSelected.Text = Server.HtmlEncode(Tree1.SelectedNode)
+        End Sub
+
+        ''' <summary>
+        ''' TTBusnOptions: a loan repayment (the operation of ?BOOprtn=, LNREC by default) on the loan
+        ''' receipt menu at the head office, for loan account LN0001 with its overdue interest and
+        ''' principal; each leg carries the host's reference (HdnBOHostRef). The heads' amount boxes are
+        ''' built again on each post back.
+        ''' </summary>
+        Private Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+            TTBusnOptions1.GrdHdnCtrlList = "HdnBOHostRef.HostRef"
+            If Not IsPostBack Then
+                TTBusnOptions1.Operation = If(Request.QueryString("BOOprtn"), "LNREC")
+                TTBusnOptions1.GetMnuID = "LNRCPT"
+                TTBusnOptions1.BrID = "1"
+                TTBusnOptions1.GetAcctID = "LN0001"
+                TTBusnOptions1.GetPendingApp = "<Apprptn><ITEMDET AcctID='LN0001' OptnType='Interest' GLHeadName='Interest' OverDueAmt='100' PendAmt='0' OptnAmt='0' />" &
+                    "<ITEMDET AcctID='LN0001' OptnType='Principal' GLHeadName='Principal' OverDueAmt='80' PendAmt='0' OptnAmt='0' /></Apprptn>"
+            Else
+                TTBusnOptions1.FnCreateCtrls()
+            End If
         End Sub
     End Class
 End Namespace
