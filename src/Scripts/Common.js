@@ -203,3 +203,173 @@ function FnQryVwPicked() {
         document.getElementById('HdnQry').value = values[3] || '';
     }
 }
+
+// Product configuration (PrdConfig.aspx): the fields of each part of the product XML, by attribute,
+// and the tables of its lists with their add-row fields.
+var PrdSections = {
+    General: [['prdName', 'TTPrdName'], ['PrdShrtDesc', 'TTPrdSDesc'], ['PrdDesc', 'TTPrdDesc'], ['PrdCtgy', 'DDLPrdCat'], ['PrdId', 'TTPrdId'], ['PrdCurrency', 'DDLPrdCurn'], ['TranSeq', 'DDLTxnSeq'], ['IntCalReq', 'CHKIcr'], ['BnkName', 'DDlBnkName']],
+    InterestParameter: [['IsIntDev', 'CHKIdr'], ['MinIntSpread', 'TTMinIntSpread'], ['MaxIntSpread', 'TTMaxIntSpread'], ['IsReqMinIntDue', 'CHKMinIntReq'], ['MinIntDueDay', 'TTMinIntDay'], ['LoanOnDep', 'TTLodid'], ['IntRateType', 'DDLIntRt'], ['IntRateTypeOvrRide', 'CHKIntRtOvrRide'], ['IntCalType', 'DDLIntCalType'], ['IntCalTypeOvrRide', 'CHKIntCalTypeOvrRide'], ['DisRate', 'CHKDisRate'], ['CompFreq', 'DDLCompFeq'], ['CompFreqOvrRide', 'CHKComFeqOvrRide'], ['CompFreqType', 'DDLCompFeqType'], ['CompFreqTypeOvrRide', 'CHKCompFeqTypeOvrRide'], ['IntPayFreq', 'DDLIntPayFeq'], ['IntPayFreqOvrRide', 'CHKIntPayFeqOvrRide'], ['IntPayFreqType', 'DDLIntPqyFeqType'], ['IntPayFreqTypeOvrRide', 'CHKIntPayFeqTypeOvrRide'], ['IntProdType', 'DDLIntPrdType'], ['IntAppMet', 'DDLIntAppMed'], ['RepayPay', 'DDLRePayMed'], ['IntAccFreq', 'DDLIntAccFeq']],
+    TenureInformation: [['DefTenureDays', 'TTDefTenDays'], ['DefTenureMon', 'TTDefTenMon'], ['DefTenYear', 'TTDefTenYear'], ['Accntlevelchangeable', 'CHKAccLvlChag'], ['MinimumPeriodDays', 'TTMinPerDay'], ['MinimumPeriodMonths', 'TTMinPerMon'], ['MinimumPeriodYears', 'TTMinPerYear'], ['MaximumPeriodDays', 'TTMaxPerDay'], ['MaximumPeriodMonths', 'TTMaxPerMon'], ['MaximumPeriodYears', 'TTMaxPerYear']],
+    SpecialFeatures: [['IsOverDraftAllowed', 'CHKOvrDrfAlo'], ['NoOfWithDrawl', 'TTNoOfWithdra'], ['IsMinBalMainReq', 'CHKMinBalReq'], ['MinBalAmt', 'TTMinBalAmt'], ['MonBalReq', 'CHKMonBalReq'], ['StartMonDays', 'TTStartMonDays'], ['OverDueGracePer', 'CHKOvrDGrcPerd'], ['DepRecReq', 'CHKDepRepReq'], ['PreClosureDev', 'TTPreCloseDev'], ['RenewalReq', 'CHKReNewReq'], ['NoOfRenewal', 'TTNoOfRenew'], ['OverDueAllowPer', 'TTOvrDueIntAlwPerd'], ['DepPrdIdforLOD', 'TTDepPrdId']]
+};
+var PrdLists = {
+    GeneralLedgerLink: ['tblGLH', [['OprType', 'OpnType'], ['GLHead', 'GLHead'], ['GLHeadName', 'GLHeadName']]],
+    InterestRateDetails: ['tblIRD', [['EffDate', 'TTDIntEffDate'], ['Type', 'DDLIntTyp'], ['DurSlabType', 'DDLDurSlabType'], ['DurSlabLower', 'TTIntDurSlabLowDay'], ['DurSlabUpper', 'TTIntDurSlabUpDay'], ['AmtSlabType', 'DDLAmtSlabType'], ['AmtSlabLower', 'TTIntAmtSlabLow'], ['AmtSlabUpper', 'TTIntAmtSlabUp'], ['AmtPercentSlabType', 'DDLPerSlabType'], ['AmtPercentSlabLower', 'TTPerSlabLow'], ['AmtPercentSlabUpper', 'TTPerSlabUp'], ['ROI', 'TTROI'], ['PenalROI', 'TTPenalROI'], ['Penalty', 'TTPenalty'], ['ExpiryROI', 'TTExpROI'], ['PreClsROI', 'TTPreClosROI']]],
+    ChargeDetails: ['tblCD', [['OprName', 'DDLOprName'], ['ChrgId', 'DDLChrgId'], ['ChrgType', 'DDLChrgType'], ['ChrgAmt', 'TTChrgAmt'], ['ChrgPer', 'TTChrgPer'], ['EffDate', 'TTDChrgEffDate']]],
+    SpecialRate: ['tblSR', [['SRName', 'SRName'], ['SRDevType', 'DDLSRDevType'], ['SRDevPercen', 'SRDevPercen'], ['EffDate', 'TTDSREffDate']]]
+};
+
+// The product XML of the page: one element per part, one per row of each list (an empty one when
+// the list has none, so that every part is there).
+function FnPrdXml() {
+    var doc = document.implementation.createDocument('', 'PrdConfig', null);
+    var name, i, r, el;
+    for (name in PrdSections) {
+        el = doc.createElement(name);
+        for (i = 0; i < PrdSections[name].length; i++) el.setAttribute(PrdSections[name][i][0], FnPrdValue(PrdSections[name][i][1]));
+        doc.documentElement.appendChild(el);
+    }
+    for (name in PrdLists) {
+        var fields = PrdLists[name][1], rows = document.getElementById(PrdLists[name][0]).rows;
+        for (r = 1; r < Math.max(rows.length, 2); r++) {
+            el = doc.createElement(name);
+            for (i = 0; i < fields.length; i++) el.setAttribute(fields[i][0], r < rows.length ? rows[r].cells[i].textContent : '');
+            doc.documentElement.appendChild(el);
+        }
+    }
+    return new XMLSerializer().serializeToString(doc);
+}
+
+function FnPrdValue(id) {
+    var el = document.getElementById(id);
+    if (el.type == 'checkbox') return el.checked ? 'True' : 'False';
+    return el.value;
+}
+
+// Adds a row of the list from its fields.
+function FnPrdAddRow(name) {
+    var fields = PrdLists[name][1], row = document.getElementById(PrdLists[name][0]).insertRow(-1);
+    for (var i = 0; i < fields.length; i++) {
+        var cell = row.insertCell(-1);
+        cell.setAttribute('data-f', fields[i][0]);
+        cell.textContent = FnPrdValue(fields[i][1]);
+    }
+}
+
+// Calls a method of WSPrdConfig.asmx with form fields and hands its text to done.
+function FnPrdCall(method, fields, done) {
+    var xhr = new XMLHttpRequest();
+    xhr.open('POST', '/WSPrdConfig.asmx/' + method);
+    xhr.setRequestHeader('Content-Type', 'application/x-www-form-urlencoded');
+    xhr.onload = function () {
+        var text = xhr.responseXML && xhr.responseXML.documentElement ? xhr.responseXML.documentElement.textContent : xhr.responseText;
+        done(xhr.status == 200 ? text : 'Error: ' + xhr.status);
+    };
+    var body = [];
+    for (var key in fields) body.push(key + '=' + encodeURIComponent(fields[key]));
+    xhr.send(body.join('&'));
+}
+
+function FnPrdUser() {
+    return document.getElementById('sbUsrPnl').textContent.split('[')[0];
+}
+
+function FnPrdMsg(text) {
+    document.getElementById('msgvalue').textContent = text;
+}
+
+// The configuration picked from a list (id:caller:created by:created on), kept over the postback.
+function FnPrdPick() {
+    return (sessionStorage.getItem('prdPick') || '').split(':');
+}
+
+function FnPrdLoad() {
+    var post = __doPostBack;
+    __doPostBack = function (target, arg) {
+        if (target == 'Radio1') sessionStorage.setItem('prdPick', arg);
+        if (target == 'excImportOK') sessionStorage.setItem('prdPick', arg + ':Modify');
+        if (target == 'clearFields') sessionStorage.removeItem('prdPick');
+        post(target, arg);
+    };
+    var pick = FnPrdPick();
+    if (pick[0]) FnPrdMsg('Configuration ' + pick[0] + (pick[1] ? ' (' + pick[1] + ')' : ''));
+}
+
+function FnPrdNew() {
+    sessionStorage.removeItem('prdPick');
+    FnPrdCall('GetPrdID', { purpose: 'PRDID' }, function (id) { document.getElementById('TTPrdId').value = id; });
+}
+
+function FnPrdClear() {
+    __doPostBack('clearFields', '');
+}
+
+function FnPrdFetchDefault() {
+    sessionStorage.removeItem('prdPick');
+    __doPostBack('FetchDefault', document.getElementById('DDLPrdCat').value);
+}
+
+// Saves a new configuration, or the one picked to modify.
+function FnPrdSave() {
+    var pick = FnPrdPick();
+    if (pick[1] == 'Modify') {
+        FnPrdCall('PrdConfigModSave', { strXML: FnPrdXml(), user: FnPrdUser(), id: pick[0] }, function (r) { FnPrdMsg(r ? 'Configuration ' + r + ' saved' : 'Not saved'); });
+    } else {
+        FnPrdCall('PrdConfigSave', { strXML: FnPrdXml(), user: FnPrdUser() }, function (r) { FnPrdMsg(r || 'Configuration saved'); });
+    }
+}
+
+function FnPrdSend() {
+    var pick = FnPrdPick();
+    FnPrdCall('SndForAprov', { strXML: FnPrdXml(), user: FnPrdUser(), id: pick[1] == 'Modify' ? pick[0] : '', Purpose: 'PRDID' }, function (r) {
+        FnPrdMsg(r || 'Sent for approval');
+        sessionStorage.removeItem('prdPick');
+    });
+}
+
+function FnPrdList(method, arg) {
+    var fields = {};
+    fields[arg.split('=')[0]] = arg.split('=')[1];
+    FnPrdCall(method, fields, function (r) { document.getElementById('divPrdList').innerHTML = r; });
+}
+
+function FnPrdToday() {
+    var d = new Date();
+    return ('0' + d.getDate()).slice(-2) + '/' + ('0' + (d.getMonth() + 1)).slice(-2) + '/' + d.getFullYear();
+}
+
+// Approves the configuration picked from those pending approval: its product is created.
+function FnPrdApprove() {
+    var pick = FnPrdPick();
+    if (pick[1] != 'Approve') { FnPrdMsg('Pick a configuration pending approval'); return; }
+    FnPrdCall('ApprovePrdConfig', { strXML: FnPrdXml(), CrtdBy: pick[2], CrtdDt: pick[3], ApprvdBy: FnPrdUser(), ApprvdDt: FnPrdToday(), id: pick[0] }, function (r) {
+        FnPrdMsg(r.indexOf('Error') == 0 ? r : 'Product ' + r + ' created');
+        sessionStorage.removeItem('prdPick');
+    });
+}
+
+// Approves the modification of a product picked from the products.
+function FnPrdApproveMod() {
+    var pick = FnPrdPick();
+    if (pick[1] != 'Approved') { FnPrdMsg('Pick a product'); return; }
+    FnPrdCall('ProductApprove', { strXML: FnPrdXml(), user: FnPrdUser(), id: pick[0] }, function (r) { FnPrdMsg(r ? 'Product modified' : 'Not modified'); });
+}
+
+// Downloads the configuration as a workbook.
+function FnPrdExport() {
+    var form = document.createElement('form');
+    form.method = 'post';
+    form.action = '/PrdConfigExcel.ashx';
+    var field = document.createElement('input');
+    field.type = 'hidden';
+    field.name = 'fileName';
+    field.value = FnPrdXml();
+    form.appendChild(field);
+    document.body.appendChild(form);
+    form.submit();
+    document.body.removeChild(form);
+}
+
+function FnPrdImportIR() {
+    __doPostBack('btnImportIRDetl', encodeURIComponent(FnPrdXml()));
+}

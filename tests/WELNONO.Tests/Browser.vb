@@ -100,4 +100,24 @@ Public Class Browser
             End Using
         End Using
     End Function
+
+    ''' <summary>
+    ''' Posts the page's form as a browser does with a file chosen: its hidden inputs, the given
+    ''' name/value pairs, and the file content under fileField.
+    ''' </summary>
+    Public Function Upload(ByVal fileField As String, ByVal fileName As String, ByVal content As Byte(), ByVal ParamArray fields() As String) As String
+        Dim form As New MultipartFormDataContent()
+        For Each input As Match In Regex.Matches(Page, "<input\b" & Attributes & ">", RegexOptions.IgnoreCase)
+            If Attribute(input.Value, "type") = "hidden" AndAlso Attribute(input.Value, "name") IsNot Nothing AndAlso Not fields.Contains(Attribute(input.Value, "name")) Then
+                form.Add(New StringContent(WebUtility.HtmlDecode(If(Attribute(input.Value, "value"), ""))), Attribute(input.Value, "name"))
+            End If
+        Next
+        For i As Integer = 0 To fields.Length - 1 Step 2
+            form.Add(New StringContent(fields(i + 1)), fields(i))
+        Next
+        form.Add(New ByteArrayContent(content), fileField, fileName)
+        Dim action As String = Attribute(Regex.Match(Page, "<form\b[^>]*>", RegexOptions.IgnoreCase).Value, "action")
+        Address = New Uri(Address, WebUtility.HtmlDecode(action))
+        Return Take(Client.PostAsync(Address, form).Result)
+    End Function
 End Class

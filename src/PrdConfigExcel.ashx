@@ -1,0 +1,1 @@
+<%@ WebHandler Language="vb" CodeBehind="PrdConfigExcel.ashx.vb" Class="WELNONO.PrdConfigExcel" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="WSPrdConfig.asmx.vb" Class="WELNONO.WSPrdConfig" %>
