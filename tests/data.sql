@@ -19,3 +19,11 @@ INSERT INTO SAM_tUser (UserID, Pwd, PwdStatus, PwdExpDt, UserGroupId, BrID, Lang
 INSERT INTO SAM_tUser (UserID, Pwd, PwdStatus, PwdExpDt, UserGroupId, BrID, Lang) VALUES
     ('menuuser', MD5(CONCAT('Welnono@1', 'YOUR_SALT_HERE')), 'A', DATE_ADD(CURDATE(), INTERVAL 1 YEAR), 'ADMIN', '1', 'en-US');
 INSERT INTO SAM_tUserRole (UserID, GrpID) VALUES ('menuuser', 'ADMIN');
+
+-- Product configuration
+-- A deposit product with its interest rates: 8 % up to 12 months, 9 % from 13 to 60 months.
+INSERT INTO SAM_tProduct (PrdID, PrdName, PrdHeadID) VALUES ('T10RATE', 'Rate test deposit', 'DEP');
+INSERT INTO SAM_tPrdIntRate (PrdID, EffDate, Type, DurSlabType, DurSlabLower, DurSlabUpper, AmtSlabType, AmtSlabLower, AmtSlabUpper,
+                             AmtPercentSlabType, AmtPercentSlabLower, AmtPercentSlabUpper, ROI, PenalROI, Penalty, ExpiryROI, PreClsROI) VALUES
+    ('T10RATE', '01/01/2020', 'GEN', 'M', '0', '12', 'A', '0', '1000000', '', '', '', '8', '1', '0', '4', '6'),
+    ('T10RATE', '01/01/2020', 'GEN', 'M', '13', '60', 'A', '0', '1000000', '', '', '', '9', '1', '0', '4', '6');

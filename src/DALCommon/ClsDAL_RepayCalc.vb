@@ -198,7 +198,7 @@ Public Class ClsDAL_RepayCalc
                     ' The base date is 31 January of the current year. Adding months to day 31
                     ' lands on each month's last day. curmth starts at IntcurMonth − 1, so
                     ' IntcurMonth = 3 gives 31 March as the first due date.
-                    BalDtlDet.Tables(0).Rows(i)("Date") = Format(DateAdd("m", curmth, "31-01-" & IntCurYear), "dd/MM/yyyy")
+                    BalDtlDet.Tables(0).Rows(i)("Date") = Format(DateAdd("m", curmth, DateSerial(IntCurYear, 1, 31)), "dd/MM/yyyy")
                     curmth = curmth + IntPerDur
                 Next
             ElseIf UCase(EorD) = "DBM" Then  'DBM
@@ -217,7 +217,7 @@ Public Class ClsDAL_RepayCalc
                     ' whole units.
                     dblPrincipalAmt -= Bal
                     BalDtlDet.Tables(0).Rows(i)("Balance") = Math.Round(dblPrincipalAmt, 0)
-                    BalDtlDet.Tables(0).Rows(i)("Date") = Format(DateAdd("m", curmth, "31-01-" & IntCurYear), "dd/MM/yyyy")
+                    BalDtlDet.Tables(0).Rows(i)("Date") = Format(DateAdd("m", curmth, DateSerial(IntCurYear, 1, 31)), "dd/MM/yyyy")
                     curmth = curmth + IntPerDur
                 Next
             ElseIf UCase(EorD) = "EFIFR" Then  'EMI Fixed Rate
@@ -245,7 +245,7 @@ Public Class ClsDAL_RepayCalc
                             BalDtlDet.Tables(0).Rows(i)("Balance") = Bal1 - BalDtlDet.Tables(0).Rows(i)("PrincipalDemand")
                             Bal1 = BalDtlDet.Tables(0).Rows(i)("Balance")
                         End If
-                        BalDtlDet.Tables(0).Rows(i)("Date") = Format(DateAdd("m", curmth, "31-01-" & IntCurYear), "dd/MM/yyyy")
+                        BalDtlDet.Tables(0).Rows(i)("Date") = Format(DateAdd("m", curmth, DateSerial(IntCurYear, 1, 31)), "dd/MM/yyyy")
                         curmth = curmth + IntPerDur
                     Next
                 End If

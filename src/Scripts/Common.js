@@ -373,3 +373,13 @@ function FnPrdExport() {
 function FnPrdImportIR() {
     __doPostBack('btnImportIRDetl', encodeURIComponent(FnPrdXml()));
 }
+
+// Interest-rate slab popup (PrdIntRateDetail.aspx): with no slab yet, shows the slab choices.
+function fnshow() {
+    document.getElementById('divSlabs').style.display = '';
+}
+
+// Interest parameter popup (IntParam.aspx): puts the cursor on the first list.
+function FnLoad() {
+    document.getElementById('CBOIRT').focus();
+}

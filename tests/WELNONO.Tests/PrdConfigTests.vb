@@ -146,4 +146,67 @@ Public Class PrdConfigTests
         Assert.Equal("No data Pending For T10None", Ws("/WSPrdConfig.asmx/GetPrdXmlFor", "Purpose", "T10None"))
         Assert.True(before >= 1)
     End Sub
+
+    <Fact>
+    Public Sub InterestRatePopupShowsItsListsAndToolOpens()
+        Dim web As New Browser
+        web.Open("/PrdIntRateDetail.aspx")
+        Assert.Contains("<option value=""SNR"">Senior citizen</option>", web.Page)
+        Assert.Contains("<option value=""M"">Months</option>", web.Page)
+        Assert.Contains("<option value=""P"">Percentage</option>", web.Page)
+        Assert.Contains("ROI:20%:Left:ROI", web.Page)
+        web.Open("/UL_IRTool_Add.aspx")
+        Assert.Equal(HttpStatusCode.OK, web.Status)
+    End Sub
+
+    <Fact>
+    Public Sub InterestParameterPopupFillsItsLists()
+        Dim web As New Browser
+        web.Open("/IntParam.aspx")
+        Assert.Equal(17, Regex.Matches(web.Page, "<select\b").Count)
+        Assert.Contains("<option value=""C"">Compound</option>", web.Page)
+        Assert.Contains("<option value=""ANV"">Anniversary</option>", web.Page)
+        Assert.Contains("<option value=""EFIFR"">Equated, flat rate</option>", web.Page)
+    End Sub
+
+    <Fact>
+    Public Sub InterestOfANewInstrumentFollowsTheProductsRates()
+        Dim args As New List(Of String) From {"ProductId", "T10RATE", "AccOpDate", "15/12/2026", "AccEffDate", "15/12/2026", "DeptAmt", "10000", "PerInMonths", "12", "PerInDays", "0",
+                                               "InterestDevPer", "0.5", "IntRepayFreq", "QLY", "IntCalType", "S", "IntProdDays", "365", "IntDeviation", "N", "SplRates", "0"}
+        Assert.Equal("800", Ws("/WSTTInstCreation.asmx/FnAutoGetInterestValues", args.ToArray()))
+        args(21) = "Y"
+        args(17) = "C"
+        ' 8.5 % compounded quarterly for a year: 10000 x (1.02125^4 - 1).
+        Assert.Equal("877.48", Ws("/WSTTInstCreation.asmx/FnAutoGetInterestValues", args.ToArray()))
+        args(9) = "24"
+        args(17) = "S"
+        args(21) = "N"
+        ' Two years, 731 days with 29 February 2028, at the 9 % slab: 10000 x 0.09 x 731 / 365.
+        Assert.Equal("1802.47", Ws("/WSTTInstCreation.asmx/FnAutoGetInterestValues", args.ToArray()))
+        args(1) = "T10NONE"
+        Assert.Equal("", Ws("/WSTTInstCreation.asmx/FnAutoGetInterestValues", args.ToArray()))
+    End Sub
+
+    <Fact>
+    Public Sub InterestDetailLookupsAndRepaymentScheduleByHand()
+        Dim detl As New WELNONO.clsIntRateDetl
+        Dim rates As String() = detl.FnFetchIntDetl("T10RATE")
+        Assert.Equal("-1", rates(0))
+        Assert.Contains("<ITEMDET>", rates(1))
+        Assert.Contains("<ROI>9</ROI>", rates(1))
+        Assert.Equal("-1", detl.FncheckPrdid("T10RATE")(0))
+        Assert.Equal("0", detl.FncheckPrdid("T10NONE")(0))
+
+        ' 3000 at 12 % over 3 months: EMI 3000 x 0.01 x 1.01^3 / (1.01^3 - 1) = 1020.07, so 1020;
+        ' interest 30, 20, 10 on the falling balance; principal 990, 1000, 1010.
+        Dim calc As New WELNONO.DALCommon.ClsDAL_RepayCalc
+        Dim rows As DataRowCollection = calc.EmiDbmList(3000, 3, 12, "MLY", "EFI", 2026, 3).Tables(0).Rows
+        Assert.Equal(3, rows.Count)
+        Assert.Equal({"1020", "30", "990", "2010", "31/03/2026"}, rows(0).ItemArray.Select(Function(v) CStr(v)).ToArray())
+        Assert.Equal({"1020", "20", "1000", "1010", "30/04/2026"}, rows(1).ItemArray.Select(Function(v) CStr(v)).ToArray())
+        Assert.Equal({"1020", "10", "1010", "0", "31/05/2026"}, rows(2).ItemArray.Select(Function(v) CStr(v)).ToArray())
+        ' Diminishing balance: principal 1000 each month, interest on the balance before it: 30, 20, 10.
+        rows = calc.EmiDbmList(3000, 3, 12, "MLY", "DBM", 2026, 3).Tables(0).Rows
+        Assert.Equal({"1030", "1020", "1010"}, rows.Cast(Of DataRow).Select(Function(r) CStr(r("EMI"))).ToArray())
+    End Sub
 End Class

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="WSTTInstCreation.asmx.vb" Class="WELNONO.WSTTInstCreation" %>
