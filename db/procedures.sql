@@ -285,6 +285,26 @@ BEGIN
     SELECT ROW_COUNT() AS Deleted;
 END //
 
+-- The next number of a series (Value, ClientVal with the series' prefix and suffix, ErrMsg); 1 for a new series.
+CREATE OR REPLACE PROCEDURE FRW_sSeqGetNext(IN p_Purpose VARCHAR(30), IN p_BrID VARCHAR(10))
+BEGIN
+    SELECT COALESCE(MAX(LastValue), 0) + 1 AS Value,
+           CONCAT(COALESCE(MAX(Prefix), ''), COALESCE(MAX(LastValue), 0) + 1, COALESCE(MAX(Suffix), '')) AS ClientVal, '' AS ErrMsg
+      FROM FRW_tSeq WHERE Purpose = p_Purpose AND BrID = p_BrID;
+END //
+
+-- Takes number p_Value of a series, or the next free one when it is taken (Changed '1').
+CREATE OR REPLACE PROCEDURE FRW_sSeqSetNext(IN p_Value VARCHAR(20), IN p_Purpose VARCHAR(30), IN p_BrID VARCHAR(10))
+BEGIN
+    DECLARE v_Last INT DEFAULT 0;
+    DECLARE v_Value INT;
+    SELECT COALESCE(MAX(LastValue), 0) INTO v_Last FROM FRW_tSeq WHERE Purpose = p_Purpose AND BrID = p_BrID FOR UPDATE;
+    SET v_Value = IF(CAST(p_Value AS INT) > v_Last, CAST(p_Value AS INT), v_Last + 1);
+    INSERT INTO FRW_tSeq (Purpose, BrID, LastValue) VALUES (p_Purpose, p_BrID, v_Value)
+        ON DUPLICATE KEY UPDATE LastValue = v_Value;
+    SELECT v_Value AS Value, IF(v_Value = CAST(p_Value AS INT), '0', '1') AS Changed;
+END //
+
 CREATE OR REPLACE PROCEDURE SAM_sSelBrName(IN p_BrID VARCHAR(10))
 BEGIN
     SELECT BrName FROM SAM_tBranch WHERE BrID = p_BrID;
@@ -321,12 +341,12 @@ END //
 
 CREATE OR REPLACE PROCEDURE sSelPrdHeadID(IN p_PrdID VARCHAR(10))
 BEGIN
-    SELECT PrdHeadID FROM SAM_tProduct WHERE PrdID = p_PrdID;
+    SELECT PrdHeadID FROM SAM_tPrdHead WHERE PrdID = p_PrdID;
 END //
 
 CREATE OR REPLACE PROCEDURE SAM_sSelProductName(IN p_PrdID VARCHAR(10))
 BEGIN
-    SELECT PrdName FROM SAM_tProduct WHERE PrdID = p_PrdID;
+    SELECT PrdDesc FROM SAM_tPrdMst WHERE PrdID = p_PrdID;
 END //
 
 CREATE OR REPLACE PROCEDURE sCSHSelCashierName(IN p_CashierID VARCHAR(20))
@@ -339,16 +359,20 @@ BEGIN
     SELECT CusName FROM CUS_tCusMst WHERE CusID = p_CusID;
 END //
 
--- The customer who holds a loan account.
+-- The customer who holds the loan account p_LnNo.
 CREATE OR REPLACE PROCEDURE LON_sSelCustName(IN p_LnNo VARCHAR(20))
 BEGIN
-    SELECT c.CusName FROM LON_tLoan l JOIN CUS_tCusMst c ON c.CusID = l.CusID WHERE l.LnNo = p_LnNo;
+    SELECT c.CusName
+      FROM SAM_tAcctMst a
+      JOIN SAM_tPrdMst p ON p.PrdID = a.PrdID AND p.PrdType = 'LON'
+      JOIN CUS_tCusMst c ON c.CusID = a.CusID
+     WHERE a.AcctID = p_LnNo;
 END //
 
 -- The account number when the account is on file at the branch under the product.
 CREATE OR REPLACE PROCEDURE SAM_sSelAcctID(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
 BEGIN
-    SELECT AcctID FROM SAM_tAcct WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID;
+    SELECT AcctID FROM SAM_tAcctMst WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID;
 END //
 
 DELIMITER ;

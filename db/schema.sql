@@ -174,11 +174,37 @@ CREATE TABLE SAM_tQryVw (
     Query     VARCHAR(1000) NOT NULL
 );
 
--- Products, cashiers, customers, accounts and loans, as far as the look-ups read them.
-CREATE TABLE SAM_tProduct (
-    PrdID     VARCHAR(10)  NOT NULL PRIMARY KEY,
-    PrdName   VARCHAR(100) NOT NULL,
-    PrdHeadID VARCHAR(10)  NOT NULL
+-- Customers, products (PrdType LON loan, DEP deposit, SB savings) and the accounts opened under
+-- them, as the account enquiries keep them; the head of each product, and the cashiers.
+CREATE TABLE CUS_tCusMst (
+    CusID   VARCHAR(20)  NOT NULL PRIMARY KEY,
+    BrID    VARCHAR(10)  NOT NULL REFERENCES SAM_tBranch (BrID),
+    CusName VARCHAR(100) NOT NULL
+);
+
+CREATE TABLE SAM_tPrdMst (
+    PrdID   VARCHAR(10)  NOT NULL PRIMARY KEY,
+    PrdDesc VARCHAR(100) NOT NULL,
+    PrdType CHAR(3)      NOT NULL
+);
+
+CREATE TABLE SAM_tAcctMst (
+    BrID      VARCHAR(10)   NOT NULL REFERENCES SAM_tBranch (BrID),
+    PrdID     VARCHAR(10)   NOT NULL REFERENCES SAM_tPrdMst (PrdID),
+    AcctID    VARCHAR(20)   NOT NULL,
+    CusID     VARCHAR(20)   NOT NULL REFERENCES CUS_tCusMst (CusID),
+    OpenDt    DATE          NOT NULL,
+    Status    CHAR(1)       NOT NULL,
+    SanctnAmt DECIMAL(18,2) NOT NULL DEFAULT 0,
+    IntRate   DECIMAL(6,2)  NOT NULL DEFAULT 0,
+    RiskCat   VARCHAR(20)   NULL,
+    RiskDt    DATE          NULL,
+    PRIMARY KEY (BrID, PrdID, AcctID)
+);
+
+CREATE TABLE SAM_tPrdHead (
+    PrdID     VARCHAR(10) NOT NULL PRIMARY KEY REFERENCES SAM_tPrdMst (PrdID),
+    PrdHeadID VARCHAR(10) NOT NULL
 );
 
 CREATE TABLE CSH_tCashier (
@@ -186,23 +212,14 @@ CREATE TABLE CSH_tCashier (
     CashierName VARCHAR(100) NOT NULL
 );
 
-CREATE TABLE CUS_tCusMst (
-    CusID   VARCHAR(20)  NOT NULL PRIMARY KEY,
-    BrID    VARCHAR(10)  NOT NULL REFERENCES SAM_tBranch (BrID),
-    CusName VARCHAR(100) NOT NULL
-);
-
-CREATE TABLE SAM_tAcct (
-    BrID   VARCHAR(10) NOT NULL REFERENCES SAM_tBranch (BrID),
-    PrdID  VARCHAR(10) NOT NULL REFERENCES SAM_tProduct (PrdID),
-    AcctID VARCHAR(20) NOT NULL,
-    CusID  VARCHAR(20) NOT NULL REFERENCES CUS_tCusMst (CusID),
-    PRIMARY KEY (BrID, PrdID, AcctID)
-);
-
-CREATE TABLE LON_tLoan (
-    LnNo  VARCHAR(20) NOT NULL PRIMARY KEY,
-    CusID VARCHAR(20) NOT NULL REFERENCES CUS_tCusMst (CusID)
+-- Number series by purpose and branch (FRW_sSeqGetNext / FRW_sSeqSetNext): the last number taken.
+CREATE TABLE FRW_tSeq (
+    Purpose   VARCHAR(30) NOT NULL,
+    BrID      VARCHAR(10) NOT NULL DEFAULT '',
+    LastValue INT         NOT NULL DEFAULT 0,
+    Prefix    VARCHAR(10) NOT NULL DEFAULT '',
+    Suffix    VARCHAR(10) NOT NULL DEFAULT '',
+    PRIMARY KEY (Purpose, BrID)
 );
 
 -- The query view's example view: the staff users of every branch.

@@ -19,3 +19,17 @@ INSERT INTO SAM_tUser (UserID, Pwd, PwdStatus, PwdExpDt, UserGroupId, BrID, Lang
 INSERT INTO SAM_tUser (UserID, Pwd, PwdStatus, PwdExpDt, UserGroupId, BrID, Lang) VALUES
     ('menuuser', MD5(CONCAT('Welnono@1', 'YOUR_SALT_HERE')), 'A', DATE_ADD(CURDATE(), INTERVAL 1 YEAR), 'ADMIN', '1', 'en-US');
 INSERT INTO SAM_tUserRole (UserID, GrpID) VALUES ('menuuser', 'ADMIN');
+
+-- Query view and business look-ups
+-- A branch with no staff users, a loan and a savings account of one customer, a cashier, and
+-- entries waiting for approval.
+INSERT INTO SAM_tBranch (BrID, BnkID, BrName, BrLCy, BussDt) VALUES ('Q8', 'WB', 'Empty Branch', 'INR', CURDATE());
+INSERT INTO CUS_tCusMst (CusID, BrID, CusName) VALUES ('Q8CUS1', '1', 'Asha Rao');
+INSERT INTO SAM_tPrdMst (PrdID, PrdDesc, PrdType) VALUES ('Q8LN', 'Home Loan', 'LON'), ('Q8SB', 'Savings', 'SB');
+INSERT INTO SAM_tPrdHead (PrdID, PrdHeadID) VALUES ('Q8LN', 'HL01');
+INSERT INTO SAM_tAcctMst (BrID, PrdID, AcctID, CusID, OpenDt, Status) VALUES
+    ('1', 'Q8LN', 'Q8L001', 'Q8CUS1', CURDATE(), 'A'), ('1', 'Q8SB', 'Q8S001', 'Q8CUS1', CURDATE(), 'A');
+INSERT INTO CSH_tCashier (CashierID, CashierName) VALUES ('Q8CSH', 'Ravi Kumar');
+INSERT INTO FRW_tUnAuth (MnuID, ScrID, ScrMVal, OprBrID, PendLvl, XmlStr, CrtdBy, CrtdDt) VALUES
+    ('SAMQRYVW', 'SAMQRYVW', 'Q8KEY', '1', 2, '<SCRXML />', 'admin', ''),
+    ('SAMQRYVW', 'Q8SCR', 'Q8GRP', '1', 1, '<SCRXML />', 'admin', '');
