@@ -34,7 +34,7 @@ Public Class PrdConfigTests
     ''' </summary>
     Private Shared Function PrdXml(ByVal prdId As String, ByVal name As String, Optional ByVal roi As String = "7.5") As String
         Dim xml As String = CStr(Browser.Scalar("SELECT XmlStr FROM SAM_tPrdDefault WHERE PrdCtgy = 'DEP'"))
-        xml = xml.Replace("PrdId=''", "PrdId='" & prdId & "'").Replace("prdName='Term Deposit'", "prdName='" & name & "'").Replace("PrdShrtDesc='TD'", "PrdShrtDesc='" & prdId & "'")
+        xml = xml.Replace("PrdId=''", "PrdId='" & prdId & "'").Replace("prdName='Term Deposit'", "prdName='" & name & "'").Replace("PrdDesc='Term deposit'", "PrdDesc='" & name & "'").Replace("PrdShrtDesc='TD'", "PrdShrtDesc='" & prdId & "'")
         Return xml.Replace("</PrdConfig>", "<GeneralLedgerLink OprType='CR' GLHead='2001' GLHeadName='Deposits' />" &
             "<InterestRateDetails EffDate='01/01/2020' Type='GEN' DurSlabType='D' DurSlabLower='0' DurSlabUpper='365' AmtSlabType='A' AmtSlabLower='0' AmtSlabUpper='100000' " &
             "AmtPercentSlabType='' AmtPercentSlabLower='' AmtPercentSlabUpper='' ROI='" & roi & "' PenalROI='1' Penalty='0' ExpiryROI='4' PreClsROI='6' />" &
@@ -137,11 +137,11 @@ Public Class PrdConfigTests
         Assert.Contains("__doPostBack('Radio1','" & id & ":Approve:admin:", Ws("/WSPrdConfig.asmx/GetPrdXmlFor", "Purpose", "Approve"))
         Assert.Equal("T10APP", Ws("/WSPrdConfig.asmx/ApprovePrdConfig", "strXML", PrdXml("T10APP", "Approved deposit"), "CrtdBy", "admin", "CrtdDt", "01/01/2026",
                                   "ApprvdBy", "admin", "ApprvdDt", "02/01/2026", "id", id))
-        Assert.Equal("Approved deposit", Browser.Scalar("SELECT PrdName FROM SAM_tProduct WHERE PrdID = 'T10APP'"))
+        Assert.Equal("Approved deposit", Browser.Scalar("SELECT PrdDesc FROM SAM_tPrdMst WHERE PrdID = 'T10APP'"))
         Assert.Equal("Error in Creating Product", Ws("/WSPrdConfig.asmx/ApprovePrdConfig", "strXML", PrdXml("T10APP", "Approved deposit"), "CrtdBy", "admin", "CrtdDt", "01/01/2026",
                                   "ApprvdBy", "admin", "ApprvdDt", "02/01/2026", "id", id))
         Assert.Equal(id, Ws("/WSPrdConfig.asmx/ProductApprove", "strXML", PrdXml("T10APP", "Renamed deposit", "6.75"), "user", "admin", "id", id))
-        Assert.Equal("Renamed deposit", Browser.Scalar("SELECT PrdName FROM SAM_tProduct WHERE PrdID = 'T10APP'"))
+        Assert.Equal("Renamed deposit", Browser.Scalar("SELECT PrdDesc FROM SAM_tPrdMst WHERE PrdID = 'T10APP'"))
         Assert.Equal("6.75", Browser.Scalar("SELECT ROI FROM SAM_tPrdIntRate WHERE PrdID = 'T10APP'"))
         Assert.Equal("No data Pending For T10None", Ws("/WSPrdConfig.asmx/GetPrdXmlFor", "Purpose", "T10None"))
         Assert.True(before >= 1)
