@@ -7,8 +7,9 @@
     <script type="text/javascript" src="/Scripts/jquery.js"></script>
     <script type="text/javascript" src="/Scripts/jquery-ui.js"></script>
     <script type="text/javascript" src="/Scripts/Common.js"></script>
+    <script type="text/javascript">$(FnPrdLoad);</script>
 </head>
-<body onload="FnPrdLoad()">
+<body>
     <form id="Form1" method="post" enctype="multipart/form-data" runat="server">
         <table>
             <tr>

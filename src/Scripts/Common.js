@@ -283,7 +283,9 @@ function FnPrdPick() {
     return (sessionStorage.getItem('prdPick') || '').split(':');
 }
 
+// Runs when the page is ready, before the page's own startup scripts.
 function FnPrdLoad() {
+    $('#Excel-dialog-form').dialog({ autoOpen: false, modal: true });
     var post = __doPostBack;
     __doPostBack = function (target, arg) {
         if (target == 'Radio1') sessionStorage.setItem('prdPick', arg);
