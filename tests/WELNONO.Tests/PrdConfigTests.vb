@@ -132,7 +132,7 @@ Public Class PrdConfigTests
     Public Sub SentConfigurationIsApprovedOnceAndItsProductModified()
         Assert.Equal("", Ws("/WSPrdConfig.asmx/PrdConfigSave", "strXML", PrdXml("T10APP", "Approved deposit"), "user", "admin"))
         Dim id As String = PkID("T10APP")
-        Dim before As Integer = CInt(Ws("/WSPrdConfig.asmx/GetPrdID", "purpose", "T10SEQ2"))
+        Assert.Equal("1", Ws("/WSPrdConfig.asmx/GetPrdID", "purpose", "T10SEQ2"))
         Assert.Equal("", Ws("/WSPrdConfig.asmx/SndForAprov", "strXML", PrdXml("T10APP", "Approved deposit"), "user", "admin", "id", id, "Purpose", "T10SEQ2"))
         Assert.Contains("__doPostBack('Radio1','" & id & ":Approve:admin:", Ws("/WSPrdConfig.asmx/GetPrdXmlFor", "Purpose", "Approve"))
         Assert.Equal("T10APP", Ws("/WSPrdConfig.asmx/ApprovePrdConfig", "strXML", PrdXml("T10APP", "Approved deposit"), "CrtdBy", "admin", "CrtdDt", "01/01/2026",
@@ -144,7 +144,6 @@ Public Class PrdConfigTests
         Assert.Equal("Renamed deposit", Browser.Scalar("SELECT PrdDesc FROM SAM_tPrdMst WHERE PrdID = 'T10APP'"))
         Assert.Equal("6.75", Browser.Scalar("SELECT ROI FROM SAM_tPrdIntRate WHERE PrdID = 'T10APP'"))
         Assert.Equal("No data Pending For T10None", Ws("/WSPrdConfig.asmx/GetPrdXmlFor", "Purpose", "T10None"))
-        Assert.True(before >= 1)
     End Sub
 
     <Fact>
