@@ -529,8 +529,9 @@ Public Class clsUIFunctions
     End Function
 
     ''' <summary>
-    ''' Approves configuration id: creates its product (SAM_sPrdCreate, its category as the product
-    ''' head) with its interest rates and marks the configuration approved, in one transaction. "0" and the product id, or "1" and
+    ''' Approves configuration id: creates its product (SAM_sPrdCreate: its description, its category
+    ''' as the product type) with its interest rates and marks the configuration approved, in one
+    ''' transaction. "0" and the product id, or "1" and
     ''' the error text (a product id already on file, say).
     ''' </summary>
     Public Function FnProdCnfgDetails(ByVal strUnqID As String, ByVal strXML As String, ByVal CrtdBy As String, ByVal CrtdDt As String, ByVal ApprvdBy As String, ByVal ApprvdDt As String, ByVal id As String) As String()
@@ -562,7 +563,7 @@ Public Class clsUIFunctions
         objTxn.FuncCreateConnection(strUnqID, objBConfg.GetCnStr)
         Try
             objTxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.ReadCommitted)
-            For Each strFld As String In New String() {"PrdId", "prdName", "PrdCtgy"}
+            For Each strFld As String In New String() {"PrdId", "PrdDesc", "PrdCtgy"}
                 colParam.Add(FnFldValue(drGen, strFld))
             Next
             objTxn.FuncSPRtnDS(strUnqID, strSP, colParam)
