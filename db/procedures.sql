@@ -421,11 +421,15 @@ BEGIN
       FROM FRW_tSeq WHERE Purpose = p_Purpose AND BrID = p_BrID;
 END //
 
--- Takes number p_Value of a series, or the next free one when it is taken (Changed '1').
+-- Takes number p_Value of a series, or the next free one when it is taken (Changed '1'). A p_BrID
+-- that is no branch (some callers pass their error text there) takes the bank-wide series ''.
 CREATE OR REPLACE PROCEDURE FRW_sSeqSetNext(IN p_Value VARCHAR(20), IN p_Purpose VARCHAR(30), IN p_BrID VARCHAR(10))
 BEGIN
     DECLARE v_Last INT DEFAULT 0;
     DECLARE v_Value INT;
+    IF NOT EXISTS (SELECT 1 FROM SAM_tBranch WHERE BrID = p_BrID) THEN
+        SET p_BrID = '';
+    END IF;
     SELECT COALESCE(MAX(LastValue), 0) INTO v_Last FROM FRW_tSeq WHERE Purpose = p_Purpose AND BrID = p_BrID FOR UPDATE;
     SET v_Value = IF(CAST(p_Value AS INT) > v_Last, CAST(p_Value AS INT), v_Last + 1);
     INSERT INTO FRW_tSeq (Purpose, BrID, LastValue) VALUES (p_Purpose, p_BrID, v_Value)
