@@ -17,7 +17,7 @@ Public Class DAL_ExportData
     Private P_cnStr As String
 
     Private cnSQL As New SqlConnection
-    Private cnOLE As New OleDbConnection
+    Private cnOLE As OleDbConnection
 
     Dim StrRet(2) As String
 

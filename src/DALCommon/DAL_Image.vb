@@ -172,5 +172,61 @@ Public Class DAL_Image
 
 #End Region
 
+#Region "Image details"
+
+    ''' <summary>
+    ''' "-1" when the customer is on file (CUS_sCusIDChk), else "0".
+    ''' </summary>
+    Public Function FunCusIDChk(ByVal struniqueid As String, ByVal StrCusId As String) As String()
+        Return FnRun(struniqueid, "CUS_sCusIDChk", StrCusId)
+    End Function
+
+    ''' <summary>
+    ''' "-1" and the XML of the approved image of the customer, purpose and type (CUS_sImgExist), or
+    ''' "0" when there is none.
+    ''' </summary>
+    Public Function FunImgExist(ByVal struniqueid As String, ByVal StrCusId As String, ByVal StrPurpose As String, ByVal StrImageType As String) As String()
+        Return FnRun(struniqueid, "CUS_sImgExist", StrCusId, StrPurpose, StrImageType)
+    End Function
+
+    ''' <summary>
+    ''' Records the image of the screen XML (CUS_tCusMst CusID, CUS_tImgDetl Purpose, ImgType and
+    ''' ImgPath), uploaded by evUsrId, to wait for approval (CUS_sInsImg): "-1" when it is recorded.
+    ''' </summary>
+    Public Function FuncInsImg(ByVal strUnqID As String, ByVal strXml As String) As String()
+        ObjXml.FuncGetXMLString(strXml, colnEntVar, ds, strerrmsg, _ScrXmlSchema)
+        strCrtdBy = objTHEMEPROCBSGEN.FnRtnEntColValue(colnEntVar, "evUsrId")
+        With ds.Tables("CUS_tImgDetl").Rows(0)
+            Return FnRun(strUnqID, "CUS_sInsImg", ds.Tables("CUS_tCusMst").Rows(0)("CusID"), .Item("Purpose"), .Item("ImgType"), .Item("ImgPath"), strCrtdBy)
+        End With
+    End Function
+
+    ''' <summary>
+    ''' Removes the approved image of the screen XML (CUS_sDelImg): "-1" when it was removed.
+    ''' </summary>
+    Public Function FnDelImg(ByVal strUnqID As String, ByVal strXml As String) As String()
+        ObjXml.FuncGetXMLString(strXml, colnEntVar, ds, strerrmsg, _ScrXmlSchema)
+        With ds.Tables("CUS_tImgDetl").Rows(0)
+            Return FnRun(strUnqID, "CUS_sDelImg", ds.Tables("CUS_tCusMst").Rows(0)("CusID"), .Item("Purpose"), .Item("ImgType"))
+        End With
+    End Function
+
+    ''' <summary>
+    ''' Runs the procedure with the values on the connection of strUnqID: "-1" when it gives a row,
+    ''' else "0", and its XML.
+    ''' </summary>
+    Private Function FnRun(ByVal strUnqID As String, ByVal strSPName As String, ByVal ParamArray Values() As Object) As String()
+        colParam = New Collection
+        For Each objValue As Object In Values
+            colParam.Add(objValue)
+        Next
+        DSobj = objTxn.FuncSPRtnDS(strUnqID, strSPName, colParam)
+        StrLclRet(0) = If(DSobj.Tables.Count > 0 AndAlso DSobj.Tables(0).Rows.Count > 0, "-1", "0")
+        StrLclRet(1) = objTTDll.FnDSToXML(DSobj)
+        Return StrLclRet
+    End Function
+
+#End Region
+
 End Class
 End Namespace

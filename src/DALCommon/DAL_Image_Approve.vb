@@ -172,5 +172,60 @@ Public Class DAL_Image_Approve
 
 #End Region
 
+#Region "Image approval"
+
+    ''' <summary>
+    ''' "-1" when an image of the customer and type waits for approval and was uploaded by a user
+    ''' other than strCrtdBy (CUS_sImgChUsrID), else "0".
+    ''' </summary>
+    Public Function FuncChUsrID(ByVal strUnqID As String, ByVal cusid As String, ByVal nimgtype As String, ByVal strCrtdBy As String) As String()
+        Return FnRun(strUnqID, "CUS_sImgChUsrID", cusid, nimgtype, strCrtdBy)
+    End Function
+
+    ''' <summary>
+    ''' "-1" and the XML of the image of the customer, purpose (comp) and type that waits for
+    ''' approval (CUS_sImgSelUnAuth), or "0" when there is none.
+    ''' </summary>
+    Public Function FunImgSel(ByVal strUnqID As String, ByVal entid As String, ByVal comp As String, ByVal nimgtype As String) As String()
+        Return FnRun(strUnqID, "CUS_sImgSelUnAuth", entid, comp, nimgtype)
+    End Function
+
+    ''' <summary>
+    ''' Approves the waiting image of the screen XML (CUS_sApproveImg): "-1" when it is approved.
+    ''' </summary>
+    Public Function FuncInsImg(ByVal strUnqID As String, ByVal strXml As String) As String()
+        ObjXml.FuncGetXMLString(strXml, colnEntVar, ds, strerrmsg, _ScrXmlSchema)
+        With ds.Tables("CUS_tImgDetl").Rows(0)
+            Return FnRun(strUnqID, "CUS_sApproveImg", ds.Tables("CUS_tCusMst").Rows(0)("CusID"), .Item("Purpose"), .Item("ImgType"))
+        End With
+    End Function
+
+    ''' <summary>
+    ''' Removes the approved image of the screen XML (CUS_sDelImg): "-1" when it was removed.
+    ''' </summary>
+    Public Function FnDelImg(ByVal strUnqID As String, ByVal strXml As String) As String()
+        ObjXml.FuncGetXMLString(strXml, colnEntVar, ds, strerrmsg, _ScrXmlSchema)
+        With ds.Tables("CUS_tImgDetl").Rows(0)
+            Return FnRun(strUnqID, "CUS_sDelImg", ds.Tables("CUS_tCusMst").Rows(0)("CusID"), .Item("Purpose"), .Item("ImgType"))
+        End With
+    End Function
+
+    ''' <summary>
+    ''' Runs the procedure with the values on the connection of strUnqID: "-1" when it gives a row,
+    ''' else "0", and its XML.
+    ''' </summary>
+    Private Function FnRun(ByVal strUnqID As String, ByVal strSPName As String, ByVal ParamArray Values() As Object) As String()
+        colParam = New Collection
+        For Each objValue As Object In Values
+            colParam.Add(objValue)
+        Next
+        DSobj = objTxn.FuncSPRtnDS(strUnqID, strSPName, colParam)
+        StrLclRet(0) = If(DSobj.Tables.Count > 0 AndAlso DSobj.Tables(0).Rows.Count > 0, "-1", "0")
+        StrLclRet(1) = objTTDll.FnDSToXML(DSobj)
+        Return StrLclRet
+    End Function
+
+#End Region
+
 End Class
 End Namespace

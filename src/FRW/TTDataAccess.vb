@@ -18,6 +18,7 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         ''' </summary>
         Public Enum UdtTransactionLevel
             ReadCommitted = IsolationLevel.ReadCommitted
+            TTReadCommitted = IsolationLevel.ReadCommitted
         End Enum
 
         ''' <summary>

@@ -108,5 +108,31 @@ Namespace Global.WELNONOFRW.FRW.TTXMLMessage
         Public Function FnGetMsg(ByVal strMsgID As String, ByVal strLang As String, ByVal strVal1 As String, ByVal strVal2 As String, ByVal strVal3 As String) As String
             Return String.Format(New TTDeveloper.StrManip().FNReadResource(strMsgID, strLang, "MSG"), strVal1, strVal2, strVal3)
         End Function
+
+        ''' <summary>
+        ''' The caption of the field StrFldNm of the table StrtblNm in the screen's caption XML (an
+        ''' element of that name under one of the table's name), or the field name when it has none.
+        ''' </summary>
+        Public Shared Function FnReadCaption(ByVal _ScrXmlCaption As String, ByVal StrtblNm As String, ByVal StrFldNm As String) As String
+            If _ScrXmlCaption <> "" Then
+                Dim xmlDoc As New XmlDocument
+                xmlDoc.LoadXml(_ScrXmlCaption)
+                Dim xnCaption As XmlNode = xmlDoc.SelectSingleNode("//" & StrtblNm & "/" & StrFldNm)
+                If xnCaption IsNot Nothing Then Return xnCaption.InnerText
+            End If
+            Return StrFldNm
+        End Function
+
+        ''' <summary>
+        ''' The message text with its places {0}, {1}, ... filled by the parameters of StrMsgParam, which
+        ''' are separated by "|".
+        ''' </summary>
+        Public Shared Function FnAssgnMsgParam(ByVal StrMsgParam As String, ByVal strerrmsg1 As String) As String
+            Dim strParams() As String = Split(StrMsgParam, "|")
+            For i As Integer = 0 To UBound(strParams)
+                strerrmsg1 = Replace(strerrmsg1, "{" & i & "}", strParams(i))
+            Next
+            Return strerrmsg1
+        End Function
     End Class
 End Namespace

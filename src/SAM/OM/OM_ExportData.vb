@@ -50,9 +50,7 @@ Partial Public Class OM_ExportData
     Public Function FnFetchFrmDB(ByVal strXmlMsg As String, ByVal blnAllowOverride As Boolean) As String()
         ' Fetch does no work: it reports the status -1 and returns the incoming message unchanged.
         Try
-            FnFetchFrmDB = New String(2) {}
-            FnFetchFrmDB(0) = -1
-            FnFetchFrmDB(1) = strXmlMsg
+            FnFetchFrmDB = New String(2) {-1, strXmlMsg, Nothing}
         Catch ex As Exception
             Throw
         End Try
@@ -63,9 +61,7 @@ Partial Public Class OM_ExportData
     '****************************************************************
     Public Function FnDeleteFrmDB(ByVal strXmlMsg As String, ByVal blnAllowOverride As Boolean) As String()
         Try
-            FnDeleteFrmDB = New String(2) {}
-            FnDeleteFrmDB(0) = -1
-            FnDeleteFrmDB(1) = strXmlMsg
+            FnDeleteFrmDB = New String(2) {-1, strXmlMsg, Nothing}
         Catch ex As Exception
             Throw
         End Try
@@ -123,8 +119,7 @@ Partial Public Class OM_ExportData
             Call Automation_ADODataset(StrBrId, StrBusnsDT, StrPurpose, StrFileName, StrExpPath, StrExpFormat)
             ' Slot 0 carries the status, and -1 marks success. The login class uses "0" for
             ' failure.
-            FnSetToDB(0) = -1
-            FnSetToDB(1) = objXMLMsg.FuncSetXMLString(Me.ColnEntVar, ds, strerrmsg)
+            FnSetToDB = New String(2) {-1, objXMLMsg.FuncSetXMLString(Me.ColnEntVar, ds, strerrmsg), Nothing}
         Catch ex As Exception
             Throw
         End Try
@@ -173,8 +168,7 @@ Partial Public Class OM_ExportData
     End Function
 
     ''' <summary>
-    ''' Writes only the first table of myDS to FileAndPath through the OWC spreadsheet COM class.
-    ''' That class must be registered on the server.
+    ''' Writes only the first table of myDS to FileAndPath through the OWC spreadsheet.
     ''' </summary>
     Private Function FnExpToXLFrmDTable(ByVal myDS As DataSet, ByVal FileName As String, ByVal FileAndPath As String)
         Try
@@ -186,7 +180,7 @@ Partial Public Class OM_ExportData
             CLSID = New System.Guid("0002E510-0000-0000-C000-000000000046")
 
             Dim oSheet As OWC.Spreadsheet
-            oSheet = System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(CLSID))
+            oSheet = New OWC.Spreadsheet
 
             myDC = New DataColumn
             mydt = myDS.Tables(0)
@@ -310,9 +304,7 @@ Partial Public Class OM_ExportData
     Public Function FnCallFrmUIEvent(ByVal strXmlMsg As String, ByVal CtlID As String, ByVal EventName As String, Optional ByVal CtrlSpecValue As String = "") As String()
 
         Try
-            FnCallFrmUIEvent = New String(2) {}
-            FnCallFrmUIEvent(0) = -1
-            FnCallFrmUIEvent(1) = strXmlMsg
+            FnCallFrmUIEvent = New String(2) {-1, strXmlMsg, Nothing}
         Catch ex As Exception
             Throw
         End Try
@@ -401,6 +393,15 @@ Partial Public Class OM_ExportData
             Throw
         End Try
     End Function
+
+    ''' <summary>
+    ''' Writes the rows of the purpose (its list, FRW_tSelQuery) to the spreadsheet file
+    ''' StrExpPath\StrFileName.xls.
+    ''' </summary>
+    Private Sub Automation_ADODataset(ByVal StrBrId As String, ByVal StrBusnsDT As String, ByVal StrPurpose As String, ByVal StrFileName As String, ByVal StrExpPath As String, ByVal StrExpFormat As String)
+        Dim dsExp As DataSet = ObjWELNONO.FnRtnListItem("EXP_" & Guid.NewGuid().ToString(), StrPurpose, New Collection, New Collection)
+        FnExpToXLFrmDTable(dsExp, StrFileName, StrExpPath & "\" & StrFileName & ".xls")
+    End Sub
 
 End Class
 End Namespace
