@@ -619,3 +619,14 @@ BEGIN
 END //
 
 DELIMITER ;
+
+-- Customer images and data export
+DELIMITER //
+
+-- The bank's business date: the date its branches work on, the earliest when they differ.
+CREATE OR REPLACE PROCEDURE SAM_sGetBussDt()
+BEGIN
+    SELECT DATE_FORMAT(MIN(BussDt), '%Y-%m-%d') AS BussDt FROM SAM_tBranch;
+END //
+
+DELIMITER ;

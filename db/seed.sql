@@ -184,3 +184,7 @@ INSERT INTO FRW_tDenomination (DenomID, CyID, DenomName, DenomVal) VALUES
     ('USD100', 'USD', '100', 100), ('USD50', 'USD', '50', 50), ('USD20', 'USD', '20', 20),
     ('USD10', 'USD', '10', 10), ('USD5', 'USD', '5', 5), ('USD1', 'USD', '1', 1),
     ('USD025', 'USD', '25 cents', 0.25);
+
+-- Customer images and data export
+-- The lists the data export can write: the branches.
+INSERT INTO FRW_tSelQuery (Purpose, Query, QryType) VALUES ('EXPBRANCH', 'SELECT BrID, BrName, BussDt FROM SAM_tBranch ORDER BY BrID', 'Q');
