@@ -623,6 +623,62 @@ DELIMITER ;
 -- Customer images and data export
 DELIMITER //
 
+CREATE OR REPLACE PROCEDURE CUS_sCusIDChk(IN p_CusID VARCHAR(20))
+BEGIN
+    SELECT CusID, BrID FROM CUS_tCusMst WHERE CusID = p_CusID;
+END //
+
+-- The approved image of a customer, purpose and type.
+CREATE OR REPLACE PROCEDURE CUS_sImgExist(IN p_CusID VARCHAR(20), IN p_Purpose VARCHAR(10), IN p_ImgType VARCHAR(30))
+BEGIN
+    SELECT CusID, Purpose, ImgType, ImgPath FROM CUS_tImgDetl WHERE CusID = p_CusID AND Purpose = p_Purpose AND ImgType = p_ImgType;
+END //
+
+-- Records an uploaded image to wait for approval; gives the row when it is recorded.
+CREATE OR REPLACE PROCEDURE CUS_sInsImg(IN p_CusID VARCHAR(20), IN p_Purpose VARCHAR(10), IN p_ImgType VARCHAR(30),
+                                        IN p_ImgPath VARCHAR(200), IN p_CrtdBy VARCHAR(20))
+BEGIN
+    INSERT INTO CUS_tImgDetlUnAuth (CusID, Purpose, ImgType, ImgPath, CrtdBy) VALUES (p_CusID, p_Purpose, p_ImgType, p_ImgPath, p_CrtdBy);
+    SELECT CusID, Purpose, ImgType, ImgPath FROM CUS_tImgDetlUnAuth WHERE CusID = p_CusID AND Purpose = p_Purpose AND ImgType = p_ImgType;
+END //
+
+-- Removes an approved image; gives one row when it was there.
+CREATE OR REPLACE PROCEDURE CUS_sDelImg(IN p_CusID VARCHAR(20), IN p_Purpose VARCHAR(10), IN p_ImgType VARCHAR(30))
+BEGIN
+    DECLARE v_Deleted INT;
+    DELETE FROM CUS_tImgDetl WHERE CusID = p_CusID AND Purpose = p_Purpose AND ImgType = p_ImgType;
+    SET v_Deleted = ROW_COUNT();
+    SELECT v_Deleted AS Deleted FROM DUAL WHERE v_Deleted > 0;
+END //
+
+CREATE OR REPLACE PROCEDURE CUS_sGetImgUploadPath()
+BEGIN
+    SELECT ImgUpPath FROM CUS_tImgConfig;
+END //
+
+-- The waiting image of a customer and type when someone other than p_UserID uploaded it.
+CREATE OR REPLACE PROCEDURE CUS_sImgChUsrID(IN p_CusID VARCHAR(20), IN p_ImgType VARCHAR(30), IN p_UserID VARCHAR(20))
+BEGIN
+    SELECT CusID, ImgType, CrtdBy FROM CUS_tImgDetlUnAuth WHERE CusID = p_CusID AND ImgType = p_ImgType AND CrtdBy <> p_UserID;
+END //
+
+CREATE OR REPLACE PROCEDURE CUS_sImgSelUnAuth(IN p_CusID VARCHAR(20), IN p_Purpose VARCHAR(10), IN p_ImgType VARCHAR(30))
+BEGIN
+    SELECT CusID, Purpose, ImgType, ImgPath FROM CUS_tImgDetlUnAuth WHERE CusID = p_CusID AND Purpose = p_Purpose AND ImgType = p_ImgType;
+END //
+
+-- Moves a waiting image into the approved ones; gives the approved row.
+CREATE OR REPLACE PROCEDURE CUS_sApproveImg(IN p_CusID VARCHAR(20), IN p_Purpose VARCHAR(10), IN p_ImgType VARCHAR(30))
+BEGIN
+    DECLARE v_Approved INT;
+    INSERT INTO CUS_tImgDetl (CusID, Purpose, ImgType, ImgPath)
+    SELECT CusID, Purpose, ImgType, ImgPath FROM CUS_tImgDetlUnAuth WHERE CusID = p_CusID AND Purpose = p_Purpose AND ImgType = p_ImgType;
+    SET v_Approved = ROW_COUNT();
+    DELETE FROM CUS_tImgDetlUnAuth WHERE CusID = p_CusID AND Purpose = p_Purpose AND ImgType = p_ImgType;
+    SELECT CusID, Purpose, ImgType, ImgPath FROM CUS_tImgDetl
+     WHERE CusID = p_CusID AND Purpose = p_Purpose AND ImgType = p_ImgType AND v_Approved > 0;
+END //
+
 -- The bank's business date: the date its branches work on, the earliest when they differ.
 CREATE OR REPLACE PROCEDURE SAM_sGetBussDt()
 BEGIN

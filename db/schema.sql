@@ -429,3 +429,28 @@ CREATE TABLE FRW_tDenomination (
     DenomName VARCHAR(30)   NOT NULL,
     DenomVal  DECIMAL(12,2) NOT NULL
 );
+
+-- Customer images and data export
+-- Customers' stored images (ImgPath: the file's name under the ImgUpPath folder).
+CREATE TABLE CUS_tImgDetl (
+    CusID   VARCHAR(20)  NOT NULL REFERENCES CUS_tCusMst (CusID),
+    Purpose VARCHAR(10)  NOT NULL,
+    ImgType VARCHAR(30)  NOT NULL,
+    ImgPath VARCHAR(200) NOT NULL,
+    PRIMARY KEY (CusID, Purpose, ImgType)
+);
+
+-- Uploaded images that wait for another user than CrtdBy to approve them into CUS_tImgDetl.
+CREATE TABLE CUS_tImgDetlUnAuth (
+    CusID   VARCHAR(20)  NOT NULL REFERENCES CUS_tCusMst (CusID),
+    Purpose VARCHAR(10)  NOT NULL,
+    ImgType VARCHAR(30)  NOT NULL,
+    ImgPath VARCHAR(200) NOT NULL,
+    CrtdBy  VARCHAR(20)  NOT NULL,
+    PRIMARY KEY (CusID, Purpose, ImgType)
+);
+
+-- The folder that holds the image files (one row), as the web host sees it.
+CREATE TABLE CUS_tImgConfig (
+    ImgUpPath VARCHAR(200) NOT NULL
+);

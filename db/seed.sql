@@ -186,5 +186,7 @@ INSERT INTO FRW_tDenomination (DenomID, CyID, DenomName, DenomVal) VALUES
     ('USD025', 'USD', '25 cents', 0.25);
 
 -- Customer images and data export
--- The lists the data export can write: the branches.
+-- The image folder (the ImgUpPath setting; tools/lib.sh makes it the full path on this machine), and
+-- the lists the data export can write: the branches.
+INSERT INTO CUS_tImgConfig (ImgUpPath) VALUES ('ImgUpload');
 INSERT INTO FRW_tSelQuery (Purpose, Query, QryType) VALUES ('EXPBRANCH', 'SELECT BrID, BrName, BussDt FROM SAM_tBranch ORDER BY BrID', 'Q');

@@ -19,3 +19,14 @@ INSERT INTO SAM_tUser (UserID, Pwd, PwdStatus, PwdExpDt, UserGroupId, BrID, Lang
 INSERT INTO SAM_tUser (UserID, Pwd, PwdStatus, PwdExpDt, UserGroupId, BrID, Lang) VALUES
     ('menuuser', MD5(CONCAT('Welnono@1', 'YOUR_SALT_HERE')), 'A', DATE_ADD(CURDATE(), INTERVAL 1 YEAR), 'ADMIN', '1', 'en-US');
 INSERT INTO SAM_tUserRole (UserID, GrpID) VALUES ('menuuser', 'ADMIN');
+
+-- Customer images and data export
+-- Customers of the image tests: IMG16B and IMG16E have an approved photo, IMG16C a signature and
+-- IMG16D a photo that wait for approval (uploaded by img16maker).
+INSERT INTO CUS_tCusMst (CusID, BrID, CusName) VALUES
+    ('IMG16A', '1', 'Ravi Kumar'), ('IMG16B', '1', 'Meena Iyer'), ('IMG16C', '1', 'John Dsouza'), ('IMG16D', '1', 'Farah Khan'),
+    ('IMG16E', '1', 'Arjun Nair');
+INSERT INTO CUS_tImgDetl (CusID, Purpose, ImgType, ImgPath) VALUES
+    ('IMG16B', 'CUS', 'Photo', 'IMG16B_Photo.png'), ('IMG16E', 'CUS', 'Photo', 'IMG16E_Photo.png');
+INSERT INTO CUS_tImgDetlUnAuth (CusID, Purpose, ImgType, ImgPath, CrtdBy) VALUES
+    ('IMG16C', 'CUS', 'Signature', 'IMG16C_Sign.png', 'img16maker'), ('IMG16D', 'CUS', 'Photo', 'IMG16D_Photo.png', 'img16maker');

@@ -51,6 +51,8 @@ start_db() {
         sql welnono < "$ROOT/db/seed.sql"
     fi
     sql welnono < "$ROOT/db/procedures.sql"
+    # The image folder of the database names the web root's ImgUpload folder on this machine.
+    sql welnono -e "UPDATE CUS_tImgConfig SET ImgUpPath = '$SRC/ImgUpload'"
 }
 
 # Starts the directory; a new data folder gets the entries of db/directory.ldif.

@@ -62,8 +62,12 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
             Return True
         End Function
 
+        ''' <summary>
+        ''' Commits the transaction of strUnqID, when there is one.
+        ''' </summary>
         Public Sub FuncCommitTransaction(ByVal strUnqID As String)
-            FnEndTransaction(strUnqID).Commit()
+            Dim txn As MySqlTransaction = FnEndTransaction(strUnqID)
+            If txn IsNot Nothing Then txn.Commit()
         End Sub
 
         ''' <summary>

@@ -54,6 +54,12 @@ Public Class ImageExportTests
         Return ds
     End Function
 
+    Private Shared Function ImageScreen(ByVal user As String, ByVal branch As String, ByVal customer As String, ByVal imageType As String, Optional ByVal file As String = "") As String
+        Return ScreenXml(user, {"TBLCONTROL", "OprBrID", "1", "GetPath", ""},
+                         {"CUS_tCusMst", "BrId", branch, "CusID", customer, "DBrId", "", "DCusID", "", "FULLPATH", ""},
+                         {"CUS_tImgDetl", "Purpose", "CUS", "ImgType", imageType, "ImgPath", file})
+    End Function
+
     <Fact>
     Public Sub ExportWritesThePurposeRowsToASpreadsheetUnderTheExportFolder()
         Dim folder As String = "/tmp/welnono-export"
@@ -91,5 +97,73 @@ Public Class ImageExportTests
     Public Sub BusinessDateIsReadFromTheNamedProcedure()
         Dim expected As String = CStr(Browser.Scalar("SELECT DATE_FORMAT(MIN(BussDt), '%Y-%m-%d') FROM SAM_tBranch"))
         Assert.Equal(expected, New WELNONO.DAL_ExportData().FnGetBusnsDt("I16" & Guid.NewGuid().ToString(), "SAM_sGetBussDt"))
+    End Sub
+
+    ''' <summary>The message ids and texts of a screen XML, as "ID text" lines.</summary>
+    Private Shared Function Messages(ByVal screen As String) As String
+        Dim errmsg As String = Nothing
+        Read(screen, Nothing, errmsg)
+        Dim doc As New Xml.XmlDocument
+        doc.LoadXml(errmsg)
+        Return String.Join(vbLf, doc.DocumentElement.ChildNodes.Cast(Of Xml.XmlNode).Select(Function(m) m("MSGID").InnerText & " " & m("MSGVALUE").InnerText))
+    End Function
+
+    <Fact>
+    Public Sub UploadedPhotoWaitsForApprovalInTheImageFolder()
+        Dim result As String() = New WELNONO.OMCommon.OM_Image With {.ScrXmlCaption = Caption}.FnSetToDB(ImageScreen("img16maker", "1", "IMG16A", "Photo", "IMG16A_Photo.png"))
+        Assert.Equal("-1", result(0))
+        Assert.Equal("P032 Image uploaded, to be approved by another user", Messages(result(1)))
+        Assert.Equal("ImgUpload/", Read(result(1)).Tables("TBLCONTROL").Rows(0)("GetPath"))
+        Assert.Equal("img16maker", Browser.Scalar("SELECT CrtdBy FROM CUS_tImgDetlUnAuth WHERE CusID = 'IMG16A' AND ImgType = 'Photo'"))
+    End Sub
+
+    <Fact>
+    Public Sub UploadChecksBranchCustomerAndStoredType()
+        Dim upload = Function(branch As String, customer As String, type As String) New WELNONO.OMCommon.OM_Image With {.ScrXmlCaption = Caption}.FnSetToDB(ImageScreen("img16maker", branch, customer, type, "x.png"))
+        Dim result As String() = upload("99", "NOSUCH16", "Photo")
+        Assert.Equal("0", result(0))
+        Assert.Equal("V025 Invalid Branch" & vbLf & "V025 Invalid Customer", Messages(result(1)))
+        result = upload("1", "IMG16E", "Photo")
+        Assert.Equal("0", result(0))
+        Assert.Contains("Image type already exists", Messages(result(1)))
+        Assert.Equal(0, CInt(Browser.Scalar("SELECT COUNT(*) FROM CUS_tImgDetlUnAuth WHERE ImgPath = 'x.png'")))
+    End Sub
+
+    <Fact>
+    Public Sub AnotherUserViewsAndApprovesAnUploadedSignature()
+        Dim approve As New WELNONO.OMCommon.OM_Image_Approve With {.ScrXmlCaption = Caption}
+        Dim result As String() = approve.FnFetchFrmDB(ImageScreen("img16checker", "1", "IMG16C", "Signature"))
+        Assert.Equal("-1", result(0))
+        Assert.Equal("ImageFile.ashx?imageName=IMG16C_Sign.png", Read(result(1)).Tables("CUS_tImgDetl").Rows(0)("ImgPath"))
+        result = New WELNONO.OMCommon.OM_Image_Approve With {.ScrXmlCaption = Caption}.FnSetToDB(ImageScreen("img16checker", "1", "IMG16C", "Signature"))
+        Assert.Equal("-1", result(0))
+        Assert.Equal("P003 Image approved", Messages(result(1)))
+        Assert.Equal("IMG16C_Sign.png", Browser.Scalar("SELECT ImgPath FROM CUS_tImgDetl WHERE CusID = 'IMG16C' AND ImgType = 'Signature'"))
+        Assert.Equal(0, CInt(Browser.Scalar("SELECT COUNT(*) FROM CUS_tImgDetlUnAuth WHERE CusID = 'IMG16C'")))
+    End Sub
+
+    <Fact>
+    Public Sub UploaderCannotApproveAndAMissingImageIsNotFound()
+        Dim result As String() = New WELNONO.OMCommon.OM_Image_Approve With {.ScrXmlCaption = Caption}.FnSetToDB(ImageScreen("img16maker", "1", "IMG16D", "Photo"))
+        Assert.StartsWith("P008 ", Messages(result(1)))
+        Assert.Equal(1, CInt(Browser.Scalar("SELECT COUNT(*) FROM CUS_tImgDetlUnAuth WHERE CusID = 'IMG16D'")))
+        result = New WELNONO.OMCommon.OM_Image_Approve With {.ScrXmlCaption = Caption}.FnFetchFrmDB(ImageScreen("img16checker", "1", "IMG16A", "Signature"))
+        Assert.Equal("0", result(0))
+        Assert.Equal("V017 No records found", Messages(result(1)))
+    End Sub
+
+    <Fact>
+    Public Sub StoredPhotoIsDeletedWithItsFile()
+        Dim folder As String = CStr(Browser.Scalar("SELECT ImgUpPath FROM CUS_tImgConfig"))
+        Directory.CreateDirectory(folder)
+        File.WriteAllBytes(Path.Combine(folder, "IMG16B_Photo.png"), {137, 80, 78, 71})
+        Dim result As String() = New WELNONO.OMCommon.OM_Image With {.ScrXmlCaption = Caption}.FnDeleteFrmDB(ImageScreen("img16maker", "1", "IMG16B", "Photo"))
+        Assert.Equal("-1", result(0))
+        Assert.Equal("P002 Deleted", Messages(result(1)))
+        Assert.False(File.Exists(Path.Combine(folder, "IMG16B_Photo.png")))
+        Assert.Equal(0, CInt(Browser.Scalar("SELECT COUNT(*) FROM CUS_tImgDetl WHERE CusID = 'IMG16B'")))
+        result = New WELNONO.OMCommon.OM_Image With {.ScrXmlCaption = Caption}.FnDeleteFrmDB(ImageScreen("img16maker", "1", "IMG16B", "Photo"))
+        Assert.Equal("0", result(0))
+        Assert.Equal("V017 No records found", Messages(result(1)))
     End Sub
 End Class
