@@ -217,3 +217,226 @@ BEGIN
 END //
 
 DELIMITER ;
+
+-- Accounts and their enquiries, customer images
+DELIMITER //
+
+-- Transaction enquiry: blank text, a 1900-01-01 date and an upper amount of 0 leave that
+-- condition open; p_TdyTxn 'Y' takes the business date's transactions; p_Unauth 'Y' the
+-- unauthorised ones, else the authorised ones.
+CREATE OR REPLACE PROCEDURE SAM_sTxnEnquiry(IN p_TdyTxn VARCHAR(1), IN p_TranId VARCHAR(20), IN p_BrId VARCHAR(10),
+                                            IN p_PrdId VARCHAR(10), IN p_AcctId VARCHAR(20), IN p_CrDr VARCHAR(1),
+                                            IN p_StrtDt DATE, IN p_EndDt DATE, IN p_LowAmt DOUBLE, IN p_UpAmt DOUBLE,
+                                            IN p_EntBy VARCHAR(20), IN p_AuthBy VARCHAR(20), IN p_BusnsDt DATE,
+                                            IN p_Unauth VARCHAR(1), IN p_Ledger VARCHAR(10))
+BEGIN
+    SELECT TxnID, BrID, PrdID, AcctID, DATE_FORMAT(TxnDt, '%d-%m-%Y') AS TxnDt, CrDr, Amount, Ledger,
+           InstType, InstID, Narration, EntBy, IFNULL(AuthBy, '') AS AuthBy
+      FROM SAM_tTxn
+     WHERE (p_TranId = '' OR TxnID = p_TranId)
+       AND (p_BrId = '' OR BrID = p_BrId)
+       AND (p_PrdId = '' OR PrdID = p_PrdId)
+       AND (p_AcctId = '' OR AcctID = p_AcctId)
+       AND (p_CrDr = '' OR CrDr = p_CrDr)
+       AND (p_TdyTxn <> 'Y' OR TxnDt = p_BusnsDt)
+       AND (p_TdyTxn = 'Y' OR p_StrtDt = '1900-01-01' OR TxnDt >= p_StrtDt)
+       AND (p_TdyTxn = 'Y' OR p_EndDt = '1900-01-01' OR TxnDt <= p_EndDt)
+       AND Amount >= p_LowAmt AND (p_UpAmt = 0 OR Amount <= p_UpAmt)
+       AND (p_EntBy = '' OR EntBy = p_EntBy)
+       AND (p_AuthBy = '' OR AuthBy = p_AuthBy)
+       AND (p_Ledger = '' OR Ledger = p_Ledger)
+       AND IF(p_Unauth = 'Y', AuthBy IS NULL, AuthBy IS NOT NULL)
+     ORDER BY TxnDt, TxnID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sPrdIDChk(IN p_PrdID VARCHAR(10))
+BEGIN
+    SELECT PrdID, PrdDesc FROM SAM_tPrdMst WHERE PrdID = p_PrdID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sAcctIDChk(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT AcctID, CusID FROM SAM_tAcctMst WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID;
+END //
+
+CREATE OR REPLACE PROCEDURE CUS_sCusIDChk(IN p_CusID VARCHAR(20))
+BEGIN
+    SELECT CusID, CusName FROM CUS_tCusMst WHERE CusID = p_CusID;
+END //
+
+CREATE OR REPLACE PROCEDURE CUS_sImgIDChk(IN p_CusID VARCHAR(20))
+BEGIN
+    SELECT Purpose, ImgType, ImgPath FROM CUS_tImgDetl WHERE CusID = p_CusID;
+END //
+
+CREATE OR REPLACE PROCEDURE CUS_sImgSel(IN p_CusID VARCHAR(20), IN p_Purpose VARCHAR(10), IN p_ImgType VARCHAR(30))
+BEGIN
+    SELECT ImgPath FROM CUS_tImgDetl WHERE CusID = p_CusID AND Purpose = p_Purpose AND ImgType = p_ImgType;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sAcctCustID(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT CusID FROM SAM_tAcctMst WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID;
+END //
+
+-- Account enquiry tabs: one row of captions and values, or the rows of a grid.
+CREATE OR REPLACE PROCEDURE SAM_sAcctEnqDetails(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT a.AcctID AS `Account Id`, p.PrdDesc AS `Product`, c.CusID AS `Customer Id`, c.CusName AS `Customer Name`,
+           DATE_FORMAT(a.OpenDt, '%d-%m-%Y') AS `Opening Date`,
+           CASE a.Status WHEN 'A' THEN 'Active' WHEN 'C' THEN 'Closed' ELSE 'Dormant' END AS `Status`,
+           a.SanctnAmt AS `Sanctioned Amount`
+      FROM SAM_tAcctMst a
+      JOIN SAM_tPrdMst p ON p.PrdID = a.PrdID
+      JOIN CUS_tCusMst c ON c.CusID = a.CusID
+     WHERE a.BrID = p_BrID AND a.PrdID = p_PrdID AND a.AcctID = p_AcctID;
+END //
+
+-- Balance as at the date from the authorised transactions; liens are held back from it.
+CREATE OR REPLACE PROCEDURE SAM_sAcctEnqBalance(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_Dt DATE)
+BEGIN
+    SELECT a.AcctID AS `Account Id`, DATE_FORMAT(p_Dt, '%d-%m-%Y') AS `As On`,
+           IFNULL(SUM(IF(t.CrDr = 'C', t.Amount, 0)), 0) AS `Total Credits`,
+           IFNULL(SUM(IF(t.CrDr = 'D', t.Amount, 0)), 0) AS `Total Debits`,
+           IFNULL(SUM(IF(t.CrDr = 'C', t.Amount, -t.Amount)), 0) AS `Balance`,
+           (SELECT IFNULL(SUM(l.LienAmt), 0) FROM SAM_tLien l
+             WHERE l.BrID = a.BrID AND l.PrdID = a.PrdID AND l.AcctID = a.AcctID) AS `Lien Amount`
+      FROM SAM_tAcctMst a
+      LEFT JOIN SAM_tTxn t ON t.BrID = a.BrID AND t.PrdID = a.PrdID AND t.AcctID = a.AcctID
+                          AND t.AuthBy IS NOT NULL AND t.TxnDt <= p_Dt
+     WHERE a.BrID = p_BrID AND a.PrdID = p_PrdID AND a.AcctID = p_AcctID
+     GROUP BY a.BrID, a.PrdID, a.AcctID;
+END //
+
+-- The schedule from p_FrDt to p_ToDt (NULL: all of it).
+CREATE OR REPLACE PROCEDURE LON_sAcctEnqSchedule(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20),
+                                                 IN p_FrDt DATE, IN p_ToDt DATE)
+BEGIN
+    SELECT InstNo AS `Inst No`, DATE_FORMAT(DueDt, '%d-%m-%Y') AS `Due Date`, Principal, Interest,
+           Principal + Interest AS `EMI`, PaidAmt AS `Paid`
+      FROM LON_tSchedule
+     WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID
+       AND (p_FrDt IS NULL OR DueDt >= p_FrDt) AND (p_ToDt IS NULL OR DueDt <= p_ToDt)
+     ORDER BY InstNo;
+END //
+
+CREATE OR REPLACE PROCEDURE LON_sAcctEnqSchdlRange(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT DATE_FORMAT(MIN(s.DueDt), '%Y-%m-%d') AS FirstDueDt, DATE_FORMAT(MAX(s.DueDt), '%Y-%m-%d') AS LastDueDt,
+           DATE_FORMAT(a.OpenDt, '%Y-%m-%d') AS OpenDt
+      FROM LON_tSchedule s
+      JOIN SAM_tAcctMst a ON a.BrID = s.BrID AND a.PrdID = s.PrdID AND a.AcctID = s.AcctID
+     WHERE s.BrID = p_BrID AND s.PrdID = p_PrdID AND s.AcctID = p_AcctID
+     GROUP BY a.OpenDt;
+END //
+
+-- Instalments due by the branch's business date and not paid in full.
+CREATE OR REPLACE PROCEDURE LON_sAcctEnqArrear(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT s.InstNo AS `Inst No`, DATE_FORMAT(s.DueDt, '%d-%m-%Y') AS `Due Date`, s.Principal + s.Interest AS `Due`,
+           s.PaidAmt AS `Paid`, s.Principal + s.Interest - s.PaidAmt AS `Arrear`
+      FROM LON_tSchedule s
+      JOIN SAM_tBranch b ON b.BrID = s.BrID
+     WHERE s.BrID = p_BrID AND s.PrdID = p_PrdID AND s.AcctID = p_AcctID
+       AND s.DueDt <= b.BussDt AND s.PaidAmt < s.Principal + s.Interest
+     ORDER BY s.InstNo;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sAcctEnqROI(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT AcctID AS `Account Id`, IntRate AS `Rate Of Interest`
+      FROM SAM_tAcctMst WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID AND IntRate <> 0;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sAcctEnqRisk(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT RiskCat AS `Risk Category`, DATE_FORMAT(RiskDt, '%d-%m-%Y') AS `Classified On`
+      FROM SAM_tAcctMst WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID AND RiskCat IS NOT NULL;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sAcctEnqPF_RC(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT ChrgType AS `Charge`, DATE_FORMAT(ChrgDt, '%d-%m-%Y') AS `Date`, Amount
+      FROM SAM_tAcctChrg WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID AND ChrgType IN ('PF', 'RC')
+     ORDER BY ChrgDt;
+END //
+
+CREATE OR REPLACE PROCEDURE LON_sRefiAccounts(IN p_RefinanceID VARCHAR(20))
+BEGIN
+    SELECT BrID AS `Branch`, PrdID AS `Product`, AcctID AS `Account Id`, DATE_FORMAT(RefiDt, '%d-%m-%Y') AS `Refinanced On`,
+           RefiAmt AS `Amount`
+      FROM LON_tRefinance WHERE RefinanceID = p_RefinanceID ORDER BY BrID, PrdID, AcctID;
+END //
+
+-- Active loans not yet refinanced under the id.
+CREATE OR REPLACE PROCEDURE LON_sRefiEligible(IN p_RefinanceID VARCHAR(20))
+BEGIN
+    SELECT a.BrID AS `Branch`, a.PrdID AS `Product`, a.AcctID AS `Account Id`, a.SanctnAmt AS `Sanctioned Amount`
+      FROM SAM_tAcctMst a
+      JOIN SAM_tPrdMst p ON p.PrdID = a.PrdID AND p.PrdType = 'LON'
+     WHERE a.Status = 'A'
+       AND NOT EXISTS (SELECT 1 FROM LON_tRefinance r WHERE r.RefinanceID = p_RefinanceID
+                          AND r.BrID = a.BrID AND r.PrdID = a.PrdID AND r.AcctID = a.AcctID)
+     ORDER BY a.BrID, a.PrdID, a.AcctID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sAcctEnqTxn(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20),
+                                            IN p_FrDt DATE, IN p_ToDt DATE)
+BEGIN
+    SELECT TxnID AS `Txn Id`, DATE_FORMAT(TxnDt, '%d-%m-%Y') AS `Date`, Narration,
+           IF(CrDr = 'D', Amount, 0) AS `Debit`, IF(CrDr = 'C', Amount, 0) AS `Credit`
+      FROM SAM_tTxn
+     WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID AND AuthBy IS NOT NULL
+       AND TxnDt BETWEEN p_FrDt AND p_ToDt
+     ORDER BY TxnDt, TxnID;
+END //
+
+CREATE OR REPLACE PROCEDURE LON_sAcctEnqPDC(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20),
+                                            IN p_FrDt DATE, IN p_ToDt DATE)
+BEGIN
+    SELECT ChqNo AS `Cheque No`, DATE_FORMAT(ChqDt, '%d-%m-%Y') AS `Cheque Date`, Amount, Status
+      FROM LON_tPDC
+     WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID AND ChqDt BETWEEN p_FrDt AND p_ToDt
+     ORDER BY ChqDt;
+END //
+
+CREATE OR REPLACE PROCEDURE DEP_sAcctEnqTDS(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20),
+                                            IN p_FrDt DATE, IN p_ToDt DATE)
+BEGIN
+    SELECT DATE_FORMAT(TDSDt, '%d-%m-%Y') AS `Date`, IntAmt AS `Interest`, TDSAmt AS `TDS`
+      FROM DEP_tTDS
+     WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID AND TDSDt BETWEEN p_FrDt AND p_ToDt
+     ORDER BY TDSDt;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sAcctEnqChqBook(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT FromChqNo AS `From Cheque No`, ToChqNo AS `To Cheque No`, DATE_FORMAT(IssueDt, '%d-%m-%Y') AS `Issued On`
+      FROM SAM_tChqBook WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID ORDER BY FromChqNo;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sAcctEnqStopChq(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT ChqNo AS `Cheque No`, DATE_FORMAT(StopDt, '%d-%m-%Y') AS `Stopped On`, Reason
+      FROM SAM_tStopChq WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID ORDER BY ChqNo;
+END //
+
+-- Cheques used in the account's transactions, numbers p_FrChqNo to p_ToChqNo (NULL: open).
+CREATE OR REPLACE PROCEDURE SAM_sAcctEnqUsedChq(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20),
+                                                IN p_FrChqNo VARCHAR(20), IN p_ToChqNo VARCHAR(20))
+BEGIN
+    SELECT InstID AS `Cheque No`, DATE_FORMAT(TxnDt, '%d-%m-%Y') AS `Date`, Amount, TxnID AS `Txn Id`
+      FROM SAM_tTxn
+     WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID AND InstType = 'CHQ'
+       AND (p_FrChqNo IS NULL OR CAST(InstID AS UNSIGNED) >= CAST(p_FrChqNo AS UNSIGNED))
+       AND (p_ToChqNo IS NULL OR CAST(InstID AS UNSIGNED) <= CAST(p_ToChqNo AS UNSIGNED))
+     ORDER BY CAST(InstID AS UNSIGNED);
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sAcctEnqLien(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT LienID AS `Lien Id`, DATE_FORMAT(LienDt, '%d-%m-%Y') AS `Date`, LienAmt AS `Amount`, Remarks
+      FROM SAM_tLien WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID ORDER BY LienDt;
+END //
+
+DELIMITER ;

@@ -131,3 +131,150 @@ CREATE TABLE SAM_tAddressType (
     AddType VARCHAR(10)  NOT NULL PRIMARY KEY,
     AddDesc VARCHAR(100) NOT NULL
 );
+
+-- Accounts and their enquiries, customer images
+-- Customers and their stored images (ImgPath: the file's name under the ImgUpPath folder).
+CREATE TABLE CUS_tCusMst (
+    CusID   VARCHAR(20)  NOT NULL PRIMARY KEY,
+    BrID    VARCHAR(10)  NOT NULL REFERENCES SAM_tBranch (BrID),
+    CusName VARCHAR(100) NOT NULL
+);
+
+CREATE TABLE CUS_tImgDetl (
+    CusID   VARCHAR(20)  NOT NULL REFERENCES CUS_tCusMst (CusID),
+    Purpose VARCHAR(10)  NOT NULL,
+    ImgType VARCHAR(30)  NOT NULL,
+    ImgPath VARCHAR(200) NOT NULL,
+    PRIMARY KEY (CusID, Purpose, ImgType)
+);
+
+-- Products (PrdType LON loan, DEP deposit, SB savings) and the accounts opened under them.
+CREATE TABLE SAM_tPrdMst (
+    PrdID   VARCHAR(10)  NOT NULL PRIMARY KEY,
+    PrdDesc VARCHAR(100) NOT NULL,
+    PrdType CHAR(3)      NOT NULL
+);
+
+CREATE TABLE SAM_tAcctMst (
+    BrID      VARCHAR(10)   NOT NULL REFERENCES SAM_tBranch (BrID),
+    PrdID     VARCHAR(10)   NOT NULL REFERENCES SAM_tPrdMst (PrdID),
+    AcctID    VARCHAR(20)   NOT NULL,
+    CusID     VARCHAR(20)   NOT NULL REFERENCES CUS_tCusMst (CusID),
+    OpenDt    DATE          NOT NULL,
+    Status    CHAR(1)       NOT NULL,
+    SanctnAmt DECIMAL(18,2) NOT NULL DEFAULT 0,
+    IntRate   DECIMAL(6,2)  NOT NULL DEFAULT 0,
+    RiskCat   VARCHAR(20)   NULL,
+    RiskDt    DATE          NULL,
+    PRIMARY KEY (BrID, PrdID, AcctID)
+);
+
+-- Transactions. AuthBy is NULL until the transaction is authorised; InstType CHQ is a cheque
+-- with its number in InstID.
+CREATE TABLE SAM_tTxn (
+    TxnID     VARCHAR(20)   NOT NULL PRIMARY KEY,
+    BrID      VARCHAR(10)   NOT NULL,
+    PrdID     VARCHAR(10)   NOT NULL,
+    AcctID    VARCHAR(20)   NOT NULL,
+    TxnDt     DATE          NOT NULL,
+    CrDr      CHAR(1)       NOT NULL,
+    Amount    DECIMAL(18,2) NOT NULL,
+    Ledger    VARCHAR(10)   NOT NULL,
+    InstType  VARCHAR(10)   NOT NULL DEFAULT '',
+    InstID    VARCHAR(20)   NOT NULL DEFAULT '',
+    Narration VARCHAR(100)  NOT NULL DEFAULT '',
+    EntBy     VARCHAR(20)   NOT NULL,
+    AuthBy    VARCHAR(20)   NULL,
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+-- Charges on an account: PF processing fee, RC renewal charge.
+CREATE TABLE SAM_tAcctChrg (
+    BrID     VARCHAR(10)   NOT NULL,
+    PrdID    VARCHAR(10)   NOT NULL,
+    AcctID   VARCHAR(20)   NOT NULL,
+    ChrgType VARCHAR(2)    NOT NULL,
+    ChrgDt   DATE          NOT NULL,
+    Amount   DECIMAL(18,2) NOT NULL,
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+-- Cheque books issued, stopped cheques and liens on an account.
+CREATE TABLE SAM_tChqBook (
+    BrID      VARCHAR(10) NOT NULL,
+    PrdID     VARCHAR(10) NOT NULL,
+    AcctID    VARCHAR(20) NOT NULL,
+    FromChqNo INT         NOT NULL,
+    ToChqNo   INT         NOT NULL,
+    IssueDt   DATE        NOT NULL,
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+CREATE TABLE SAM_tStopChq (
+    BrID   VARCHAR(10)  NOT NULL,
+    PrdID  VARCHAR(10)  NOT NULL,
+    AcctID VARCHAR(20)  NOT NULL,
+    ChqNo  INT          NOT NULL,
+    StopDt DATE         NOT NULL,
+    Reason VARCHAR(100) NOT NULL,
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+CREATE TABLE SAM_tLien (
+    BrID    VARCHAR(10)   NOT NULL,
+    PrdID   VARCHAR(10)   NOT NULL,
+    AcctID  VARCHAR(20)   NOT NULL,
+    LienID  VARCHAR(20)   NOT NULL PRIMARY KEY,
+    LienDt  DATE          NOT NULL,
+    LienAmt DECIMAL(18,2) NOT NULL,
+    Remarks VARCHAR(100)  NOT NULL DEFAULT '',
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+-- A loan's repayment schedule, its post-dated cheques, and the loans refinanced under a
+-- refinance id.
+CREATE TABLE LON_tSchedule (
+    BrID      VARCHAR(10)   NOT NULL,
+    PrdID     VARCHAR(10)   NOT NULL,
+    AcctID    VARCHAR(20)   NOT NULL,
+    InstNo    INT           NOT NULL,
+    DueDt     DATE          NOT NULL,
+    Principal DECIMAL(18,2) NOT NULL,
+    Interest  DECIMAL(18,2) NOT NULL,
+    PaidAmt   DECIMAL(18,2) NOT NULL DEFAULT 0,
+    PRIMARY KEY (BrID, PrdID, AcctID, InstNo),
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+CREATE TABLE LON_tPDC (
+    BrID   VARCHAR(10)   NOT NULL,
+    PrdID  VARCHAR(10)   NOT NULL,
+    AcctID VARCHAR(20)   NOT NULL,
+    ChqNo  VARCHAR(20)   NOT NULL,
+    ChqDt  DATE          NOT NULL,
+    Amount DECIMAL(18,2) NOT NULL,
+    Status VARCHAR(10)   NOT NULL,
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+CREATE TABLE LON_tRefinance (
+    RefinanceID VARCHAR(20)   NOT NULL,
+    BrID        VARCHAR(10)   NOT NULL,
+    PrdID       VARCHAR(10)   NOT NULL,
+    AcctID      VARCHAR(20)   NOT NULL,
+    RefiDt      DATE          NOT NULL,
+    RefiAmt     DECIMAL(18,2) NOT NULL,
+    PRIMARY KEY (RefinanceID, BrID, PrdID, AcctID),
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+-- Tax deducted at source from a deposit's interest.
+CREATE TABLE DEP_tTDS (
+    BrID   VARCHAR(10)   NOT NULL,
+    PrdID  VARCHAR(10)   NOT NULL,
+    AcctID VARCHAR(20)   NOT NULL,
+    TDSDt  DATE          NOT NULL,
+    IntAmt DECIMAL(18,2) NOT NULL,
+    TDSAmt DECIMAL(18,2) NOT NULL,
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);

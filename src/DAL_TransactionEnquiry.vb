@@ -18,7 +18,7 @@ Public Class DAL_TransactionEnquiry
     Dim ds As New DataSet
     Dim dtreader As SqlDataReader
     Dim cnsql As New SqlConnection
-    Dim cnole As New OleDbConnection
+    Dim cnole As OleDbConnection
     Dim strErrMsg As String
     Dim strLang As String
     Dim _ScrXmlSchema As String
@@ -50,6 +50,39 @@ Public Class DAL_TransactionEnquiry
                     DSet.Tables(0).Rows(i)(ItmName) = ItmVal.ToString()
                 End If
             Next i
+        Catch
+            Throw
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The transactions that match the enquiry (SAM_sTxnEnquiry), on the connection of strUnqID:
+    ''' "-1" and the rows as XML (no rows: an empty result). TdyTxn "Y" takes the business date's
+    ''' transactions, else StrtDt to Enddt; 01/01/1900 leaves a date open, as an upper amount of 0
+    ''' and a blank field do. UnauthTxns "Y" takes the unauthorised ones, else the authorised ones.
+    ''' </summary>
+    Public Function FnGetData(ByVal strUnqID As String, ByVal TdyTxn As String, ByVal TranId As String, ByVal TrnBrId As String, ByVal EntityID As String, ByVal ActID As String, ByVal CrDr As String, ByVal StrtDt As Date, ByVal Enddt As Date, ByVal LwrAmt As Double, ByVal UprAmt As Double, ByVal EntBy As String, ByVal AuthBy As String, ByVal BusnsDt As Date, ByVal UnauthTxns As String, ByVal Ledger As String) As String()
+        Try
+            colParam = New Collection
+            colParam.Add(TdyTxn)
+            colParam.Add(TranId)
+            colParam.Add(TrnBrId)
+            colParam.Add(EntityID)
+            colParam.Add(ActID)
+            colParam.Add(CrDr)
+            colParam.Add(StrtDt)
+            colParam.Add(Enddt)
+            colParam.Add(LwrAmt)
+            colParam.Add(UprAmt)
+            colParam.Add(EntBy)
+            colParam.Add(AuthBy)
+            colParam.Add(BusnsDt)
+            colParam.Add(UnauthTxns)
+            colParam.Add(Ledger)
+            DSObj = objTxn.FuncSPRtnDS(strUnqID, "SAM_sTxnEnquiry", colParam)
+            StrRet(0) = "-1"
+            StrRet(1) = objTTDepr.FnDSToXML(DSObj)
+            Return StrRet
         Catch
             Throw
         End Try

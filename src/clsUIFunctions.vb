@@ -440,4 +440,150 @@ Public Class clsUIFunctions
         End Try
     End Function
 
+    '*******************************************************************
+    '*Account enquiry tabs (UL_AccountEnquiry.asmx): each returns "-1" and the rows as XML, or "0"
+    '*when the account has none. Dates come as Date or as the text of the tab's date inputs.
+    '********************************************************************
+    Public Function FnAccountDetails(ByVal strUniqueId As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String, ByVal BussDate As String, ByVal calling As String) As String()
+        Return FnEnquiryRows(strUniqueId, "SAM_sAcctEnqDetails", BranchId, ProductId, AccountId)
+    End Function
+
+    Public Function FnAccountBalanceDetails(ByVal strUniqueId As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String, ByVal BussDate As String) As String()
+        Return FnEnquiryRows(strUniqueId, "SAM_sAcctEnqBalance", BranchId, ProductId, AccountId, FnEnquiryDate(BussDate))
+    End Function
+
+    Public Function FnAccountSchdlDetails(ByVal strUniqueId As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String) As String()
+        Return FnEnquiryRows(strUniqueId, "LON_sAcctEnqSchedule", BranchId, ProductId, AccountId, Nothing, Nothing)
+    End Function
+
+    Public Function FnAccountArrearDetails(ByVal strUniqueId As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String) As String()
+        Return FnEnquiryRows(strUniqueId, "LON_sAcctEnqArrear", BranchId, ProductId, AccountId)
+    End Function
+
+    Public Function FnROIDetails(ByVal strUniqueId As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String, ByVal BussDate As String, ByVal calling As String) As String()
+        Return FnEnquiryRows(strUniqueId, "SAM_sAcctEnqROI", BranchId, ProductId, AccountId)
+    End Function
+
+    Public Function FnRiskDetails(ByVal strUniqueId As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String, ByVal BussDate As String, ByVal calling As String) As String()
+        Return FnEnquiryRows(strUniqueId, "SAM_sAcctEnqRisk", BranchId, ProductId, AccountId)
+    End Function
+
+    Public Function FnPF_RCDetails(ByVal strUniqueId As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String, ByVal BussDate As String, ByVal calling As String) As String()
+        Return FnEnquiryRows(strUniqueId, "SAM_sAcctEnqPF_RC", BranchId, ProductId, AccountId)
+    End Function
+
+    Public Function FnRefiAccountDetails(ByVal strUniqueId As String, ByVal RefinanceId As String, ByVal BussDate As String, ByVal calling As String) As String()
+        Return FnEnquiryRows(strUniqueId, "LON_sRefiAccounts", RefinanceId)
+    End Function
+
+    Public Function FnRefiEligiDetails(ByVal strUniqueId As String, ByVal RefinanceId As String, ByVal BussDate As String, ByVal calling As String) As String()
+        Return FnEnquiryRows(strUniqueId, "LON_sRefiEligible", RefinanceId)
+    End Function
+
+    Public Function FnAccountTransactionDetails(ByVal strUniqueId As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String, ByVal dtFrDate As Object, ByVal BussDate As String, ByVal calling As String) As String()
+        Return FnEnquiryRows(strUniqueId, "SAM_sAcctEnqTxn", BranchId, ProductId, AccountId, FnEnquiryDate(dtFrDate), FnEnquiryDate(BussDate))
+    End Function
+
+    ''' <summary>
+    ''' "-1", the first and the last due date of the loan's schedule (yyyy-MM-dd) and its opening
+    ''' date; "0" when it has no schedule.
+    ''' </summary>
+    Public Function FnScheduleBeginDetails(ByVal strUniqueId As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String) As String()
+        Dim arrResult() As String = FnEnquiryRows(strUniqueId, "LON_sAcctEnqSchdlRange", BranchId, ProductId, AccountId)
+        If arrResult(0) = "-1" Then
+            Dim dr As DataRow = objTTDepr.FnXMLToDS(arrResult(1)).Tables(0).Rows(0)
+            Return New String() {"-1", CStr(dr("FirstDueDt")), CStr(dr("LastDueDt")), CStr(dr("OpenDt"))}
+        End If
+        Return arrResult
+    End Function
+
+    ''' <summary>
+    ''' "-1" when the dates lie between the account's opening date and its last due date, else "0".
+    ''' </summary>
+    Public Function FnChkScheduleDetails(ByVal strUniqueId As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String, ByVal dtFrDate As Object, ByVal BussDate As String, ByVal calling As String) As String()
+        Dim arrRange() As String = FnScheduleBeginDetails(strUniqueId, BranchId, ProductId, AccountId)
+        If arrRange(0) = "-1" AndAlso FnEnquiryDate(dtFrDate) >= CDate(arrRange(3)) AndAlso FnEnquiryDate(dtFrDate) <= FnEnquiryDate(BussDate) _
+           AndAlso FnEnquiryDate(BussDate) <= CDate(arrRange(2)) Then
+            Return New String() {"-1", ""}
+        End If
+        Return New String() {"0", ""}
+    End Function
+
+    Public Function FnAccountScheduleDetails(ByVal strUniqueId As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String, ByVal dtFrDate As Object, ByVal BussDate As String, ByVal calling As String) As String()
+        Return FnEnquiryRows(strUniqueId, "LON_sAcctEnqSchedule", BranchId, ProductId, AccountId, FnEnquiryDate(dtFrDate), FnEnquiryDate(BussDate))
+    End Function
+
+    Public Function FnPDCDetails(ByVal strUniqueId As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String, ByVal dtFrDate As Object, ByVal BussDate As String, ByVal calling As String) As String()
+        Return FnEnquiryRows(strUniqueId, "LON_sAcctEnqPDC", BranchId, ProductId, AccountId, FnEnquiryDate(dtFrDate), FnEnquiryDate(BussDate))
+    End Function
+
+    Public Function FnAccountTDSDetails(ByVal strUniqueId As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String, ByVal dtFrDate As Object, ByVal BussDate As String, ByVal calling As String) As String()
+        Return FnEnquiryRows(strUniqueId, "DEP_sAcctEnqTDS", BranchId, ProductId, AccountId, FnEnquiryDate(dtFrDate), FnEnquiryDate(BussDate))
+    End Function
+
+    Public Function FnChequeDetails(ByVal strUniqueId As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String) As String()
+        Return FnEnquiryRows(strUniqueId, "SAM_sAcctEnqChqBook", BranchId, ProductId, AccountId)
+    End Function
+
+    Public Function FnStopChequeDetails(ByVal strUniqueId As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String) As String()
+        Return FnEnquiryRows(strUniqueId, "SAM_sAcctEnqStopChq", BranchId, ProductId, AccountId)
+    End Function
+
+    ''' <summary>
+    ''' The cheques of the account used in transactions, numbers FrChequeNo to ToChequeNo; "All"
+    ''' (the tab's default) or blank leaves that end open.
+    ''' </summary>
+    Public Function FnUsedChequeDetails(ByVal strUniqueId As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String, ByVal FrChequeNo As String, ByVal ToChequeNo As String) As String()
+        Return FnEnquiryRows(strUniqueId, "SAM_sAcctEnqUsedChq", BranchId, ProductId, AccountId, FnChequeNo(FrChequeNo), FnChequeNo(ToChequeNo))
+    End Function
+
+    Public Function FnLienDetl(ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String) As String()
+        Return FnEnquiryRows("LIEN_" & Guid.NewGuid().ToString(), "SAM_sAcctEnqLien", BranchId, ProductId, AccountId)
+    End Function
+
+    ''' <summary>
+    ''' "-1" and the account's customer id (column 0) as XML, or "0".
+    ''' </summary>
+    Public Function FnSelCustID(ByVal strrandom As String, ByVal BranchId As String, ByVal ProductId As String, ByVal AccountId As String) As String()
+        Return FnEnquiryRows(strrandom, "SAM_sAcctCustID", BranchId, ProductId, AccountId)
+    End Function
+
+    ''' <summary>
+    ''' Runs strSPName with the values in order on a connection of its own under strUniqueId.
+    ''' </summary>
+    Private Function FnEnquiryRows(ByVal strUniqueId As String, ByVal strSPName As String, ByVal ParamArray arrParam() As Object) As String()
+        Dim arrResult(2) As String
+        Dim colParam As New Collection
+        Try
+            For Each objParam As Object In arrParam
+                colParam.Add(objParam)
+            Next
+            arrResult(0) = "0"
+            objTxn.FuncCreateConnection(strUniqueId, objBConfg.GetCnStr)
+            Dim DsEnq As DataSet = objTxn.FuncSPRtnDS(strUniqueId, strSPName, colParam)
+            If DsEnq.Tables.Count > 0 AndAlso DsEnq.Tables(0).Rows.Count > 0 Then
+                arrResult(0) = "-1"
+                arrResult(1) = objTTDepr.FnDSToXML(DsEnq)
+            End If
+            Return arrResult
+        Finally
+            objTxn.FuncCloseConnection(strUniqueId)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' A tab's date: a Date as it is, text as dd-MM-yyyy (the tabs' inputs and the session's
+    ''' business date), dd/MM/yyyy or yyyy-MM-dd, else as the current culture reads it.
+    ''' </summary>
+    Private Function FnEnquiryDate(ByVal objDate As Object) As Date
+        Dim dtResult As Date
+        If TypeOf objDate Is Date Then Return CDate(objDate)
+        If Date.TryParseExact(Trim(CStr(objDate)), New String() {"dd-MM-yyyy", "dd/MM/yyyy", "yyyy-MM-dd"}, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, dtResult) Then Return dtResult
+        Return CDate(objDate)
+    End Function
+
+    Private Function FnChequeNo(ByVal strChequeNo As String) As Object
+        If Trim(strChequeNo) = "" OrElse UCase(Trim(strChequeNo)) = "ALL" Then Return Nothing
+        Return Trim(strChequeNo)
+    End Function
 End Class

@@ -74,7 +74,7 @@ stop_ldap() {
 start_web() {
     mkdir -p "$RUN/log" "$RUN/nginx" "$RUN/eventlog"
     stop_web
-    fastcgi-mono-server4 /applications=/:"$SRC" /socket=tcp:127.0.0.1:9081 \
+    (cd "$SRC" && exec fastcgi-mono-server4 /applications=/:"$SRC" /socket=tcp:127.0.0.1:9081) \
         >"$RUN/log/fastcgi.log" 2>&1 &
     echo $! > "$RUN/fastcgi.pid"
     sed -e "s#@RUN@#$RUN#g" -e "s#@SRC@#$SRC#g" "$ROOT/conf/nginx.conf" > "$RUN/nginx.conf"

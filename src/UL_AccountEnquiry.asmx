@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" Class="WELNONO.UL_AccountEnquiry" %>
