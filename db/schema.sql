@@ -132,23 +132,56 @@ CREATE TABLE SAM_tAddressType (
     AddDesc VARCHAR(100) NOT NULL
 );
 
--- Accounts and their enquiries, customer images
--- Customers and their stored images (ImgPath: the file's name under the ImgUpPath folder).
+-- Screen framework, query view and business look-ups
+-- Screen entries that wait for approval (by menu, screen, key value and branch), with the number
+-- of approvals they still need.
+CREATE TABLE FRW_tUnAuth (
+    PKID    INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    MnuID   VARCHAR(10)  NOT NULL,
+    ScrID   VARCHAR(20)  NOT NULL,
+    ScrMVal VARCHAR(100) NOT NULL,
+    OprBrID VARCHAR(10)  NOT NULL,
+    PendLvl INT          NOT NULL,
+    XmlStr  LONGTEXT     NOT NULL,
+    CrtdBy  VARCHAR(20)  NOT NULL,
+    CrtdDt  VARCHAR(30)  NOT NULL
+);
+
+-- Screen entries that users keep as drafts.
+CREATE TABLE FRW_tDraft (
+    PKID    INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    MnuID   VARCHAR(10)  NOT NULL,
+    ScrID   VARCHAR(20)  NOT NULL,
+    ScrMVal VARCHAR(100) NOT NULL,
+    OprBrID VARCHAR(10)  NOT NULL,
+    XmlStr  LONGTEXT     NOT NULL,
+    CrtdBy  VARCHAR(20)  NOT NULL,
+    CrtdDt  VARCHAR(30)  NOT NULL
+);
+
+-- The number of approvals the entries of a menu need (none when the menu has no row).
+CREATE TABLE FRW_tApprvLvl (
+    MnuID    VARCHAR(10) NOT NULL PRIMARY KEY REFERENCES SAM_tMenu (MnuID),
+    ApprvLvl INT         NOT NULL
+);
+
+-- The queries of the query view, by purpose: InputType 'S' a procedure called with the branch,
+-- 'Q' query text, 'V' a view.
+CREATE TABLE SAM_tQryVw (
+    Purp      VARCHAR(20)   NOT NULL PRIMARY KEY,
+    QryName   VARCHAR(100)  NOT NULL,
+    InputType CHAR(1)       NOT NULL,
+    Query     VARCHAR(1000) NOT NULL
+);
+
+-- Customers, products (PrdType LON loan, DEP deposit, SB savings) and the accounts opened under
+-- them, as the account enquiries keep them; the head of each product, and the cashiers.
 CREATE TABLE CUS_tCusMst (
     CusID   VARCHAR(20)  NOT NULL PRIMARY KEY,
     BrID    VARCHAR(10)  NOT NULL REFERENCES SAM_tBranch (BrID),
     CusName VARCHAR(100) NOT NULL
 );
 
-CREATE TABLE CUS_tImgDetl (
-    CusID   VARCHAR(20)  NOT NULL REFERENCES CUS_tCusMst (CusID),
-    Purpose VARCHAR(10)  NOT NULL,
-    ImgType VARCHAR(30)  NOT NULL,
-    ImgPath VARCHAR(200) NOT NULL,
-    PRIMARY KEY (CusID, Purpose, ImgType)
-);
-
--- Products (PrdType LON loan, DEP deposit, SB savings) and the accounts opened under them.
 CREATE TABLE SAM_tPrdMst (
     PrdID   VARCHAR(10)  NOT NULL PRIMARY KEY,
     PrdDesc VARCHAR(100) NOT NULL,
@@ -167,6 +200,39 @@ CREATE TABLE SAM_tAcctMst (
     RiskCat   VARCHAR(20)   NULL,
     RiskDt    DATE          NULL,
     PRIMARY KEY (BrID, PrdID, AcctID)
+);
+
+CREATE TABLE SAM_tPrdHead (
+    PrdID     VARCHAR(10) NOT NULL PRIMARY KEY REFERENCES SAM_tPrdMst (PrdID),
+    PrdHeadID VARCHAR(10) NOT NULL
+);
+
+CREATE TABLE CSH_tCashier (
+    CashierID   VARCHAR(20)  NOT NULL PRIMARY KEY,
+    CashierName VARCHAR(100) NOT NULL
+);
+
+-- Number series by purpose and branch (FRW_sSeqGetNext / FRW_sSeqSetNext): the last number taken.
+CREATE TABLE FRW_tSeq (
+    Purpose   VARCHAR(30) NOT NULL,
+    BrID      VARCHAR(10) NOT NULL DEFAULT '',
+    LastValue INT         NOT NULL DEFAULT 0,
+    Prefix    VARCHAR(10) NOT NULL DEFAULT '',
+    Suffix    VARCHAR(10) NOT NULL DEFAULT '',
+    PRIMARY KEY (Purpose, BrID)
+);
+
+-- The query view's example view: the staff users of every branch.
+CREATE VIEW SAM_vBrUsers AS SELECT BrID, UserID, UserGroupId FROM SAM_tUser;
+
+-- Accounts and their enquiries, customer images
+-- Customers' stored images (ImgPath: the file's name under the ImgUpPath folder).
+CREATE TABLE CUS_tImgDetl (
+    CusID   VARCHAR(20)  NOT NULL REFERENCES CUS_tCusMst (CusID),
+    Purpose VARCHAR(10)  NOT NULL,
+    ImgType VARCHAR(30)  NOT NULL,
+    ImgPath VARCHAR(200) NOT NULL,
+    PRIMARY KEY (CusID, Purpose, ImgType)
 );
 
 -- Transactions. AuthBy is NULL until the transaction is authorised; InstType CHQ is a cheque

@@ -48,15 +48,22 @@ INSERT INTO SAM_tAddressType (AddType, AddDesc) VALUES ('RES', 'Residence'), ('O
 INSERT INTO FRW_tSelQuery (Purpose, Query, QryType)
 VALUES ('AddressType', 'SELECT AddDesc AS ADDDESC, AddType AS ADDTYPE FROM SAM_tAddressType ORDER BY AddType', 'Q');
 
+-- Screen framework, query view and business look-ups
+-- The query view screen (GetIt shortcut QRYVW) and one query of each kind.
+INSERT INTO SAM_tMenu (MnuID, ParentID, MnuLevel, MnuName, ProgramName, ScreenID, Acronym, MenuSlNo) VALUES
+    ('SAMENQ', 'SAM', 2, 'Enquiry', '', '', NULL, 2),
+    ('SAMQRYVW', 'SAMENQ', 3, 'Query View', 'UL_QuerySelPage_View.aspx', 'SAMQRYVW', 'QRYVW', 1);
+INSERT INTO SAM_tRoleMenu (GrpID, MnuID, AccessRights) VALUES ('ADMIN', 'SAMENQ', 'V'), ('ADMIN', 'SAMQRYVW', 'V');
+INSERT INTO SAM_tQryVw (Purp, QryName, InputType, Query) VALUES
+    ('BRUSR', 'Users of the branch', 'S', 'SAM_sQryBrUsers'),
+    ('BRLST', 'Branches', 'Q', 'SELECT BrID, BrName, BussDt FROM SAM_tBranch ORDER BY BrID'),
+    ('USRVW', 'Users of every branch', 'V', 'SAM_vBrUsers');
+
 -- Accounts and their enquiries, customer images
 -- The transaction enquiry screen and its lists; its report URL is the screen's HDN_URL.
 INSERT INTO SAM_tMenu (MnuID, ParentID, MnuLevel, MnuName, ProgramName, ScreenID, Acronym, MenuSlNo) VALUES
-    ('ENQ', NULL, 1, 'Enquiry', '', '', NULL, 2),
-    ('ENQTXN', 'ENQ', 2, 'Transactions', '', '', NULL, 1),
-    ('TXNENQ', 'ENQTXN', 3, 'Transaction Enquiry', 'UL_TxnEnquiry_Rpt.aspx', 'TXNENQ', 'TXNENQ', 1);
-INSERT INTO SAM_tRoleMenu (GrpID, MnuID, AccessRights) VALUES
-    ('ADMIN', 'ENQ', 'EPV'), ('ADMIN', 'ENQTXN', 'EPV'), ('ADMIN', 'TXNENQ', 'EPV'),
-    ('TELLER', 'ENQ', 'EPV'), ('TELLER', 'ENQTXN', 'EPV'), ('TELLER', 'TXNENQ', 'EPV');
+    ('TXNENQ', 'SAMENQ', 3, 'Transaction Enquiry', 'UL_TxnEnquiry_Rpt.aspx', 'TXNENQ', 'TXNENQ', 2);
+INSERT INTO SAM_tRoleMenu (GrpID, MnuID, AccessRights) VALUES ('ADMIN', 'TXNENQ', 'EPV');
 INSERT INTO FRW_tSelQuery (Purpose, Query, QryType) VALUES
     ('ACS', 'SELECT ''Active'', ''A'' UNION ALL SELECT ''Closed'', ''C'' UNION ALL SELECT ''Dormant'', ''D''', 'Q'),
     ('TXNTYP', 'SELECT ''CREDIT'', ''C'' UNION ALL SELECT ''DEBIT'', ''D''', 'Q'),

@@ -440,6 +440,19 @@ Public Class clsUIFunctions
         End Try
     End Function
 
+    ''' <summary>
+    ''' The id of the entry of screen ScrId with the key fields KeyFields that waits for approval
+    ''' (FRW_sGetUnAuthId), on the connection StrTblName: "-1" and the id, or "0" when none waits.
+    ''' </summary>
+    Public Function FnGetUnAuthorizedId(ByVal StrTblName As String, ByVal ScrId As String, ByVal KeyFields As String) As String()
+        Dim ColParam As New Collection
+        ColParam.Add(ScrId)
+        ColParam.Add(KeyFields)
+        Dim DsUnAuth As DataSet = objTxn.FuncSPRtnDS(StrTblName, "FRW_sGetUnAuthId", ColParam)
+        If DsUnAuth.Tables(0).Rows.Count = 0 Then Return New String() {"0", ""}
+        Return New String() {"-1", CStr(DsUnAuth.Tables(0).Rows(0)(0))}
+    End Function
+
     '*******************************************************************
     '*Account enquiry tabs (UL_AccountEnquiry.asmx): each returns "-1" and the rows as XML, or "0"
     '*when the account has none. Dates come as Date or as the text of the tab's date inputs.
@@ -586,4 +599,5 @@ Public Class clsUIFunctions
         If Trim(strChequeNo) = "" OrElse UCase(Trim(strChequeNo)) = "ALL" Then Return Nothing
         Return Trim(strChequeNo)
     End Function
+
 End Class
