@@ -598,4 +598,69 @@ BEGIN
       FROM SAM_tLien WHERE BrID = p_BrID AND PrdID = p_PrdID AND AcctID = p_AcctID ORDER BY LienDt;
 END //
 
+-- The number of the role's menu entries that open the screen.
+CREATE OR REPLACE PROCEDURE SAM_sIsMnuValid(IN p_ScrID VARCHAR(20), IN p_RoleID VARCHAR(20))
+BEGIN
+    SELECT COUNT(*) AS Valid FROM SAM_tMenu m JOIN SAM_tRoleMenu r ON r.MnuID = m.MnuID
+     WHERE m.ScreenID = p_ScrID AND r.GrpID = p_RoleID;
+END //
+
+-- Waiting entries of the screens (FRW_tUnAuth): queue, change, approve, remove.
+CREATE OR REPLACE PROCEDURE FRW_sUnAuthInsert(IN p_MnuID VARCHAR(10), IN p_ScrMVal VARCHAR(100), IN p_OprBrID VARCHAR(10), IN p_ScrID VARCHAR(20),
+                                              IN p_Xml LONGTEXT, IN p_UserID VARCHAR(20), IN p_LogDt VARCHAR(30))
+BEGIN
+    INSERT INTO FRW_tUnAuth (MnuID, ScrID, ScrMVal, OprBrID, PendLvl, XmlStr, CrtdBy, CrtdDt)
+    VALUES (p_MnuID, p_ScrID, p_ScrMVal, p_OprBrID, COALESCE((SELECT ApprvLvl FROM FRW_tApprvLvl WHERE MnuID = p_MnuID), 1),
+            p_Xml, p_UserID, p_LogDt);
+    SELECT LAST_INSERT_ID() AS PKID;
+END //
+
+CREATE OR REPLACE PROCEDURE FRW_sUnAuthUpdate(IN p_MnuID VARCHAR(10), IN p_ScrMVal VARCHAR(100), IN p_OprBrID VARCHAR(10), IN p_Xml LONGTEXT,
+                                              IN p_ModBy VARCHAR(20), IN p_ModDt VARCHAR(30))
+BEGIN
+    UPDATE FRW_tUnAuth SET XmlStr = p_Xml WHERE MnuID = p_MnuID AND ScrMVal = p_ScrMVal AND OprBrID = p_OprBrID;
+    SELECT ROW_COUNT() AS Updated;
+END //
+
+-- Status 0: none waits; 5: the approver queued it; 3: approved, approvals still pending; 1: the
+-- last approval, with the entry's row in a second result.
+CREATE OR REPLACE PROCEDURE FRW_sUnAuthApprove(IN p_MnuID VARCHAR(10), IN p_ScrMVal VARCHAR(100), IN p_OprBrID VARCHAR(10), IN p_UserID VARCHAR(20))
+BEGIN
+    DECLARE v_PKID INT;
+    DECLARE v_Lvl INT;
+    DECLARE v_By VARCHAR(20);
+    SELECT PKID, PendLvl, CrtdBy INTO v_PKID, v_Lvl, v_By FROM FRW_tUnAuth
+     WHERE MnuID = p_MnuID AND ScrMVal = p_ScrMVal AND OprBrID = p_OprBrID LIMIT 1;
+    IF v_PKID IS NULL THEN
+        SELECT '0' AS Status;
+    ELSEIF v_By = p_UserID THEN
+        SELECT '5' AS Status;
+    ELSEIF v_Lvl > 1 THEN
+        UPDATE FRW_tUnAuth SET PendLvl = PendLvl - 1 WHERE PKID = v_PKID;
+        SELECT '3' AS Status;
+    ELSE
+        SELECT '1' AS Status;
+        SELECT XmlStr, PKID FROM FRW_tUnAuth WHERE PKID = v_PKID;
+    END IF;
+END //
+
+CREATE OR REPLACE PROCEDURE FRW_sUnAuthDelete(IN p_MnuID VARCHAR(10), IN p_ScrMVal VARCHAR(100), IN p_OprBrID VARCHAR(10))
+BEGIN
+    DELETE FROM FRW_tUnAuth WHERE MnuID = p_MnuID AND ScrMVal = p_ScrMVal AND OprBrID = p_OprBrID;
+    SELECT ROW_COUNT() AS Deleted;
+END //
+
+-- A number series' last number taken (Value), or no row; and setting one up.
+CREATE OR REPLACE PROCEDURE FRW_sSeqGetCurrent(IN p_Purpose VARCHAR(30), IN p_BrID VARCHAR(10))
+BEGIN
+    SELECT LastValue AS Value FROM FRW_tSeq WHERE Purpose = p_Purpose AND BrID = p_BrID;
+END //
+
+CREATE OR REPLACE PROCEDURE FRW_sSeqInit(IN p_Purpose VARCHAR(30), IN p_BrID VARCHAR(10), IN p_Last INT, IN p_Prefix VARCHAR(10),
+                                         IN p_Suffix VARCHAR(10))
+BEGIN
+    INSERT IGNORE INTO FRW_tSeq (Purpose, BrID, LastValue, Prefix, Suffix) VALUES (p_Purpose, p_BrID, p_Last, p_Prefix, p_Suffix);
+    SELECT ROW_COUNT() AS Created;
+END //
+
 DELIMITER ;

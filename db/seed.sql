@@ -63,7 +63,7 @@ INSERT INTO SAM_tQryVw (Purp, QryName, InputType, Query) VALUES
 -- The transaction enquiry screen and its lists; its report URL is the screen's HDN_URL.
 INSERT INTO SAM_tMenu (MnuID, ParentID, MnuLevel, MnuName, ProgramName, ScreenID, Acronym, MenuSlNo) VALUES
     ('TXNENQ', 'SAMENQ', 3, 'Transaction Enquiry', 'UL_TxnEnquiry_Rpt.aspx', 'TXNENQ', 'TXNENQ', 2);
-INSERT INTO SAM_tRoleMenu (GrpID, MnuID, AccessRights) VALUES ('ADMIN', 'TXNENQ', 'EPV');
+INSERT INTO SAM_tRoleMenu (GrpID, MnuID, AccessRights) VALUES ('ADMIN', 'TXNENQ', 'EPL');
 INSERT INTO FRW_tSelQuery (Purpose, Query, QryType) VALUES
     ('ACS', 'SELECT ''Active'', ''A'' UNION ALL SELECT ''Closed'', ''C'' UNION ALL SELECT ''Dormant'', ''D''', 'Q'),
     ('TXNTYP', 'SELECT ''CREDIT'', ''C'' UNION ALL SELECT ''DEBIT'', ''D''', 'Q'),

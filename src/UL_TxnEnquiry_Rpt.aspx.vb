@@ -124,4 +124,129 @@ Partial Public Class UL_TxnEnquiry_Rpt
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
 
     End Sub
+
+#Region " Screen functions "
+    ''' <summary>
+    ''' The screen's captions, one DETAIL/Table per field (PageCtlName, PageCtlCaption), which
+    ''' ProcAsgnValToCaptn localises and the OM and BL read their message captions from.
+    ''' </summary>
+    Public Function FnXMLforCaption() As String
+        Dim strCaptions() As String = {"PGCaption|Transaction Enquiry", "TdyTxn|Todays Transaction", "TranId|Transaction Id", _
+            "BrId|Branch Id", "PrdId|Product Id", "AcctId|Account Id", "BO|Business Operation", "SO|Settlement Options", _
+            "AccSta|Account Status", "IBT|IBT Only", "StrtDt|Start Date", "EndDt|End Date", "LowAmt|Lower Amt", _
+            "UpAmt|Upper Amount", "EntBy|Entered By", "DelTxns|Deleted Transactions", "UnauthTxns|Unauthorized Transactions", _
+            "InstType|Instrument Type", "InstId|Instrument Id", "AuthBy|Authorised By", "Ledger|Ledger", "CrDr|Credit/Debit"}
+        Dim strXml As String = "<DETAIL>"
+        For Each strCaption As String In strCaptions
+            strXml &= "<Table><PageCtlName>" & Split(strCaption, "|")(0) & "</PageCtlName><PageCtlCaption>" & Split(strCaption, "|")(1) & "</PageCtlCaption></Table>"
+        Next
+        Return strXml & "</DETAIL>"
+    End Function
+
+    ''' <summary>
+    ''' Hands the screen XML of the form to an OM function and takes its answer back: the entity
+    ''' variables, the fields and the messages (StrRtnErrMsg). Returns the OM's status.
+    ''' </summary>
+    Private Function FnCallOM(ByVal strFunction As String, Optional ByVal CtlName As String = "", Optional ByVal EventName As String = "") As String
+        Dim SAM_31 As String()
+        FnChangeColValues("evDateTime", Format(Now.Date, Global_asax.DateFormat) & "  " & Now.TimeOfDay.ToString, False)
+        Dim strXml As String = objXmlMsg.FuncSetXMLString(ColnEntVar, dsFlds, StrErrMsg)
+        Select Case strFunction
+            Case "Init"
+                SAM_31 = objOMan.FnInitPage(strXml, blnAllowOverride)
+            Case "Event"
+                SAM_31 = objOMan.FnCallFrmUIEvent(strXml, CtlName, EventName, blnAllowOverride)
+            Case Else
+                SAM_31 = objOMan.FnSetToDB(strXml, blnAllowOverride)
+        End Select
+        objXmlMsg.FuncGetXMLString(SAM_31(1), ColnEntVar, dsFlds, StrRtnErrMsg, StrDetXmlSchema)
+        FnExecuteTask()
+        Return SAM_31(0)
+    End Function
+
+    Public Function FnPageInitFuncs() As String
+        FnAssignToDataset()
+        Return FnCallOM("Init")
+    End Function
+
+    Public Function FnUIEventRtnFuncs(ByVal CtlName As String, ByVal EventName As String) As String
+        FnAssignToDataset()
+        Return FnCallOM("Event", CtlName, EventName)
+    End Function
+
+    ''' <summary>
+    ''' Execute (E): the OM validates the form and searches; the transactions found (TBLCONTROL
+    ''' DSet) fill the grid and are kept for the postbacks that follow.
+    ''' </summary>
+    Public Function FnExecuteValues() As String
+        FnAssignToDataset()
+        FnExecuteValues = FnCallOM("SetToDB")
+        If FnExecuteValues = "-1" Then
+            Dim dsGrid As New DataSet
+            If FnChkDBNull(dsFlds.Tables("TBLCONTROL").Rows(0)("DSet"), "String") <> "" Then
+                dsGrid = objTdll.FnXMLToDS(dsFlds.Tables("TBLCONTROL").Rows(0)("DSet"))
+            End If
+            Session("GrdValue") = dsGrid
+            Session("flg") = 3
+            TTSFieldDtls.DataSource = dsGrid
+            HdnDSet.Value = FnChkDBNull(dsFlds.Tables("TBLCONTROL").Rows(0)("DSet"), "String")
+        End If
+    End Function
+
+    ''' <summary>
+    ''' Print (P): the form is validated and searched as on Execute; the report code stays in the
+    ''' session for the report window.
+    ''' </summary>
+    Public Function FnPrintValues() As String
+        FnChangeColValues("evOprtnTag", "E")
+        FnPrintValues = FnExecuteValues()
+        FnChangeColValues("evOprtnTag", "P")
+        Session("evRptCode") = FnRtnColValue("evRptCode")
+    End Function
+
+    ''' <summary>
+    ''' Clear (L): the form's fields and the grid.
+    ''' </summary>
+    Public Function FnClearDataset()
+        With dsFlds.Tables("TBLCONTROL").Rows(0)
+            For Each dcFld As DataColumn In dsFlds.Tables("TBLCONTROL").Columns
+                .Item(dcFld) = DBNull.Value
+            Next
+        End With
+        ProcClearOMTaskDS(dsFlds)
+    End Function
+
+    Public Function FnClearCtls()
+        Session.Remove("GrdValue")
+        TTSFieldDtls.DataSource = Nothing
+        FnRetriveFromDs()
+    End Function
+
+    Public Function FnFocusToFirstCtl()
+        SetFocus("TXTTranId")
+    End Function
+
+    ''' <summary>
+    ''' The OM's tasks (evTaskName, separated by "|"): the date fields are disabled or enabled, and
+    ''' the browser runs FnExecuteTasks for each.
+    ''' </summary>
+    Public Function FnExecuteTask(Optional ByVal IsFromPB As Boolean = False) As String
+        Dim strScript As String = ""
+        If FnRtnColValue("evTaskName") = "" Then Exit Function
+        For Each strTask As String In Split(FnRtnColValue("evTaskName"), "|")
+            Select Case strTask
+                Case "Tsk_StartDateDisable"
+                    TTDStrtDt.Enabled = False
+                Case "Tsk_EndDateDisable"
+                    TTDEndDt.Enabled = False
+                Case "Tsk_Enable"
+                    TTDStrtDt.Enabled = True
+                Case "Tsk_EndDateEnable"
+                    TTDEndDt.Enabled = True
+            End Select
+            strScript &= "FnExecuteTasks('" & strTask & "');"
+        Next
+        RegisterStartupScript(If(IsFromPB, "DefaultExecuteTask", "ExecuteTask"), "<SCRIPT language='javascript'>" & strScript & "</SCRIPT>")
+    End Function
+#End Region
 End Class

@@ -18,6 +18,7 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         ''' </summary>
         Public Enum UdtTransactionLevel
             ReadCommitted = IsolationLevel.ReadCommitted
+            DirtyRead = IsolationLevel.ReadUncommitted
         End Enum
 
         ''' <summary>
@@ -102,10 +103,11 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         End Function
 
         ''' <summary>
-        ''' Runs strSQL with the values of ColParam for its ? marks. An id with no open connection
-        ''' gets one (COMMON) for this call only.
+        ''' Runs strSQL with the values of ColParam for its ? marks. An id with no open connection,
+        ''' or no id (Nothing), gets one (COMMON) for this call only.
         ''' </summary>
         Private Function FnRun(ByVal UniqueId As String, ByVal strSQL As String, ByVal ColParam As Collection) As DataSet
+            If UniqueId Is Nothing Then UniqueId = Guid.NewGuid().ToString()
             Dim blnOwnConnection As Boolean = FuncCreateConnection(UniqueId, "COMMON")
             Try
                 Dim cmd As MySqlCommand

@@ -79,5 +79,75 @@ Namespace Global.WELNONOFRW.FRW.TTUnAuthorized
             colParam.Add(StrBrId)
             Return New String() {"-1", CStr(objDB.FuncSPRtnDS(struniqueid, "FRW_sUnAuthDelRecs", colParam).Tables(0).Rows(0)(0))}
         End Function
+
+        ''' <summary>
+        ''' Queues the screen XML strXml of the entry strScrMVal of a menu for approval at the branch
+        ''' (FRW_sUnAuthInsert), needing the menu's approval levels: "-1" and the entry's id.
+        ''' </summary>
+        Public Function FnInsertUnAuth(ByVal UnqID As String, ByVal strMnuID As String, ByVal strScrMVal As String, ByVal strOprBrID As String, ByVal strScrID As String, ByVal strUsrID As String, ByVal strLogDt As String, ByVal strXml As String) As String()
+            Dim colParam As New Collection
+            colParam.Add(strMnuID)
+            colParam.Add(strScrMVal)
+            colParam.Add(strOprBrID)
+            colParam.Add(strScrID)
+            colParam.Add(strXml)
+            colParam.Add(strUsrID)
+            colParam.Add(strLogDt)
+            Return New String() {"-1", CStr(objDB.FuncSPRtnDS(UnqID, "FRW_sUnAuthInsert", colParam).Tables(0).Rows(0)(0))}
+        End Function
+
+        ''' <summary>
+        ''' Replaces the screen XML of the waiting entry (FRW_sUnAuthUpdate): "-1" and the number of
+        ''' entries changed.
+        ''' </summary>
+        Public Function FnUpdateUnAuth(ByVal UnqID As String, ByVal strMnuID As String, ByVal strScrMVal As String, ByVal strOprBrID As String, ByVal strScrID As String, ByVal strXml As String, ByVal strModBy As String, ByVal strModDt As String) As String()
+            Dim colParam As New Collection
+            colParam.Add(strMnuID)
+            colParam.Add(strScrMVal)
+            colParam.Add(strOprBrID)
+            colParam.Add(strXml)
+            colParam.Add(strModBy)
+            colParam.Add(strModDt)
+            Return New String() {"-1", CStr(objDB.FuncSPRtnDS(UnqID, "FRW_sUnAuthUpdate", colParam).Tables(0).Rows(0)(0))}
+        End Function
+
+        ''' <summary>
+        ''' One approval of the waiting entry by strUsrID (FRW_sUnAuthApprove): "1" and the XML of
+        ''' its row (the screen XML first, then its id) when it was the last one needed, "3" when
+        ''' more are pending, "5" when the user queued the entry, "0" when none waits.
+        ''' </summary>
+        Public Function FnApprove(ByVal UnqID As String, ByVal strMnuID As String, ByVal strScrMVal As String, ByVal strOprBrID As String, ByVal strUsrID As String, ByVal strLogDt As String) As String()
+            Dim colParam As New Collection
+            colParam.Add(strMnuID)
+            colParam.Add(strScrMVal)
+            colParam.Add(strOprBrID)
+            colParam.Add(strUsrID)
+            Dim ds As DataSet = objDB.FuncSPRtnDS(UnqID, "FRW_sUnAuthApprove", colParam)
+            Dim strStatus As String = CStr(ds.Tables(0).Rows(0)(0))
+            If strStatus <> "1" Then Return New String() {strStatus, ""}
+            Dim dsRow As New DataSet
+            dsRow.Tables.Add(ds.Tables(1).Copy())
+            Return New String() {strStatus, dsRow.GetXml()}
+        End Function
+
+        ''' <summary>
+        ''' Rejects the waiting entry, which is removed (FRW_sUnAuthDelete): "-1", or "0" when none
+        ''' waits.
+        ''' </summary>
+        Public Function FnReject(ByVal UnqID As String, ByVal strMnuID As String, ByVal strScrMVal As String, ByVal strOprBrID As String) As String()
+            Return FnDeleteUnAuth(UnqID, strMnuID, strScrMVal, strOprBrID)
+        End Function
+
+        ''' <summary>
+        ''' Removes the waiting entry (FRW_sUnAuthDelete): "-1", or "0" when none waits.
+        ''' </summary>
+        Public Function FnDeleteUnAuth(ByVal UnqID As String, ByVal strMnuID As String, ByVal strScrMVal As String, ByVal strOprBrID As String) As String()
+            Dim colParam As New Collection
+            colParam.Add(strMnuID)
+            colParam.Add(strScrMVal)
+            colParam.Add(strOprBrID)
+            Dim strCount As String = CStr(objDB.FuncSPRtnDS(UnqID, "FRW_sUnAuthDelete", colParam).Tables(0).Rows(0)(0))
+            Return New String() {If(strCount = "0", "0", "-1"), strCount}
+        End Function
     End Class
 End Namespace

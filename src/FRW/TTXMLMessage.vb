@@ -100,5 +100,33 @@ Namespace Global.WELNONOFRW.FRW.TTXMLMessage
             End If
             Return ds
         End Function
+
+        ''' <summary>
+        ''' The caption of the field StrFldNm of the table StrtblNm in the screen's caption XML (an
+        ''' element of that name under one of the table's name, or the PageCtlCaption of the field's
+        ''' DETAIL/Table entry as the pages build it), or the field name when it has none.
+        ''' </summary>
+        Public Shared Function FnReadCaption(ByVal _ScrXmlCaption As String, ByVal StrtblNm As String, ByVal StrFldNm As String) As String
+            If _ScrXmlCaption <> "" Then
+                Dim xmlDoc As New XmlDocument
+                xmlDoc.LoadXml(_ScrXmlCaption)
+                Dim xnCaption As XmlNode = xmlDoc.SelectSingleNode("//" & StrtblNm & "/" & StrFldNm)
+                If xnCaption Is Nothing Then xnCaption = xmlDoc.SelectSingleNode("DETAIL/Table[PageCtlName='" & StrFldNm & "']/PageCtlCaption")
+                If xnCaption IsNot Nothing Then Return xnCaption.InnerText
+            End If
+            Return StrFldNm
+        End Function
+
+        ''' <summary>
+        ''' The message text with its places {0}, {1}, ... filled by the parameters of StrMsgParam, which
+        ''' are separated by "|".
+        ''' </summary>
+        Public Shared Function FnAssgnMsgParam(ByVal StrMsgParam As String, ByVal strerrmsg1 As String) As String
+            Dim strParams() As String = Split(StrMsgParam, "|")
+            For i As Integer = 0 To UBound(strParams)
+                strerrmsg1 = Replace(strerrmsg1, "{" & i & "}", strParams(i))
+            Next
+            Return strerrmsg1
+        End Function
     End Class
 End Namespace

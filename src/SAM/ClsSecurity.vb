@@ -187,5 +187,19 @@ Public Class ClsSecurity
         End If
     End Function
 
+    ''' <summary>
+    ''' Whether the role strRoleID may open the screen strScrID (SAM_sIsMnuValid): "-1", else "0"
+    ''' and StrErrMsg with the message V105.
+    ''' </summary>
+    Public Function FuncisMnuValid(ByVal strUnqID As String, ByVal strUsrID As Object, ByVal strScrID As String, ByVal strDateTime As String, ByVal strBrID As Object, ByVal strRoleID As Object, ByVal StrErrMsg As String) As String()
+        Dim colParam As New Collection
+        colParam.Add(strScrID)
+        colParam.Add(CStr(strRoleID))
+        If CInt(ObjDB.FuncSPRtnDS(strUnqID, "SAM_sIsMnuValid", colParam).Tables(0).Rows(0)(0)) > 0 Then
+            Return New String() {"-1", StrErrMsg}
+        End If
+        Dim strLang As String = CStr(System.Web.HttpContext.Current.Session("evUsrBrwLang"))
+        Return New String() {"0", New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage().FuncAppendMessage(StrErrMsg, "V105", "Validation", objTDll.FNReadResource("V105", If(strLang = "", "en-US", strLang), "MSG"))}
+    End Function
 End Class
 End Namespace
