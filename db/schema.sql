@@ -174,16 +174,13 @@ CREATE TABLE SAM_tQryVw (
     Query     VARCHAR(1000) NOT NULL
 );
 
--- Products, cashiers, customers, accounts and loans, as far as the look-ups read them.
+-- Customers, products (PrdType LON loan, DEP deposit, SB savings) and the accounts opened under
+-- them, as the account enquiries keep them; the head of each product, and the cashiers.
+-- Products as the product configuration creates them (SAM_tPrdIntRate).
 CREATE TABLE SAM_tProduct (
     PrdID     VARCHAR(10)  NOT NULL PRIMARY KEY,
     PrdName   VARCHAR(100) NOT NULL,
     PrdHeadID VARCHAR(10)  NOT NULL
-);
-
-CREATE TABLE CSH_tCashier (
-    CashierID   VARCHAR(20)  NOT NULL PRIMARY KEY,
-    CashierName VARCHAR(100) NOT NULL
 );
 
 CREATE TABLE CUS_tCusMst (
@@ -192,17 +189,34 @@ CREATE TABLE CUS_tCusMst (
     CusName VARCHAR(100) NOT NULL
 );
 
-CREATE TABLE SAM_tAcct (
-    BrID   VARCHAR(10) NOT NULL REFERENCES SAM_tBranch (BrID),
-    PrdID  VARCHAR(10) NOT NULL REFERENCES SAM_tProduct (PrdID),
-    AcctID VARCHAR(20) NOT NULL,
-    CusID  VARCHAR(20) NOT NULL REFERENCES CUS_tCusMst (CusID),
+CREATE TABLE SAM_tPrdMst (
+    PrdID   VARCHAR(10)  NOT NULL PRIMARY KEY,
+    PrdDesc VARCHAR(100) NOT NULL,
+    PrdType CHAR(3)      NOT NULL
+);
+
+CREATE TABLE SAM_tAcctMst (
+    BrID      VARCHAR(10)   NOT NULL REFERENCES SAM_tBranch (BrID),
+    PrdID     VARCHAR(10)   NOT NULL REFERENCES SAM_tPrdMst (PrdID),
+    AcctID    VARCHAR(20)   NOT NULL,
+    CusID     VARCHAR(20)   NOT NULL REFERENCES CUS_tCusMst (CusID),
+    OpenDt    DATE          NOT NULL,
+    Status    CHAR(1)       NOT NULL,
+    SanctnAmt DECIMAL(18,2) NOT NULL DEFAULT 0,
+    IntRate   DECIMAL(6,2)  NOT NULL DEFAULT 0,
+    RiskCat   VARCHAR(20)   NULL,
+    RiskDt    DATE          NULL,
     PRIMARY KEY (BrID, PrdID, AcctID)
 );
 
-CREATE TABLE LON_tLoan (
-    LnNo  VARCHAR(20) NOT NULL PRIMARY KEY,
-    CusID VARCHAR(20) NOT NULL REFERENCES CUS_tCusMst (CusID)
+CREATE TABLE SAM_tPrdHead (
+    PrdID     VARCHAR(10) NOT NULL PRIMARY KEY REFERENCES SAM_tPrdMst (PrdID),
+    PrdHeadID VARCHAR(10) NOT NULL
+);
+
+CREATE TABLE CSH_tCashier (
+    CashierID   VARCHAR(20)  NOT NULL PRIMARY KEY,
+    CashierName VARCHAR(100) NOT NULL
 );
 
 -- The query view's example view: the staff users of every branch.
@@ -430,7 +444,7 @@ CREATE TABLE FRW_tDenomination (
     DenomVal  DECIMAL(12,2) NOT NULL
 );
 
--- Customer images and data export
+-- Accounts and their enquiries, customer images
 -- Customers' stored images (ImgPath: the file's name under the ImgUpPath folder).
 CREATE TABLE CUS_tImgDetl (
     CusID   VARCHAR(20)  NOT NULL REFERENCES CUS_tCusMst (CusID),
@@ -440,6 +454,117 @@ CREATE TABLE CUS_tImgDetl (
     PRIMARY KEY (CusID, Purpose, ImgType)
 );
 
+-- Transactions. AuthBy is NULL until the transaction is authorised; InstType CHQ is a cheque
+-- with its number in InstID.
+CREATE TABLE SAM_tTxn (
+    TxnID     VARCHAR(20)   NOT NULL PRIMARY KEY,
+    BrID      VARCHAR(10)   NOT NULL,
+    PrdID     VARCHAR(10)   NOT NULL,
+    AcctID    VARCHAR(20)   NOT NULL,
+    TxnDt     DATE          NOT NULL,
+    CrDr      CHAR(1)       NOT NULL,
+    Amount    DECIMAL(18,2) NOT NULL,
+    Ledger    VARCHAR(10)   NOT NULL,
+    InstType  VARCHAR(10)   NOT NULL DEFAULT '',
+    InstID    VARCHAR(20)   NOT NULL DEFAULT '',
+    Narration VARCHAR(100)  NOT NULL DEFAULT '',
+    EntBy     VARCHAR(20)   NOT NULL,
+    AuthBy    VARCHAR(20)   NULL,
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+-- Charges on an account: PF processing fee, RC renewal charge.
+CREATE TABLE SAM_tAcctChrg (
+    BrID     VARCHAR(10)   NOT NULL,
+    PrdID    VARCHAR(10)   NOT NULL,
+    AcctID   VARCHAR(20)   NOT NULL,
+    ChrgType VARCHAR(2)    NOT NULL,
+    ChrgDt   DATE          NOT NULL,
+    Amount   DECIMAL(18,2) NOT NULL,
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+-- Cheque books issued, stopped cheques and liens on an account.
+CREATE TABLE SAM_tChqBook (
+    BrID      VARCHAR(10) NOT NULL,
+    PrdID     VARCHAR(10) NOT NULL,
+    AcctID    VARCHAR(20) NOT NULL,
+    FromChqNo INT         NOT NULL,
+    ToChqNo   INT         NOT NULL,
+    IssueDt   DATE        NOT NULL,
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+CREATE TABLE SAM_tStopChq (
+    BrID   VARCHAR(10)  NOT NULL,
+    PrdID  VARCHAR(10)  NOT NULL,
+    AcctID VARCHAR(20)  NOT NULL,
+    ChqNo  INT          NOT NULL,
+    StopDt DATE         NOT NULL,
+    Reason VARCHAR(100) NOT NULL,
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+CREATE TABLE SAM_tLien (
+    BrID    VARCHAR(10)   NOT NULL,
+    PrdID   VARCHAR(10)   NOT NULL,
+    AcctID  VARCHAR(20)   NOT NULL,
+    LienID  VARCHAR(20)   NOT NULL PRIMARY KEY,
+    LienDt  DATE          NOT NULL,
+    LienAmt DECIMAL(18,2) NOT NULL,
+    Remarks VARCHAR(100)  NOT NULL DEFAULT '',
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+-- A loan's repayment schedule, its post-dated cheques, and the loans refinanced under a
+-- refinance id.
+CREATE TABLE LON_tSchedule (
+    BrID      VARCHAR(10)   NOT NULL,
+    PrdID     VARCHAR(10)   NOT NULL,
+    AcctID    VARCHAR(20)   NOT NULL,
+    InstNo    INT           NOT NULL,
+    DueDt     DATE          NOT NULL,
+    Principal DECIMAL(18,2) NOT NULL,
+    Interest  DECIMAL(18,2) NOT NULL,
+    PaidAmt   DECIMAL(18,2) NOT NULL DEFAULT 0,
+    PRIMARY KEY (BrID, PrdID, AcctID, InstNo),
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+CREATE TABLE LON_tPDC (
+    BrID   VARCHAR(10)   NOT NULL,
+    PrdID  VARCHAR(10)   NOT NULL,
+    AcctID VARCHAR(20)   NOT NULL,
+    ChqNo  VARCHAR(20)   NOT NULL,
+    ChqDt  DATE          NOT NULL,
+    Amount DECIMAL(18,2) NOT NULL,
+    Status VARCHAR(10)   NOT NULL,
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+CREATE TABLE LON_tRefinance (
+    RefinanceID VARCHAR(20)   NOT NULL,
+    BrID        VARCHAR(10)   NOT NULL,
+    PrdID       VARCHAR(10)   NOT NULL,
+    AcctID      VARCHAR(20)   NOT NULL,
+    RefiDt      DATE          NOT NULL,
+    RefiAmt     DECIMAL(18,2) NOT NULL,
+    PRIMARY KEY (RefinanceID, BrID, PrdID, AcctID),
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+-- Tax deducted at source from a deposit's interest.
+CREATE TABLE DEP_tTDS (
+    BrID   VARCHAR(10)   NOT NULL,
+    PrdID  VARCHAR(10)   NOT NULL,
+    AcctID VARCHAR(20)   NOT NULL,
+    TDSDt  DATE          NOT NULL,
+    IntAmt DECIMAL(18,2) NOT NULL,
+    TDSAmt DECIMAL(18,2) NOT NULL,
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+-- Customer images and data export
 -- Uploaded images that wait for another user than CrtdBy to approve them into CUS_tImgDetl.
 CREATE TABLE CUS_tImgDetlUnAuth (
     CusID   VARCHAR(20)  NOT NULL REFERENCES CUS_tCusMst (CusID),

@@ -30,3 +30,22 @@ INSERT INTO CUS_tImgDetl (CusID, Purpose, ImgType, ImgPath) VALUES
     ('IMG16B', 'CUS', 'Photo', 'IMG16B_Photo.png'), ('IMG16E', 'CUS', 'Photo', 'IMG16E_Photo.png');
 INSERT INTO CUS_tImgDetlUnAuth (CusID, Purpose, ImgType, ImgPath, CrtdBy) VALUES
     ('IMG16C', 'CUS', 'Signature', 'IMG16C_Sign.png', 'img16maker'), ('IMG16D', 'CUS', 'Photo', 'IMG16D_Photo.png', 'img16maker');
+
+-- Query view and business look-ups
+-- A branch with no staff users, a loan and a savings account of one customer, a cashier, and
+-- entries waiting for approval.
+INSERT INTO SAM_tBranch (BrID, BnkID, BrName, BrLCy, BussDt) VALUES ('Q8', 'WB', 'Empty Branch', 'INR', CURDATE());
+INSERT INTO CUS_tCusMst (CusID, BrID, CusName) VALUES ('Q8CUS1', '1', 'Asha Rao');
+INSERT INTO SAM_tPrdMst (PrdID, PrdDesc, PrdType) VALUES ('Q8LN', 'Home Loan', 'LON'), ('Q8SB', 'Savings', 'SB');
+INSERT INTO SAM_tPrdHead (PrdID, PrdHeadID) VALUES ('Q8LN', 'HL01');
+INSERT INTO SAM_tAcctMst (BrID, PrdID, AcctID, CusID, OpenDt, Status) VALUES
+    ('1', 'Q8LN', 'Q8L001', 'Q8CUS1', CURDATE(), 'A'), ('1', 'Q8SB', 'Q8S001', 'Q8CUS1', CURDATE(), 'A');
+INSERT INTO CSH_tCashier (CashierID, CashierName) VALUES ('Q8CSH', 'Ravi Kumar');
+INSERT INTO FRW_tUnAuth (MnuID, ScrID, ScrMVal, OprBrID, PendLvl, XmlStr, CrtdBy, CrtdDt) VALUES
+    ('SAMQRYVW', 'SAMQRYVW', 'Q8KEY', '1', 2, '<SCRXML />', 'admin', ''),
+    ('SAMQRYVW', 'Q8SCR', 'Q8GRP', '1', 1, '<SCRXML />', 'admin', '');
+
+-- Accounts and their enquiries, customer images
+-- An account with no transactions, schedule, cheques or images.
+INSERT INTO CUS_tCusMst (CusID, BrID, CusName) VALUES ('ENQCUS', '1', 'Enquiry Customer');
+INSERT INTO SAM_tAcctMst (BrID, PrdID, AcctID, CusID, OpenDt, Status) VALUES ('1', 'SB', 'ENQ1', 'ENQCUS', CURDATE(), 'A');
