@@ -30,6 +30,9 @@ INSERT INTO CUS_tImgDetl (CusID, Purpose, ImgType, ImgPath) VALUES
     ('IMG16B', 'CUS', 'Photo', 'IMG16B_Photo.png'), ('IMG16E', 'CUS', 'Photo', 'IMG16E_Photo.png');
 INSERT INTO CUS_tImgDetlUnAuth (CusID, Purpose, ImgType, ImgPath, CrtdBy) VALUES
     ('IMG16C', 'CUS', 'Signature', 'IMG16C_Sign.png', 'img16maker'), ('IMG16D', 'CUS', 'Photo', 'IMG16D_Photo.png', 'img16maker');
+-- Savings accounts of IMG16A (no stored image) and IMG16E.
+INSERT INTO SAM_tAcctMst (BrID, PrdID, AcctID, CusID, OpenDt, Status) VALUES
+    ('1', 'SB', 'IMG16A1', 'IMG16A', CURDATE(), 'A'), ('1', 'SB', 'IMG16E1', 'IMG16E', CURDATE(), 'A');
 
 -- Query view and business look-ups
 -- A branch with no staff users, a loan and a savings account of one customer, a cashier, and

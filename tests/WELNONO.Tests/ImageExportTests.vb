@@ -5,7 +5,7 @@ Imports Xunit
 
 ''' <summary>
 ''' The repayment schedule report (job 70), the data export (71) and the customer images: upload
-''' (73), delete (74), approval (75) and the image of an account (76). The classes that no page
+''' (73), delete (74), approval (75) and the photo of an account (76). The classes that no page
 ''' calls are called as their screen would: with the screen XML of its entity variables and tables.
 ''' </summary>
 Public Class ImageExportTests
@@ -163,6 +163,29 @@ Public Class ImageExportTests
         Assert.False(File.Exists(Path.Combine(folder, "IMG16B_Photo.png")))
         Assert.Equal(0, CInt(Browser.Scalar("SELECT COUNT(*) FROM CUS_tImgDetl WHERE CusID = 'IMG16B'")))
         result = New WELNONO.OMCommon.OM_Image With {.ScrXmlCaption = Caption}.FnDeleteFrmDB(ImageScreen("img16maker", "1", "IMG16B", "Photo"))
+        Assert.Equal("0", result(0))
+        Assert.Equal("V017 No records found", Messages(result(1)))
+    End Sub
+
+    Private Shared Function AccountImageScreen(ByVal product As String, ByVal account As String, ByVal customer As String) As String
+        Return ScreenXml("img16viewer", {"TBLCONTROL", "OprBrId", "1", "BrID", "1", "PrdID", product, "AcctID", account, "CusID", customer},
+                         {"CUS_tImgDetl", "Purpose", "CUS", "ImgType", "Photo", "ImgPath", ""})
+    End Function
+
+    <Fact>
+    Public Sub AccountShowsItsCustomersPhotoThroughTheImageHandler()
+        Dim result As String() = New WELNONO.OMCommon.OM_ImageDetl().FnFetchFrmDB(AccountImageScreen("SB", "IMG16E1", "IMG16E"))
+        Assert.Equal("-1", result(0))
+        Assert.Equal("ImageFile.ashx?imageName=IMG16E_Photo.png", Read(result(1)).Tables("CUS_tImgDetl").Rows(0)("ImgPath"))
+    End Sub
+
+    <Fact>
+    Public Sub AccountImageChecksProductAccountAndStoredImages()
+        Dim view As New WELNONO.OMCommon.OM_ImageDetl With {.ScrXmlCaption = "<CAPTION><TBLCONTROL><PrdID>Product</PrdID><AcctID>Account</AcctID></TBLCONTROL></CAPTION>"}
+        Dim result As String() = view.FnFetchFrmDB(AccountImageScreen("NOPRD16", "IMG16E1", "IMG16E"))
+        Assert.Equal("0", result(0))
+        Assert.Equal("V025 Invalid Product" & vbLf & "V025 Invalid Account", Messages(result(1)))
+        result = New WELNONO.OMCommon.OM_ImageDetl().FnFetchFrmDB(AccountImageScreen("SB", "IMG16A1", "IMG16A"))
         Assert.Equal("0", result(0))
         Assert.Equal("V017 No records found", Messages(result(1)))
     End Sub
