@@ -20,6 +20,20 @@ INSERT INTO SAM_tUser (UserID, Pwd, PwdStatus, PwdExpDt, UserGroupId, BrID, Lang
     ('menuuser', MD5(CONCAT('Welnono@1', 'YOUR_SALT_HERE')), 'A', DATE_ADD(CURDATE(), INTERVAL 1 YEAR), 'ADMIN', '1', 'en-US');
 INSERT INTO SAM_tUserRole (UserID, GrpID) VALUES ('menuuser', 'ADMIN');
 
+-- Customer images and data export
+-- Customers of the image tests: IMG16B and IMG16E have an approved photo, IMG16C a signature and
+-- IMG16D a photo that wait for approval (uploaded by img16maker).
+INSERT INTO CUS_tCusMst (CusID, BrID, CusName) VALUES
+    ('IMG16A', '1', 'Ravi Kumar'), ('IMG16B', '1', 'Meena Iyer'), ('IMG16C', '1', 'John Dsouza'), ('IMG16D', '1', 'Farah Khan'),
+    ('IMG16E', '1', 'Arjun Nair');
+INSERT INTO CUS_tImgDetl (CusID, Purpose, ImgType, ImgPath) VALUES
+    ('IMG16B', 'CUS', 'Photo', 'IMG16B_Photo.png'), ('IMG16E', 'CUS', 'Photo', 'IMG16E_Photo.png');
+INSERT INTO CUS_tImgDetlUnAuth (CusID, Purpose, ImgType, ImgPath, CrtdBy) VALUES
+    ('IMG16C', 'CUS', 'Signature', 'IMG16C_Sign.png', 'img16maker'), ('IMG16D', 'CUS', 'Photo', 'IMG16D_Photo.png', 'img16maker');
+-- Savings accounts of IMG16A (no stored image) and IMG16E.
+INSERT INTO SAM_tAcctMst (BrID, PrdID, AcctID, CusID, OpenDt, Status) VALUES
+    ('1', 'SB', 'IMG16A1', 'IMG16A', CURDATE(), 'A'), ('1', 'SB', 'IMG16E1', 'IMG16E', CURDATE(), 'A');
+
 -- Product configuration
 -- A deposit product with its interest rates: 8 % up to 12 months, 9 % from 13 to 60 months.
 INSERT INTO SAM_tPrdMst (PrdID, PrdDesc, PrdType) VALUES ('T10RATE', 'Rate test deposit', 'DEP');
@@ -41,3 +55,8 @@ INSERT INTO CSH_tCashier (CashierID, CashierName) VALUES ('Q8CSH', 'Ravi Kumar')
 INSERT INTO FRW_tUnAuth (MnuID, ScrID, ScrMVal, OprBrID, PendLvl, XmlStr, CrtdBy, CrtdDt) VALUES
     ('SAMQRYVW', 'SAMQRYVW', 'Q8KEY', '1', 2, '<SCRXML />', 'admin', ''),
     ('SAMQRYVW', 'Q8SCR', 'Q8GRP', '1', 1, '<SCRXML />', 'admin', '');
+
+-- Accounts and their enquiries, customer images
+-- An account with no transactions, schedule, cheques or images.
+INSERT INTO CUS_tCusMst (CusID, BrID, CusName) VALUES ('ENQCUS', '1', 'Enquiry Customer');
+INSERT INTO SAM_tAcctMst (BrID, PrdID, AcctID, CusID, OpenDt, Status) VALUES ('1', 'SB', 'ENQ1', 'ENQCUS', CURDATE(), 'A');

@@ -51,6 +51,8 @@ start_db() {
         sql welnono < "$ROOT/db/seed.sql"
     fi
     sql welnono < "$ROOT/db/procedures.sql"
+    # The image folder of the database names the web root's ImgUpload folder on this machine.
+    sql welnono -e "UPDATE CUS_tImgConfig SET ImgUpPath = '$SRC/ImgUpload'"
 }
 
 # Starts the directory; a new data folder gets the entries of db/directory.ldif.
@@ -74,7 +76,7 @@ stop_ldap() {
 start_web() {
     mkdir -p "$RUN/log" "$RUN/nginx" "$RUN/eventlog"
     stop_web
-    fastcgi-mono-server4 /applications=/:"$SRC" /socket=tcp:127.0.0.1:9081 \
+    (cd "$SRC" && exec fastcgi-mono-server4 /applications=/:"$SRC" /socket=tcp:127.0.0.1:9081) \
         >"$RUN/log/fastcgi.log" 2>&1 &
     echo $! > "$RUN/fastcgi.pid"
     sed -e "s#@RUN@#$RUN#g" -e "s#@SRC@#$SRC#g" "$ROOT/conf/nginx.conf" > "$RUN/nginx.conf"

@@ -27,5 +27,14 @@ Namespace Global.TTtext.FRW
                 writer.AddAttribute("onkeypress", "return /[0-9" & If(TTTxtType = 0, "", ".") & "]/.test(String.fromCharCode(event.which || event.keyCode));")
             End If
         End Sub
+
+        ''' <summary>
+        ''' The number in the box (an amount or a rate); 0 when it holds none.
+        ''' </summary>
+        Public ReadOnly Property NumericValue As Double
+            Get
+                Return Val(Text)
+            End Get
+        End Property
     End Class
 End Namespace
