@@ -56,5 +56,5 @@ INSERT INTO SAM_tMenu (MnuID, ParentID, MnuLevel, MnuName, ProgramName, ScreenID
 INSERT INTO SAM_tRoleMenu (GrpID, MnuID, AccessRights) VALUES ('ADMIN', 'SAMENQ', 'V'), ('ADMIN', 'SAMQRYVW', 'V');
 INSERT INTO SAM_tQryVw (Purp, QryName, InputType, Query) VALUES
     ('BRUSR', 'Users of the branch', 'S', 'SAM_sQryBrUsers'),
-    ('BRLST', 'Branches', 'Q', 'SELECT BrID, BrName, BussDt FROM SAM_tBranch ORDER BY BrID'),
+    ('BRLST', 'Branches', 'Q', 'SELECT BrID, BrName, DATE_FORMAT(BussDt, ''%d-%m-%Y'') AS BussDt FROM SAM_tBranch ORDER BY BrID'),
     ('USRVW', 'Users of every branch', 'V', 'SAM_vBrUsers');

@@ -38,15 +38,17 @@ Public Class QueryViewTests
         Assert.Equal("QRYVW", web.Text("HDNQryVUAcronym"))
         Assert.Contains("<td>diruser</td><td>TELLER</td>", View(web, "1", "BRUSR"))
         Assert.DoesNotContain("<td>remote</td>", web.Page)
-        Assert.Contains("<td>2</td><td>Remote Branch</td>", View(web, "1", "BRLST"))
+        Assert.Contains("<td>2</td><td>Remote Branch</td><td>" & Date.Today.ToString("dd-MM-yyyy") & "</td>", View(web, "1", "BRLST"))
         Assert.Contains("<td>2</td><td>remote</td><td>ADMIN</td>", View(web, "1", "USRVW"))
     End Sub
 
     <Fact>
     Public Sub QueryViewWithNoRowsOrBlankFieldsShowsNoRows()
         Dim web As Browser = QueryViewOf("admin")
-        Assert.Contains("No records found", View(web, "Q8", "BRUSR"))
-        Assert.DoesNotContain("<td>", web.Text("TTSFieldDtls"))
+        For Each branch As String In {"Q8", "NOSUCH"}
+            Assert.Contains("No records found", View(web, branch, "BRUSR"))
+            Assert.DoesNotContain("<td>", web.Text("TTSFieldDtls"))
+        Next
         Dim other As Browser = QueryViewOf("admin")
         For Each fields As String() In {New String() {"1", ""}, New String() {"", "BRLST"}}
             View(other, fields(0), fields(1))

@@ -323,7 +323,7 @@ Public Class ClsDAL_QryVw
 
     ''' <summary>
     ''' The name of the screen's branch BrId (SAM_sSelBrName), put as XML in the Result column:
-    ''' "-1" and the screen XML, or "0" when there is no such branch.
+    ''' "-1" and the screen XML, or "0" with V017 when there is no such branch.
     ''' </summary>
     Public Function Fn_SAM_sSelBrName(ByVal UniqueId As String, ByVal strXmlmsg() As String) As String()
         Dim strarr(2) As String
@@ -333,6 +333,11 @@ Public Class ClsDAL_QryVw
         DSObj = objDB.FuncSPRtnDS(UniqueId, "SAM_sSelBrName", colParam)
         strarr(0) = If(DSObj.Tables(0).Rows.Count = 0, "0", "-1")
         ds.Tables("TBLCONTROLDEF").Rows(0).Item("Result") = DSObj.GetXml
+        If strarr(0) = "0" Then
+            strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(colnEntVar, "evUsrBrwLang")
+            ds.Tables("TBLCONTROLDEF").Rows(0).Item("RsltSchma") = DSObj.GetXmlSchema
+            strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V017", "Validation", objtdll.FNReadResource("V017", strlang, "MSG"), "")
+        End If
         strarr(1) = objXMLMsg.FuncSetXMLString(colnEntVar, ds, strerrmsg)
         Return strarr
     End Function
