@@ -59,7 +59,7 @@ Partial Public Class UL_QuerySelPage_View
         End Try
     End Function
 
-    Private Sub TTSFieldDtls_Reload(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TTSFieldDtls_Reload(ByVal sender As Object, ByVal e As System.EventArgs) Handles TTSFieldDtls.Reload
         FnFillQryVw()
     End Sub
 

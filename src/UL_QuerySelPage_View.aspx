@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="UL_QuerySelPage_View.aspx.vb" Inherits="WELNONO.UL_QuerySelPage_View" %>
+<%@ Page Language="vb" AutoEventWireup="false" ValidateRequest="false" CodeBehind="UL_QuerySelPage_View.aspx.vb" Inherits="WELNONO.UL_QuerySelPage_View" %>
 <%@ Register TagPrefix="sel" Namespace="TTSelector" Assembly="WELNONO" %>
 <%@ Register TagPrefix="tt" Namespace="TTtext.FRW" Assembly="WELNONO" %>
 <!DOCTYPE html>

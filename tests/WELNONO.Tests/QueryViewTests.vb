@@ -84,6 +84,7 @@ Public Class QueryViewTests
     <Fact>
     Public Sub ShortcutOnTheQueryViewOpensTheScreen()
         Dim web As Browser = QueryViewOf("admin")
+        View(web, "1", "BRLST")
         web.Submit("txtGetIt", "chpwd", "__EVENTTARGET", "btnGetIt")
         Assert.StartsWith("/UI_ChangePassword.aspx?ACR=ADEV&MID=SAMPWD&SCR=SAMPWD", web.Location)
         web.Open(QueryView)
