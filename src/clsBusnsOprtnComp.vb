@@ -420,7 +420,7 @@ Public Class clsBusnsOprtnComp
                     Else
                         ' A result greater than zero counts as success. Otherwise no value is
                         ' fetched and Nothing is returned.
-                        inti = .InitializeSeqProperties(strPurpose, 1, 1, "100000", "", "", "", "", strBrID, 0, 0, 0)
+                        inti = .InitializeSeqProperties(strUniqueID, strPurpose, 1, 1, "100000", "", "", "", strBrID, 0, 0, 0)
                         If inti > 0 Then
                             dsNVal = objTdll.FnXMLToDS(.GetNextValue(strUniqueID, strPurpose, strBrID), "")
                             If dsNVal.Tables.Count > 0 Then

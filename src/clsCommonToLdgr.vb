@@ -364,4 +364,47 @@ Partial Public Class clsCommonToLdgr
 
 
 #End Region
+
+    ''' <summary>
+    ''' The menu whose charges a transfer of an operation to its contra operation and option
+    ''' takes (SAM_sGetTfrMnuID); "" when the transfer takes none.
+    ''' </summary>
+    Public Function Fn_SAM_sGetTfrMnuID(ByVal StrUnqID As String, ByVal strOprID As String, ByVal strContraOprtnID As String, ByVal strSetlmntID As String) As String
+        colParam = New Collection
+        colParam.Add(strOprID)
+        colParam.Add(strContraOprtnID)
+        colParam.Add(strSetlmntID)
+        DSObj = objTxn.FuncSPRtnDS(StrUnqID, "SAM_sGetTfrMnuID", colParam)
+        If DSObj.Tables(0).Rows.Count = 0 Then Return ""
+        Return CStr(DSObj.Tables(0).Rows(0)(0))
+    End Function
+
+    ''' <summary>
+    ''' The operation that takes up an amount of an option type of a product for a purpose, such
+    ''' as "Penalty_Colln" (SAM_sGetXsIntRev): "-1" and the XML of its row (AOprtnID, OprtnName,
+    ''' TxnProduct, TxnACNo, SetlmntID, HeadName, GLHeadGrp, VchType, GLType, GLHead, AutoCr,
+    ''' IDHID), or "0" when there is none.
+    ''' </summary>
+    Private Function Fn_SAM_sGetXsIntRev(ByVal StrUnqID As String, ByVal StrMnuID As String, ByVal strOprID As String, ByVal strOptnTypeID As String, ByVal strPrdID As String, ByVal strPurpose As String) As String()
+        colParam = New Collection
+        colParam.Add(StrMnuID)
+        colParam.Add(strOprID)
+        colParam.Add(strOptnTypeID)
+        colParam.Add(strPrdID)
+        colParam.Add(strPurpose)
+        DSObj = objTxn.FuncSPRtnDS(StrUnqID, "SAM_sGetXsIntRev", colParam)
+        If DSObj.Tables(0).Rows.Count = 0 Then Return New String() {"0", ""}
+        Return New String() {"-1", DSObj.GetXml()}
+    End Function
+
+    ''' <summary>
+    ''' The general-ledger heads of an operation for all its options (SAM_sSelOprsOptions): "-1"
+    ''' and the XML of their rows.
+    ''' </summary>
+    Private Function Func_SAM_sSelOprsOptions(ByVal StrUnqID As String, ByVal stroprID As String) As String()
+        colParam = New Collection
+        colParam.Add(stroprID)
+        colParam.Add("")
+        Return New String() {"-1", objTxn.FuncSPRtnDS(StrUnqID, "SAM_sSelOprsOptions", colParam).GetXml()}
+    End Function
 End Class

@@ -1641,4 +1641,50 @@ Partial Public Class clsIDHInstLdgrPosting
     End Function
 
 
+
+    ''' <summary>
+    ''' The type of an operation (SAM_sSelOprtnType), such as DEP or WDL.
+    ''' </summary>
+    Private Function FnSelOprtnType(ByVal StrUnqID As String, ByVal strOprID As String) As String
+        Return FnSAM_sSelOprtnType(StrUnqID, strOprID)(1)
+    End Function
+
+    ''' <summary>
+    ''' The type of an operation (SAM_sSelOprtnType): "-1" and the type.
+    ''' </summary>
+    Private Function FnSAM_sSelOprtnType(ByVal strUnqID As String, ByVal strOprID As String) As String()
+        colParam = New Collection
+        colParam.Add(strOprID)
+        Return New String() {"-1", CStr(objTxn.FuncSPRtnDS(strUnqID, "SAM_sSelOprtnType", colParam).Tables(0).Rows(0)(0))}
+    End Function
+
+    ''' <summary>
+    ''' The general-ledger heads that an operation and option post to, for a product when one
+    ''' is given (SAM_sSelGLHeadDetls): "-1" and the XML of their rows (GLHeadName, OptnTypeID,
+    ''' GLHeadID, GLHeadIdCD).
+    ''' </summary>
+    Private Function FnGetGLHeadDetl(ByVal strUniqueID As String, ByVal strOprID As String, ByVal StrSetlmntID As String, ByVal strPrdID As String) As String()
+        colParam = New Collection
+        colParam.Add(strOprID)
+        colParam.Add(StrSetlmntID)
+        colParam.Add(strPrdID)
+        Return New String() {"-1", objTxn.FuncSPRtnDS(strUniqueID, "SAM_sSelGLHeadDetls", colParam).GetXml()}
+    End Function
+
+    ''' <summary>
+    ''' The account of ledger row intAcctSlNo of a posted group in a ledger
+    ''' (SAM_sMnInstLdgrDet_SEL): "-1", the product and the account, or "0" when there is none.
+    ''' </summary>
+    Private Function FnSAM_sMnInstLdgrDet_SEL(ByVal strUniqueID As String, ByVal strOprBrID As String, ByVal IntInsGrp As String, ByVal strBusnDt As String, ByVal strMnLdgr As String, ByVal intAcctSlNo As Integer) As String()
+        colParam = New Collection
+        colParam.Add(strOprBrID)
+        colParam.Add(IntInsGrp)
+        colParam.Add(strBusnDt)
+        colParam.Add(strMnLdgr)
+        colParam.Add(intAcctSlNo)
+        Dim ds As DataSet = objTxn.FuncSPRtnDS(strUniqueID, "SAM_sMnInstLdgrDet_SEL", colParam)
+        If ds.Tables(0).Rows.Count = 0 Then Return New String() {"0", "", ""}
+        Return New String() {"-1", CStr(ds.Tables(0).Rows(0)("PrdID")), CStr(ds.Tables(0).Rows(0)("AcctID"))}
+    End Function
+
 End Class

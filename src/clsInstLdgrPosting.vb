@@ -397,6 +397,186 @@ Partial Public Class clsInstLdgrPosting
     End Function
 #End Region 'FnInsertInstLdgrEntry function to insert data to MainLdgr table.
 
+#Region "Data calls."
+    ''' <summary>
+    ''' Posts the ledger XML and takes out the entries of the delete XML (SAM_sInstLdgrPost):
+    ''' "-1", or "0" and the code of the business rule the posting breaks (a debit beyond the
+    ''' balance) when AllowOverride is not set.
+    ''' </summary>
+    Private Function FnSAM_sInstLdgrPost(ByVal strUnqID As String, ByVal strLdgrXml As String, ByVal strDelXml As String, ByVal AllowOverride As Boolean) As String()
+        Return FnRtnRow(strUnqID, "SAM_sInstLdgrPost", strLdgrXml, strDelXml, IIf(AllowOverride, 1, 0))
+    End Function
+
+    ''' <summary>
+    ''' Links the FAS transaction of the voucher to the posted group (SAM_sILFASTxnID_UPD).
+    ''' </summary>
+    Private Function FnSAM_sILFASTxnID_UPD(ByVal strUnqID As String, ByVal strFASXML As String, ByVal intInsGrpID As Object, ByVal strBrDate As String, ByVal strFASTxnID As String) As String()
+        Return FnRtnRow(strUnqID, "SAM_sILFASTxnID_UPD", strFASXML, intInsGrpID, strBrDate, strFASTxnID)
+    End Function
+
+    ''' <summary>
+    ''' Takes out a posted group of a ledger, or only its unapproved entries when strUnAuth is
+    ''' "Y" (SAM_sInstLdgr_DEL): "-1" and the number of entries, or "0" and the message code.
+    ''' </summary>
+    Private Function FnSAM_sInstLdgr_DEL(ByVal strUnqID As String, ByVal strOprBrID As String, ByVal intInsGrpID As Integer, ByVal strBusnDt As String, ByVal strMnLdgr As String, ByVal strUnAuth As String) As String()
+        Return FnRtnRow(strUnqID, "SAM_sInstLdgr_DEL", strOprBrID, intInsGrpID, strBusnDt, strMnLdgr, strUnAuth)
+    End Function
+
+    ''' <summary>
+    ''' The product and account of ledger row intAcctSlNo of a posted group
+    ''' (SAM_sMnInstLdgrDet_SEL).
+    ''' </summary>
+    Private Function FnSAM_sMnInstLdgrDet_SEL(ByVal strUnqID As String, ByVal strOprBrID As String, ByVal intInsGrpID As Object, ByVal strBusnDt As String, ByVal strMnLdgr As String, ByVal intAcctSlNo As Integer) As String()
+        Return FnRtnRow(strUnqID, "SAM_sMnInstLdgrDet_SEL", strOprBrID, intInsGrpID, strBusnDt, strMnLdgr, intAcctSlNo)
+    End Function
+
+    ''' <summary>
+    ''' True when an operation posts to the inter-branch (IBT) ledger (SAM_sIsIBTLedger).
+    ''' </summary>
+    Private Function FnIsIBTLedger(ByVal strUnqID As String, ByVal strOprID As String) As Boolean
+        Return FnRtnRow(strUnqID, "SAM_sIsIBTLedger", strOprID)(1) = "Y"
+    End Function
+
+    ''' <summary>
+    ''' Writes the IBT register rows of strIBTReg (IBT_sRegister_INS).
+    ''' </summary>
+    Private Function FnIBT_sRegister_INS(ByVal strUnqID As String, ByVal strIBTReg As String) As String()
+        Return FnRtnRow(strUnqID, "IBT_sRegister_INS", strIBTReg)
+    End Function
+
+    ''' <summary>
+    ''' Writes the IBT register rows of strIBTReg for the opposite branch, as responded when
+    ''' strResp is "Y" (IBT_sOppRegister_INS).
+    ''' </summary>
+    Private Function FnIBT_sOppRegister_INS(ByVal strUnqID As String, ByVal strIBTReg As String, ByVal strResp As String) As String()
+        Return FnRtnRow(strUnqID, "IBT_sOppRegister_INS", strIBTReg, strResp)
+    End Function
+
+    ''' <summary>
+    ''' The category of a product and the ledger its accounts stand in (SAM_sGetPrdCatgy).
+    ''' </summary>
+    Private Function FnSAM_sGetPrdCatgy(ByVal strUnqID As String, ByVal strPrdID As String) As String()
+        Return FnRtnRow(strUnqID, "SAM_sGetPrdCatgy", strPrdID)
+    End Function
+
+    ''' <summary>
+    ''' "Y" when the operation is a cash exchange, which writes no voucher (SAM_sGetCshExBOID).
+    ''' </summary>
+    Private Function FnSAM_sGetCshExBOID(ByVal strUnqID As String, ByVal strOprID As String) As String
+        Return FnRtnRow(strUnqID, "SAM_sGetCshExBOID", strOprID)(1)
+    End Function
+
+    ''' <summary>
+    ''' The contra operation a product posts to automatically for an operation, or ""
+    ''' (SAM_sGetAutoPost).
+    ''' </summary>
+    Private Function FnSAM_sGetAutoPost(ByVal strUnqID As String, ByVal strPrdID As String, ByVal strContraOprtnID As String) As String
+        Return FnRtnRow(strUnqID, "SAM_sGetAutoPost", strPrdID, strContraOprtnID)(1)
+    End Function
+
+    ''' <summary>
+    ''' The type of an operation (SAM_sSelOprtnType).
+    ''' </summary>
+    Private Function FnSAM_sSelOprtnType(ByVal strUnqID As String, ByVal strOprID As String) As String
+        Return FnRtnRow(strUnqID, "SAM_sSelOprtnType", strOprID)(1)
+    End Function
+
+    ''' <summary>
+    ''' The product and account that stand for a ledger's entries of a product
+    ''' (SAM_sSelIDHAcctDet).
+    ''' </summary>
+    Private Function FnSAM_sSelIDHAcctDet(ByVal strUnqID As String, ByVal intNumLdgr As Object, ByVal strMnPrdID As String) As String()
+        Return FnRtnRow(strUnqID, "SAM_sSelIDHAcctDet", intNumLdgr, strMnPrdID)
+    End Function
+
+    ''' <summary>
+    ''' The cash account (account, product) of a cashier in a currency (CSH_sSelCashAcctDetl).
+    ''' </summary>
+    Private Function FnCSH_sSelCashAcctDetl(ByVal strUnqID As String, ByVal strOprBrID As String, ByVal strCshrID As String, ByVal strCyID As String) As String()
+        Return FnRtnRow(strUnqID, "CSH_sSelCashAcctDetl", strOprBrID, strCshrID, strCyID)
+    End Function
+
+    ''' <summary>
+    ''' The vault account (account, product) of the branch in a currency (CSH_sSelVaultAcctDetl).
+    ''' </summary>
+    Private Function FnCSH_sSelVaultAcctDetl(ByVal strUnqID As String, ByVal strOprBrID As String, ByVal strCyID As String) As String()
+        Return FnRtnRow(strUnqID, "CSH_sSelVaultAcctDetl", strOprBrID, strCyID)
+    End Function
+
+    ''' <summary>
+    ''' Whether the option of an operation is open for entry on the menu, and whether it prints
+    ''' a challan (SAM_sSelEntryAllowed): "-1", "Y"/"N" and "Y"/"N".
+    ''' </summary>
+    Private Function Fn_SAM_sSelEntryAllowed(ByVal strUnqID As String, ByVal strOprID As String, ByVal strMnuID As String, ByVal strSetlmntID As String) As String()
+        Return FnRtnRow(strUnqID, "SAM_sSelEntryAllowed", strOprID, strMnuID, strSetlmntID)
+    End Function
+
+    ''' <summary>
+    ''' The general-ledger heads of an operation and option (SAM_sSelGLHeadDetls): "-1" and
+    ''' the XML of their rows.
+    ''' </summary>
+    Private Function Fn_SAM_sSelGLHeadDetls(ByVal strUnqID As String, ByVal strOprID As String, ByVal strSetlmntID As String, ByVal strPrdID As String) As String()
+        Return FnRtnXml(strUnqID, "SAM_sSelGLHeadDetls", strOprID, strSetlmntID, strPrdID)
+    End Function
+
+    ''' <summary>
+    ''' Whether the account branch must approve an operation's option at the operating branch
+    ''' (SAM_sGetIBTAcctApprvl): "-1" and the XML of its row (AcctBrchApprvReqd).
+    ''' </summary>
+    Private Function Fn_SAM_sGetIBTAcctApprvl(ByVal strUnqID As String, ByVal strOprBrID As String, ByVal strOprID As String, ByVal strSetlmntID As String) As String()
+        Return FnRtnXml(strUnqID, "SAM_sGetIBTAcctApprvl", strOprBrID, strOprID, strSetlmntID)
+    End Function
+
+    ''' <summary>
+    ''' The voucher rows an automatic inter-branch operation posts at a branch
+    ''' (SAM_sGetIBTFrmAutoBO): "-1" and their XML.
+    ''' </summary>
+    Private Function Fn_SAM_sGetIBTFrmAutoBO(ByVal StrUnqID As String, ByVal strLdgrAutoBO As String, ByVal strBrID As String) As String()
+        Return FnRtnXml(StrUnqID, "SAM_sGetIBTFrmAutoBO", strLdgrAutoBO, strBrID)
+    End Function
+
+    ''' <summary>
+    ''' The deposit ledger entries of a posted group (DEP_sInstLdgr_SEL): "-1" and their XML.
+    ''' </summary>
+    Private Function Func_DEP_sInstLdgr_SEL(ByVal strUnqID As String, ByVal strMnuID As String, ByVal strOprBrID As String, ByVal strOprID As String, ByVal strBusnDt As String, ByVal intInsGrpID As Object, ByVal strVchType As String, ByVal strJVNo As String, ByVal strApprv As String) As String()
+        Return FnRtnXml(strUnqID, "DEP_sInstLdgr_SEL", strMnuID, strOprBrID, strOprID, strBusnDt, intInsGrpID, strVchType, strJVNo, strApprv)
+    End Function
+
+    ''' <summary>
+    ''' Runs a procedure and returns "-1" and the columns of its first row, or "0" and "" when it
+    ''' returns none.
+    ''' </summary>
+    Private Function FnRtnRow(ByVal strUnqID As String, ByVal strSPName As String, ByVal ParamArray objParams() As Object) As String()
+        colParam = New Collection
+        For Each objParam As Object In objParams
+            colParam.Add(objParam)
+        Next
+        DsObj = objTxn.FuncSPRtnDS(strUnqID, strSPName, colParam)
+        If DsObj.Tables.Count = 0 OrElse DsObj.Tables(0).Rows.Count = 0 Then Return New String() {"0", "", ""}
+        Dim strRow As New System.Collections.Generic.List(Of String)
+        strRow.Add("-1")
+        For Each objVal As Object In DsObj.Tables(0).Rows(0).ItemArray
+            strRow.Add(If(IsDBNull(objVal), "", CStr(objVal)))
+        Next
+        If strRow.Count < 3 Then strRow.Add("")
+        Return strRow.ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Runs a procedure and returns "-1" and the XML of its rows, or "0" and "" when it returns
+    ''' none.
+    ''' </summary>
+    Private Function FnRtnXml(ByVal strUnqID As String, ByVal strSPName As String, ByVal ParamArray objParams() As Object) As String()
+        colParam = New Collection
+        For Each objParam As Object In objParams
+            colParam.Add(objParam)
+        Next
+        DsObj = objTxn.FuncSPRtnDS(strUnqID, strSPName, colParam)
+        If DsObj.Tables.Count = 0 OrElse DsObj.Tables(0).Rows.Count = 0 Then Return New String() {"0", "", ""}
+        Return New String() {"-1", DsObj.GetXml(), ""}
+    End Function
+#End Region
+
 
 End Class
 

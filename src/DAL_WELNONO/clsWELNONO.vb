@@ -473,5 +473,54 @@ CStr(DsTxn.Tables("HeaderLdgr").Rows(0).Item("CrtdBy")), "BO", CStr(DsTxn.Tables
 
     End Function
 
+    ''' <summary>
+    ''' The charges taken on a transaction of an operation and option for the account
+    ''' (SAM_sGetChrgs), as the XML of their rows: Amt and PrdChrgID; no row when none.
+    ''' </summary>
+    Public Function Fn_SAM_sGetChrgs(ByVal StrUnqID As String, ByVal strMnuID As String, ByVal strOprID As String, ByVal strSetlmntID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String, ByVal strBusnDt As String) As String
+        colParam = New Collection
+        colParam.Add(strMnuID)
+        colParam.Add(strOprID)
+        colParam.Add(strSetlmntID)
+        colParam.Add(strBrID)
+        colParam.Add(strPrdID)
+        colParam.Add(strAcctID)
+        colParam.Add(strBusnDt)
+        Return ObjTxn.FuncSPRtnDS(StrUnqID, "SAM_sGetChrgs", colParam).GetXml()
+    End Function
+
+    ''' <summary>
+    ''' The interest work an operation type starts on the account (SAM_sGetIntCalcPurpose):
+    ''' "-1" and the ledger XML of the offset entry to post (HeaderLdgr, DetailLdgr), or "" when
+    ''' there is none; "0" and the message when the interest cannot be worked.
+    ''' </summary>
+    Public Function Fn_SAM_sGetIntCalcPurpose(ByVal StrUnqID As String, ByVal StrOprType As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String, ByVal strBusnDt As String, ByVal strValueDt As String, ByVal strUsrID As String, ByVal dblTotal As String, ByVal strLang As String, ByVal IntInsGrp As String, ByVal IntIGrpSlNo As Integer) As String()
+        colParam = New Collection
+        colParam.Add(StrOprType)
+        colParam.Add(strBrID)
+        colParam.Add(strPrdID)
+        colParam.Add(strAcctID)
+        colParam.Add(strBusnDt)
+        colParam.Add(strValueDt)
+        colParam.Add(strUsrID)
+        colParam.Add(dblTotal)
+        colParam.Add(strLang)
+        colParam.Add(IntInsGrp)
+        colParam.Add(IntIGrpSlNo)
+        DSObj = ObjTxn.FuncSPRtnDS(StrUnqID, "SAM_sGetIntCalcPurpose", colParam)
+        Return New String() {CStr(DSObj.Tables(0).Rows(0)("Status")), CStr(DSObj.Tables(0).Rows(0)("Result"))}
+    End Function
+
+    ''' <summary>
+    ''' The general-ledger heads of an operation (SAM_sSelOprsOptions): "-1" and the XML of their
+    ''' rows.
+    ''' </summary>
+    Public Function Fn_SAM_sSelOprsOptions(ByVal strUniqueID As String, ByVal strOprID As String, ByVal StrSetlmntID As String) As String()
+        colParam = New Collection
+        colParam.Add(strOprID)
+        colParam.Add(StrSetlmntID)
+        Return New String() {"-1", ObjTxn.FuncSPRtnDS(strUniqueID, "SAM_sSelOprsOptions", colParam).GetXml()}
+    End Function
+
 End Class
 End Namespace

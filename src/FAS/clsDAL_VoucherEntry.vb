@@ -11,7 +11,7 @@ Partial Public Class clsDAL_VoucherEntry
     Dim StrErrMsg As String = "<ERRMSG></ERRMSG>"
     Dim strJulienDate As String
     Dim cnSQL As New System.Data.SqlClient.SqlConnection
-    Dim cnOLE As New System.Data.OleDb.OleDbConnection
+    Dim cnOLE As System.Data.OleDb.OleDbConnection
     Dim objBnkSys As New DAL_WELNONO.clsWELNONO
     Dim objErr As New WELNONOFRW.FRW.TTErrorHandler.ErrorHandler
     Dim objDB As New TTDataAccess.FRW.TTDataAccess.DAComCon
@@ -222,7 +222,7 @@ Partial Public Class clsDAL_VoucherEntry
             ' number is issued. Both must exist before the reversal is written.
             strTxnRes = objBnkSys.FuncGetTxnID(UniqueId, "TRN", strBranchID, strBranchDate)
             If strTxnRes(0) = "-1" Then
-                strTxnRes = objBnkSys.FuncSetTxnID(UniqueId, "TRN", strBranchID, strTxnRes(2), strBranchDate)
+                strTxnRes = objBnkSys.FuncSetTxnID(UniqueId, "TRN", strBranchID, strTxnRes(1), strBranchDate)
                 If strTxnRes(0) = "-1" Then
                     strTxnID = strTxnRes(1)
                 End If
@@ -246,6 +246,78 @@ Partial Public Class clsDAL_VoucherEntry
 
     End Function
     '****************************************************************************************************
+
+    ''' <summary>
+    ''' Writes the voucher rows of strVoucherDetails (TransactionDetails rows, with or without
+    ''' their NewDataSet root) under the transaction strTxnId, or a new TRN number when it is
+    ''' empty (FAS_sVoucher_INS, one call a row). The debits of each voucher must equal its
+    ''' credits. Returns "-1" and the transaction id, or "0" and the message.
+    ''' </summary>
+    Public Function FuncInsertVoucherEntry(ByVal UniqueId As String, ByVal strBranchID As String, ByVal strBranchDate As String, ByVal strVoucherDetails As String, ByVal CreatedBy As String, ByVal CreatedDate As String, Optional ByVal strTxnId As String = "") As String()
+        Dim dsVch As DataSet = FnVchDS(strVoucherDetails)
+        Dim strRet(2) As String
+        If dsVch.Tables.Count = 0 Then
+            Return New String() {"-1", strTxnId, ""}
+        End If
+        Dim colTot As New Collection
+        For Each drVch As DataRow In dsVch.Tables(0).Rows
+            Dim strVchNo As String = CStr(If(IsDBNull(drVch("VchNo")), "", drVch("VchNo")))
+            If Not colTot.Contains(strVchNo) Then colTot.Add(0D, strVchNo)
+            Dim decTot As Decimal = colTot(strVchNo) + Val(drVch("DrAmt")) - Val(drVch("CrAmt"))
+            colTot.Remove(strVchNo)
+            colTot.Add(decTot, strVchNo)
+        Next
+        For Each decTot As Decimal In colTot
+            If decTot <> 0 Then
+                Return New String() {"0", objXMLMsg.FuncAppendMessage(StrErrMsg, "FAS001", "Error", objTTDev.FNReadResource("FAS001", strLang, "MSG"), ""), ""}
+            End If
+        Next
+        If strTxnId = "" Then
+            strRet = objBnkSys.FuncGetTxnID(UniqueId, "TRN", strBranchID, strBranchDate)
+            If strRet(0) <> "-1" Then Return strRet
+            strTxnId = objBnkSys.FuncSetTxnID(UniqueId, "TRN", strBranchID, strRet(1), strBranchDate)(1)
+        End If
+        FnInsVchRows(UniqueId, strBranchID, strBranchDate, strTxnId, "", dsVch, CreatedBy, CreatedDate, False)
+        Return New String() {"-1", strTxnId, ""}
+    End Function
+
+    ''' <summary>
+    ''' Writes the reversal of the voucher rows in strVchRevDetails under the transaction
+    ''' strTxnID and voucher number iVchNo: each row with its debit and credit swapped. Returns
+    ''' the number of rows written.
+    ''' </summary>
+    Public Function FuncRevVchDetails(ByVal UniqueId As String, ByVal strBranchID As String, ByVal strTxnID As String, ByVal iVchNo As Integer, ByVal strVchRevDetails As String, ByVal CreatedBy As String, ByVal CreatedDate As String) As Integer
+        Dim dsVch As DataSet = FnVchDS(strVchRevDetails)
+        If dsVch.Tables.Count = 0 Then Return 0
+        Return FnInsVchRows(UniqueId, strBranchID, "", strTxnID, CStr(iVchNo), dsVch, CreatedBy, CreatedDate, True)
+    End Function
+
+    Private Function FnVchDS(ByVal strVoucherDetails As String) As DataSet
+        If strVoucherDetails Is Nothing OrElse strVoucherDetails.Trim = "" Then Return New DataSet
+        If Not strVoucherDetails.TrimStart.StartsWith("<NewDataSet") Then strVoucherDetails = "<NewDataSet>" & strVoucherDetails & "</NewDataSet>"
+        Return objTTDev.FnXMLToDS(strVoucherDetails, "")
+    End Function
+
+    Private Function FnInsVchRows(ByVal UniqueId As String, ByVal strBranchID As String, ByVal strBranchDate As String, ByVal strTxnID As String, ByVal strVchNo As String, ByVal dsVch As DataSet, ByVal CreatedBy As String, ByVal CreatedDate As String, ByVal blnReverse As Boolean) As Integer
+        Dim colParam As Collection
+        For Each drVch As DataRow In dsVch.Tables(0).Rows
+            colParam = New Collection
+            colParam.Add(strTxnID)
+            colParam.Add(strBranchID)
+            colParam.Add(strBranchDate)
+            For Each strCol As String In New String() {"VchType", "VchNo", "PrdID", "GLHeadID", "AcctID", "AcctBrID", "ValDt", "TxnType", "DrAmt", "CrAmt", "CyID", "Narration", "InitFrom"}
+                Dim objVal As Object = If(dsVch.Tables(0).Columns.Contains(strCol), drVch(strCol), DBNull.Value)
+                If strCol = "VchNo" And strVchNo <> "" Then objVal = strVchNo
+                If blnReverse And strCol = "DrAmt" Then objVal = drVch("CrAmt")
+                If blnReverse And strCol = "CrAmt" Then objVal = drVch("DrAmt")
+                colParam.Add(objVal)
+            Next
+            colParam.Add(CreatedBy)
+            colParam.Add(CreatedDate)
+            objDB.FuncSPRtnDS(UniqueId, "FAS_sVoucher_INS", colParam)
+        Next
+        Return dsVch.Tables(0).Rows.Count
+    End Function
 
 End Class
 End Namespace

@@ -59,4 +59,15 @@ Namespace Global.WELNONOFRW.FRW.TTDeveloper
             Return Resources.GetString(strPurpose & "_" & strCode, New CultureInfo(strlang))
         End Function
     End Class
+
+    ''' <summary>
+    ''' Makes free text (a narration) safe to carry inside the XML that the postings build: the
+    ''' characters that XML reserves are written as entities. Nothing or DBNull gives "".
+    ''' </summary>
+    Public Class Encoder
+        Public Function Encode(ByVal strText As Object) As Object
+            If strText Is Nothing OrElse IsDBNull(strText) Then Return ""
+            Return System.Security.SecurityElement.Escape(CStr(strText))
+        End Function
+    End Class
 End Namespace

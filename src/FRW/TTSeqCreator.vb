@@ -31,5 +31,31 @@ Namespace Global.WELNONOFRW.FRW.TTSeqCreator
             colParam.Add(If(strBranchID <> "", strBranchID, strBrID))
             Return objDB.FuncSPRtnDS(UniqueId, "FRW_sSeqSetNext", colParam).GetXml()
         End Function
+
+        ''' <summary>
+        ''' The XML of the series of a purpose at a branch (FRW_sSeqGetCurrent): one row with its
+        ''' last number taken (Value), or no row when the series has not been set up.
+        ''' </summary>
+        Public Function GetCurrentValue(ByVal UniqueId As String, ByVal strPurpose As String, ByVal strBranchID As String) As String
+            Dim colParam As New Collection
+            colParam.Add(strPurpose)
+            colParam.Add(strBranchID)
+            Return objDB.FuncSPRtnDS(UniqueId, "FRW_sSeqGetCurrent", colParam).GetXml()
+        End Function
+
+        ''' <summary>
+        ''' Sets up the series of a purpose at a branch (FRW_sSeqInit) to start at lngStart, with
+        ''' its prefix and suffix; the branch is strBranchID when given, else strBrID. Returns the
+        ''' number of series set up: 0 when it already existed.
+        ''' </summary>
+        Public Function InitializeSeqProperties(ByVal UniqueId As String, ByVal strPurpose As Object, ByVal lngStart As Integer, ByVal lngStep As Object, ByVal lngMax As Object, ByVal strPrefix As String, ByVal strSufix As String, ByVal strFormat As String, ByVal strBrID As String, ByVal strBranchID As Object, Optional ByVal intReset As Integer = 0, Optional ByVal intCycle As Integer = 0) As Integer
+            Dim colParam As New Collection
+            colParam.Add(CStr(strPurpose))
+            colParam.Add(If(CStr(strBranchID) <> "" AndAlso CStr(strBranchID) <> "0", CStr(strBranchID), strBrID))
+            colParam.Add(lngStart - 1)
+            colParam.Add(strPrefix)
+            colParam.Add(strSufix)
+            Return CInt(objDB.FuncSPRtnDS(UniqueId, "FRW_sSeqInit", colParam).Tables(0).Rows(0)(0))
+        End Function
     End Class
 End Namespace

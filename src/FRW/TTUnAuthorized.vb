@@ -29,5 +29,17 @@ Namespace Global.WELNONOFRW.FRW.TTUnAuthorized
             colParam.Add(StrOprBrID)
             Return New String() {"-1", CStr(objDB.FuncSPRtnDS(strUniqueId, "SAM_sSelPenApprvLvlEnt", colParam).Tables(0).Rows(0)(0))}
         End Function
+
+        ''' <summary>
+        ''' Whether a transaction needs approval (FRW_sChkApprvTXN), from the HeaderDetail row of
+        ''' strApprvXML (ScrID, OprtnID, BrID): "0" when it needs none, so it is approved at once,
+        ''' else "-1" and the number of approval levels.
+        ''' </summary>
+        Public Function FnChkApprvTXN(ByVal strUnqID As String, ByVal strApprvXML As String) As String()
+            Dim colParam As New Collection
+            colParam.Add(strApprvXML)
+            Dim strLvl As String = CStr(objDB.FuncSPRtnDS(strUnqID, "FRW_sChkApprvTXN", colParam).Tables(0).Rows(0)(0))
+            Return New String() {If(strLvl = "0", "0", "-1"), strLvl}
+        End Function
     End Class
 End Namespace

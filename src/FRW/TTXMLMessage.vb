@@ -1,3 +1,4 @@
+Imports System.IO
 Imports System.Xml
 
 Namespace Global.WELNONOFRW.FRW.TTXMLMessage
@@ -22,6 +23,56 @@ Namespace Global.WELNONOFRW.FRW.TTXMLMessage
         ''' </summary>
         Public Function FnGetMsg(ByVal strMsgID As String, ByVal strLang As String, ByVal strVal1 As String, ByVal strVal2 As String, ByVal strVal3 As String) As String
             Return String.Format(New TTDeveloper.StrManip().FNReadResource(strMsgID, strLang, "MSG"), strVal1, strVal2, strVal3)
+        End Function
+
+        ''' <summary>
+        ''' The inner XML of the first element named strTag in strXml, so that fragments from
+        ''' several documents can be joined under one root; "" when there is no such element.
+        ''' </summary>
+        Public Shared Function GetTagValue(ByVal strXml As String, ByVal strTag As String) As String
+            If strXml Is Nothing OrElse strXml = "" Then Return ""
+            Dim xmlDoc As New XmlDocument
+            xmlDoc.LoadXml(strXml)
+            Dim xn As XmlNode = If(xmlDoc.DocumentElement.Name = strTag, xmlDoc.DocumentElement, xmlDoc.DocumentElement.SelectSingleNode("//" & strTag))
+            If xn Is Nothing Then Return ""
+            Return xn.InnerXml
+        End Function
+
+        ''' <summary>
+        ''' Reads the screen XML of FuncSetXMLString back: the entity variables as collections of
+        ''' NAME and INNERTEXT, the DataSet, and the messages. A DataSet written without its schema
+        ''' is read with _ScrXmlSchema when one is given.
+        ''' </summary>
+        Public Sub FuncGetXMLString(ByVal strXml As String, ByRef ColnEntVar() As Collection, ByRef ds As DataSet, ByRef StrErrMsg As String, ByVal _ScrXmlSchema As String)
+            Dim xmlDoc As New XmlDocument
+            xmlDoc.LoadXml(strXml)
+            Dim xnVars As XmlNodeList = xmlDoc.SelectNodes("SCRXML/ENTITY/*")
+            ReDim ColnEntVar(xnVars.Count - 1)
+            For i As Integer = 0 To xnVars.Count - 1
+                ColnEntVar(i) = New Collection
+                ColnEntVar(i).Add(xnVars(i).InnerText, "INNERTEXT")
+                ColnEntVar(i).Add(XmlConvert.DecodeName(xnVars(i).Name), "NAME")
+            Next
+            ds = FnReadDataSet(xmlDoc, _ScrXmlSchema)
+            Dim xnMsg As XmlNode = xmlDoc.SelectSingleNode("SCRXML/ERRMSG")
+            StrErrMsg = If(xnMsg Is Nothing, "<ERRMSG></ERRMSG>", xnMsg.OuterXml)
+        End Sub
+
+        Private Function FnReadDataSet(ByVal xmlDoc As XmlDocument, ByVal strSchema As String) As DataSet
+            Dim ds As New DataSet
+            Dim xnData As XmlNode = xmlDoc.SelectSingleNode("SCRXML/DATA/*")
+            If xnData Is Nothing Then Return ds
+            Dim nsMgr As New XmlNamespaceManager(xmlDoc.NameTable)
+            nsMgr.AddNamespace("xs", "http://www.w3.org/2001/XMLSchema")
+            If xnData.SelectSingleNode("xs:schema", nsMgr) IsNot Nothing Then
+                ds.ReadXml(New StringReader(xnData.OuterXml), XmlReadMode.ReadSchema)
+            ElseIf strSchema <> "" Then
+                ds.ReadXmlSchema(New StringReader(strSchema))
+                ds.ReadXml(New StringReader(xnData.OuterXml), XmlReadMode.IgnoreSchema)
+            Else
+                ds.ReadXml(New StringReader(xnData.OuterXml), XmlReadMode.InferSchema)
+            End If
+            Return ds
         End Function
     End Class
 End Namespace
