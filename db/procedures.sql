@@ -345,3 +345,296 @@ BEGIN
 END //
 
 DELIMITER ;
+
+-- instrument ledger posting
+DELIMITER //
+
+-- The next number of a series (Value, ClientVal with the series' prefix and suffix, ErrMsg); 1 for a new series.
+CREATE OR REPLACE PROCEDURE FRW_sSeqGetNext(IN p_Purpose VARCHAR(30), IN p_BrID VARCHAR(10))
+BEGIN
+    SELECT COALESCE(MAX(LastValue), 0) + 1 AS Value,
+           CONCAT(COALESCE(MAX(Prefix), ''), COALESCE(MAX(LastValue), 0) + 1, COALESCE(MAX(Suffix), '')) AS ClientVal, '' AS ErrMsg
+      FROM FRW_tSeq WHERE Purpose = p_Purpose AND BrID = p_BrID;
+END //
+
+-- Takes number p_Value of a series, or the next free one when it is taken (Changed '1').
+CREATE OR REPLACE PROCEDURE FRW_sSeqSetNext(IN p_Value VARCHAR(20), IN p_Purpose VARCHAR(30), IN p_BrID VARCHAR(10))
+BEGIN
+    DECLARE v_Last INT DEFAULT 0;
+    DECLARE v_Value INT;
+    SELECT COALESCE(MAX(LastValue), 0) INTO v_Last FROM FRW_tSeq WHERE Purpose = p_Purpose AND BrID = p_BrID FOR UPDATE;
+    SET v_Value = IF(CAST(p_Value AS INT) > v_Last, CAST(p_Value AS INT), v_Last + 1);
+    INSERT INTO FRW_tSeq (Purpose, BrID, LastValue) VALUES (p_Purpose, p_BrID, v_Value)
+        ON DUPLICATE KEY UPDATE LastValue = v_Value;
+    SELECT v_Value AS Value, IF(v_Value = CAST(p_Value AS INT), '0', '1') AS Changed;
+END //
+
+-- The series of a purpose at a branch: its last number (no row when it is not set up).
+CREATE OR REPLACE PROCEDURE FRW_sSeqGetCurrent(IN p_Purpose VARCHAR(30), IN p_BrID VARCHAR(10))
+BEGIN
+    SELECT LastValue AS Value FROM FRW_tSeq WHERE Purpose = p_Purpose AND BrID = p_BrID;
+END //
+
+-- Sets up a series; the number of series set up (0 when it was there).
+CREATE OR REPLACE PROCEDURE FRW_sSeqInit(IN p_Purpose VARCHAR(30), IN p_BrID VARCHAR(10), IN p_Last INT, IN p_Prefix VARCHAR(10), IN p_Suffix VARCHAR(10))
+BEGIN
+    INSERT IGNORE INTO FRW_tSeq (Purpose, BrID, LastValue, Prefix, Suffix) VALUES (p_Purpose, p_BrID, p_Last, p_Prefix, p_Suffix);
+    SELECT ROW_COUNT() AS Done;
+END //
+
+-- Whether a transaction needs approval: the number of approval levels of its screen, operation
+-- and branch (the HeaderDetail row of the approval XML); 0 when it is approved at once.
+CREATE OR REPLACE PROCEDURE FRW_sChkApprvTXN(IN p_Xml LONGTEXT)
+BEGIN
+    SELECT COUNT(*) AS ApprvLvl FROM SAM_tApprvLvl
+     WHERE ScrID = ExtractValue(p_Xml, '/descendant::HeaderDetail[1]/ScrID')
+       AND OprID = ExtractValue(p_Xml, '/descendant::HeaderDetail[1]/OprtnID')
+       AND BrID = ExtractValue(p_Xml, '/descendant::HeaderDetail[1]/BrID');
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelOprtnType(IN p_OprID VARCHAR(10))
+BEGIN
+    SELECT OprType FROM SAM_tOprType WHERE OprID = p_OprID;
+END //
+
+-- 'Y' when the operation is a cash exchange (it writes no voucher).
+CREATE OR REPLACE PROCEDURE SAM_sGetCshExBOID(IN p_OprID VARCHAR(10))
+BEGIN
+    SELECT IFNULL(MAX(CshEx), 'N') AS CshEx FROM SAM_tOprType WHERE OprID = p_OprID;
+END //
+
+-- The category of a product and the ledger its accounts stand in.
+CREATE OR REPLACE PROCEDURE SAM_sGetPrdCatgy(IN p_PrdID VARCHAR(10))
+BEGIN
+    SELECT PrdType AS PrdCatgy, PrdType AS Ldgr FROM SAM_tPrdType WHERE PrdID = p_PrdID;
+END //
+
+-- 'Y' when the operation's product stands in the inter-branch (IBT) ledger.
+CREATE OR REPLACE PROCEDURE SAM_sIsIBTLedger(IN p_OprID VARCHAR(10))
+BEGIN
+    SELECT IF(EXISTS (SELECT 1 FROM SAM_tOprtn o JOIN SAM_tPrdType p ON p.PrdID = o.PrdID
+                       WHERE o.OprID = p_OprID AND p.PrdType = 'IBT'), 'Y', 'N') AS IsIBT;
+END //
+
+-- Reads the HeaderLdgr and DetailLdgr rows of a ledger XML (attributes, at any depth) into the
+-- session's tmp_LdgrHdr and tmp_LdgrDet; a detail line belongs to the header of its TxnID.
+CREATE OR REPLACE PROCEDURE SAM_sLdgrRead(IN p_Xml LONGTEXT)
+BEGIN
+    DECLARE n, i INT;
+    DROP TEMPORARY TABLE IF EXISTS tmp_LdgrHdr;
+    DROP TEMPORARY TABLE IF EXISTS tmp_LdgrDet;
+    CREATE TEMPORARY TABLE tmp_LdgrHdr (SlNo INT, InsGrpID VARCHAR(20), TxnID VARCHAR(20), Ldgr VARCHAR(10), BrID VARCHAR(10),
+        PrdID VARCHAR(10), AcctID VARCHAR(20), OprBrID VARCHAR(10), OprID VARCHAR(10), OprType VARCHAR(10), BusnsDt VARCHAR(30),
+        CyID VARCHAR(5), JVNo VARCHAR(20), FASTxnID VARCHAR(20), Approve CHAR(1), CrtdBy VARCHAR(20), CrtdDt VARCHAR(30));
+    CREATE TEMPORARY TABLE tmp_LdgrDet (SlNo INT, TxnID VARCHAR(20), OptnTypeID VARCHAR(10), TxnType CHAR(1), Amount DECIMAL(18,2),
+        SetlmntID VARCHAR(10), ContraOprtnID VARCHAR(10), TxnBrID VARCHAR(10), TxnPrdID VARCHAR(10), TxnACNo VARCHAR(20),
+        ValueDt VARCHAR(30), Narration VARCHAR(200));
+    SET n = ExtractValue(p_Xml, 'count(//HeaderLdgr[@TxnID])'), i = 1;
+    WHILE i <= n DO
+        INSERT INTO tmp_LdgrHdr VALUES (i,
+            ExtractValue(p_Xml, CONCAT('/descendant::HeaderLdgr[@TxnID][', i, ']/@InsGrpID')),
+            ExtractValue(p_Xml, CONCAT('/descendant::HeaderLdgr[@TxnID][', i, ']/@TxnID')),
+            ExtractValue(p_Xml, CONCAT('/descendant::HeaderLdgr[@TxnID][', i, ']/@Ldgr')),
+            ExtractValue(p_Xml, CONCAT('/descendant::HeaderLdgr[@TxnID][', i, ']/@BrID')),
+            ExtractValue(p_Xml, CONCAT('/descendant::HeaderLdgr[@TxnID][', i, ']/@PrdID')),
+            ExtractValue(p_Xml, CONCAT('/descendant::HeaderLdgr[@TxnID][', i, ']/@AcctID')),
+            ExtractValue(p_Xml, CONCAT('/descendant::HeaderLdgr[@TxnID][', i, ']/@OprBrID')),
+            ExtractValue(p_Xml, CONCAT('/descendant::HeaderLdgr[@TxnID][', i, ']/@OprID')),
+            ExtractValue(p_Xml, CONCAT('/descendant::HeaderLdgr[@TxnID][', i, ']/@OprType')),
+            ExtractValue(p_Xml, CONCAT('/descendant::HeaderLdgr[@TxnID][', i, ']/@BusnsDt')),
+            ExtractValue(p_Xml, CONCAT('/descendant::HeaderLdgr[@TxnID][', i, ']/@CyFK')),
+            ExtractValue(p_Xml, CONCAT('/descendant::HeaderLdgr[@TxnID][', i, ']/@JVNo')),
+            ExtractValue(p_Xml, CONCAT('/descendant::HeaderLdgr[@TxnID][', i, ']/@FASTxnID')),
+            ExtractValue(p_Xml, CONCAT('/descendant::HeaderLdgr[@TxnID][', i, ']/@Approve')),
+            ExtractValue(p_Xml, CONCAT('/descendant::HeaderLdgr[@TxnID][', i, ']/@CrtdBy')),
+            ExtractValue(p_Xml, CONCAT('/descendant::HeaderLdgr[@TxnID][', i, ']/@CrtdDt')));
+        SET i = i + 1;
+    END WHILE;
+    SET n = ExtractValue(p_Xml, 'count(//DetailLdgr[@TxnID])'), i = 1;
+    WHILE i <= n DO
+        INSERT INTO tmp_LdgrDet VALUES (i,
+            ExtractValue(p_Xml, CONCAT('/descendant::DetailLdgr[@TxnID][', i, ']/@TxnID')),
+            ExtractValue(p_Xml, CONCAT('/descendant::DetailLdgr[@TxnID][', i, ']/@OptnTypeID')),
+            ExtractValue(p_Xml, CONCAT('/descendant::DetailLdgr[@TxnID][', i, ']/@TxnType')),
+            CAST(IFNULL(NULLIF(ExtractValue(p_Xml, CONCAT('/descendant::DetailLdgr[@TxnID][', i, ']/@Amount')), ''), '0') AS DECIMAL(18,2)),
+            ExtractValue(p_Xml, CONCAT('/descendant::DetailLdgr[@TxnID][', i, ']/@SetlmntID')),
+            ExtractValue(p_Xml, CONCAT('/descendant::DetailLdgr[@TxnID][', i, ']/@ContraOprtnID')),
+            ExtractValue(p_Xml, CONCAT('/descendant::DetailLdgr[@TxnID][', i, ']/@TxnBrID')),
+            ExtractValue(p_Xml, CONCAT('/descendant::DetailLdgr[@TxnID][', i, ']/@TxnPrdID')),
+            ExtractValue(p_Xml, CONCAT('/descendant::DetailLdgr[@TxnID][', i, ']/@TxnACNo')),
+            ExtractValue(p_Xml, CONCAT('/descendant::DetailLdgr[@TxnID][', i, ']/@ValueDt')),
+            ExtractValue(p_Xml, CONCAT('/descendant::DetailLdgr[@TxnID][', i, ']/@Narration')));
+        SET i = i + 1;
+    END WHILE;
+END //
+
+-- The record version of each account of a ledger XML, one result per header.
+CREATE OR REPLACE PROCEDURE SAM_sGetAcctRVER(IN p_Xml LONGTEXT, IN p_Purp VARCHAR(10))
+BEGIN
+    DECLARE n, i INT;
+    CALL SAM_sLdgrRead(p_Xml);
+    SELECT COUNT(*) INTO n FROM tmp_LdgrHdr;
+    SET i = 1;
+    WHILE i <= n DO
+        SELECT h.TxnID, a.BrID, a.PrdID, a.AcctID, a.RVersion
+          FROM tmp_LdgrHdr h JOIN SAM_tInstAcct a ON a.BrID = h.BrID AND a.PrdID = h.PrdID AND a.AcctID = h.AcctID
+         WHERE h.SlNo = i;
+        SET i = i + 1;
+    END WHILE;
+END //
+
+-- Business rule BR001: the entries of the ledger XML read into tmp_LdgrHdr/tmp_LdgrDet take an
+-- account that may not go below zero below its balance. One row per account that breaks it.
+CREATE OR REPLACE PROCEDURE SAM_sLdgrBalnBreach()
+BEGIN
+    SELECT 'BR001' AS MsgID, a.BrID, a.PrdID, a.AcctID
+      FROM (SELECT h.BrID, h.PrdID, h.AcctID, SUM(IF(d.TxnType = 'C', d.Amount, -d.Amount)) AS Net
+              FROM tmp_LdgrHdr h JOIN tmp_LdgrDet d ON d.TxnID = h.TxnID
+             GROUP BY h.BrID, h.PrdID, h.AcctID) t
+      JOIN SAM_tInstAcct a ON a.BrID = t.BrID AND a.PrdID = t.PrdID AND a.AcctID = t.AcctID
+     WHERE a.AllowNeg = 'N' AND a.Baln + t.Net < 0;
+END //
+
+-- The business rule check of FnBrValidation for BR001, on the operation's XML.
+CREATE OR REPLACE PROCEDURE SAM_sBRChkBaln(IN p_Xml LONGTEXT)
+BEGIN
+    CALL SAM_sLdgrRead(p_Xml);
+    CALL SAM_sLdgrBalnBreach();
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelBusRules(IN p_OprID VARCHAR(10), IN p_OprTag VARCHAR(10))
+BEGIN
+    SELECT RuleSP FROM SAM_tBusRule WHERE OprID = p_OprID AND (OprTag IS NULL OR OprTag = p_OprTag);
+END //
+
+-- Moves the balances of the approved entries of tmp_LdgrHdr/tmp_LdgrDet by p_Sign (1 to post,
+-- -1 to take out) and raises their accounts' record versions.
+CREATE OR REPLACE PROCEDURE SAM_sLdgrBaln(IN p_Sign INT)
+BEGIN
+    UPDATE SAM_tInstAcct a
+      JOIN (SELECT h.BrID, h.PrdID, h.AcctID, SUM(IF(d.TxnType = 'C', d.Amount, -d.Amount)) AS Net
+              FROM tmp_LdgrHdr h JOIN tmp_LdgrDet d ON d.TxnID = h.TxnID
+             WHERE h.Approve = 'Y'
+             GROUP BY h.BrID, h.PrdID, h.AcctID) t ON a.BrID = t.BrID AND a.PrdID = t.PrdID AND a.AcctID = t.AcctID
+       SET a.Baln = a.Baln + p_Sign * t.Net, a.RVersion = a.RVersion + 1;
+END //
+
+-- Posts the entries of a ledger XML after taking out those of the delete XML (by group and
+-- transaction). Status '-1', or '0' and the code of the business rule broken (BR001) when
+-- p_AllowOverride is 0; nothing is written then.
+CREATE OR REPLACE PROCEDURE SAM_sInstLdgrPost(IN p_Xml LONGTEXT, IN p_DelXml LONGTEXT, IN p_AllowOverride INT)
+proc: BEGIN
+    DECLARE v_Breach VARCHAR(10);
+    CALL SAM_sLdgrRead(p_DelXml);
+    DELETE FROM tmp_LdgrDet;
+    INSERT INTO tmp_LdgrDet (TxnID, TxnType, Amount)
+    SELECT d.TxnID, d.TxnType, d.Amount FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.TxnID = d.TxnID;
+    UPDATE tmp_LdgrHdr h JOIN SAM_tInstLdgrHdr s ON s.InsGrpID = h.InsGrpID AND s.TxnID = h.TxnID
+       SET h.BrID = s.BrID, h.PrdID = s.PrdID, h.AcctID = s.AcctID, h.Approve = s.Approve;
+    CALL SAM_sLdgrBaln(-1);
+    DELETE d FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.TxnID = d.TxnID;
+    DELETE s FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrHdr h ON h.InsGrpID = s.InsGrpID AND h.TxnID = s.TxnID;
+
+    CALL SAM_sLdgrRead(p_Xml);
+    IF p_AllowOverride = 0 THEN
+        SELECT MIN('BR001') INTO v_Breach
+          FROM (SELECT h.BrID, h.PrdID, h.AcctID, SUM(IF(d.TxnType = 'C', d.Amount, -d.Amount)) AS Net
+                  FROM tmp_LdgrHdr h JOIN tmp_LdgrDet d ON d.TxnID = h.TxnID
+                 GROUP BY h.BrID, h.PrdID, h.AcctID) t
+          JOIN SAM_tInstAcct a ON a.BrID = t.BrID AND a.PrdID = t.PrdID AND a.AcctID = t.AcctID
+         WHERE a.AllowNeg = 'N' AND a.Baln + t.Net < 0;
+        IF v_Breach IS NOT NULL THEN
+            SELECT '0' AS Status, v_Breach AS MsgCode;
+            LEAVE proc;
+        END IF;
+    END IF;
+    INSERT INTO SAM_tInstLdgrHdr (InsGrpID, TxnID, Ldgr, BrID, PrdID, AcctID, OprBrID, OprID, OprType, BusnsDt, CyID, JVNo, FASTxnID,
+                                  Approve, CrtdBy, CrtdDt, LstApprvdBy, LstApprvdDt)
+    SELECT InsGrpID, TxnID, Ldgr, BrID, PrdID, AcctID, OprBrID, OprID, OprType, BusnsDt, CyID, JVNo, FASTxnID, IF(Approve = 'Y', 'Y', 'N'),
+           CrtdBy, CrtdDt, IF(Approve = 'Y', CrtdBy, NULL), IF(Approve = 'Y', CrtdDt, NULL)
+      FROM tmp_LdgrHdr;
+    INSERT INTO SAM_tInstLdgrDet (InsGrpID, TxnID, SlNo, OptnTypeID, TxnType, Amount, SetlmntID, ContraOprtnID, TxnBrID, TxnPrdID,
+                                  TxnACNo, ValueDt, Narration)
+    SELECT h.InsGrpID, d.TxnID, d.SlNo, d.OptnTypeID, d.TxnType, d.Amount, d.SetlmntID, d.ContraOprtnID, d.TxnBrID, d.TxnPrdID,
+           d.TxnACNo, d.ValueDt, d.Narration
+      FROM tmp_LdgrDet d JOIN tmp_LdgrHdr h ON h.TxnID = d.TxnID;
+    CALL SAM_sLdgrBaln(1);
+    SELECT '-1' AS Status, '' AS MsgCode;
+END //
+
+-- Links the voucher's FAS transaction to the posted group.
+CREATE OR REPLACE PROCEDURE SAM_sILFASTxnID_UPD(IN p_FASXml LONGTEXT, IN p_InsGrpID VARCHAR(20), IN p_BusnDt VARCHAR(30), IN p_FASTxnID VARCHAR(20))
+BEGIN
+    UPDATE SAM_tInstLdgrHdr SET FASTxnID = p_FASTxnID WHERE InsGrpID = p_InsGrpID;
+    SELECT '-1' AS Status;
+END //
+
+-- Records the charges of an ITEMDET XML (elements) as demanded from the account.
+CREATE OR REPLACE PROCEDURE SAM_sOnTxnDmdChrg_INS(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_ChrgXml LONGTEXT,
+        IN p_BusnsDt VARCHAR(30), IN p_UsrID VARCHAR(20), IN p_Yrs INT, IN p_Mnths INT, IN p_Days INT, IN p_CalcDays INT,
+        IN p_PrdChrgID VARCHAR(10), IN p_BOXml LONGTEXT)
+BEGIN
+    DECLARE n, i INT;
+    SET n = ExtractValue(p_ChrgXml, 'count(//ITEMDET)'), i = 1;
+    WHILE i <= n DO
+        INSERT INTO SAM_tDmdChrg (BrID, PrdID, AcctID, CyID, PrdChrgID, Amt, BusnsDt, CrtdBy)
+        VALUES (p_BrID, p_PrdID, p_AcctID, ExtractValue(p_ChrgXml, CONCAT('/descendant::ITEMDET[', i, ']/CyID')),
+                IFNULL(NULLIF(ExtractValue(p_ChrgXml, CONCAT('/descendant::ITEMDET[', i, ']/PrdChrgID')), ''), p_PrdChrgID),
+                CAST(IFNULL(NULLIF(ExtractValue(p_ChrgXml, CONCAT('/descendant::ITEMDET[', i, ']/TxnAmount')), ''), '0') AS DECIMAL(18,2)),
+                p_BusnsDt, p_UsrID);
+        SET i = i + 1;
+    END WHILE;
+    SELECT '-1' AS Status, '' AS Message;
+END //
+
+-- The interest work an operation type starts on an account: interest is worked by the end-of-day
+-- routines here, so no operation type starts an offset entry on the transaction itself.
+CREATE OR REPLACE PROCEDURE SAM_sGetIntCalcPurpose(IN p_OprType VARCHAR(10), IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20),
+        IN p_BusnsDt VARCHAR(30), IN p_ValueDt VARCHAR(30), IN p_UsrID VARCHAR(20), IN p_OnTxnAmt VARCHAR(20), IN p_Lang VARCHAR(10),
+        IN p_InsGrpID VARCHAR(20), IN p_IGrpSlNo INT)
+BEGIN
+    SELECT '-1' AS Status, '' AS Result;
+END //
+
+-- One voucher row.
+CREATE OR REPLACE PROCEDURE FAS_sVoucher_INS(IN p_TxnID VARCHAR(20), IN p_BrID VARCHAR(10), IN p_BusnDt VARCHAR(30), IN p_VchType VARCHAR(10),
+        IN p_VchNo VARCHAR(20), IN p_PrdID VARCHAR(10), IN p_GLHeadID VARCHAR(20), IN p_AcctID VARCHAR(20), IN p_AcctBrID VARCHAR(10),
+        IN p_ValDt VARCHAR(30), IN p_TxnType VARCHAR(10), IN p_DrAmt VARCHAR(20), IN p_CrAmt VARCHAR(20), IN p_CyID VARCHAR(5),
+        IN p_Narration VARCHAR(200), IN p_InitFrom VARCHAR(10), IN p_CrtdBy VARCHAR(20), IN p_CrtdDt VARCHAR(30))
+BEGIN
+    INSERT INTO FAS_tVoucher (TxnID, BrID, BusnDt, VchType, VchNo, PrdID, GLHeadID, AcctID, AcctBrID, ValDt, TxnType, DrAmt, CrAmt, CyID,
+                              Narration, InitFrom, CrtdBy, CrtdDt)
+    VALUES (p_TxnID, p_BrID, IFNULL(p_BusnDt, ''), IFNULL(p_VchType, ''), IFNULL(p_VchNo, ''), IFNULL(p_PrdID, ''), IFNULL(p_GLHeadID, ''),
+            IFNULL(p_AcctID, ''), IFNULL(p_AcctBrID, ''), IFNULL(p_ValDt, ''), IFNULL(p_TxnType, ''),
+            CAST(IFNULL(NULLIF(p_DrAmt, ''), '0') AS DECIMAL(18,2)), CAST(IFNULL(NULLIF(p_CrAmt, ''), '0') AS DECIMAL(18,2)),
+            IFNULL(p_CyID, ''), IFNULL(p_Narration, ''), IFNULL(p_InitFrom, ''), IFNULL(p_CrtdBy, ''), IFNULL(p_CrtdDt, ''));
+END //
+
+-- Writes the IBTRegister row of a register XML (attributes) for the originating branch (p_Opp
+-- 'N') or the opposite one ('Y'), as responded (p_Resp).
+CREATE OR REPLACE PROCEDURE IBT_sRegisterWrite(IN p_Xml LONGTEXT, IN p_Opp CHAR(1), IN p_Resp CHAR(1))
+BEGIN
+    INSERT INTO IBT_tRegister (IBTNo, Opp, OrgBrId, OrgTxnId, OrgOprId, MainLdgr, MainAcctId, OppBrId, OppAcctId, TxnAmt, ResAppr, BusnsDt)
+    VALUES (ExtractValue(p_Xml, '/descendant::IBTRegister[1]/@IBTNo'), p_Opp,
+            ExtractValue(p_Xml, '/descendant::IBTRegister[1]/@OrgBrId'), ExtractValue(p_Xml, '/descendant::IBTRegister[1]/@OrgTxnId'),
+            ExtractValue(p_Xml, '/descendant::IBTRegister[1]/@OrgOprId'), ExtractValue(p_Xml, '/descendant::IBTRegister[1]/@MainLdgr'),
+            ExtractValue(p_Xml, '/descendant::IBTRegister[1]/@MainAcctId'), ExtractValue(p_Xml, '/descendant::IBTRegister[1]/@OppBrId'),
+            ExtractValue(p_Xml, '/descendant::IBTRegister[1]/@OppAcctId'),
+            CAST(IFNULL(NULLIF(ExtractValue(p_Xml, '/descendant::IBTRegister[1]/@TxnAmt'), ''), '0') AS DECIMAL(18,2)),
+            IF(p_Resp = 'Y', 'Y', ExtractValue(p_Xml, '/descendant::IBTRegister[1]/@ResAppr')),
+            ExtractValue(p_Xml, '/descendant::IBTRegister[1]/@BusnsDt'))
+    ON DUPLICATE KEY UPDATE ResAppr = VALUES(ResAppr);
+    SELECT '-1' AS Status;
+END //
+
+CREATE OR REPLACE PROCEDURE IBT_sRegister_INS(IN p_Xml LONGTEXT)
+BEGIN
+    CALL IBT_sRegisterWrite(p_Xml, 'N', 'N');
+END //
+
+CREATE OR REPLACE PROCEDURE IBT_sOppRegister_INS(IN p_Xml LONGTEXT, IN p_Resp CHAR(1))
+BEGIN
+    CALL IBT_sRegisterWrite(p_Xml, 'Y', p_Resp);
+END //
+
+DELIMITER ;

@@ -278,3 +278,139 @@ CREATE TABLE SAM_tApprvLvl (
     GrpID    VARCHAR(20) NOT NULL,
     PRIMARY KEY (ScrID, OprID, BrID, ApprvLvl)
 );
+
+-- instrument ledger posting
+-- Number series by purpose and branch (FRW_sSeqGetNext / FRW_sSeqSetNext): the last number taken.
+CREATE TABLE FRW_tSeq (
+    Purpose   VARCHAR(30) NOT NULL,
+    BrID      VARCHAR(10) NOT NULL DEFAULT '',
+    LastValue INT         NOT NULL DEFAULT 0,
+    Prefix    VARCHAR(10) NOT NULL DEFAULT '',
+    Suffix    VARCHAR(10) NOT NULL DEFAULT '',
+    PRIMARY KEY (Purpose, BrID)
+);
+
+-- The type of each operation (DEP, WDL, ...), read with its operation by the ledger postings.
+CREATE TABLE SAM_tOprType (
+    OprID   VARCHAR(10) NOT NULL PRIMARY KEY,
+    OprType VARCHAR(10) NOT NULL,
+    CshEx   CHAR(1)     NOT NULL DEFAULT 'N'
+);
+
+-- The accounts of the instrument ledgers: balance, record version (raised by every posting) and
+-- whether the balance may go below zero (AllowNeg).
+CREATE TABLE SAM_tInstAcct (
+    BrID     VARCHAR(10)   NOT NULL,
+    PrdID    VARCHAR(10)   NOT NULL,
+    AcctID   VARCHAR(20)   NOT NULL,
+    CyID     VARCHAR(5)    NOT NULL,
+    Baln     DECIMAL(18,2) NOT NULL DEFAULT 0,
+    AllowNeg CHAR(1)       NOT NULL DEFAULT 'N',
+    RVersion INT           NOT NULL DEFAULT 0,
+    PRIMARY KEY (BrID, PrdID, AcctID)
+);
+
+-- Posted entries: one header per transaction (TxnID) of a group (InsGrpID), its detail lines with
+-- the amount, side (TxnType D/C) and the option it was settled by. An approved entry (Approve 'Y')
+-- has moved its account's balance.
+CREATE TABLE SAM_tInstLdgrHdr (
+    InsGrpID     BIGINT      NOT NULL,
+    TxnID        VARCHAR(20) NOT NULL,
+    Ldgr         VARCHAR(10) NOT NULL,
+    BrID         VARCHAR(10) NOT NULL,
+    PrdID        VARCHAR(10) NOT NULL,
+    AcctID       VARCHAR(20) NOT NULL,
+    OprBrID      VARCHAR(10) NOT NULL,
+    OprID        VARCHAR(10) NOT NULL,
+    OprType      VARCHAR(10) NOT NULL,
+    BusnsDt      VARCHAR(30) NOT NULL,
+    CyID         VARCHAR(5)  NOT NULL,
+    JVNo         VARCHAR(20) NOT NULL,
+    FASTxnID     VARCHAR(20) NOT NULL,
+    Approve      CHAR(1)     NOT NULL,
+    CrtdBy       VARCHAR(20) NOT NULL,
+    CrtdDt       VARCHAR(30) NOT NULL,
+    LstApprvdBy  VARCHAR(20) NULL,
+    LstApprvdDt  VARCHAR(30) NULL,
+    PRIMARY KEY (InsGrpID, TxnID)
+);
+
+CREATE TABLE SAM_tInstLdgrDet (
+    InsGrpID      BIGINT        NOT NULL,
+    TxnID         VARCHAR(20)   NOT NULL,
+    SlNo          INT           NOT NULL,
+    OptnTypeID    VARCHAR(10)   NOT NULL,
+    TxnType       CHAR(1)       NOT NULL,
+    Amount        DECIMAL(18,2) NOT NULL,
+    SetlmntID     VARCHAR(10)   NOT NULL,
+    ContraOprtnID VARCHAR(10)   NOT NULL,
+    TxnBrID       VARCHAR(10)   NOT NULL,
+    TxnPrdID      VARCHAR(10)   NOT NULL,
+    TxnACNo       VARCHAR(20)   NOT NULL,
+    ValueDt       VARCHAR(30)   NOT NULL,
+    Narration     VARCHAR(200)  NOT NULL,
+    PRIMARY KEY (InsGrpID, TxnID, SlNo)
+);
+
+-- Charges demanded from an account on a transaction (SAM_sOnTxnDmdChrg_INS).
+CREATE TABLE SAM_tDmdChrg (
+    DmdID     BIGINT        NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    BrID      VARCHAR(10)   NOT NULL,
+    PrdID     VARCHAR(10)   NOT NULL,
+    AcctID    VARCHAR(20)   NOT NULL,
+    CyID      VARCHAR(5)    NOT NULL,
+    PrdChrgID VARCHAR(10)   NOT NULL,
+    Amt       DECIMAL(18,2) NOT NULL,
+    BusnsDt   VARCHAR(30)   NOT NULL,
+    CrtdBy    VARCHAR(20)   NOT NULL
+);
+
+-- Voucher rows of the financial accounts (FAS): each voucher (VchNo) of a transaction (TxnID)
+-- debits and credits general-ledger heads by equal totals.
+CREATE TABLE FAS_tVoucher (
+    VchRowID  BIGINT        NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    TxnID     VARCHAR(20)   NOT NULL,
+    BrID      VARCHAR(10)   NOT NULL,
+    BusnDt    VARCHAR(30)   NOT NULL,
+    VchType   VARCHAR(10)   NOT NULL,
+    VchNo     VARCHAR(20)   NOT NULL,
+    PrdID     VARCHAR(10)   NOT NULL,
+    GLHeadID  VARCHAR(20)   NOT NULL,
+    AcctID    VARCHAR(20)   NOT NULL,
+    AcctBrID  VARCHAR(10)   NOT NULL,
+    ValDt     VARCHAR(30)   NOT NULL,
+    TxnType   VARCHAR(10)   NOT NULL,
+    DrAmt     DECIMAL(18,2) NOT NULL,
+    CrAmt     DECIMAL(18,2) NOT NULL,
+    CyID      VARCHAR(5)    NOT NULL,
+    Narration VARCHAR(200)  NOT NULL,
+    InitFrom  VARCHAR(10)   NOT NULL,
+    CrtdBy    VARCHAR(20)   NOT NULL,
+    CrtdDt    VARCHAR(30)   NOT NULL
+);
+
+-- The inter-branch transfer register: one row per transfer (IBTNo) from the originating branch's
+-- entry to the account at the opposite branch; Opp 'Y' for the opposite branch's row.
+CREATE TABLE IBT_tRegister (
+    IBTNo      VARCHAR(20)   NOT NULL,
+    Opp        CHAR(1)       NOT NULL,
+    OrgBrId    VARCHAR(10)   NOT NULL,
+    OrgTxnId   VARCHAR(20)   NOT NULL,
+    OrgOprId   VARCHAR(10)   NOT NULL,
+    MainLdgr   VARCHAR(10)   NOT NULL,
+    MainAcctId VARCHAR(20)   NOT NULL,
+    OppBrId    VARCHAR(10)   NOT NULL,
+    OppAcctId  VARCHAR(20)   NOT NULL,
+    TxnAmt     DECIMAL(18,2) NOT NULL,
+    ResAppr    CHAR(1)       NOT NULL,
+    BusnsDt    VARCHAR(30)   NOT NULL,
+    PRIMARY KEY (IBTNo, Opp)
+);
+
+-- Business rules of an operation (for one operation tag, or all when OprTag is NULL): RuleSP
+-- names the procedure that checks the operation's XML and returns one row per breach.
+CREATE TABLE SAM_tBusRule (
+    OprID  VARCHAR(10) NOT NULL,
+    OprTag VARCHAR(10) NULL,
+    RuleSP VARCHAR(50) NOT NULL
+);

@@ -404,14 +404,14 @@ Partial Public Class clsInstLdgrPosting
     ''' balance) when AllowOverride is not set.
     ''' </summary>
     Private Function FnSAM_sInstLdgrPost(ByVal strUnqID As String, ByVal strLdgrXml As String, ByVal strDelXml As String, ByVal AllowOverride As Boolean) As String()
-        Return FnRtnRow(strUnqID, "SAM_sInstLdgrPost", strLdgrXml, strDelXml, IIf(AllowOverride, 1, 0))
+        Return FnRtnStatus(strUnqID, "SAM_sInstLdgrPost", strLdgrXml, strDelXml, IIf(AllowOverride, 1, 0))
     End Function
 
     ''' <summary>
     ''' Links the FAS transaction of the voucher to the posted group (SAM_sILFASTxnID_UPD).
     ''' </summary>
     Private Function FnSAM_sILFASTxnID_UPD(ByVal strUnqID As String, ByVal strFASXML As String, ByVal intInsGrpID As Object, ByVal strBrDate As String, ByVal strFASTxnID As String) As String()
-        Return FnRtnRow(strUnqID, "SAM_sILFASTxnID_UPD", strFASXML, intInsGrpID, strBrDate, strFASTxnID)
+        Return FnRtnStatus(strUnqID, "SAM_sILFASTxnID_UPD", strFASXML, intInsGrpID, strBrDate, strFASTxnID)
     End Function
 
     ''' <summary>
@@ -419,7 +419,7 @@ Partial Public Class clsInstLdgrPosting
     ''' "Y" (SAM_sInstLdgr_DEL): "-1" and the number of entries, or "0" and the message code.
     ''' </summary>
     Private Function FnSAM_sInstLdgr_DEL(ByVal strUnqID As String, ByVal strOprBrID As String, ByVal intInsGrpID As Integer, ByVal strBusnDt As String, ByVal strMnLdgr As String, ByVal strUnAuth As String) As String()
-        Return FnRtnRow(strUnqID, "SAM_sInstLdgr_DEL", strOprBrID, intInsGrpID, strBusnDt, strMnLdgr, strUnAuth)
+        Return FnRtnStatus(strUnqID, "SAM_sInstLdgr_DEL", strOprBrID, intInsGrpID, strBusnDt, strMnLdgr, strUnAuth)
     End Function
 
     ''' <summary>
@@ -441,7 +441,7 @@ Partial Public Class clsInstLdgrPosting
     ''' Writes the IBT register rows of strIBTReg (IBT_sRegister_INS).
     ''' </summary>
     Private Function FnIBT_sRegister_INS(ByVal strUnqID As String, ByVal strIBTReg As String) As String()
-        Return FnRtnRow(strUnqID, "IBT_sRegister_INS", strIBTReg)
+        Return FnRtnStatus(strUnqID, "IBT_sRegister_INS", strIBTReg)
     End Function
 
     ''' <summary>
@@ -449,7 +449,7 @@ Partial Public Class clsInstLdgrPosting
     ''' strResp is "Y" (IBT_sOppRegister_INS).
     ''' </summary>
     Private Function FnIBT_sOppRegister_INS(ByVal strUnqID As String, ByVal strIBTReg As String, ByVal strResp As String) As String()
-        Return FnRtnRow(strUnqID, "IBT_sOppRegister_INS", strIBTReg, strResp)
+        Return FnRtnStatus(strUnqID, "IBT_sOppRegister_INS", strIBTReg, strResp)
     End Function
 
     ''' <summary>
@@ -560,6 +560,15 @@ Partial Public Class clsInstLdgrPosting
         Next
         If strRow.Count < 3 Then strRow.Add("")
         Return strRow.ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Runs a procedure that answers with its status first ("-1" or "0") and returns the
+    ''' columns of its row.
+    ''' </summary>
+    Private Function FnRtnStatus(ByVal strUnqID As String, ByVal strSPName As String, ByVal ParamArray objParams() As Object) As String()
+        Dim strRow() As String = FnRtnRow(strUnqID, strSPName, objParams)
+        Return New String() {strRow(1), strRow(2), ""}
     End Function
 
     ''' <summary>

@@ -19,3 +19,15 @@ INSERT INTO SAM_tUser (UserID, Pwd, PwdStatus, PwdExpDt, UserGroupId, BrID, Lang
 INSERT INTO SAM_tUser (UserID, Pwd, PwdStatus, PwdExpDt, UserGroupId, BrID, Lang) VALUES
     ('menuuser', MD5(CONCAT('Welnono@1', 'YOUR_SALT_HERE')), 'A', DATE_ADD(CURDATE(), INTERVAL 1 YEAR), 'ADMIN', '1', 'en-US');
 INSERT INTO SAM_tUserRole (UserID, GrpID) VALUES ('menuuser', 'ADMIN');
+
+-- ledger posting (ILP)
+-- Savings product ILPSB (deposit ledger) and inter-branch product ILPIB; deposits, withdrawals
+-- (cash takes a charge of 10) and a transfer to the other branch; three savings accounts.
+INSERT INTO SAM_tPrdType (PrdID, PrdType, BalnType) VALUES ('ILPSB', 'DEP', 'C'), ('ILPIB', 'IBT', 'C');
+INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES
+    ('ILPDEP', 'ILP Deposit', 'ILPSB'), ('ILPWDL', 'ILP Withdrawal', 'ILPSB'), ('ILPIBT', 'ILP Branch Transfer', 'ILPIB');
+INSERT INTO SAM_tOprType (OprID, OprType) VALUES ('ILPDEP', 'DEP'), ('ILPWDL', 'WDL'), ('ILPIBT', 'IBT');
+INSERT INTO SAM_tOprChrg (PrdChrgID, OprID, SetlmntID, Amt, Pct, IsAdjChrg, AllowSingleTime, OptnTypeID, ChrgBOID, ChrgPrdID, ChrgAcctID)
+VALUES ('ILPCH1', 'ILPWDL', 'CASH', 10, 0, 'N', 'Y', '3', 'CHGINC', 'GL01', '40001');
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES
+    ('1', 'ILPSB', 'ILP0001', 'INR', 1000), ('1', 'ILPSB', 'ILP0002', 'INR', 50), ('1', 'ILPSB', 'ILP0003', 'INR', 500);

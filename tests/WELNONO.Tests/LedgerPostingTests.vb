@@ -1,0 +1,86 @@
+Imports Xunit
+
+''' <summary>
+''' Instrument ledger posting (jobs 47 to 60), called directly as the screens and end-of-day tasks
+''' would, on the savings accounts ILP0001 to ILP0003 of tests/data.sql.
+''' </summary>
+Public Class LedgerPostingTests
+    Private Shared Function UnqID() As String
+        Return "ILP_" & Guid.NewGuid().ToString()
+    End Function
+
+    ''' <summary>
+    ''' The ledger XML of one entry on a savings account: its header and one detail line.
+    ''' </summary>
+    Private Shared Function Ledger(ByVal grp As Integer, ByVal txn As String, ByVal opr As String, ByVal acct As String, ByVal side As String,
+                                   ByVal amount As Decimal, ByVal approve As String, Optional ByVal contra As String = "ILPDEP") As String
+        Return "<Ledger><NewDataSet><HeaderLdgr InsGrpID=""" & grp & """ TxnID=""" & txn & """ Ldgr=""DEP"" BrID=""1"" PrdID=""ILPSB"" AcctID=""" & acct &
+            """ OprBrID=""1"" OprID=""" & opr & """ OprType=""WDL"" BusnsDt=""2026-12-15"" CyFK=""INR"" JVNo=""" & txn & """ FASTxnID="""" Approve=""" & approve &
+            """ CrtdBy=""ilpuser"" CrtdDt=""2026-12-15"" MnLdgrInsGrpID=""0"" MnLdgrInsGrpSlNo=""0"" RVersion=""0"" />" &
+            "<DetailLdgr TxnID=""" & txn & """ OptnTypeID=""1"" TxnType=""" & side & """ Amount=""" & amount & """ SetlmntID=""CASH"" ContraOprtnID=""" & contra &
+            """ TxnBrID=""2"" TxnPrdID=""ILPSB"" TxnACNo=""ILP0003"" ValueDt=""2026-12-15"" Narration=""ILP test"" /></NewDataSet></Ledger>"
+    End Function
+
+    ''' <summary>
+    ''' A voucher with one debit and one credit row.
+    ''' </summary>
+    Private Shared Function Voucher(ByVal vch As String, ByVal debit As Decimal, ByVal credit As Decimal) As String
+        Return "<TransactionDetails OprtngBrID=""1"" VchType=""CVR"" VchNo=""" & vch & """ PrdID=""ILPSB"" GLHeadID=""SB001"" AcctID=""ILP0001"" AcctBrID=""1"" " &
+               "ValDt=""2026-12-15"" TxnType=""D"" DrAmt=""" & debit & """ CrAmt=""0"" CyID=""INR"" Narration=""ILP"" InitFrom=""DEP"" />" &
+               "<TransactionDetails OprtngBrID=""1"" VchType=""CVR"" VchNo=""" & vch & """ PrdID="""" GLHeadID=""CSH001"" AcctID="""" AcctBrID=""1"" " &
+               "ValDt=""2026-12-15"" TxnType=""C"" DrAmt=""0"" CrAmt=""" & credit & """ CyID=""INR"" Narration=""ILP"" InitFrom=""DEP"" />"
+    End Function
+
+    Private Shared Function TxnDetail(ByVal fasTxn As String) As String
+        Return "<NewDataSet><TxnHdr BrID=""1"" BusnDt=""2026-12-15"" CrtdBy=""ilpuser"" CrtdDt=""2026-12-15"" FASTxnID=""" & fasTxn & """ /></NewDataSet>"
+    End Function
+
+    Private Shared Function Baln(ByVal acct As String) As Decimal
+        Return CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE BrID = '1' AND PrdID = 'ILPSB' AND AcctID = ?", acct))
+    End Function
+
+    <Fact>
+    Public Sub PostsEntriesWithChargesAndABalancedVoucher()
+        Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Ledger(47001, "T47001", "ILPWDL", "ILP0001", "D", 200, "Y"), "",
+            Voucher("V47001", 200, 200), TxnDetail("F47001"), "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False, "ILPMNU")
+        Assert.Equal({"-1", "47001", "0"}, ret)
+        Assert.Equal(800D, Baln("ILP0001"))
+        Assert.Equal("F47001", Browser.Scalar("SELECT FASTxnID FROM SAM_tInstLdgrHdr WHERE InsGrpID = 47001 AND Approve = 'Y'"))
+        Assert.Equal(200D, CDec(Browser.Scalar("SELECT Amount FROM SAM_tInstLdgrDet WHERE InsGrpID = 47001 AND TxnType = 'D'")))
+        Assert.Equal(10D, CDec(Browser.Scalar("SELECT SUM(Amt) FROM SAM_tDmdChrg WHERE AcctID = 'ILP0001' AND PrdChrgID = 'ILPCH1'")))
+        Assert.Equal(200D, CDec(Browser.Scalar("SELECT SUM(DrAmt) FROM FAS_tVoucher WHERE TxnID = 'F47001'")))
+        Assert.Equal(200D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE TxnID = 'F47001'")))
+    End Sub
+
+    <Fact>
+    Public Sub ABusinessRuleBreachComesBackAsItsMessageUnlessOverridden()
+        Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Ledger(47002, "T47002", "ILPDEP", "ILP0002", "D", 80, "Y"), "",
+            Voucher("V47002", 80, 80), TxnDetail("F47002"), "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)
+        Assert.Equal("0", ret(0))
+        Assert.Contains("<BRExceptions><MSGID>BR001</MSGID><MSGVALUE>The balance of the account is not enough for this debit.</MSGVALUE>", ret(1))
+        Assert.Equal(0, CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tInstLdgrHdr WHERE InsGrpID = 47002")))
+        Assert.Equal(0, CInt(Browser.Scalar("SELECT COUNT(*) FROM FAS_tVoucher WHERE TxnID = 'F47002'")))
+        Assert.Equal(50D, Baln("ILP0002"))
+
+        ret = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Ledger(47002, "T47002", "ILPDEP", "ILP0002", "D", 80, "Y"), "",
+            Voucher("V47002", 80, 80), TxnDetail("F47002"), "ONSCR", "en-US", "<ERRMSG></ERRMSG>", True)
+        Assert.Equal("-1", ret(0))
+        Assert.Equal(-30D, Baln("ILP0002"))
+    End Sub
+
+    <Fact>
+    Public Sub AnUnbalancedVoucherIsRefused()
+        Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), "", "", Voucher("V47003", 100, 90), TxnDetail("F47003"),
+            "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)
+        Assert.Equal("0", ret(0))
+        Assert.Equal(0, CInt(Browser.Scalar("SELECT COUNT(*) FROM FAS_tVoucher WHERE TxnID = 'F47003'")))
+    End Sub
+
+    <Fact>
+    Public Sub AnApprovedEntryToTheInterBranchLedgerWritesItsRegister()
+        Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Ledger(47004, "T47004", "ILPWDL", "ILP0003", "D", 75, "Y", "ILPIBT"), "",
+            "", TxnDetail(""), "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)
+        Assert.Equal("-1", ret(0))
+        Assert.Equal(75D, CDec(Browser.Scalar("SELECT TxnAmt FROM IBT_tRegister WHERE OrgTxnId = '47004' AND Opp = 'Y' AND MainAcctId = 'ILP0003' AND OppBrId = '1'")))
+    End Sub
+End Class
