@@ -637,4 +637,22 @@ BEGIN
     CALL IBT_sRegisterWrite(p_Xml, 'Y', p_Resp);
 END //
 
+-- Takes out a posted group at its operating branch: only its unapproved entries when p_UnAuth is
+-- 'Y', else all of them, giving back the balances the approved ones moved. '-1' and the number of
+-- entries taken out.
+CREATE OR REPLACE PROCEDURE SAM_sInstLdgr_DEL(IN p_OprBrID VARCHAR(10), IN p_InsGrpID VARCHAR(20), IN p_BusnDt VARCHAR(30), IN p_Ldgr VARCHAR(10), IN p_UnAuth CHAR(1))
+BEGIN
+    DROP TEMPORARY TABLE IF EXISTS tmp_LdgrHdr;
+    DROP TEMPORARY TABLE IF EXISTS tmp_LdgrDet;
+    CREATE TEMPORARY TABLE tmp_LdgrHdr AS
+    SELECT InsGrpID, TxnID, BrID, PrdID, AcctID, Approve FROM SAM_tInstLdgrHdr
+     WHERE InsGrpID = p_InsGrpID AND OprBrID = p_OprBrID AND (p_UnAuth <> 'Y' OR Approve <> 'Y');
+    CREATE TEMPORARY TABLE tmp_LdgrDet AS
+    SELECT d.TxnID, d.TxnType, d.Amount FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.TxnID = d.TxnID;
+    CALL SAM_sLdgrBaln(-1);
+    DELETE d FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.TxnID = d.TxnID;
+    DELETE s FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrHdr h ON h.InsGrpID = s.InsGrpID AND h.TxnID = s.TxnID;
+    SELECT '-1' AS Status, ROW_COUNT() AS Deleted;
+END //
+
 DELIMITER ;

@@ -83,4 +83,31 @@ Public Class LedgerPostingTests
         Assert.Equal("-1", ret(0))
         Assert.Equal(75D, CDec(Browser.Scalar("SELECT TxnAmt FROM IBT_tRegister WHERE OrgTxnId = '47004' AND Opp = 'Y' AND MainAcctId = 'ILP0003' AND OppBrId = '1'")))
     End Sub
+    <Fact>
+    Public Sub DeletesAGroupAndGivesBackItsBalance()
+        Dim ilp As New clsInstLdgrPosting
+        Assert.Equal("-1", ilp.FnInsertInstLdgrEntry(UnqID(), Ledger(51001, "T51001", "ILPDEP", "ILP0004", "C", 40, "Y"), "", "", TxnDetail(""),
+            "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)(0))
+        Assert.Equal(540D, Baln("ILP0004"))
+        Assert.Equal("-1", ilp.FnDeleteInstLdgrEntry(UnqID(), "1", "2026-12-15", 51001, "DEP")(0))
+        Assert.Equal(1, CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tInstLdgrHdr WHERE InsGrpID = 51001")))
+        Assert.Equal("-1", ilp.FnDeleteInstLdgrEntry(UnqID(), "1", "2026-12-15", 51001, "DEP", "N")(0))
+        Assert.Equal(0, CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tInstLdgrHdr WHERE InsGrpID = 51001")))
+        Assert.Equal(500D, Baln("ILP0004"))
+    End Sub
+
+    <Fact>
+    Public Sub ReversesAVoucherAndWritesItsReplacement()
+        Dim fas As New WELNONO.FAS.clsDAL_VoucherEntry
+        Dim ret() As String = fas.FuncReverseVoucherEntry(UnqID(), "ILPBR", "2026-12-15", Voucher("V60", 100, 100), Voucher("V60N", 120, 120), "ilpuser", "2026-12-15")
+        Assert.Equal("-1", ret(0))
+        Assert.Equal(100D, CDec(Browser.Scalar("SELECT SUM(DrAmt) FROM FAS_tVoucher WHERE BrID = 'ILPBR' AND TxnID = '1' AND GLHeadID = 'CSH001' AND VchNo = '1'")))
+        Assert.Equal(100D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE BrID = 'ILPBR' AND TxnID = '1' AND GLHeadID = 'SB001'")))
+        Assert.Equal("2", ret(1))
+        Assert.Equal(120D, CDec(Browser.Scalar("SELECT SUM(DrAmt) FROM FAS_tVoucher WHERE BrID = 'ILPBR' AND TxnID = '2' AND VchNo = 'V60N'")))
+        Assert.Equal(120D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE BrID = 'ILPBR' AND TxnID = '2'")))
+
+        Assert.Equal({"-1", "F60M", ""}, CType(fas.FuncModifyVoucherEntry(UnqID(), "ILPBR", "2026-12-15", Voucher("V60M", 5, 5), "ilpuser", "2026-12-15", "F60M"), String()))
+        Assert.Equal(2, CInt(Browser.Scalar("SELECT COUNT(*) FROM FAS_tVoucher WHERE TxnID = 'F60M'")))
+    End Sub
 End Class
