@@ -426,7 +426,7 @@ BEGIN
     CREATE TEMPORARY TABLE tmp_LdgrHdr (SlNo INT, InsGrpID VARCHAR(20), TxnID VARCHAR(20), Ldgr VARCHAR(10), BrID VARCHAR(10),
         PrdID VARCHAR(10), AcctID VARCHAR(20), OprBrID VARCHAR(10), OprID VARCHAR(10), OprType VARCHAR(10), BusnsDt VARCHAR(30),
         CyID VARCHAR(5), JVNo VARCHAR(20), FASTxnID VARCHAR(20), Approve CHAR(1), CrtdBy VARCHAR(20), CrtdDt VARCHAR(30));
-    CREATE TEMPORARY TABLE tmp_LdgrDet (SlNo INT, TxnID VARCHAR(20), OptnTypeID VARCHAR(10), TxnType CHAR(1), Amount DECIMAL(18,2),
+    CREATE TEMPORARY TABLE tmp_LdgrDet (SlNo INT, TxnID VARCHAR(20), Ldgr VARCHAR(10), OptnTypeID VARCHAR(10), TxnType CHAR(1), Amount DECIMAL(18,2),
         SetlmntID VARCHAR(10), ContraOprtnID VARCHAR(10), TxnBrID VARCHAR(10), TxnPrdID VARCHAR(10), TxnACNo VARCHAR(20),
         ValueDt VARCHAR(30), Narration VARCHAR(200));
     SET n = ExtractValue(p_Xml, 'count(//HeaderLdgr[@TxnID])'), i = 1;
@@ -454,6 +454,7 @@ BEGIN
     WHILE i <= n DO
         INSERT INTO tmp_LdgrDet VALUES (i,
             ExtractValue(p_Xml, CONCAT('/descendant::DetailLdgr[@TxnID][', i, ']/@TxnID')),
+            ExtractValue(p_Xml, CONCAT('/descendant::DetailLdgr[@TxnID][', i, ']/@Ldgr')),
             ExtractValue(p_Xml, CONCAT('/descendant::DetailLdgr[@TxnID][', i, ']/@OptnTypeID')),
             ExtractValue(p_Xml, CONCAT('/descendant::DetailLdgr[@TxnID][', i, ']/@TxnType')),
             CAST(IFNULL(NULLIF(ExtractValue(p_Xml, CONCAT('/descendant::DetailLdgr[@TxnID][', i, ']/@Amount')), ''), '0') AS DECIMAL(18,2)),
@@ -489,7 +490,7 @@ CREATE OR REPLACE PROCEDURE SAM_sLdgrBalnBreach()
 BEGIN
     SELECT 'BR001' AS MsgID, a.BrID, a.PrdID, a.AcctID
       FROM (SELECT h.BrID, h.PrdID, h.AcctID, SUM(IF(d.TxnType = 'C', d.Amount, -d.Amount)) AS Net
-              FROM tmp_LdgrHdr h JOIN tmp_LdgrDet d ON d.TxnID = h.TxnID
+              FROM tmp_LdgrHdr h JOIN tmp_LdgrDet d ON d.TxnID = h.TxnID AND d.Ldgr = h.Ldgr
              GROUP BY h.BrID, h.PrdID, h.AcctID) t
       JOIN SAM_tInstAcct a ON a.BrID = t.BrID AND a.PrdID = t.PrdID AND a.AcctID = t.AcctID
      WHERE a.AllowNeg = 'N' AND a.Baln + t.Net < 0;
@@ -513,7 +514,7 @@ CREATE OR REPLACE PROCEDURE SAM_sLdgrBaln(IN p_Sign INT)
 BEGIN
     UPDATE SAM_tInstAcct a
       JOIN (SELECT h.BrID, h.PrdID, h.AcctID, SUM(IF(d.TxnType = 'C', d.Amount, -d.Amount)) AS Net
-              FROM tmp_LdgrHdr h JOIN tmp_LdgrDet d ON d.TxnID = h.TxnID
+              FROM tmp_LdgrHdr h JOIN tmp_LdgrDet d ON d.TxnID = h.TxnID AND d.Ldgr = h.Ldgr
              WHERE h.Approve = 'Y'
              GROUP BY h.BrID, h.PrdID, h.AcctID) t ON a.BrID = t.BrID AND a.PrdID = t.PrdID AND a.AcctID = t.AcctID
        SET a.Baln = a.Baln + p_Sign * t.Net, a.RVersion = a.RVersion + 1;
@@ -527,19 +528,19 @@ proc: BEGIN
     DECLARE v_Breach VARCHAR(10);
     CALL SAM_sLdgrRead(p_DelXml);
     DELETE FROM tmp_LdgrDet;
-    INSERT INTO tmp_LdgrDet (TxnID, TxnType, Amount)
-    SELECT d.TxnID, d.TxnType, d.Amount FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.TxnID = d.TxnID;
-    UPDATE tmp_LdgrHdr h JOIN SAM_tInstLdgrHdr s ON s.InsGrpID = h.InsGrpID AND s.TxnID = h.TxnID
+    INSERT INTO tmp_LdgrDet (TxnID, Ldgr, TxnType, Amount)
+    SELECT d.TxnID, d.Ldgr, d.TxnType, d.Amount FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.Ldgr = d.Ldgr AND h.TxnID = d.TxnID;
+    UPDATE tmp_LdgrHdr h JOIN SAM_tInstLdgrHdr s ON s.InsGrpID = h.InsGrpID AND s.Ldgr = h.Ldgr AND s.TxnID = h.TxnID
        SET h.BrID = s.BrID, h.PrdID = s.PrdID, h.AcctID = s.AcctID, h.Approve = s.Approve;
     CALL SAM_sLdgrBaln(-1);
-    DELETE d FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.TxnID = d.TxnID;
-    DELETE s FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrHdr h ON h.InsGrpID = s.InsGrpID AND h.TxnID = s.TxnID;
+    DELETE d FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.Ldgr = d.Ldgr AND h.TxnID = d.TxnID;
+    DELETE s FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrHdr h ON h.InsGrpID = s.InsGrpID AND h.Ldgr = s.Ldgr AND h.TxnID = s.TxnID;
 
     CALL SAM_sLdgrRead(p_Xml);
     IF p_AllowOverride = 0 THEN
         SELECT MIN('BR001') INTO v_Breach
           FROM (SELECT h.BrID, h.PrdID, h.AcctID, SUM(IF(d.TxnType = 'C', d.Amount, -d.Amount)) AS Net
-                  FROM tmp_LdgrHdr h JOIN tmp_LdgrDet d ON d.TxnID = h.TxnID
+                  FROM tmp_LdgrHdr h JOIN tmp_LdgrDet d ON d.TxnID = h.TxnID AND d.Ldgr = h.Ldgr
                  GROUP BY h.BrID, h.PrdID, h.AcctID) t
           JOIN SAM_tInstAcct a ON a.BrID = t.BrID AND a.PrdID = t.PrdID AND a.AcctID = t.AcctID
          WHERE a.AllowNeg = 'N' AND a.Baln + t.Net < 0;
@@ -553,11 +554,11 @@ proc: BEGIN
     SELECT InsGrpID, TxnID, Ldgr, BrID, PrdID, AcctID, OprBrID, OprID, OprType, BusnsDt, CyID, JVNo, FASTxnID, IF(Approve = 'Y', 'Y', 'N'),
            CrtdBy, CrtdDt, IF(Approve = 'Y', CrtdBy, NULL), IF(Approve = 'Y', CrtdDt, NULL)
       FROM tmp_LdgrHdr;
-    INSERT INTO SAM_tInstLdgrDet (InsGrpID, TxnID, SlNo, OptnTypeID, TxnType, Amount, SetlmntID, ContraOprtnID, TxnBrID, TxnPrdID,
+    INSERT INTO SAM_tInstLdgrDet (InsGrpID, Ldgr, TxnID, SlNo, OptnTypeID, TxnType, Amount, SetlmntID, ContraOprtnID, TxnBrID, TxnPrdID,
                                   TxnACNo, ValueDt, Narration)
-    SELECT h.InsGrpID, d.TxnID, d.SlNo, d.OptnTypeID, d.TxnType, d.Amount, d.SetlmntID, d.ContraOprtnID, d.TxnBrID, d.TxnPrdID,
+    SELECT h.InsGrpID, d.Ldgr, d.TxnID, d.SlNo, d.OptnTypeID, d.TxnType, d.Amount, d.SetlmntID, d.ContraOprtnID, d.TxnBrID, d.TxnPrdID,
            d.TxnACNo, d.ValueDt, d.Narration
-      FROM tmp_LdgrDet d JOIN tmp_LdgrHdr h ON h.TxnID = d.TxnID;
+      FROM tmp_LdgrDet d JOIN tmp_LdgrHdr h ON h.TxnID = d.TxnID AND h.Ldgr = d.Ldgr;
     CALL SAM_sLdgrBaln(1);
     SELECT '-1' AS Status, '' AS MsgCode;
 END //
@@ -645,14 +646,102 @@ BEGIN
     DROP TEMPORARY TABLE IF EXISTS tmp_LdgrHdr;
     DROP TEMPORARY TABLE IF EXISTS tmp_LdgrDet;
     CREATE TEMPORARY TABLE tmp_LdgrHdr AS
-    SELECT InsGrpID, TxnID, BrID, PrdID, AcctID, Approve FROM SAM_tInstLdgrHdr
+    SELECT InsGrpID, Ldgr, TxnID, BrID, PrdID, AcctID, Approve FROM SAM_tInstLdgrHdr
      WHERE InsGrpID = p_InsGrpID AND OprBrID = p_OprBrID AND (p_UnAuth <> 'Y' OR Approve <> 'Y');
     CREATE TEMPORARY TABLE tmp_LdgrDet AS
-    SELECT d.TxnID, d.TxnType, d.Amount FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.TxnID = d.TxnID;
+    SELECT d.TxnID, d.Ldgr, d.TxnType, d.Amount FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.Ldgr = d.Ldgr AND h.TxnID = d.TxnID;
     CALL SAM_sLdgrBaln(-1);
-    DELETE d FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.TxnID = d.TxnID;
-    DELETE s FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrHdr h ON h.InsGrpID = s.InsGrpID AND h.TxnID = s.TxnID;
+    DELETE d FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.Ldgr = d.Ldgr AND h.TxnID = d.TxnID;
+    DELETE s FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrHdr h ON h.InsGrpID = s.InsGrpID AND h.Ldgr = s.Ldgr AND h.TxnID = s.TxnID;
     SELECT '-1' AS Status, ROW_COUNT() AS Deleted;
+END //
+
+-- The general-ledger heads an operation posts to (the same for each of its options).
+CREATE OR REPLACE PROCEDURE SAM_sSelGLHeadDetls(IN p_OprID VARCHAR(10), IN p_SetlmntID VARCHAR(10), IN p_PrdID VARCHAR(10))
+BEGIN
+    SELECT h.GLHeadName, h.OptnTypeID, g.GLHeadID, g.GLHeadIdCD, g.VchType
+      FROM SAM_tOprHead h JOIN SAM_tOprGLHead g ON g.OprID = h.OprID AND g.OptnTypeID = h.OptnTypeID
+     WHERE h.OprID = p_OprID
+     ORDER BY h.SlNo;
+END //
+
+-- How an amount of an operation is taken up by the option types of its heads: all of it by the
+-- main head.
+CREATE OR REPLACE PROCEDURE SAM_sGetODAmt(IN p_OprID VARCHAR(10), IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20),
+                                          IN p_Amt DECIMAL(18,2), IN p_BusnDt VARCHAR(30))
+BEGIN
+    SELECT OptnTypeID, p_Amt AS OptnAmt FROM SAM_tOprHead WHERE OprID = p_OprID AND MainHead = 'Y';
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sGetTfrMnuID(IN p_OprID VARCHAR(10), IN p_ContraOprtnID VARCHAR(10), IN p_SetlmntID VARCHAR(10))
+BEGIN
+    SELECT MnuID FROM SAM_tTfrMnu WHERE OprID = p_OprID AND ContraOprtnID = p_ContraOprtnID AND SetlmntID = p_SetlmntID;
+END //
+
+-- The product and account of entry p_SlNo (from 0, in transaction order) of a posted group in a ledger.
+CREATE OR REPLACE PROCEDURE SAM_sMnInstLdgrDet_SEL(IN p_OprBrID VARCHAR(10), IN p_InsGrpID VARCHAR(20), IN p_BusnDt VARCHAR(30), IN p_Ldgr VARCHAR(10), IN p_SlNo INT)
+BEGIN
+    SELECT PrdID, AcctID FROM SAM_tInstLdgrHdr
+     WHERE InsGrpID = p_InsGrpID AND OprBrID = p_OprBrID AND Ldgr = p_Ldgr
+     ORDER BY TxnID LIMIT p_SlNo, 1;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelIDHAcctDet(IN p_LdgrNo INT, IN p_PrdID VARCHAR(10))
+BEGIN
+    SELECT AcctPrdID, AcctID FROM SAM_tLdgrAcct WHERE LdgrNo = p_LdgrNo AND PrdID = p_PrdID;
+END //
+
+-- The cash account (account, product) of a cashier in a currency.
+CREATE OR REPLACE PROCEDURE CSH_sSelCashAcctDetl(IN p_BrID VARCHAR(10), IN p_CshrID VARCHAR(20), IN p_CyID VARCHAR(5))
+BEGIN
+    SELECT AcctID, PrdID FROM CSH_tCashAcct WHERE BrID = p_BrID AND CshrID = p_CshrID AND CyID = p_CyID;
+END //
+
+CREATE OR REPLACE PROCEDURE CSH_sSelVaultAcctDetl(IN p_BrID VARCHAR(10), IN p_CyID VARCHAR(5))
+BEGIN
+    SELECT AcctID, PrdID FROM CSH_tCashAcct WHERE BrID = p_BrID AND CshrID = 'VAULT' AND CyID = p_CyID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sGetAutoPost(IN p_PrdID VARCHAR(10), IN p_ContraOprtnID VARCHAR(10))
+BEGIN
+    SELECT AutoOprID FROM SAM_tAutoPost WHERE PrdID = p_PrdID AND ContraOprtnID = p_ContraOprtnID;
+END //
+
+-- Whether the account's branch must approve the option of an operation taken at another branch:
+-- 'Y' when the operation has approval levels at a branch other than the operating one.
+CREATE OR REPLACE PROCEDURE SAM_sGetIBTAcctApprvl(IN p_OprBrID VARCHAR(10), IN p_OprID VARCHAR(10), IN p_SetlmntID VARCHAR(10))
+BEGIN
+    SELECT IF(EXISTS (SELECT 1 FROM SAM_tApprvLvl WHERE OprID = p_OprID AND BrID <> p_OprBrID), 'Y', 'N') AS AcctBrchApprvReqd;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sGetIBTFrmAutoBO(IN p_AutoBO VARCHAR(20), IN p_BrID VARCHAR(10))
+BEGIN
+    SELECT AOprtnID, OprtnType, TxnProduct, TxnAcNo FROM IBT_tAutoBO WHERE AutoBO = p_AutoBO AND BrID = p_BrID;
+END //
+
+-- The deposit ledger entries of a posted group, with the columns of a vault entry.
+CREATE OR REPLACE PROCEDURE DEP_sInstLdgr_SEL(IN p_MnuID VARCHAR(10), IN p_OprBrID VARCHAR(10), IN p_OprID VARCHAR(10), IN p_BusnDt VARCHAR(30),
+        IN p_InsGrpID VARCHAR(20), IN p_VchType VARCHAR(10), IN p_JVNo VARCHAR(20), IN p_Apprv CHAR(1))
+BEGIN
+    SELECT h.BrID, h.PrdID, h.AcctID, h.OprBrID, h.TxnID, h.JVNo, h.FASTxnID, 'I' AS GrdRecStatus, d.SlNo AS InsGrpSlNo, '0' AS TokenNo,
+           d.TxnBrID, d.TxnPrdID, d.TxnACNo, d.TxnACNo AS TxnAcctNo, h.JVNo AS TxnJVNo, '' AS TxnChqNo, '' AS TxnChqDt, '' AS TxnChqSlno,
+           '' AS instrslno, '' AS InstrNo, '' AS InstrDt, '' AS TxnDraweeBnk, '' AS TxnDraweeBrn, '' AS DrawnBnk, '' AS DrawnBr,
+           '' AS TxnInFavourof, '' AS InFavourOf, d.ValueDt, d.ValueDt AS AvailDt, d.Narration
+      FROM SAM_tInstLdgrHdr h JOIN SAM_tInstLdgrDet d ON d.InsGrpID = h.InsGrpID AND d.Ldgr = h.Ldgr AND d.TxnID = h.TxnID
+     WHERE h.InsGrpID = p_InsGrpID AND h.OprBrID = p_OprBrID AND h.OprID = p_OprID AND h.Ldgr = 'DEP';
+END //
+
+-- The operation that takes up an amount of an option type of a product for a purpose (such as a
+-- penalty collection).
+CREATE OR REPLACE PROCEDURE SAM_sGetXsIntRev(IN p_MnuID VARCHAR(10), IN p_OprID VARCHAR(10), IN p_OptnTypeID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_Purpose VARCHAR(30))
+BEGIN
+    SELECT o.OprID AS AOprtnID, o.OprName AS OprtnName, o.PrdID AS TxnProduct, g.GLHeadID AS TxnACNo, s.SetlmntID, h.GLHeadName AS HeadName,
+           s.GLHeadGrp, s.VchType, s.GLHeadIdCD AS GLType, s.GLHeadID AS GLHead, s.AutoCr, s.IDHID
+      FROM SAM_tOprHead h JOIN SAM_tOprGLHead g ON g.OprID = h.OprID AND g.OptnTypeID = h.OptnTypeID
+      JOIN SAM_tOprtn o ON o.OprID = h.OprID
+      JOIN SAM_tOprSetlmnt os ON os.OprID = h.OprID JOIN SAM_tSetlmntOptn s ON s.SetlmntID = os.SetlmntID
+     WHERE h.OprID = p_OprID AND h.OptnTypeID = p_OptnTypeID
+     LIMIT 1;
 END //
 
 DELIMITER ;

@@ -332,11 +332,12 @@ CREATE TABLE SAM_tInstLdgrHdr (
     CrtdDt       VARCHAR(30) NOT NULL,
     LstApprvdBy  VARCHAR(20) NULL,
     LstApprvdDt  VARCHAR(30) NULL,
-    PRIMARY KEY (InsGrpID, TxnID)
+    PRIMARY KEY (InsGrpID, Ldgr, TxnID)
 );
 
 CREATE TABLE SAM_tInstLdgrDet (
     InsGrpID      BIGINT        NOT NULL,
+    Ldgr          VARCHAR(10)   NOT NULL,
     TxnID         VARCHAR(20)   NOT NULL,
     SlNo          INT           NOT NULL,
     OptnTypeID    VARCHAR(10)   NOT NULL,
@@ -349,7 +350,7 @@ CREATE TABLE SAM_tInstLdgrDet (
     TxnACNo       VARCHAR(20)   NOT NULL,
     ValueDt       VARCHAR(30)   NOT NULL,
     Narration     VARCHAR(200)  NOT NULL,
-    PRIMARY KEY (InsGrpID, TxnID, SlNo)
+    PRIMARY KEY (InsGrpID, Ldgr, TxnID, SlNo)
 );
 
 -- Charges demanded from an account on a transaction (SAM_sOnTxnDmdChrg_INS).
@@ -413,4 +414,63 @@ CREATE TABLE SAM_tBusRule (
     OprID  VARCHAR(10) NOT NULL,
     OprTag VARCHAR(10) NULL,
     RuleSP VARCHAR(50) NOT NULL
+);
+
+-- The general-ledger head each head of an operation (SAM_tOprHead) posts to, its side (GLHeadIdCD
+-- D/C) and voucher type.
+CREATE TABLE SAM_tOprGLHead (
+    OprID      VARCHAR(10) NOT NULL,
+    OptnTypeID VARCHAR(10) NOT NULL,
+    GLHeadID   VARCHAR(20) NOT NULL,
+    GLHeadIdCD CHAR(1)     NOT NULL,
+    VchType    VARCHAR(10) NOT NULL,
+    PRIMARY KEY (OprID, OptnTypeID)
+);
+
+-- The menu whose charges a transfer from an operation to its contra operation by an option takes.
+CREATE TABLE SAM_tTfrMnu (
+    OprID         VARCHAR(10) NOT NULL,
+    ContraOprtnID VARCHAR(10) NOT NULL,
+    SetlmntID     VARCHAR(10) NOT NULL,
+    MnuID         VARCHAR(10) NOT NULL,
+    PRIMARY KEY (OprID, ContraOprtnID, SetlmntID)
+);
+
+-- The cash account of each cashier, and the branch's vault (CshrID 'VAULT'), in a currency.
+CREATE TABLE CSH_tCashAcct (
+    BrID   VARCHAR(10) NOT NULL,
+    CshrID VARCHAR(20) NOT NULL,
+    CyID   VARCHAR(5)  NOT NULL,
+    AcctID VARCHAR(20) NOT NULL,
+    PrdID  VARCHAR(10) NOT NULL,
+    PRIMARY KEY (BrID, CshrID, CyID)
+);
+
+-- The account that stands for a ledger's (by its number) entries of a product, such as its IDH
+-- account.
+CREATE TABLE SAM_tLdgrAcct (
+    LdgrNo INT         NOT NULL,
+    PrdID  VARCHAR(10) NOT NULL,
+    AcctPrdID VARCHAR(10) NOT NULL,
+    AcctID VARCHAR(20) NOT NULL,
+    PRIMARY KEY (LdgrNo, PrdID)
+);
+
+-- The operation a product posts to by itself for a contra operation.
+CREATE TABLE SAM_tAutoPost (
+    PrdID         VARCHAR(10) NOT NULL,
+    ContraOprtnID VARCHAR(10) NOT NULL,
+    AutoOprID     VARCHAR(10) NOT NULL,
+    PRIMARY KEY (PrdID, ContraOprtnID)
+);
+
+-- The inter-branch operation an automatic business operation posts at a branch, with its account.
+CREATE TABLE IBT_tAutoBO (
+    AutoBO     VARCHAR(20) NOT NULL,
+    BrID       VARCHAR(10) NOT NULL,
+    AOprtnID   VARCHAR(10) NOT NULL,
+    OprtnType  VARCHAR(10) NOT NULL,
+    TxnProduct VARCHAR(10) NOT NULL,
+    TxnAcNo    VARCHAR(20) NOT NULL,
+    PRIMARY KEY (AutoBO, BrID)
 );

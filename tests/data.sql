@@ -31,4 +31,16 @@ INSERT INTO SAM_tOprChrg (PrdChrgID, OprID, SetlmntID, Amt, Pct, IsAdjChrg, Allo
 VALUES ('ILPCH1', 'ILPWDL', 'CASH', 10, 0, 'N', 'Y', '3', 'CHGINC', 'GL01', '40001');
 INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES
     ('1', 'ILPSB', 'ILP0001', 'INR', 1000), ('1', 'ILPSB', 'ILP0002', 'INR', 50), ('1', 'ILPSB', 'ILP0003', 'INR', 500),
-    ('1', 'ILPSB', 'ILP0004', 'INR', 500);
+    ('1', 'ILPSB', 'ILP0004', 'INR', 500), ('1', 'ILPSB', 'ILP0005', 'INR', 0);
+-- The heads of the ILP operations and their general-ledger heads: a deposit credits the savings
+-- head, a withdrawal debits it; cash in (ILPCIN) debits the cash head, cash out (ILPCOUT) credits it.
+INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES ('ILPCIN', 'ILP Cash In', 'ILPCS'), ('ILPCOUT', 'ILP Cash Out', 'ILPCS');
+INSERT INTO SAM_tPrdType (PrdID, PrdType, BalnType) VALUES ('ILPCS', 'CSH', 'D');
+INSERT INTO SAM_tOprType (OprID, OprType) VALUES ('ILPCIN', 'CIN'), ('ILPCOUT', 'COUT');
+INSERT INTO SAM_tOprHead (OprID, SlNo, GLHeadName, OptnTypeID, MainHead, WaiveAllowed, `Default`) VALUES
+    ('ILPDEP', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('ILPWDL', 1, 'Principal', '1', 'Y', 'N', 'Y'),
+    ('ILPCIN', 1, 'Cash', '1', 'Y', 'N', 'Y'), ('ILPCOUT', 1, 'Cash', '1', 'Y', 'N', 'Y');
+INSERT INTO SAM_tOprGLHead (OprID, OptnTypeID, GLHeadID, GLHeadIdCD, VchType) VALUES
+    ('ILPDEP', '1', 'SB001', 'C', 'CVR'), ('ILPWDL', '1', 'SB001', 'D', 'CVR'),
+    ('ILPCIN', '1', 'CSH001', 'D', 'CVR'), ('ILPCOUT', '1', 'CSH001', 'C', 'CVR');
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln, AllowNeg) VALUES ('1', 'ILPCS', 'ILPCSH1', 'INR', 10000, 'Y');

@@ -17,7 +17,7 @@ Public Class LedgerPostingTests
         Return "<Ledger><NewDataSet><HeaderLdgr InsGrpID=""" & grp & """ TxnID=""" & txn & """ Ldgr=""DEP"" BrID=""1"" PrdID=""ILPSB"" AcctID=""" & acct &
             """ OprBrID=""1"" OprID=""" & opr & """ OprType=""WDL"" BusnsDt=""2026-12-15"" CyFK=""INR"" JVNo=""" & txn & """ FASTxnID="""" Approve=""" & approve &
             """ CrtdBy=""ilpuser"" CrtdDt=""2026-12-15"" MnLdgrInsGrpID=""0"" MnLdgrInsGrpSlNo=""0"" RVersion=""0"" />" &
-            "<DetailLdgr TxnID=""" & txn & """ OptnTypeID=""1"" TxnType=""" & side & """ Amount=""" & amount & """ SetlmntID=""CASH"" ContraOprtnID=""" & contra &
+            "<DetailLdgr TxnID=""" & txn & """ Ldgr=""DEP"" OptnTypeID=""1"" TxnType=""" & side & """ Amount=""" & amount & """ SetlmntID=""CASH"" ContraOprtnID=""" & contra &
             """ TxnBrID=""2"" TxnPrdID=""ILPSB"" TxnACNo=""ILP0003"" ValueDt=""2026-12-15"" Narration=""ILP test"" /></NewDataSet></Ledger>"
     End Function
 
@@ -109,5 +109,44 @@ Public Class LedgerPostingTests
 
         Assert.Equal({"-1", "F60M", ""}, CType(fas.FuncModifyVoucherEntry(UnqID(), "ILPBR", "2026-12-15", Voucher("V60M", 5, 5), "ilpuser", "2026-12-15", "F60M"), String()))
         Assert.Equal(2, CInt(Browser.Scalar("SELECT COUNT(*) FROM FAS_tVoucher WHERE TxnID = 'F60M'")))
+    End Sub
+    ''' <summary>
+    ''' The business row (XMLMain) of one entry for a ledger class, as the dispatch hands it on.
+    ''' </summary>
+    Private Shared Function Business(ByVal grp As Integer, ByVal opr As String, ByVal prd As String, ByVal acct As String, ByVal amount As Decimal,
+                                     ByVal contraOpr As String, ByVal contraPrd As String, ByVal contraAcct As String, ByVal jv As String) As String
+        Return "<NewDataSet><Table HdrUnqID=""1"" BrID=""1"" PrdID=""" & prd & """ AcctID=""" & acct & """ OprBrID=""1"" OprID=""" & opr & """ OprType="""" " &
+            "BusnsDt=""2026-12-15"" CrtdBy=""ilpuser"" CrtdDt=""2026-12-15"" CshrID=""C1"" CyFK=""INR"" CyID=""INR"" FASTxnID="""" FrmIDH=""N"" " &
+            "GrdRecStatus=""I"" InsGrpID=""" & grp & """ InsGrpSlNo=""1"" LstIGrpSlNo=""1"" JVNo=""" & jv & """ Lang=""en-US"" LstApprvdBy="""" LstApprvdDt="""" " &
+            "MnLdgr="""" MnLdgrInsGrpID=""0"" MnLdgrInsGrpSlNo=""0"" Narration=""ILP"" Option=""CASH"" ScrID=""ILPSCR"" TokenNo=""0"" TxnSrc=""ILPSCR"" " &
+            "TxnAmount=""" & amount & """ TxnBranch=""1"" TxnProduct=""" & contraPrd & """ TxnACNo=""" & contraAcct & """ AOprtnID=""" & contraOpr & """ " &
+            "ValueDt=""2026-12-15"" AvailDt=""2026-12-15"" VchType=""CVR"" HeadName=""Principal"" TxnChqDt="""" TxnChqNo="""" TxnDraweeBnk="""" " &
+            "TxnDraweeBrn="""" TxnInFavour="""" CBOChequeType="""" TXTMICRNO="""" /></NewDataSet>"
+    End Function
+
+    ''' <summary>
+    ''' The settlement row (XMLSetlmt) of that entry: the amount and the contra account.
+    ''' </summary>
+    Private Shared Function Settlement(ByVal amount As Decimal, ByVal contraOpr As String, ByVal contraPrd As String, ByVal contraAcct As String) As String
+        Return "<NewDataSet><Table HdrUnqID=""1"" SetlmntID=""CASH"" SetlmntOptnName=""Cash"" SetlmntOptnID=""CASH"" TxnAmount=""" & amount & """ ValueDt=""2026-12-15"" " &
+            "AvailDt=""2026-12-15"" Narration=""ILP"" TxnBrID=""1"" TxnPrdID=""" & contraPrd & """ TxnACNo=""" & contraAcct & """ ContraOprtnID=""" & contraOpr & """ " &
+            "TokenNo=""0"" TxnChqNo="""" TxnChqDt="""" TxnDraweeBnk="""" TxnDraweeBrn="""" TxnInFavourof="""" Realised=""N"" RealisedDt="""" FASTxnID="""" " &
+            "GrdRecStatus=""I"" InsGrpSlNo=""1"" MnLdgrInsGrpID=""0"" MnLdgrInsGrpSlNo=""0"" OptnType="""" TXTMICRNO="""" CBOChequeType="""" /></NewDataSet>"
+    End Function
+
+    <Fact>
+    Public Sub CashAndDepositLedgersBuildAPairThatPostsWithABalancedVoucher()
+        Dim csh() As String = New clsCSHInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Business(52001, "ILPCIN", "ILPCS", "ILPCSH1", 300, "ILPDEP", "ILPSB", "ILP0005", "J52001"),
+            Settlement(300, "ILPDEP", "ILPSB", "ILP0005"), "Y", "", False)
+        Assert.Equal("-1", csh(0))
+        Dim dep() As String = New clsDEPInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Business(52001, "ILPDEP", "ILPSB", "ILP0005", 300, "ILPCIN", "ILPCS", "ILPCSH1", "J52001"),
+            Settlement(300, "ILPCIN", "ILPCS", "ILPCSH1"), "Y", "", False)
+        Assert.Equal("-1", dep(0))
+        Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), csh(1) & dep(1), "", csh(2) & dep(2), TxnDetail("F52001"),
+            "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)
+        Assert.Equal({"-1", "52001", "0"}, ret)
+        Assert.Equal(300D, Baln("ILP0005"))
+        Assert.Equal(300D, CDec(Browser.Scalar("SELECT DrAmt FROM FAS_tVoucher WHERE TxnID = 'F52001' AND GLHeadID = 'CSH001'")))
+        Assert.Equal(300D, CDec(Browser.Scalar("SELECT CrAmt FROM FAS_tVoucher WHERE TxnID = 'F52001' AND GLHeadID = 'SB001'")))
     End Sub
 End Class
