@@ -149,5 +149,17 @@ Namespace Global.WELNONOFRW.FRW.TTUnAuthorized
             Dim strCount As String = CStr(objDB.FuncSPRtnDS(UnqID, "FRW_sUnAuthDelete", colParam).Tables(0).Rows(0)(0))
             Return New String() {If(strCount = "0", "0", "-1"), strCount}
         End Function
+
+        ''' <summary>
+        ''' Whether a transaction needs approval (FRW_sChkApprvTXN), from the HeaderDetail row of
+        ''' strApprvXML (ScrID, OprtnID, BrID): "0" when it needs none, so it is approved at once,
+        ''' else "-1" and the number of approval levels.
+        ''' </summary>
+        Public Function FnChkApprvTXN(ByVal strUnqID As String, ByVal strApprvXML As String) As String()
+            Dim colParam As New Collection
+            colParam.Add(strApprvXML)
+            Dim strLvl As String = CStr(objDB.FuncSPRtnDS(strUnqID, "FRW_sChkApprvTXN", colParam).Tables(0).Rows(0)(0))
+            Return New String() {If(strLvl = "0", "0", "-1"), strLvl}
+        End Function
     End Class
 End Namespace

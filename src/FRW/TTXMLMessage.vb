@@ -136,5 +136,18 @@ Namespace Global.WELNONOFRW.FRW.TTXMLMessage
             Next
             Return strerrmsg1
         End Function
+
+        ''' <summary>
+        ''' The inner XML of the first element named strTag in strXml, so that fragments from
+        ''' several documents can be joined under one root; "" when there is no such element.
+        ''' </summary>
+        Public Shared Function GetTagValue(ByVal strXml As String, ByVal strTag As String) As String
+            If strXml Is Nothing OrElse strXml = "" Then Return ""
+            Dim xmlDoc As New XmlDocument
+            xmlDoc.LoadXml(strXml)
+            Dim xn As XmlNode = If(xmlDoc.DocumentElement.Name = strTag, xmlDoc.DocumentElement, xmlDoc.DocumentElement.SelectSingleNode("//" & strTag))
+            If xn Is Nothing Then Return ""
+            Return xn.InnerXml
+        End Function
     End Class
 End Namespace

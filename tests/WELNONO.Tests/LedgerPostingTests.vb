@@ -1,0 +1,152 @@
+Imports Xunit
+
+''' <summary>
+''' Instrument ledger posting (jobs 47 to 60), called directly as the screens and end-of-day tasks
+''' would, on the savings accounts ILP0001 to ILP0003 of tests/data.sql.
+''' </summary>
+Public Class LedgerPostingTests
+    Private Shared Function UnqID() As String
+        Return "ILP_" & Guid.NewGuid().ToString()
+    End Function
+
+    ''' <summary>
+    ''' The ledger XML of one entry on a savings account: its header and one detail line.
+    ''' </summary>
+    Private Shared Function Ledger(ByVal grp As Integer, ByVal txn As String, ByVal opr As String, ByVal acct As String, ByVal side As String,
+                                   ByVal amount As Decimal, ByVal approve As String, Optional ByVal contra As String = "ILPDEP") As String
+        Return "<Ledger><NewDataSet><HeaderLdgr InsGrpID=""" & grp & """ TxnID=""" & txn & """ Ldgr=""DEP"" BrID=""1"" PrdID=""ILPSB"" AcctID=""" & acct &
+            """ OprBrID=""1"" OprID=""" & opr & """ OprType=""WDL"" BusnsDt=""2026-12-15"" CyFK=""INR"" JVNo=""" & txn & """ FASTxnID="""" Approve=""" & approve &
+            """ CrtdBy=""ilpuser"" CrtdDt=""2026-12-15"" MnLdgrInsGrpID=""0"" MnLdgrInsGrpSlNo=""0"" RVersion=""0"" />" &
+            "<DetailLdgr TxnID=""" & txn & """ Ldgr=""DEP"" OptnTypeID=""1"" TxnType=""" & side & """ Amount=""" & amount & """ SetlmntID=""CASH"" ContraOprtnID=""" & contra &
+            """ TxnBrID=""2"" TxnPrdID=""ILPSB"" TxnACNo=""ILP0003"" ValueDt=""2026-12-15"" Narration=""ILP test"" /></NewDataSet></Ledger>"
+    End Function
+
+    ''' <summary>
+    ''' A voucher with one debit and one credit row.
+    ''' </summary>
+    Private Shared Function Voucher(ByVal vch As String, ByVal debit As Decimal, ByVal credit As Decimal) As String
+        Return "<TransactionDetails OprtngBrID=""1"" VchType=""CVR"" VchNo=""" & vch & """ PrdID=""ILPSB"" GLHeadID=""SB001"" AcctID=""ILP0001"" AcctBrID=""1"" " &
+               "ValDt=""2026-12-15"" TxnType=""D"" DrAmt=""" & debit & """ CrAmt=""0"" CyID=""INR"" Narration=""ILP"" InitFrom=""DEP"" />" &
+               "<TransactionDetails OprtngBrID=""1"" VchType=""CVR"" VchNo=""" & vch & """ PrdID="""" GLHeadID=""CSH001"" AcctID="""" AcctBrID=""1"" " &
+               "ValDt=""2026-12-15"" TxnType=""C"" DrAmt=""0"" CrAmt=""" & credit & """ CyID=""INR"" Narration=""ILP"" InitFrom=""DEP"" />"
+    End Function
+
+    Private Shared Function TxnDetail(ByVal fasTxn As String) As String
+        Return "<NewDataSet><TxnHdr BrID=""1"" BusnDt=""2026-12-15"" CrtdBy=""ilpuser"" CrtdDt=""2026-12-15"" FASTxnID=""" & fasTxn & """ /></NewDataSet>"
+    End Function
+
+    Private Shared Function Baln(ByVal acct As String) As Decimal
+        Return CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE BrID = '1' AND PrdID = 'ILPSB' AND AcctID = ?", acct))
+    End Function
+
+    <Fact>
+    Public Sub PostsEntriesWithChargesAndABalancedVoucher()
+        Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Ledger(47001, "T47001", "ILPWDL", "ILP0001", "D", 200, "Y"), "",
+            Voucher("V47001", 200, 200), TxnDetail("F47001"), "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False, "ILPMNU")
+        Assert.Equal({"-1", "47001", "0"}, ret)
+        Assert.Equal(800D, Baln("ILP0001"))
+        Assert.Equal("F47001", Browser.Scalar("SELECT FASTxnID FROM SAM_tInstLdgrHdr WHERE InsGrpID = 47001 AND Approve = 'Y'"))
+        Assert.Equal(200D, CDec(Browser.Scalar("SELECT Amount FROM SAM_tInstLdgrDet WHERE InsGrpID = 47001 AND TxnType = 'D'")))
+        Assert.Equal(10D, CDec(Browser.Scalar("SELECT SUM(Amt) FROM SAM_tDmdChrg WHERE AcctID = 'ILP0001' AND PrdChrgID = 'ILPCH1'")))
+        Assert.Equal(200D, CDec(Browser.Scalar("SELECT SUM(DrAmt) FROM FAS_tVoucher WHERE TxnID = 'F47001'")))
+        Assert.Equal(200D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE TxnID = 'F47001'")))
+    End Sub
+
+    <Fact>
+    Public Sub ABusinessRuleBreachComesBackAsItsMessageUnlessOverridden()
+        Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Ledger(47002, "T47002", "ILPDEP", "ILP0002", "D", 80, "Y"), "",
+            Voucher("V47002", 80, 80), TxnDetail("F47002"), "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)
+        Assert.Equal("0", ret(0))
+        Assert.Contains("<BRExceptions><MSGID>BR001</MSGID><MSGVALUE>The balance of the account is not enough for this debit.</MSGVALUE>", ret(1))
+        Assert.Equal(0, CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tInstLdgrHdr WHERE InsGrpID = 47002")))
+        Assert.Equal(0, CInt(Browser.Scalar("SELECT COUNT(*) FROM FAS_tVoucher WHERE TxnID = 'F47002'")))
+        Assert.Equal(50D, Baln("ILP0002"))
+
+        ret = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Ledger(47002, "T47002", "ILPDEP", "ILP0002", "D", 80, "Y"), "",
+            Voucher("V47002", 80, 80), TxnDetail("F47002"), "ONSCR", "en-US", "<ERRMSG></ERRMSG>", True)
+        Assert.Equal("-1", ret(0))
+        Assert.Equal(-30D, Baln("ILP0002"))
+    End Sub
+
+    <Fact>
+    Public Sub AnUnbalancedVoucherIsRefused()
+        Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), "", "", Voucher("V47003", 100, 90), TxnDetail("F47003"),
+            "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)
+        Assert.Equal("0", ret(0))
+        Assert.Equal(0, CInt(Browser.Scalar("SELECT COUNT(*) FROM FAS_tVoucher WHERE TxnID = 'F47003'")))
+    End Sub
+
+    <Fact>
+    Public Sub AnApprovedEntryToTheInterBranchLedgerWritesItsRegister()
+        Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Ledger(47004, "T47004", "ILPWDL", "ILP0003", "D", 75, "Y", "ILPIBT"), "",
+            "", TxnDetail(""), "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)
+        Assert.Equal("-1", ret(0))
+        Assert.Equal(75D, CDec(Browser.Scalar("SELECT TxnAmt FROM IBT_tRegister WHERE OrgTxnId = '47004' AND Opp = 'Y' AND MainAcctId = 'ILP0003' AND OppBrId = '1'")))
+    End Sub
+    <Fact>
+    Public Sub DeletesAGroupAndGivesBackItsBalance()
+        Dim ilp As New clsInstLdgrPosting
+        Assert.Equal("-1", ilp.FnInsertInstLdgrEntry(UnqID(), Ledger(51001, "T51001", "ILPDEP", "ILP0004", "C", 40, "Y"), "", "", TxnDetail(""),
+            "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)(0))
+        Assert.Equal(540D, Baln("ILP0004"))
+        Assert.Equal("-1", ilp.FnDeleteInstLdgrEntry(UnqID(), "1", "2026-12-15", 51001, "DEP")(0))
+        Assert.Equal(1, CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tInstLdgrHdr WHERE InsGrpID = 51001")))
+        Assert.Equal("-1", ilp.FnDeleteInstLdgrEntry(UnqID(), "1", "2026-12-15", 51001, "DEP", "N")(0))
+        Assert.Equal(0, CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tInstLdgrHdr WHERE InsGrpID = 51001")))
+        Assert.Equal(500D, Baln("ILP0004"))
+    End Sub
+
+    <Fact>
+    Public Sub ReversesAVoucherAndWritesItsReplacement()
+        Dim fas As New WELNONO.FAS.clsDAL_VoucherEntry
+        Dim ret() As String = fas.FuncReverseVoucherEntry(UnqID(), "ILPBR", "2026-12-15", Voucher("V60", 100, 100), Voucher("V60N", 120, 120), "ilpuser", "2026-12-15")
+        Assert.Equal("-1", ret(0))
+        Assert.Equal(100D, CDec(Browser.Scalar("SELECT SUM(DrAmt) FROM FAS_tVoucher WHERE BrID = 'ILPBR' AND TxnID = '1' AND GLHeadID = 'CSH001' AND VchNo = '1'")))
+        Assert.Equal(100D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE BrID = 'ILPBR' AND TxnID = '1' AND GLHeadID = 'SB001'")))
+        Assert.Equal("2", ret(1))
+        Assert.Equal(120D, CDec(Browser.Scalar("SELECT SUM(DrAmt) FROM FAS_tVoucher WHERE BrID = 'ILPBR' AND TxnID = '2' AND VchNo = 'V60N'")))
+        Assert.Equal(120D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE BrID = 'ILPBR' AND TxnID = '2'")))
+
+        Assert.Equal({"-1", "F60M", ""}, CType(fas.FuncModifyVoucherEntry(UnqID(), "ILPBR", "2026-12-15", Voucher("V60M", 5, 5), "ilpuser", "2026-12-15", "F60M"), String()))
+        Assert.Equal(2, CInt(Browser.Scalar("SELECT COUNT(*) FROM FAS_tVoucher WHERE TxnID = 'F60M'")))
+    End Sub
+    ''' <summary>
+    ''' The business row (XMLMain) of one entry for a ledger class, as the dispatch hands it on.
+    ''' </summary>
+    Private Shared Function Business(ByVal grp As Integer, ByVal opr As String, ByVal prd As String, ByVal acct As String, ByVal amount As Decimal,
+                                     ByVal contraOpr As String, ByVal contraPrd As String, ByVal contraAcct As String, ByVal jv As String) As String
+        Return "<NewDataSet><Table HdrUnqID=""1"" BrID=""1"" PrdID=""" & prd & """ AcctID=""" & acct & """ OprBrID=""1"" OprID=""" & opr & """ OprType="""" " &
+            "BusnsDt=""2026-12-15"" CrtdBy=""ilpuser"" CrtdDt=""2026-12-15"" CshrID=""C1"" CyFK=""INR"" CyID=""INR"" FASTxnID="""" FrmIDH=""N"" " &
+            "GrdRecStatus=""I"" InsGrpID=""" & grp & """ InsGrpSlNo=""1"" LstIGrpSlNo=""1"" JVNo=""" & jv & """ Lang=""en-US"" LstApprvdBy="""" LstApprvdDt="""" " &
+            "MnLdgr="""" MnLdgrInsGrpID=""0"" MnLdgrInsGrpSlNo=""0"" Narration=""ILP"" Option=""CASH"" ScrID=""ILPSCR"" TokenNo=""0"" TxnSrc=""ILPSCR"" " &
+            "TxnAmount=""" & amount & """ TxnBranch=""1"" TxnProduct=""" & contraPrd & """ TxnACNo=""" & contraAcct & """ AOprtnID=""" & contraOpr & """ " &
+            "ValueDt=""2026-12-15"" AvailDt=""2026-12-15"" VchType=""CVR"" HeadName=""Principal"" TxnChqDt="""" TxnChqNo="""" TxnDraweeBnk="""" " &
+            "TxnDraweeBrn="""" TxnInFavour="""" CBOChequeType="""" TXTMICRNO="""" /></NewDataSet>"
+    End Function
+
+    ''' <summary>
+    ''' The settlement row (XMLSetlmt) of that entry: the amount and the contra account.
+    ''' </summary>
+    Private Shared Function Settlement(ByVal amount As Decimal, ByVal contraOpr As String, ByVal contraPrd As String, ByVal contraAcct As String) As String
+        Return "<NewDataSet><Table HdrUnqID=""1"" SetlmntID=""CASH"" SetlmntOptnName=""Cash"" SetlmntOptnID=""CASH"" TxnAmount=""" & amount & """ ValueDt=""2026-12-15"" " &
+            "AvailDt=""2026-12-15"" Narration=""ILP"" TxnBrID=""1"" TxnPrdID=""" & contraPrd & """ TxnACNo=""" & contraAcct & """ ContraOprtnID=""" & contraOpr & """ " &
+            "TokenNo=""0"" TxnChqNo="""" TxnChqDt="""" TxnDraweeBnk="""" TxnDraweeBrn="""" TxnInFavourof="""" Realised=""N"" RealisedDt="""" FASTxnID="""" " &
+            "GrdRecStatus=""I"" InsGrpSlNo=""1"" MnLdgrInsGrpID=""0"" MnLdgrInsGrpSlNo=""0"" OptnType="""" TXTMICRNO="""" CBOChequeType="""" /></NewDataSet>"
+    End Function
+
+    <Fact>
+    Public Sub CashAndDepositLedgersBuildAPairThatPostsWithABalancedVoucher()
+        Dim csh() As String = New clsCSHInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Business(52001, "ILPCIN", "ILPCS", "ILPCSH1", 300, "ILPDEP", "ILPSB", "ILP0005", "J52001"),
+            Settlement(300, "ILPDEP", "ILPSB", "ILP0005"), "Y", "", False)
+        Assert.Equal("-1", csh(0))
+        Dim dep() As String = New clsDEPInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Business(52001, "ILPDEP", "ILPSB", "ILP0005", 300, "ILPCIN", "ILPCS", "ILPCSH1", "J52001"),
+            Settlement(300, "ILPCIN", "ILPCS", "ILPCSH1"), "Y", "", False)
+        Assert.Equal("-1", dep(0))
+        Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), csh(1) & dep(1), "", csh(2) & dep(2), TxnDetail("F52001"),
+            "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)
+        Assert.Equal({"-1", "52001", "0"}, ret)
+        Assert.Equal(300D, Baln("ILP0005"))
+        Assert.Equal(300D, CDec(Browser.Scalar("SELECT DrAmt FROM FAS_tVoucher WHERE TxnID = 'F52001' AND GLHeadID = 'CSH001'")))
+        Assert.Equal(300D, CDec(Browser.Scalar("SELECT CrAmt FROM FAS_tVoucher WHERE TxnID = 'F52001' AND GLHeadID = 'SB001'")))
+    End Sub
+End Class
