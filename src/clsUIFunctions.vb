@@ -440,4 +440,93 @@ Public Class clsUIFunctions
         End Try
     End Function
 
+    ''' <summary>
+    ''' Runs the procedure strSPName with the values in order: its result sets, on a connection of
+    ''' their own.
+    ''' </summary>
+    Private Function FnRunSP(ByVal strSPName As String, ByVal ParamArray strValues() As String) As DataSet
+        Dim colParam As New Collection
+        For Each strValue As String In strValues
+            colParam.Add(strValue)
+        Next
+        Dim rndId As String = Guid.NewGuid().ToString
+        Try
+            objTxn.FuncCreateConnection(rndId, objBConfg.GetCnStr)
+            Return objTxn.FuncSPRtnDS(rndId, strSPName, colParam)
+        Finally
+            objTxn.FuncCloseConnection(rndId)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The XML of the rows of the procedure, or "0" when it gives none.
+    ''' </summary>
+    Private Function FnSPRtnXML(ByVal strSPName As String, ByVal ParamArray strValues() As String) As String
+        Dim ds As DataSet = FnRunSP(strSPName, strValues)
+        If ds.Tables.Count = 0 OrElse ds.Tables(0).Rows.Count = 0 Then Return "0"
+        Return objTTDepr.FnDSToXML(ds)
+    End Function
+
+    ''' <summary>
+    ''' The column 0 of the first row of the procedure, or "0" when it gives none.
+    ''' </summary>
+    Private Function FnSPRtnValue(ByVal strSPName As String, ByVal ParamArray strValues() As String) As String
+        Dim ds As DataSet = FnRunSP(strSPName, strValues)
+        If ds.Tables.Count = 0 OrElse ds.Tables(0).Rows.Count = 0 Then Return "0"
+        Return CStr(ds.Tables(0).Rows(0)(0))
+    End Function
+
+    ''' <summary>
+    ''' The drawee bank and branch of a cheque's MICR number, as XML, or "0".
+    ''' </summary>
+    Public Function fngetbranchbank(ByVal MICRNO As String) As String
+        Return FnSPRtnXML("CLG_sGetMICRBranchBank", MICRNO)
+    End Function
+
+    ''' <summary>
+    ''' Deletes the clearing transaction txnid that the branch entered on the business date
+    ''' busnsdate (dd-MM-yyyy): "-1", or "0" when there is none.
+    ''' </summary>
+    Public Function FnCallServicedlettxn_fn(ByVal BrId As String, ByVal busnsdate As String, ByVal txnid As String) As String
+        Return If(FnSPRtnValue("CLG_sDelTxn", BrId, busnsdate, txnid) = "0", "0", "-1")
+    End Function
+
+    ''' <summary>
+    ''' The number of the next demand draft of the branch's DD series for the operation and the
+    ''' drawing account, or "0" when there is no such series.
+    ''' </summary>
+    Public Function FnGetCurValue(ByVal BrID As String, ByVal OperationID As String, ByVal AccountID As String) As String
+        Return FnSPRtnValue("REM_sGetDDCurVal", BrID, OperationID, AccountID)
+    End Function
+
+    ''' <summary>
+    ''' Moves the branch's DD series for the operation past curValue, the number just issued, and
+    ''' returns the next number, or "0" when there is no such series.
+    ''' </summary>
+    Public Function FnSetNextValue(ByVal BrID As String, ByVal OperationID As String, ByVal curValue As String) As String
+        Return FnSPRtnValue("REM_sSetDDNextVal", BrID, OperationID, curValue)
+    End Function
+
+    ''' <summary>
+    ''' The clearing types of a clearing option, as XML, or "0".
+    ''' </summary>
+    Public Function FnGetComboItems(ByVal ClrOption As String) As String
+        Return FnSPRtnXML("CLG_sSelClrType", ClrOption)
+    End Function
+
+    ''' <summary>
+    ''' The clearing types of a clearing option that the entry screens offer, as XML, or "0".
+    ''' </summary>
+    Public Function FnFillComboScr(ByVal ClrOption As String) As String
+        Return FnSPRtnXML("CLG_sSelClrTypeScr", ClrOption)
+    End Function
+
+    ''' <summary>
+    ''' The clearing types of a clearing option that the clearing open and close screens offer, as
+    ''' XML, or "0".
+    ''' </summary>
+    Public Function FnFillComboScr_openclose(ByVal ClrOption As String) As String
+        Return FnSPRtnXML("CLG_sSelClrTypeOpenClose", ClrOption)
+    End Function
+
 End Class
