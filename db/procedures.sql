@@ -216,4 +216,136 @@ BEGIN
     SELECT BrID, BrName FROM SAM_tBranch WHERE BrName LIKE CONCAT('%', p_BrName, '%') ORDER BY BrID;
 END //
 
+-- transaction look-ups
+-- The settlement options of an operation at a branch and on a menu.
+CREATE OR REPLACE PROCEDURE SAM_sSelOprsSetlmntOptns(IN p_OprID VARCHAR(10), IN p_BrID VARCHAR(10), IN p_MnuID VARCHAR(10))
+BEGIN
+    SELECT o.SetlmntID, o.SetlmntName, o.GLHeadIdCD, o.GLHeadID, o.GLHeadGrp, o.AutoCr, o.IDHID, o.VchType
+      FROM SAM_tOprSetlmnt s JOIN SAM_tSetlmntOptn o ON o.SetlmntID = s.SetlmntID
+     WHERE s.OprID = p_OprID AND (s.BrID IS NULL OR s.BrID = p_BrID) AND (s.MnuID IS NULL OR s.MnuID = p_MnuID)
+     ORDER BY o.SetlmntID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelBrName(IN p_BrID VARCHAR(10))
+BEGIN
+    SELECT BrName FROM SAM_tBranch WHERE BrID = p_BrID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelProductName(IN p_PrdID VARCHAR(10))
+BEGIN
+    SELECT PrdDesc FROM SAM_tPrdMst WHERE PrdID = p_PrdID;
+END //
+
+-- The product when the list (a menu id, or BPV, BPVST, GLST) offers it.
+CREATE OR REPLACE PROCEDURE SAM_sSelPrdInList(IN p_ListID VARCHAR(10), IN p_PrdID VARCHAR(10))
+BEGIN
+    SELECT p.PrdDesc FROM SAM_tPrdList l JOIN SAM_tPrdMst p ON p.PrdID = l.PrdID
+     WHERE l.ListID = p_ListID AND l.PrdID = p_PrdID;
+END //
+
+-- A GL head: a product of type GL.
+CREATE OR REPLACE PROCEDURE SAM_sSelGLHead(IN p_GLHeadID VARCHAR(10))
+BEGIN
+    SELECT PrdDesc FROM SAM_tPrdMst WHERE PrdID = p_GLHeadID AND PrdType = 'GL';
+END //
+
+-- The GL head as a head of the product, one row an option type.
+CREATE OR REPLACE PROCEDURE SAM_sSelPrdGLHead(IN p_GLHeadID VARCHAR(10), IN p_PrdID VARCHAR(10))
+BEGIN
+    SELECT g.PrdDesc, h.OptnTypeID FROM SAM_tPrdGLHead h JOIN SAM_tPrdMst g ON g.PrdID = h.GLHeadID
+     WHERE h.GLHeadID = p_GLHeadID AND h.PrdID = p_PrdID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelAccount(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT c.CusName AS ApplicantName FROM SAM_tAcctMst a JOIN CUS_tCusMst c ON c.CusID = a.CusID
+     WHERE a.BrID = p_BrID AND a.PrdID = p_PrdID AND a.AcctID = p_AcctID;
+END //
+
+-- The account when the GL head is a head of its product.
+CREATE OR REPLACE PROCEDURE SAM_sSelAcctGLHead(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_GLHeadID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT c.CusName AS ApplicantName FROM SAM_tAcctMst a JOIN CUS_tCusMst c ON c.CusID = a.CusID
+     WHERE a.BrID = p_BrID AND a.PrdID = p_PrdID AND a.AcctID = p_AcctID
+       AND EXISTS (SELECT 1 FROM SAM_tPrdGLHead h WHERE h.PrdID = a.PrdID AND h.GLHeadID = p_GLHeadID);
+END //
+
+-- The due date (dd-mm-yyyy) of a loan account's first instalment not paid in full; the column is
+-- left out when every instalment is paid.
+CREATE OR REPLACE PROCEDURE LON_sSelDueDt(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT DATE_FORMAT((SELECT MIN(s.DueDt) FROM LON_tSchedule s
+                         WHERE s.BrID = a.BrID AND s.PrdID = a.PrdID AND s.AcctID = a.AcctID
+                           AND s.PaidAmt < s.Principal + s.Interest), '%d-%m-%Y') AS DueDt, c.CusName
+      FROM SAM_tAcctMst a JOIN CUS_tCusMst c ON c.CusID = a.CusID
+     WHERE a.BrID = p_BrID AND a.PrdID = p_PrdID AND a.AcctID = p_AcctID;
+END //
+
+-- The customer of each loan account numbered p_AcctID, at any branch, with post-dated cheques
+-- still to be presented.
+CREATE OR REPLACE PROCEDURE CLG_sSelPDCAcct(IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT c.CusName AS Cusname FROM SAM_tAcctMst a JOIN CUS_tCusMst c ON c.CusID = a.CusID
+     WHERE a.AcctID = p_AcctID
+       AND EXISTS (SELECT 1 FROM LON_tPDC d WHERE d.BrID = a.BrID AND d.PrdID = a.PrdID AND d.AcctID = a.AcctID
+                                               AND d.Status = 'Pending');
+END //
+
+-- The loan account's post-dated cheques still to be presented, one row a cheque, with the
+-- instalment it pays and the date it expires (a cheque is valid for three months from its date).
+CREATE OR REPLACE PROCEDURE CLG_sSelPDCCheques(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT d.AcctID AS Acctid, c.CusName AS Memlname, CAST(d.Amount AS CHAR) AS EMIamt, d.PrdID,
+           DATE_FORMAT(d.ChqDt, '%d-%m-%Y') AS ChequeDate, DATE_FORMAT(DATE_ADD(d.ChqDt, INTERVAL 3 MONTH), '%d-%m-%Y') AS ExpiryDt
+      FROM LON_tPDC d
+      JOIN SAM_tAcctMst a ON a.BrID = d.BrID AND a.PrdID = d.PrdID AND a.AcctID = d.AcctID
+      JOIN CUS_tCusMst c ON c.CusID = a.CusID
+     WHERE d.BrID = p_BrID AND d.PrdID = p_PrdID AND d.AcctID = p_AcctID AND d.Status = 'Pending'
+     ORDER BY d.ChqDt;
+END //
+
+CREATE OR REPLACE PROCEDURE CLG_sSelDrwBank(IN p_BankCode VARCHAR(10))
+BEGIN
+    SELECT BnkName FROM CLG_tBank WHERE BankCode = p_BankCode;
+END //
+
+CREATE OR REPLACE PROCEDURE CLG_sSelDrwBankBr(IN p_BankCode VARCHAR(10), IN p_BankBrCode VARCHAR(10))
+BEGIN
+    SELECT OBBrName FROM CLG_tBankBr WHERE BankCode = p_BankCode AND BankBrCode = p_BankBrCode;
+END //
+
+-- The BRS (bank) accounts of a branch, through which its clearing goes.
+CREATE OR REPLACE PROCEDURE CLG_sSelBRSAcct(IN p_BrID VARCHAR(10))
+BEGIN
+    SELECT a.AcctID FROM SAM_tAcctMst a JOIN SAM_tPrdMst p ON p.PrdID = a.PrdID
+     WHERE a.BrID = p_BrID AND p.PrdType = 'BRS';
+END //
+
+-- The branch when it has a BRS account.
+CREATE OR REPLACE PROCEDURE CLG_sSelClrBranch(IN p_BrID VARCHAR(10))
+BEGIN
+    SELECT b.BrName FROM SAM_tBranch b
+     WHERE b.BrID = p_BrID
+       AND EXISTS (SELECT 1 FROM SAM_tAcctMst a JOIN SAM_tPrdMst p ON p.PrdID = a.PrdID WHERE a.BrID = b.BrID AND p.PrdType = 'BRS');
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelOperation(IN p_OprID VARCHAR(10))
+BEGIN
+    SELECT OprName FROM SAM_tOprtn WHERE OprID = p_OprID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelOprProduct(IN p_OprID VARCHAR(10))
+BEGIN
+    SELECT OprName AS OprtnName, PrdID FROM SAM_tOprtn WHERE OprID = p_OprID AND PrdID IS NOT NULL;
+END //
+
+-- The operation when it has a settlement option at the branch on the menu.
+CREATE OR REPLACE PROCEDURE SAM_sSelMnuOperation(IN p_MnuID VARCHAR(10), IN p_BrID VARCHAR(10), IN p_OprID VARCHAR(10))
+BEGIN
+    SELECT o.OprName FROM SAM_tOprtn o
+     WHERE o.OprID = p_OprID
+       AND EXISTS (SELECT 1 FROM SAM_tOprSetlmnt s WHERE s.OprID = o.OprID AND (s.BrID IS NULL OR s.BrID = p_BrID)
+                                                     AND (s.MnuID IS NULL OR s.MnuID = p_MnuID));
+END //
+
 DELIMITER ;

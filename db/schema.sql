@@ -131,3 +131,129 @@ CREATE TABLE SAM_tAddressType (
     AddType VARCHAR(10)  NOT NULL PRIMARY KEY,
     AddDesc VARCHAR(100) NOT NULL
 );
+
+
+-- transaction look-ups
+-- (Customers, products, accounts, transactions, loan schedules and post-dated cheques as the
+-- account enquiries keep them; operations and settlement options as the business options do.)
+-- Customers, products (PrdType LON loan, DEP deposit, SB savings) and the accounts opened under
+-- them, as the account enquiries keep them; the head of each product, and the cashiers.
+CREATE TABLE CUS_tCusMst (
+    CusID   VARCHAR(20)  NOT NULL PRIMARY KEY,
+    BrID    VARCHAR(10)  NOT NULL REFERENCES SAM_tBranch (BrID),
+    CusName VARCHAR(100) NOT NULL
+);
+
+CREATE TABLE SAM_tPrdMst (
+    PrdID   VARCHAR(10)  NOT NULL PRIMARY KEY,
+    PrdDesc VARCHAR(100) NOT NULL,
+    PrdType CHAR(3)      NOT NULL
+);
+
+CREATE TABLE SAM_tAcctMst (
+    BrID      VARCHAR(10)   NOT NULL REFERENCES SAM_tBranch (BrID),
+    PrdID     VARCHAR(10)   NOT NULL REFERENCES SAM_tPrdMst (PrdID),
+    AcctID    VARCHAR(20)   NOT NULL,
+    CusID     VARCHAR(20)   NOT NULL REFERENCES CUS_tCusMst (CusID),
+    OpenDt    DATE          NOT NULL,
+    Status    CHAR(1)       NOT NULL,
+    SanctnAmt DECIMAL(18,2) NOT NULL DEFAULT 0,
+    IntRate   DECIMAL(6,2)  NOT NULL DEFAULT 0,
+    RiskCat   VARCHAR(20)   NULL,
+    RiskDt    DATE          NULL,
+    PRIMARY KEY (BrID, PrdID, AcctID)
+);
+
+-- A loan's repayment schedule, its post-dated cheques, and the loans refinanced under a
+-- refinance id.
+CREATE TABLE LON_tSchedule (
+    BrID      VARCHAR(10)   NOT NULL,
+    PrdID     VARCHAR(10)   NOT NULL,
+    AcctID    VARCHAR(20)   NOT NULL,
+    InstNo    INT           NOT NULL,
+    DueDt     DATE          NOT NULL,
+    Principal DECIMAL(18,2) NOT NULL,
+    Interest  DECIMAL(18,2) NOT NULL,
+    PaidAmt   DECIMAL(18,2) NOT NULL DEFAULT 0,
+    PRIMARY KEY (BrID, PrdID, AcctID, InstNo),
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+CREATE TABLE LON_tPDC (
+    BrID   VARCHAR(10)   NOT NULL,
+    PrdID  VARCHAR(10)   NOT NULL,
+    AcctID VARCHAR(20)   NOT NULL,
+    ChqNo  VARCHAR(20)   NOT NULL,
+    ChqDt  DATE          NOT NULL,
+    Amount DECIMAL(18,2) NOT NULL,
+    Status VARCHAR(10)   NOT NULL,
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
+-- Business operations (OprID) with the product they work on, and the types of products.
+CREATE TABLE SAM_tOprtn (
+    OprID   VARCHAR(10)  NOT NULL PRIMARY KEY,
+    OprName VARCHAR(100) NOT NULL,
+    PrdID   VARCHAR(10)  NULL
+);
+
+-- PrdType: LON loan, DEP deposit; BalnType: the side its balance is kept on (D debit, C credit).
+CREATE TABLE SAM_tPrdType (
+    PrdID    VARCHAR(10) NOT NULL PRIMARY KEY,
+    PrdType  VARCHAR(3)  NOT NULL,
+    BalnType CHAR(1)     NOT NULL
+);
+
+-- Settlement options: the general-ledger head the other side of an operation goes to (GLHeadID,
+-- of kind GLHeadIdCD), its group of entry fields (CSHINFO cash, TFRINFO transfer, INSTRUINFO
+-- instrument), whether it is credited on its own (AutoCr), its IDH and voucher type.
+CREATE TABLE SAM_tSetlmntOptn (
+    SetlmntID   VARCHAR(10)  NOT NULL PRIMARY KEY,
+    SetlmntName VARCHAR(100) NOT NULL,
+    GLHeadIdCD  VARCHAR(10)  NOT NULL,
+    GLHeadID    VARCHAR(20)  NOT NULL,
+    GLHeadGrp   VARCHAR(10)  NOT NULL,
+    AutoCr      CHAR(1)      NOT NULL,
+    IDHID       VARCHAR(10)  NOT NULL,
+    VchType     VARCHAR(10)  NOT NULL
+);
+
+-- The options of an operation, at a branch and on a menu (NULL: all); UIMap 'Y' when the screen's
+-- own fields stand for the option.
+CREATE TABLE SAM_tOprSetlmnt (
+    OprID     VARCHAR(10) NOT NULL REFERENCES SAM_tOprtn (OprID),
+    SetlmntID VARCHAR(10) NOT NULL REFERENCES SAM_tSetlmntOptn (SetlmntID),
+    BrID      VARCHAR(10) NULL,
+    MnuID     VARCHAR(10) NULL,
+    UIMap     CHAR(1)     NOT NULL DEFAULT 'N'
+);
+
+-- The products a list offers: a screen's menu id (the products it accepts) or a look-up's list
+-- (BPV, BPVST, GLST). GL heads are products of type GL, the banks' (BRS) accounts of type BRS.
+CREATE TABLE SAM_tPrdList (
+    ListID VARCHAR(10) NOT NULL,
+    PrdID  VARCHAR(10) NOT NULL REFERENCES SAM_tPrdMst (PrdID),
+    PRIMARY KEY (ListID, PrdID)
+);
+
+-- The GL heads of a product and the option type under which each serves it.
+CREATE TABLE SAM_tPrdGLHead (
+    PrdID      VARCHAR(10) NOT NULL REFERENCES SAM_tPrdMst (PrdID),
+    GLHeadID   VARCHAR(10) NOT NULL REFERENCES SAM_tPrdMst (PrdID),
+    OptnTypeID VARCHAR(10) NOT NULL,
+    PRIMARY KEY (PrdID, GLHeadID, OptnTypeID)
+);
+
+-- Drawee banks and their branches; MICRNo is the branch's code printed on its cheques.
+CREATE TABLE CLG_tBank (
+    BankCode VARCHAR(10)  NOT NULL PRIMARY KEY,
+    BnkName  VARCHAR(100) NOT NULL
+);
+
+CREATE TABLE CLG_tBankBr (
+    BankCode   VARCHAR(10)  NOT NULL REFERENCES CLG_tBank (BankCode),
+    BankBrCode VARCHAR(10)  NOT NULL,
+    OBBrName   VARCHAR(100) NOT NULL,
+    MICRNo     VARCHAR(9)   NOT NULL UNIQUE,
+    PRIMARY KEY (BankCode, BankBrCode)
+);

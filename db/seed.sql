@@ -47,3 +47,35 @@ INSERT INTO SAM_tUserRole (UserID, GrpID) VALUES ('diruser', 'TELLER');
 INSERT INTO SAM_tAddressType (AddType, AddDesc) VALUES ('RES', 'Residence'), ('OFF', 'Office'), ('PER', 'Permanent');
 INSERT INTO FRW_tSelQuery (Purpose, Query, QryType)
 VALUES ('AddressType', 'SELECT AddDesc AS ADDDESC, AddType AS ADDTYPE FROM SAM_tAddressType ORDER BY AddType', 'Q');
+
+-- transaction look-ups
+-- Products (GL100 and GL200 are GL heads, BRS01 the banks' accounts), the lists that offer them
+-- and the heads of each.
+INSERT INTO SAM_tPrdMst (PrdID, PrdDesc, PrdType) VALUES
+    ('SD01', 'Savings Deposit', 'SB'), ('PL01', 'Personal Loan', 'LON'), ('BRS01', 'Bank Accounts', 'BRS'),
+    ('GL100', 'Clearing Adjustment', 'GL'), ('GL200', 'Sundry Creditors', 'GL');
+INSERT INTO SAM_tPrdList (ListID, PrdID) VALUES ('OWCLR', 'SD01'), ('BPV', 'SD01'), ('BPVST', 'PL01'), ('GLST', 'GL200');
+INSERT INTO SAM_tPrdGLHead (PrdID, GLHeadID, OptnTypeID) VALUES ('SD01', 'GL100', '1'), ('PL01', 'GL200', '2');
+-- Customers and accounts of the head office: a savings account, a loan whose second instalment
+-- falls due in ten days with a post-dated cheque for it, and the branch's BRS account.
+INSERT INTO CUS_tCusMst (CusID, BrID, CusName) VALUES ('C1000', '1', 'Welnono Bank'), ('C1001', '1', 'Kavita Menon'), ('C1002', '1', 'Vikram Shah');
+INSERT INTO SAM_tAcctMst (BrID, PrdID, AcctID, CusID, OpenDt, Status, SanctnAmt) VALUES
+    ('1', 'SD01', '1001', 'C1001', DATE_SUB(CURDATE(), INTERVAL 1 YEAR), 'A', 0),
+    ('1', 'PL01', '5001', 'C1002', DATE_SUB(CURDATE(), INTERVAL 50 DAY), 'A', 50000),
+    ('1', 'BRS01', '9001', 'C1000', DATE_SUB(CURDATE(), INTERVAL 1 YEAR), 'A', 0);
+INSERT INTO LON_tSchedule (BrID, PrdID, AcctID, InstNo, DueDt, Principal, Interest, PaidAmt) VALUES
+    ('1', 'PL01', '5001', 1, DATE_SUB(CURDATE(), INTERVAL 20 DAY), 2000, 500, 2500),
+    ('1', 'PL01', '5001', 2, DATE_ADD(CURDATE(), INTERVAL 10 DAY), 2050, 450, 0);
+INSERT INTO LON_tPDC (BrID, PrdID, AcctID, ChqNo, ChqDt, Amount, Status) VALUES
+    ('1', 'PL01', '5001', '000101', DATE_SUB(CURDATE(), INTERVAL 20 DAY), 2500, 'Cleared'),
+    ('1', 'PL01', '5001', '000102', DATE_ADD(CURDATE(), INTERVAL 10 DAY), 2500, 'Pending');
+-- Drawee banks and their branches with the MICR numbers of their cheques.
+INSERT INTO CLG_tBank (BankCode, BnkName) VALUES ('NTB', 'National Trade Bank'), ('CCB', 'City Co-operative Bank');
+INSERT INTO CLG_tBankBr (BankCode, BankBrCode, OBBrName, MICRNo) VALUES
+    ('NTB', '001', 'Fort', '400010001'), ('NTB', '002', 'Andheri', '400010002'), ('CCB', '001', 'Dadar', '400020001');
+-- Deposit payment and collection, paid in cash.
+INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES ('DPPAY', 'Deposit Payment', 'SD01'), ('DPCOL', 'Deposit Collection', 'SD01');
+INSERT INTO SAM_tSetlmntOptn (SetlmntID, SetlmntName, GLHeadIdCD, GLHeadID, GLHeadGrp, AutoCr, IDHID, VchType) VALUES
+    ('DPCSH', 'Cash Payment', 'GL', 'GL100', 'CSHINFO', 'Y', 'N', 'CVR'),
+    ('DPTRF', 'Transfer Payment', 'AC', 'GL200', 'TFRINFO', 'N', 'N', 'JV');
+INSERT INTO SAM_tOprSetlmnt (OprID, SetlmntID, BrID, MnuID) VALUES ('DPPAY', 'DPCSH', NULL, NULL), ('DPCOL', 'DPCSH', NULL, 'DEPCOL');

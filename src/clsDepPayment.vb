@@ -51,7 +51,7 @@ Public Class clsDepPayment
     End Function
 
     Public Function FnDALPrid(ByVal PrdID As String) As String()
-        Return FnLookUp("SAM_sSelProduct", PrdID)
+        Return FnLookUp("SAM_sSelProductName", PrdID)
     End Function
 
     Public Function FnDALBrid(ByVal BrID As String) As String()

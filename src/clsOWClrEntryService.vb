@@ -51,7 +51,7 @@ Public Class clsOWClrEntryService
     End Function
 
     Public Function FnDALPrid(ByVal PrdID As String) As String()
-        Return FnLookUp("SAM_sSelProduct", PrdID)
+        Return FnLookUp("SAM_sSelProductName", PrdID)
     End Function
 
     ''' <summary>
@@ -70,7 +70,7 @@ Public Class clsOWClrEntryService
     End Function
 
     ''' <summary>
-    ''' A GL head: a product of the GL ledger.
+    ''' A GL head: a product of type GL.
     ''' </summary>
     Public Function FnDALglheadid(ByVal glheadid As String) As String()
         Return FnLookUp("SAM_sSelGLHead", glheadid)

@@ -19,3 +19,17 @@ INSERT INTO SAM_tUser (UserID, Pwd, PwdStatus, PwdExpDt, UserGroupId, BrID, Lang
 INSERT INTO SAM_tUser (UserID, Pwd, PwdStatus, PwdExpDt, UserGroupId, BrID, Lang) VALUES
     ('menuuser', MD5(CONCAT('Welnono@1', 'YOUR_SALT_HERE')), 'A', DATE_ADD(CURDATE(), INTERVAL 1 YEAR), 'ADMIN', '1', 'en-US');
 INSERT INTO SAM_tUserRole (UserID, GrpID) VALUES ('menuuser', 'ADMIN');
+
+-- transaction look-ups
+-- Loan account OW5002 has cheques to present at two branches, OW5003 is paid up, and operation
+-- DPTWO has two settlement options.
+INSERT INTO CUS_tCusMst (CusID, BrID, CusName) VALUES ('OWC01', '1', 'Meena Iyer'), ('OWC02', '2', 'Ravi Kumar');
+INSERT INTO SAM_tAcctMst (BrID, PrdID, AcctID, CusID, OpenDt, Status) VALUES
+    ('1', 'PL01', 'OW5002', 'OWC01', CURDATE(), 'A'), ('2', 'PL01', 'OW5002', 'OWC02', CURDATE(), 'A'),
+    ('1', 'PL01', 'OW5003', 'OWC01', CURDATE(), 'A');
+INSERT INTO LON_tPDC (BrID, PrdID, AcctID, ChqNo, ChqDt, Amount, Status) VALUES
+    ('1', 'PL01', 'OW5002', '000201', CURDATE(), 1000, 'Pending'), ('2', 'PL01', 'OW5002', '000301', CURDATE(), 1500, 'Pending');
+INSERT INTO LON_tSchedule (BrID, PrdID, AcctID, InstNo, DueDt, Principal, Interest, PaidAmt) VALUES
+    ('1', 'PL01', 'OW5003', 1, CURDATE(), 900, 100, 1000);
+INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES ('DPTWO', 'Deposit Closure', 'SD01');
+INSERT INTO SAM_tOprSetlmnt (OprID, SetlmntID, BrID, MnuID) VALUES ('DPTWO', 'DPCSH', NULL, NULL), ('DPTWO', 'DPTRF', NULL, NULL);

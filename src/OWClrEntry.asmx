@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="OWClrEntry.asmx.vb" Class="WELNONO.OWClrEntry" %>

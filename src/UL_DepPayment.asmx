@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="UL_DepPayment.asmx.vb" Class="WELNONO.UL_DepPayment" %>
