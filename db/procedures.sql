@@ -348,4 +348,25 @@ BEGIN
                                                      AND (s.MnuID IS NULL OR s.MnuID = p_MnuID));
 END //
 
+-- The drawee bank and branch of a MICR number.
+CREATE OR REPLACE PROCEDURE CLG_sGetMICRBranchBank(IN p_MICRNo VARCHAR(9))
+BEGIN
+    SELECT r.BankCode, b.BnkName, r.BankBrCode, r.OBBrName FROM CLG_tBankBr r JOIN CLG_tBank b ON b.BankCode = r.BankCode
+     WHERE r.MICRNo = p_MICRNo;
+END //
+
+-- Deletes a transaction of the branch's business date (dd-mm-yyyy) that is not yet authorised;
+-- the number deleted.
+CREATE OR REPLACE PROCEDURE SAM_sDelTxn(IN p_BrID VARCHAR(10), IN p_BusnsDt VARCHAR(10), IN p_TxnID VARCHAR(20))
+BEGIN
+    DELETE FROM SAM_tTxn
+     WHERE BrID = p_BrID AND TxnDt = STR_TO_DATE(p_BusnsDt, '%d-%m-%Y') AND TxnID = p_TxnID AND AuthBy IS NULL;
+    SELECT ROW_COUNT() AS Deleted;
+END //
+
+CREATE OR REPLACE PROCEDURE FRW_tGetchequeType()
+BEGIN
+    SELECT ChqTypeID, ChqTypeName FROM FRW_tChequeType ORDER BY ChqTypeID;
+END //
+
 DELIMITER ;

@@ -164,6 +164,25 @@ CREATE TABLE SAM_tAcctMst (
     PRIMARY KEY (BrID, PrdID, AcctID)
 );
 
+-- Transactions. AuthBy is NULL until the transaction is authorised; InstType CHQ is a cheque
+-- with its number in InstID.
+CREATE TABLE SAM_tTxn (
+    TxnID     VARCHAR(20)   NOT NULL PRIMARY KEY,
+    BrID      VARCHAR(10)   NOT NULL,
+    PrdID     VARCHAR(10)   NOT NULL,
+    AcctID    VARCHAR(20)   NOT NULL,
+    TxnDt     DATE          NOT NULL,
+    CrDr      CHAR(1)       NOT NULL,
+    Amount    DECIMAL(18,2) NOT NULL,
+    Ledger    VARCHAR(10)   NOT NULL,
+    InstType  VARCHAR(10)   NOT NULL DEFAULT '',
+    InstID    VARCHAR(20)   NOT NULL DEFAULT '',
+    Narration VARCHAR(100)  NOT NULL DEFAULT '',
+    EntBy     VARCHAR(20)   NOT NULL,
+    AuthBy    VARCHAR(20)   NULL,
+    FOREIGN KEY (BrID, PrdID, AcctID) REFERENCES SAM_tAcctMst (BrID, PrdID, AcctID)
+);
+
 -- A loan's repayment schedule, its post-dated cheques, and the loans refinanced under a
 -- refinance id.
 CREATE TABLE LON_tSchedule (
@@ -256,4 +275,9 @@ CREATE TABLE CLG_tBankBr (
     OBBrName   VARCHAR(100) NOT NULL,
     MICRNo     VARCHAR(9)   NOT NULL UNIQUE,
     PRIMARY KEY (BankCode, BankBrCode)
+);
+
+CREATE TABLE FRW_tChequeType (
+    ChqTypeID   VARCHAR(10) NOT NULL PRIMARY KEY,
+    ChqTypeName VARCHAR(50) NOT NULL
 );

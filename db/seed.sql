@@ -79,3 +79,4 @@ INSERT INTO SAM_tSetlmntOptn (SetlmntID, SetlmntName, GLHeadIdCD, GLHeadID, GLHe
     ('DPCSH', 'Cash Payment', 'GL', 'GL100', 'CSHINFO', 'Y', 'N', 'CVR'),
     ('DPTRF', 'Transfer Payment', 'AC', 'GL200', 'TFRINFO', 'N', 'N', 'JV');
 INSERT INTO SAM_tOprSetlmnt (OprID, SetlmntID, BrID, MnuID) VALUES ('DPPAY', 'DPCSH', NULL, NULL), ('DPCOL', 'DPCSH', NULL, 'DEPCOL');
+INSERT INTO FRW_tChequeType (ChqTypeID, ChqTypeName) VALUES ('CHQ', 'Cheque'), ('DD', 'Demand Draft'), ('PO', 'Pay Order');

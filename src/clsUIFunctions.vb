@@ -484,11 +484,11 @@ Public Class clsUIFunctions
     End Function
 
     ''' <summary>
-    ''' Deletes the clearing transaction txnid that the branch entered on the business date
-    ''' busnsdate (dd-MM-yyyy): "-1", or "0" when there is none.
+    ''' Deletes the transaction txnid that the branch entered on the business date busnsdate
+    ''' (dd-MM-yyyy) and that is not yet authorised: "-1", or "0" when there is none.
     ''' </summary>
     Public Function FnCallServicedlettxn_fn(ByVal BrId As String, ByVal busnsdate As String, ByVal txnid As String) As String
-        Return If(FnSPRtnValue("CLG_sDelTxn", BrId, busnsdate, txnid) = "0", "0", "-1")
+        Return If(FnSPRtnValue("SAM_sDelTxn", BrId, busnsdate, txnid) = "0", "0", "-1")
     End Function
 
     ''' <summary>

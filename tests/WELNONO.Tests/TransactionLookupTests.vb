@@ -89,4 +89,20 @@ Public Class TransactionLookupTests
         Assert.Equal("<Data status='Error'>Invalid account:NONE</Data>", Invoke(web, "UL_DepPayment", "FnWSLoanAcctID_DueDt", "BrId", "1", "PrdID", "PL01", "AcctId", "NONE"))
         Assert.Equal("<Data status='Error'>1</Data>", Invoke(web, "UL_DepPayment", "FnWSLoanAcctID_DueDt", "BrId", "1", "PrdID", "PL01", "AcctId", "OW5003"))
     End Sub
+
+    <Fact>
+    Public Sub MicrServiceFindsBankAndBranchDeletesTheDaysTransactionAndFillsLists()
+        Dim web As Browser = Teller()
+        Dim bank As String = Invoke(web, "WSMICR", "FnBranchBankFetchFromDB", "MICRNO", "400010002")
+        Assert.Contains("<BankCode>NTB</BankCode>", bank)
+        Assert.Contains("<OBBrName>Andheri</OBBrName>", bank)
+        Assert.Null(Invoke(web, "WSMICR", "FnBranchBankFetchFromDB", "MICRNO", "999999999"))
+        Dim today As String = Date.Today.ToString("dd-MM-yyyy")
+        Assert.Equal("-1", Invoke(web, "WSMICR", "FnCallServicedlettxn", "BrId", "1", "busnsdate", today, "txnid", "OWT001"))
+        Assert.Equal(0L, CLng(Browser.Scalar("SELECT COUNT(*) FROM SAM_tTxn WHERE TxnID = 'OWT001'")))
+        Assert.Null(Invoke(web, "WSMICR", "FnCallServicedlettxn", "BrId", "1", "busnsdate", today, "txnid", "OWT001"))
+        Assert.Null(Invoke(web, "WSMICR", "FnCallServicedlettxn", "BrId", "1", "busnsdate", today, "txnid", "OWT002"))
+        Assert.Contains("<ChqTypeName>Demand Draft</ChqTypeName>", Invoke(web, "WSMICR", "FngetChequTypFromDB"))
+        Assert.Contains("<BrName>Head Office</BrName>", Invoke(web, "WSMICR", "FNAjaxFill", "SPNamePrms", "SAM_sSelBranch:Head"))
+    End Sub
 End Class

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="WSMICR.asmx.vb" Class="WELNONO.WSMICR" %>
