@@ -369,4 +369,22 @@ BEGIN
     SELECT ChqTypeID, ChqTypeName FROM FRW_tChequeType ORDER BY ChqTypeID;
 END //
 
+-- The number of the branch's next draft for the operation, drawn on the account.
+CREATE OR REPLACE PROCEDURE REM_sGetDDCurVal(IN p_BrID VARCHAR(10), IN p_OprID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    SELECT CAST(CurValue AS CHAR) AS CurValue FROM REM_tDDSeries WHERE BrID = p_BrID AND OprID = p_OprID AND AcctID = p_AcctID;
+END //
+
+-- Moves the series past the draft number just issued; the next number.
+CREATE OR REPLACE PROCEDURE REM_sSetDDNextVal(IN p_BrID VARCHAR(10), IN p_OprID VARCHAR(10), IN p_CurValue BIGINT)
+BEGIN
+    UPDATE REM_tDDSeries SET CurValue = p_CurValue + 1 WHERE BrID = p_BrID AND OprID = p_OprID;
+    SELECT CAST(CurValue AS CHAR) AS CurValue FROM REM_tDDSeries WHERE BrID = p_BrID AND OprID = p_OprID;
+END //
+
+CREATE OR REPLACE PROCEDURE REM_sGetAutoGenFlag()
+BEGIN
+    SELECT AutoGenFlag FROM REM_tParam;
+END //
+
 DELIMITER ;

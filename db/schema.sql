@@ -281,3 +281,18 @@ CREATE TABLE FRW_tChequeType (
     ChqTypeID   VARCHAR(10) NOT NULL PRIMARY KEY,
     ChqTypeName VARCHAR(50) NOT NULL
 );
+
+-- Demand-draft series: the number of the next draft a branch issues for an operation, drawn on the
+-- account AcctID.
+CREATE TABLE REM_tDDSeries (
+    BrID     VARCHAR(10) NOT NULL,
+    OprID    VARCHAR(10) NOT NULL,
+    AcctID   VARCHAR(20) NOT NULL,
+    CurValue BIGINT      NOT NULL,
+    PRIMARY KEY (BrID, OprID)
+);
+
+-- Remittance settings: AutoGenFlag 'Y' when draft numbers are generated.
+CREATE TABLE REM_tParam (
+    AutoGenFlag CHAR(1) NOT NULL
+);

@@ -80,3 +80,7 @@ INSERT INTO SAM_tSetlmntOptn (SetlmntID, SetlmntName, GLHeadIdCD, GLHeadID, GLHe
     ('DPTRF', 'Transfer Payment', 'AC', 'GL200', 'TFRINFO', 'N', 'N', 'JV');
 INSERT INTO SAM_tOprSetlmnt (OprID, SetlmntID, BrID, MnuID) VALUES ('DPPAY', 'DPCSH', NULL, NULL), ('DPCOL', 'DPCSH', NULL, 'DEPCOL');
 INSERT INTO FRW_tChequeType (ChqTypeID, ChqTypeName) VALUES ('CHQ', 'Cheque'), ('DD', 'Demand Draft'), ('PO', 'Pay Order');
+-- Demand drafts of the head office, drawn on its BRS account and numbered by the program.
+INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES ('DDISS', 'Demand Draft Issue', NULL);
+INSERT INTO REM_tDDSeries (BrID, OprID, AcctID, CurValue) VALUES ('1', 'DDISS', '9001', 100001);
+INSERT INTO REM_tParam (AutoGenFlag) VALUES ('Y');

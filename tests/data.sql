@@ -33,7 +33,10 @@ INSERT INTO LON_tSchedule (BrID, PrdID, AcctID, InstNo, DueDt, Principal, Intere
     ('1', 'PL01', 'OW5003', 1, CURDATE(), 900, 100, 1000);
 INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES ('DPTWO', 'Deposit Closure', 'SD01');
 INSERT INTO SAM_tOprSetlmnt (OprID, SetlmntID, BrID, MnuID) VALUES ('DPTWO', 'DPCSH', NULL, NULL), ('DPTWO', 'DPTRF', NULL, NULL);
--- Today's transactions at the head office, one waiting for authorisation.
+-- Today's transactions at the head office, one waiting for authorisation, and a draft series the
+-- tests move on.
 INSERT INTO SAM_tTxn (TxnID, BrID, PrdID, AcctID, TxnDt, CrDr, Amount, Ledger, EntBy, AuthBy) VALUES
     ('OWT001', '1', 'SD01', '1001', CURDATE(), 'C', 500, 'SB', 'admin', NULL),
     ('OWT002', '1', 'SD01', '1001', CURDATE(), 'C', 700, 'SB', 'admin', 'admin');
+INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES ('DDTST', 'Draft Issue Test', NULL);
+INSERT INTO REM_tDDSeries (BrID, OprID, AcctID, CurValue) VALUES ('1', 'DDTST', '9001', 500);

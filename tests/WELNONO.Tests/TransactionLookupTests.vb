@@ -105,4 +105,14 @@ Public Class TransactionLookupTests
         Assert.Contains("<ChqTypeName>Demand Draft</ChqTypeName>", Invoke(web, "WSMICR", "FngetChequTypFromDB"))
         Assert.Contains("<BrName>Head Office</BrName>", Invoke(web, "WSMICR", "FNAjaxFill", "SPNamePrms", "SAM_sSelBranch:Head"))
     End Sub
+
+    <Fact>
+    Public Sub DraftNumbersAreReadAndMovedOn()
+        Dim web As Browser = Teller()
+        Assert.Equal("500", Invoke(web, "WSMultiDDIssuance", "FnGetCurVal", "BrID", "1", "OperationID", "DDTST", "AccountID", "9001"))
+        Assert.Equal("501", Invoke(web, "WSMultiDDIssuance", "FnSetNextVal", "BrID", "1", "OperationID", "DDTST", "curValue", "500"))
+        Assert.Equal("501", Invoke(web, "WSMultiDDIssuance", "FnGetCurVal", "BrID", "1", "OperationID", "DDTST", "AccountID", "9001"))
+        Assert.Null(Invoke(web, "WSMultiDDIssuance", "FnGetCurVal", "BrID", "1", "OperationID", "DDTST", "AccountID", "1001"))
+        Assert.Contains("<AutoGenFlag>Y</AutoGenFlag>", New WELNONO.clsUIFunctions().FnGetDDAutoGenFlag("1"))
+    End Sub
 End Class

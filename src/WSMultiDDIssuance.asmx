@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="WSMultiDDIssuance.asmx.vb" Class="WELNONO.WSMultiDDIssuance" %>
