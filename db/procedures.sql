@@ -387,4 +387,19 @@ BEGIN
     SELECT AutoGenFlag FROM REM_tParam;
 END //
 
+CREATE OR REPLACE PROCEDURE CLG_sSelClrType(IN p_ClrOption VARCHAR(10))
+BEGIN
+    SELECT ClrTypeID, ClrTypeName FROM CLG_tClrType WHERE ClrOption = p_ClrOption ORDER BY ClrTypeID;
+END //
+
+CREATE OR REPLACE PROCEDURE CLG_sSelClrTypeScr(IN p_ClrOption VARCHAR(10))
+BEGIN
+    SELECT ClrTypeID, ClrTypeName FROM CLG_tClrType WHERE ClrOption = p_ClrOption AND EntryScr = 'Y' ORDER BY ClrTypeID;
+END //
+
+CREATE OR REPLACE PROCEDURE CLG_sSelClrTypeOpenClose(IN p_ClrOption VARCHAR(10))
+BEGIN
+    SELECT ClrTypeID, ClrTypeName FROM CLG_tClrType WHERE ClrOption = p_ClrOption AND OpenCloseScr = 'Y' ORDER BY ClrTypeID;
+END //
+
 DELIMITER ;

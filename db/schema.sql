@@ -296,3 +296,14 @@ CREATE TABLE REM_tDDSeries (
 CREATE TABLE REM_tParam (
     AutoGenFlag CHAR(1) NOT NULL
 );
+
+-- The clearing types of each clearing option; EntryScr and OpenCloseScr are 'Y' where the entry
+-- screens and the clearing open and close screens offer the type.
+CREATE TABLE CLG_tClrType (
+    ClrOption    VARCHAR(10) NOT NULL,
+    ClrTypeID    VARCHAR(10) NOT NULL,
+    ClrTypeName  VARCHAR(50) NOT NULL,
+    EntryScr     CHAR(1)     NOT NULL,
+    OpenCloseScr CHAR(1)     NOT NULL,
+    PRIMARY KEY (ClrOption, ClrTypeID)
+);

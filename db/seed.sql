@@ -84,3 +84,7 @@ INSERT INTO FRW_tChequeType (ChqTypeID, ChqTypeName) VALUES ('CHQ', 'Cheque'), (
 INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES ('DDISS', 'Demand Draft Issue', NULL);
 INSERT INTO REM_tDDSeries (BrID, OprID, AcctID, CurValue) VALUES ('1', 'DDISS', '9001', 100001);
 INSERT INTO REM_tParam (AutoGenFlag) VALUES ('Y');
+-- Clearing types of the outward (O) and inward (I) clearing.
+INSERT INTO CLG_tClrType (ClrOption, ClrTypeID, ClrTypeName, EntryScr, OpenCloseScr) VALUES
+    ('O', 'NOR', 'Normal', 'Y', 'Y'), ('O', 'HVL', 'High Value', 'Y', 'N'), ('O', 'RET', 'Return', 'N', 'Y'),
+    ('I', 'NOR', 'Normal', 'Y', 'Y');

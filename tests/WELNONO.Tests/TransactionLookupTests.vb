@@ -115,4 +115,19 @@ Public Class TransactionLookupTests
         Assert.Null(Invoke(web, "WSMultiDDIssuance", "FnGetCurVal", "BrID", "1", "OperationID", "DDTST", "AccountID", "1001"))
         Assert.Contains("<AutoGenFlag>Y</AutoGenFlag>", New WELNONO.clsUIFunctions().FnGetDDAutoGenFlag("1"))
     End Sub
+
+    <Fact>
+    Public Sub ClearingTypesAreListedForEachScreen()
+        Dim web As Browser = Teller()
+        Dim all As String = Invoke(web, "WSTTClrTypeSelection", "FnGetClrType", "ClrOption", "O")
+        Dim entry As String = Invoke(web, "WSTTClrTypeSelection", "FnGetClrTypeSCR", "ClrOption", "O")
+        Dim openClose As String = Invoke(web, "WSTTClrTypeSelection", "FnGetClrTypeBOCSCR", "ClrOption", "O")
+        Assert.Contains("High Value", all)
+        Assert.Contains("Return", all)
+        Assert.Contains("High Value", entry)
+        Assert.DoesNotContain("Return", entry)
+        Assert.Contains("Return", openClose)
+        Assert.DoesNotContain("High Value", openClose)
+        Assert.Null(Invoke(web, "WSTTClrTypeSelection", "FnGetClrType", "ClrOption", "X"))
+    End Sub
 End Class

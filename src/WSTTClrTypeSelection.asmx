@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="WSTTClrTypeSelection.asmx.vb" Class="WELNONO.WSTTClrTypeSelection" %>
