@@ -758,3 +758,65 @@ CREATE TABLE CUS_tImgDetlUnAuth (
 CREATE TABLE CUS_tImgConfig (
     ImgUpPath VARCHAR(200) NOT NULL
 );
+
+-- transaction look-ups
+-- The products a list offers: a screen's menu id (the products it accepts) or a look-up's list
+-- (BPV, BPVST, GLST). GL heads are products of type GL, the banks' (BRS) accounts of type BRS.
+CREATE TABLE SAM_tPrdList (
+    ListID VARCHAR(10) NOT NULL,
+    PrdID  VARCHAR(10) NOT NULL REFERENCES SAM_tPrdMst (PrdID),
+    PRIMARY KEY (ListID, PrdID)
+);
+
+-- The GL heads of a product and the option type under which each serves it.
+CREATE TABLE SAM_tPrdGLHead (
+    PrdID      VARCHAR(10) NOT NULL REFERENCES SAM_tPrdMst (PrdID),
+    GLHeadID   VARCHAR(10) NOT NULL REFERENCES SAM_tPrdMst (PrdID),
+    OptnTypeID VARCHAR(10) NOT NULL,
+    PRIMARY KEY (PrdID, GLHeadID, OptnTypeID)
+);
+
+-- Drawee banks and their branches; MICRNo is the branch's code printed on its cheques.
+CREATE TABLE CLG_tBank (
+    BankCode VARCHAR(10)  NOT NULL PRIMARY KEY,
+    BnkName  VARCHAR(100) NOT NULL
+);
+
+CREATE TABLE CLG_tBankBr (
+    BankCode   VARCHAR(10)  NOT NULL REFERENCES CLG_tBank (BankCode),
+    BankBrCode VARCHAR(10)  NOT NULL,
+    OBBrName   VARCHAR(100) NOT NULL,
+    MICRNo     VARCHAR(9)   NOT NULL UNIQUE,
+    PRIMARY KEY (BankCode, BankBrCode)
+);
+
+CREATE TABLE FRW_tChequeType (
+    ChqTypeID   VARCHAR(10) NOT NULL PRIMARY KEY,
+    ChqTypeName VARCHAR(50) NOT NULL
+);
+
+-- Demand-draft series: the number of the next draft a branch issues for an operation, drawn on the
+-- account AcctID.
+CREATE TABLE REM_tDDSeries (
+    BrID     VARCHAR(10) NOT NULL,
+    OprID    VARCHAR(10) NOT NULL,
+    AcctID   VARCHAR(20) NOT NULL,
+    CurValue BIGINT      NOT NULL,
+    PRIMARY KEY (BrID, OprID)
+);
+
+-- Remittance settings: AutoGenFlag 'Y' when draft numbers are generated.
+CREATE TABLE REM_tParam (
+    AutoGenFlag CHAR(1) NOT NULL
+);
+
+-- The clearing types of each clearing option; EntryScr and OpenCloseScr are 'Y' where the entry
+-- screens and the clearing open and close screens offer the type.
+CREATE TABLE CLG_tClrType (
+    ClrOption    VARCHAR(10) NOT NULL,
+    ClrTypeID    VARCHAR(10) NOT NULL,
+    ClrTypeName  VARCHAR(50) NOT NULL,
+    EntryScr     CHAR(1)     NOT NULL,
+    OpenCloseScr CHAR(1)     NOT NULL,
+    PRIMARY KEY (ClrOption, ClrTypeID)
+);
