@@ -217,3 +217,27 @@ BEGIN
 END //
 
 DELIMITER ;
+
+-- End-of-day tasks
+DELIMITER //
+
+CREATE OR REPLACE PROCEDURE SAM_sTaskStatusInsert(IN p_TaskID VARCHAR(20), IN p_TaskName VARCHAR(100), IN p_TaskLevel VARCHAR(10),
+                                                  IN p_ParamNames VARCHAR(500), IN p_ParamValues VARCHAR(500), IN p_RecordCount INT,
+                                                  IN p_FailedCount INT, IN p_BusnsDt VARCHAR(30), IN p_Status VARCHAR(500),
+                                                  IN p_ErrMsg VARCHAR(500), IN p_UserID VARCHAR(20))
+BEGIN
+    INSERT INTO SAM_tTaskStatus (TaskID, TaskName, TaskLevel, ParamNames, ParamValues, RecordCount, FailedCount, BusnsDt, Status, ErrMsg, UserID)
+    VALUES (p_TaskID, p_TaskName, p_TaskLevel, p_ParamNames, p_ParamValues, p_RecordCount, p_FailedCount, p_BusnsDt, p_Status, p_ErrMsg, p_UserID);
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sAuditSelect()
+BEGIN
+    SELECT AccessType, UserId, ResId, OprnTime, Oprn FROM SAM_tAudit ORDER BY AuditID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sAuditDelete()
+BEGIN
+    DELETE FROM SAM_tAudit;
+END //
+
+DELIMITER ;

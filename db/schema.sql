@@ -131,3 +131,21 @@ CREATE TABLE SAM_tAddressType (
     AddType VARCHAR(10)  NOT NULL PRIMARY KEY,
     AddDesc VARCHAR(100) NOT NULL
 );
+
+-- End-of-day tasks
+-- One row per step of an end-of-day task (clsTaskStatusUpdation).
+CREATE TABLE SAM_tTaskStatus (
+    TaskStatusID INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    TaskID       VARCHAR(20)  NULL,
+    TaskName     VARCHAR(100) NULL,
+    TaskLevel    VARCHAR(10)  NULL,
+    ParamNames   VARCHAR(500) NULL,
+    ParamValues  VARCHAR(500) NULL,
+    RecordCount  INT          NOT NULL,
+    FailedCount  INT          NOT NULL,
+    BusnsDt      VARCHAR(30)  NULL,
+    Status       VARCHAR(500) NULL,
+    ErrMsg       VARCHAR(500) NULL,
+    UserID       VARCHAR(20)  NULL,
+    LoggedAt     DATETIME     NOT NULL DEFAULT CURRENT_TIMESTAMP
+);

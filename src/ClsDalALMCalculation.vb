@@ -1,7 +1,6 @@
 Imports WELNONOFRW.FRW
 Imports TTDataAccess.FRW.TTDataAccess
 Imports System.Transactions
-Imports TTText
 Imports System.Data.OleDb
 Imports THEMEPROCBS.ProcessExecution
 Partial Public Class ClsDalALMCalculation

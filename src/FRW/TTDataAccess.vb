@@ -12,12 +12,25 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
     Public Class DAComCon
         Private Shared ReadOnly Connections As New Dictionary(Of String, MySqlConnection)
         Private Shared ReadOnly Transactions As New Dictionary(Of String, MySqlTransaction)
+        ' Ids whose connection FuncBeginTransaction opened: it closes when the transaction ends.
+        Private Shared ReadOnly TransactionConnections As New HashSet(Of String)
 
         ''' <summary>
         ''' Isolation levels of FuncBeginTransaction, numbered as System.Data.IsolationLevel.
         ''' </summary>
         Public Enum UdtTransactionLevel
             ReadCommitted = IsolationLevel.ReadCommitted
+            ReadUnCommited = IsolationLevel.ReadUncommitted
+            RepeatableRead = IsolationLevel.RepeatableRead
+            CursorLib = IsolationLevel.ReadCommitted
+            DACXactReadComm = IsolationLevel.ReadCommitted
+        End Enum
+
+        ''' <summary>
+        ''' The kind of connection FuncExecuteSP runs on.
+        ''' </summary>
+        Public Enum UdtCnnType
+            ReadWrite = 1
         End Enum
 
         ''' <summary>
@@ -52,9 +65,14 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
 
         ''' <summary>
         ''' Starts the transaction of strUnqID's connection; the procedures run on it until it is
-        ''' committed or rolled back.
+        ''' committed or rolled back. An id with no open connection gets one (COMMON) until then.
         ''' </summary>
         Public Function FuncBeginTransaction(ByVal strUnqID As String, ByVal udtTransactionLevel As UdtTransactionLevel) As Boolean
+            If FuncCreateConnection(strUnqID, "COMMON") Then
+                SyncLock Connections
+                    TransactionConnections.Add(strUnqID)
+                End SyncLock
+            End If
             SyncLock Connections
                 Transactions(strUnqID) = Connections(strUnqID).BeginTransaction(CType(udtTransactionLevel, IsolationLevel))
             End SyncLock
@@ -62,15 +80,14 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         End Function
 
         Public Sub FuncCommitTransaction(ByVal strUnqID As String)
-            FnEndTransaction(strUnqID).Commit()
+            FnEndTransaction(strUnqID, True)
         End Sub
 
         ''' <summary>
         ''' Rolls back the transaction of strUnqID, when there is one.
         ''' </summary>
         Public Sub FuncRollbackTransaction(ByVal strUnqID As String)
-            Dim txn As MySqlTransaction = FnEndTransaction(strUnqID)
-            If txn IsNot Nothing Then txn.Rollback()
+            FnEndTransaction(strUnqID, False)
         End Sub
 
         Private Function FnEndTransaction(ByVal strUnqID As String) As MySqlTransaction
@@ -79,6 +96,40 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
                 If strUnqID IsNot Nothing AndAlso Transactions.TryGetValue(strUnqID, txn) Then Transactions.Remove(strUnqID)
             End SyncLock
             Return txn
+        End Function
+
+        ''' <summary>
+        ''' Ends the transaction of strUnqID and closes the connection that FuncBeginTransaction
+        ''' opened for it.
+        ''' </summary>
+        Private Sub FnEndTransaction(ByVal strUnqID As String, ByVal blnCommit As Boolean)
+            Dim txn As MySqlTransaction = FnEndTransaction(strUnqID)
+            If txn IsNot Nothing Then
+                If blnCommit Then txn.Commit() Else txn.Rollback()
+            End If
+            Dim blnOwned As Boolean
+            SyncLock Connections
+                blnOwned = strUnqID IsNot Nothing AndAlso TransactionConnections.Remove(strUnqID)
+            End SyncLock
+            If blnOwned Then FuncCloseConnection(strUnqID)
+        End Sub
+
+        ''' <summary>
+        ''' Runs a stored procedure that returns no rows and gives the number of rows it changed.
+        ''' </summary>
+        Public Function FuncExecuteSP(ByVal UniqueID As String, ByVal strSPName As String, ByVal udtCnnType As UdtCnnType) As Integer
+            Dim blnOwnConnection As Boolean = FuncCreateConnection(UniqueID, "COMMON")
+            Try
+                Dim cmd As MySqlCommand
+                SyncLock Connections
+                    Dim txn As MySqlTransaction = Nothing
+                    Transactions.TryGetValue(UniqueID, txn)
+                    cmd = New MySqlCommand("CALL `" & strSPName.Replace("`", "``") & "`()", Connections(UniqueID), txn)
+                End SyncLock
+                Return cmd.ExecuteNonQuery()
+            Finally
+                If blnOwnConnection Then FuncCloseConnection(UniqueID)
+            End Try
         End Function
 
         ''' <summary>

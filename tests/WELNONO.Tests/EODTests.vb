@@ -1,0 +1,45 @@
+Imports System.IO
+Imports Xunit
+
+''' <summary>
+''' The end-of-day tasks (jobs 61–69), called as the scheduler would. They purge shared tables, so
+''' they run alone, after the other classes.
+''' </summary>
+<CollectionDefinition("EOD", DisableParallelization:=True)>
+Public Class EODCollection
+End Class
+
+<Collection("EOD")>
+Public Class EODTests
+    Private Shared Function TaskStatus(ByVal task As String) As String
+        Return CStr(Browser.Scalar("SELECT GROUP_CONCAT(Status ORDER BY TaskStatusID SEPARATOR ',') FROM SAM_tTaskStatus WHERE TaskName = ?", task))
+    End Function
+
+    <Fact>
+    Public Sub AuditBackupWritesEveryRowToADatedFileAndPurgesThem()
+        Browser.Scalar("INSERT INTO SAM_tAudit (AccessType, UserId, ResId, OprnTime, Oprn) VALUES ('LOGIN', 'eoduser', 'UI_login', '2026-12-15 09:00', 'Login')")
+        Dim rows As Integer = CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tAudit"))
+        Dim result As String() = New WELNONO.ClsAuditBackup().FnAuditEODTask("EODAudit", "audit.txt", "2026-12-15", "admin")
+        Assert.Equal({"-1", "", Nothing}, result)
+        Dim lines As String() = File.ReadAllLines(Path.Combine(Environment.CurrentDirectory, "AUDIT15-12-26.TXT"))
+        Assert.Equal(rows, lines.Length)
+        Assert.Contains("LOGIN" & Space(25) & "eoduser" & Space(23) & "UI_login" & Space(22) & "2026-12-15 09:00" & Space(14) & "Login" & Space(25), lines)
+        Assert.Equal(0L, Browser.Scalar("SELECT COUNT(*) FROM SAM_tAudit"))
+        Assert.Equal("Started,Completed", TaskStatus("FnAuditBackup"))
+        Assert.Equal("Started,Completed", TaskStatus("FnAuditDelete"))
+    End Sub
+
+    <Fact>
+    Public Sub EventLogBackupCopiesTheEntriesAndClearsTheLog()
+        EventLog.WriteEntry("WELNONOEOD", "Cash vault closed")
+        Dim result As String() = New WELNONO.ClsEventLogBackup().FnEventLogEODTask(".", "WELNONOEOD", "events.txt", "2026-12-15", "admin")
+        Assert.Equal("-1", result(0))
+        Assert.Contains("Cash vault closed", File.ReadAllText(Path.Combine(Environment.CurrentDirectory, "EVENTS15-12-26.TXT")))
+        Assert.Equal(0, New EventLog With {.Source = "WELNONOEOD"}.Entries.Count)
+
+        result = New WELNONO.ClsEventLogBackup().FnEventLogEODTask(".", "NOSUCHSOURCE", "events.txt", "2026-12-15", "admin")
+        Assert.Equal({"0", "Event Log Not Deleted"}, {result(0), result(1)})
+        Assert.Equal("Started,Completed,Started,Failure", TaskStatus("FnLogBackup"))
+        Assert.Equal("Started,Completed", TaskStatus("FnLogDelete"))
+    End Sub
+End Class
