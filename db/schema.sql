@@ -148,6 +148,7 @@ CREATE TABLE SAM_tTaskStatus (
     ErrMsg       VARCHAR(500) NULL,
     UserID       VARCHAR(20)  NULL,
     LoggedAt     DATETIME     NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
 
 -- Screen framework, query view and business look-ups
 -- Screen entries that wait for approval (by menu, screen, key value and branch), with the number

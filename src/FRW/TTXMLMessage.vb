@@ -121,42 +121,5 @@ Namespace Global.WELNONOFRW.FRW.TTXMLMessage
             If xn Is Nothing Then Return ""
             Return xn.InnerXml
         End Function
-
-        ''' <summary>
-        ''' Reads the screen XML of FuncSetXMLString back: the entity variables as collections of
-        ''' NAME and INNERTEXT, the DataSet, and the messages. A DataSet written without its schema
-        ''' is read with _ScrXmlSchema when one is given.
-        ''' </summary>
-        Public Sub FuncGetXMLString(ByVal strXml As String, ByRef ColnEntVar() As Collection, ByRef ds As DataSet, ByRef StrErrMsg As String, ByVal _ScrXmlSchema As String)
-            Dim xmlDoc As New XmlDocument
-            xmlDoc.LoadXml(strXml)
-            Dim xnVars As XmlNodeList = xmlDoc.SelectNodes("SCRXML/ENTITY/*")
-            ReDim ColnEntVar(xnVars.Count - 1)
-            For i As Integer = 0 To xnVars.Count - 1
-                ColnEntVar(i) = New Collection
-                ColnEntVar(i).Add(xnVars(i).InnerText, "INNERTEXT")
-                ColnEntVar(i).Add(XmlConvert.DecodeName(xnVars(i).Name), "NAME")
-            Next
-            ds = FnReadDataSet(xmlDoc, _ScrXmlSchema)
-            Dim xnMsg As XmlNode = xmlDoc.SelectSingleNode("SCRXML/ERRMSG")
-            StrErrMsg = If(xnMsg Is Nothing, "<ERRMSG></ERRMSG>", xnMsg.OuterXml)
-        End Sub
-
-        Private Function FnReadDataSet(ByVal xmlDoc As XmlDocument, ByVal strSchema As String) As DataSet
-            Dim ds As New DataSet
-            Dim xnData As XmlNode = xmlDoc.SelectSingleNode("SCRXML/DATA/*")
-            If xnData Is Nothing Then Return ds
-            Dim nsMgr As New XmlNamespaceManager(xmlDoc.NameTable)
-            nsMgr.AddNamespace("xs", "http://www.w3.org/2001/XMLSchema")
-            If xnData.SelectSingleNode("xs:schema", nsMgr) IsNot Nothing Then
-                ds.ReadXml(New StringReader(xnData.OuterXml), XmlReadMode.ReadSchema)
-            ElseIf strSchema <> "" Then
-                ds.ReadXmlSchema(New StringReader(strSchema))
-                ds.ReadXml(New StringReader(xnData.OuterXml), XmlReadMode.IgnoreSchema)
-            Else
-                ds.ReadXml(New StringReader(xnData.OuterXml), XmlReadMode.InferSchema)
-            End If
-            Return ds
-        End Function
     End Class
 End Namespace
