@@ -503,4 +503,35 @@ BEGIN
     DELETE FROM SAM_tAudit;
 END //
 
+-- Puts the branch's balances into buckets by the days from the value date to p_Dt of each balance
+-- (its repricing, maturity or the earlier of both), replacing an earlier run of the same kind.
+CREATE OR REPLACE PROCEDURE ALM_sBucket(IN p_ValueDt DATE, IN p_BrID VARCHAR(10), IN p_ALMType VARCHAR(10))
+BEGIN
+    DELETE FROM ALM_tResult WHERE BrID = p_BrID AND ValueDt = p_ValueDt AND ALMType = p_ALMType;
+    INSERT INTO ALM_tResult (BrID, ValueDt, ALMType, Bucket, Amount)
+    SELECT p_BrID, p_ValueDt, p_ALMType,
+           CASE WHEN d <= 30 THEN '0-30' WHEN d <= 90 THEN '31-90' WHEN d <= 180 THEN '91-180'
+                WHEN d <= 365 THEN '181-365' ELSE '>365' END AS Bucket, SUM(Balance)
+    FROM (SELECT Balance, DATEDIFF(CASE p_ALMType WHEN 'IR' THEN RepriceDt WHEN 'Time' THEN MaturityDt
+                                                  ELSE LEAST(COALESCE(RepriceDt, MaturityDt), MaturityDt) END, p_ValueDt) AS d
+          FROM ALM_tBalance WHERE BrID = p_BrID AND (p_ALMType <> 'IR' OR RepriceDt IS NOT NULL)) b
+    GROUP BY Bucket;
+    SELECT COUNT(*) AS Balances FROM ALM_tBalance WHERE BrID = p_BrID AND (p_ALMType <> 'IR' OR RepriceDt IS NOT NULL);
+END //
+
+CREATE OR REPLACE PROCEDURE ALM_sIRALMCalc(IN p_ValueDt DATE, IN p_BrID VARCHAR(10))
+BEGIN
+    CALL ALM_sBucket(p_ValueDt, p_BrID, 'IR');
+END //
+
+CREATE OR REPLACE PROCEDURE ALM_sTimeALMCalc(IN p_ValueDt DATE, IN p_BrID VARCHAR(10))
+BEGIN
+    CALL ALM_sBucket(p_ValueDt, p_BrID, 'Time');
+END //
+
+CREATE OR REPLACE PROCEDURE ALM_sIRTimeALMCalc(IN p_ValueDt DATE, IN p_BrID VARCHAR(10))
+BEGIN
+    CALL ALM_sBucket(p_ValueDt, p_BrID, 'IRTime');
+END //
+
 DELIMITER ;

@@ -372,3 +372,23 @@ CREATE TABLE SAM_tApprvLvl (
     GrpID    VARCHAR(20) NOT NULL,
     PRIMARY KEY (ScrID, OprID, BrID, ApprvLvl)
 );
+
+-- End-of-day tasks
+-- The balances the ALM calculation puts into buckets: RepriceDt is NULL for a fixed-rate balance.
+CREATE TABLE ALM_tBalance (
+    BrID       VARCHAR(10)   NOT NULL,
+    AcctID     VARCHAR(20)   NOT NULL,
+    Balance    DECIMAL(18,2) NOT NULL,
+    MaturityDt DATE          NOT NULL,
+    RepriceDt  DATE          NULL
+);
+
+-- The buckets of an ALM run: ALMType IR, Time or IRTime.
+CREATE TABLE ALM_tResult (
+    BrID    VARCHAR(10)   NOT NULL,
+    ValueDt DATE          NOT NULL,
+    ALMType VARCHAR(10)   NOT NULL,
+    Bucket  VARCHAR(10)   NOT NULL,
+    Amount  DECIMAL(18,2) NOT NULL,
+    PRIMARY KEY (BrID, ValueDt, ALMType, Bucket)
+);

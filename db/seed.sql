@@ -96,3 +96,10 @@ VALUES ('H0001', 'G0001', 1, 'Principal', 400, 'LNREC', 'TRF', '1', 'SB01', 'SB0
 -- Loan repayments at the head office are approved at three levels.
 INSERT INTO SAM_tApprvLvl (ScrID, OprID, BrID, ApprvLvl, GrpID) VALUES
     ('LNRCPT', 'LNREC', '1', 1, 'TELLER'), ('LNRCPT', 'LNREC', '1', 2, 'ADMIN'), ('LNRCPT', 'LNREC', '1', 3, 'ADMIN');
+
+-- End-of-day tasks
+-- The head office's balances for the ALM calculation.
+INSERT INTO ALM_tBalance (BrID, AcctID, Balance, MaturityDt, RepriceDt) VALUES
+    ('1', 'SB0001', 5000.00, '2027-12-31', NULL),
+    ('1', 'FD0001', 20000.00, '2027-02-15', '2027-01-10'),
+    ('1', 'LN0001', 12000.00, '2029-06-30', '2027-05-01');

@@ -1053,6 +1053,88 @@ Last:
         End Try
     End Function
 
+#Region "Data calls."
+    ''' <summary>
+    ''' The distinct debit accounts (PrdID, AcctID) of the branch's standing instructions due on
+    ''' strBusnsDt (SAM_sSelSIDistAcct).
+    ''' </summary>
+    Private Function Fn_SAM_sSelSIDistAcct(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strBusnsDt As String) As DataSet
+        Return FnRtnDS(strUniqueID, "SAM_sSelSIDistAcct", strBrID, strBusnsDt)
+    End Function
 
+    ''' <summary>
+    ''' The instructions of one debit account due on strBusnsDt (SAM_sSelCrAccts): SIID, the debit
+    ''' and credit operations, branches, products and accounts, TxnAmount, AmtSetlmnt, OprtnType.
+    ''' </summary>
+    Private Function Fn_SAM_sSelCrAccts(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strPrdID As Object, ByVal strAcctID As Object, ByVal strBusnsDt As String) As DataSet
+        Return FnRtnDS(strUniqueID, "SAM_sSelCrAccts", strBrID, strPrdID, strAcctID, strBusnsDt)
+    End Function
 
+    ''' <summary>
+    ''' The general-ledger heads of an operation (SAM_sSelOprsOptions with no settlement option).
+    ''' </summary>
+    Private Function Fn_SAM_sSelOprsOptions(ByVal strUniqueID As String, ByVal strOprID As String) As DataSet
+        Return FnRtnDS(strUniqueID, "SAM_sSelOprsOptions", strOprID, "")
+    End Function
+
+    ''' <summary>
+    ''' The type of an operation (SAM_sSelOprtnType).
+    ''' </summary>
+    Private Function Fn_SAM_sSelOprtnType(ByVal strUniqueID As String, ByVal strOprID As String) As String
+        Return FnRtnValue(strUniqueID, "SAM_sSelOprtnType", strOprID)
+    End Function
+
+    ''' <summary>
+    ''' The ledger (DEP, LON, ...) an operation posts to (SAM_sSelPayOutCrLdgr).
+    ''' </summary>
+    Private Function Fn_SAM_sSelPayOutCrLdgr(ByVal strUniqueID As String, ByVal strOprID As String) As String
+        Return FnRtnValue(strUniqueID, "SAM_sSelPayOutCrLdgr", strOprID)
+    End Function
+
+    ''' <summary>
+    ''' The name of a settlement option (SAM_sSelPayOutOppSetlmnt).
+    ''' </summary>
+    Private Function Fn_SAM_sSelPayOutOppSetlmnt(ByVal strUniqueID As String, ByVal strSetlmntID As String) As Object
+        Return FnRtnValue(strUniqueID, "SAM_sSelPayOutOppSetlmnt", strSetlmntID)
+    End Function
+
+    ''' <summary>
+    ''' The heads of the debit operation on the debit account, one row per option in the order of
+    ''' the appropriation (SAM_sSIDrOprAcctDetl): OptnType, OptnTypeID, GLHeadID, GLHeadIDCD.
+    ''' </summary>
+    Private Function Fn_SAM_sSIDrOprAcctDetl(ByVal strUniqueID As String, ByVal strBrID As Object, ByVal strPrdID As Object, ByVal strAcctID As Object, ByVal strOprID As String, ByVal dblTxnAmount As Double) As DataSet
+        Return FnRtnDS(strUniqueID, "SAM_sSIDrOprAcctDetl", strBrID, strPrdID, strAcctID, strOprID, dblTxnAmount)
+    End Function
+
+    ''' <summary>
+    ''' The heads of the credit operation on the credit account (SAM_sSelSICrOprAcctDetl).
+    ''' </summary>
+    Private Function Fn_SAM_sSelSICrOprAcctDetl(ByVal strUniqueID As String, ByVal strBrID As Object, ByVal strPrdID As Object, ByVal strAcctID As Object, ByVal strOprID As Object) As DataSet
+        Return FnRtnDS(strUniqueID, "SAM_sSelSICrOprAcctDetl", strBrID, strPrdID, strAcctID, strOprID)
+    End Function
+
+    ''' <summary>
+    ''' Marks the instruction executed (S) or failed (F) on strBusnsDt (SI_sUPDTSKStat).
+    ''' </summary>
+    Private Sub Fn_SI_sUPDTSKStat(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strSIID As String, ByVal strTxnBrID As String, ByVal strCrOprID As String, ByVal strTxnAcctID As String, ByVal strStatus As String, ByVal strBusnsDt As String)
+        FnRtnDS(strUniqueID, "SI_sUPDTSKStat", strBrID, strSIID, strTxnBrID, strCrOprID, strTxnAcctID, strStatus, strBusnsDt)
+    End Sub
+
+    Private Function FnRtnDS(ByVal strUniqueID As String, ByVal strSPName As String, ByVal ParamArray objParams() As Object) As DataSet
+        colParam = New Collection
+        For Each objParam As Object In objParams
+            colParam.Add(objParam)
+        Next
+        Return objTxn.FuncSPRtnDS(strUniqueID, strSPName, colParam)
+    End Function
+
+    ''' <summary>
+    ''' The first column of the first row a procedure returns, or "" when it returns none.
+    ''' </summary>
+    Private Function FnRtnValue(ByVal strUniqueID As String, ByVal strSPName As String, ByVal ParamArray objParams() As Object) As String
+        Dim ds As DataSet = FnRtnDS(strUniqueID, strSPName, objParams)
+        If ds.Tables.Count = 0 OrElse ds.Tables(0).Rows.Count = 0 Then Return ""
+        Return CStr(ds.Tables(0).Rows(0)(0))
+    End Function
+#End Region
 End Class

@@ -1,6 +1,7 @@
 Imports WELNONOFRW.FRW
 Imports TTDataAccess.FRW.TTDataAccess
 Imports System.Transactions
+Imports WELNONOFRW
 Imports System.Data.OleDb
 Imports THEMEPROCBS.ProcessExecution
 Partial Public Class ClsDalALMCalculation
@@ -78,5 +79,38 @@ Partial Public Class ClsDalALMCalculation
             objTskSc.FnInsertTaskStatus("", StrLclTaskNm, "GRP", "UniqueId|LoginID|ValueDt|BrId|AllowOverride", UniqueId + "|" + LoginID + "|" + ValueDt + "|" + BrId + "|" + AllowOverride, 0, 0, StrBusnsDt, "Failed - " + ex.Message, "", LoginID)
             ObjDB.FuncRollbackTransaction(UniqueId)
         End Try
+    End Function
+    ''' <summary>
+    ''' Interest-rate ALM: the branch's rate-sensitive balances by the days from ValueDt to their next
+    ''' repricing (ALM_sIRALMCalc). False when the branch has no such balance.
+    ''' </summary>
+    Private Function FnIRALMCalc(ByVal UniqueId As String, ByVal ValueDt As String, ByVal BrId As String, ByVal AllowOverride As String) As Boolean
+        Return FnALMCalc(UniqueId, "ALM_sIRALMCalc", ValueDt, BrId)
+    End Function
+
+    ''' <summary>
+    ''' Time ALM: the branch's balances by the days from ValueDt to their maturity (ALM_sTimeALMCalc).
+    ''' </summary>
+    Private Function FnTimeALMCalc(ByVal UniqueId As String, ByVal ValueDt As String, ByVal BrId As String, ByVal AllowOverride As String) As Boolean
+        Return FnALMCalc(UniqueId, "ALM_sTimeALMCalc", ValueDt, BrId)
+    End Function
+
+    ''' <summary>
+    ''' Interest-rate and time ALM: the balances by the days to whichever comes first, repricing or
+    ''' maturity (ALM_sIRTimeALMCalc).
+    ''' </summary>
+    Private Function FnIRTimeALMCalc(ByVal UniqueId As String, ByVal ValueDt As String, ByVal BrId As String, ByVal AllowOverride As String) As Boolean
+        Return FnALMCalc(UniqueId, "ALM_sIRTimeALMCalc", ValueDt, BrId)
+    End Function
+
+    ''' <summary>
+    ''' Runs one ALM procedure in the task's transaction; it answers the number of balances it put
+    ''' into buckets.
+    ''' </summary>
+    Private Function FnALMCalc(ByVal UniqueId As String, ByVal strSPName As String, ByVal ValueDt As String, ByVal BrId As String) As Boolean
+        Dim colParam As New Collection
+        colParam.Add(ValueDt)
+        colParam.Add(BrId)
+        Return CInt(ObjDB.FuncSPRtnDS(UniqueId, strSPName, colParam).Tables(0).Rows(0)("Balances")) > 0
     End Function
 End Class

@@ -186,4 +186,21 @@ Partial Public Class ClsPLPosting
 
     End Function
 
+    ''' <summary>
+    ''' The P&amp;L ledger entries of the branch for the value date (PL_sGetLdgrDetl): "-1" and the
+    ''' XML of its HeaderLdgr, DetailLdgr and TransactionDetails rows, or "0" when there is nothing
+    ''' to transfer.
+    ''' </summary>
+    Private Function FnPL_GetLdgrDetl(ByVal strUnqID As String, ByVal ValueDt As String, ByVal StrLoginID As String, ByVal StrBrID As String) As String()
+        Dim colParam As New Collection
+        colParam.Add(ValueDt)
+        colParam.Add(StrLoginID)
+        colParam.Add(StrBrID)
+        Dim ds As DataSet = objTxn.FuncSPRtnDS(strUnqID, "PL_sGetLdgrDetl", colParam)
+        If ds.Tables.Count < 3 OrElse ds.Tables(0).Rows.Count = 0 Then Return New String() {"0", "", ""}
+        ds.Tables(0).TableName = "HeaderLdgr"
+        ds.Tables(1).TableName = "DetailLdgr"
+        ds.Tables(2).TableName = "TransactionDetails"
+        Return New String() {"-1", ds.GetXml(), ""}
+    End Function
 End Class

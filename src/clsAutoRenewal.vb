@@ -813,4 +813,74 @@ Public Class clsAutoRenewal
 
     End Function
 
+#Region "Data calls."
+    ''' <summary>
+    ''' Renews the deposits due on the business date (ARC_sAutoRenewal): those of the screen's
+    ''' DataSet XML, or, with no XML, every one of the branch and product. "-1" and the XML of the
+    ''' renewal's HeaderLdgr, DetailLdgr and TransactionDetails rows, or "0" when none is due.
+    ''' </summary>
+    Private Function FnARC_sAutoRenewal(ByVal strUnqID As String, ByVal StrBusnsDt As String, ByVal StrValueDt As String, ByVal strUsrID As String, ByVal StrBrID As String, ByVal StrPrdID As String, ByVal StrAcctID As String, ByVal Approve As String, ByVal strDsXML As String, ByVal strSource As String) As String()
+        Return FnRtnLdgrDetl(strUnqID, "ARC_sAutoRenewal", StrBusnsDt, StrValueDt, strUsrID, StrBrID, StrPrdID, StrAcctID, Approve, strDsXML, strSource)
+    End Function
+
+    ''' <summary>
+    ''' The journal entries of the screen XML (JL_sGetLdgrDetl), as FnARC_sAutoRenewal.
+    ''' </summary>
+    Private Function FnJL_GetLdgrDetl(ByVal strUnqID As String, ByVal ValueDt As String, ByVal StrLoginID As String, ByVal StrBrID As String, ByVal strXML As String) As String()
+        Return FnRtnLdgrDetl(strUnqID, "JL_sGetLdgrDetl", ValueDt, StrLoginID, StrBrID, strXML)
+    End Function
+
+    ''' <summary>
+    ''' The dividend journal entries of the screen XML (JL_sGetLdgrDetl_DIV).
+    ''' </summary>
+    Private Function FnJL_GetLdgrDetl_DIV(ByVal strUnqID As String, ByVal ValueDt As String, ByVal StrLoginID As String, ByVal StrBrID As String, ByVal strXML As String) As String()
+        Return FnRtnLdgrDetl(strUnqID, "JL_sGetLdgrDetl_DIV", ValueDt, StrLoginID, StrBrID, strXML)
+    End Function
+
+    ''' <summary>
+    ''' The fixed-asset entries of the screen XML (FAM_sGetLdgrDetl).
+    ''' </summary>
+    Private Function FnFAM_GetLdgrDetl(ByVal strUnqID As String, ByVal ValueDt As String, ByVal StrLoginID As String, ByVal StrBrID As String, ByVal strXML As String) As String()
+        Return FnRtnLdgrDetl(strUnqID, "FAM_sGetLdgrDetl", ValueDt, StrLoginID, StrBrID, strXML)
+    End Function
+
+    ''' <summary>
+    ''' The fixed-asset entries of the screen XML against a deposit (FAM_sGetLdgrDetlDEP).
+    ''' </summary>
+    Private Function FnFAM_GetLdgrDetlDEP(ByVal strUnqID As String, ByVal ValueDt As String, ByVal StrLoginID As String, ByVal StrBrID As String, ByVal strXML As String) As String()
+        Return FnRtnLdgrDetl(strUnqID, "FAM_sGetLdgrDetlDEP", ValueDt, StrLoginID, StrBrID, strXML)
+    End Function
+
+    ''' <summary>
+    ''' The cash journal entries of the screen XML (JLCash_sGetLdgrDetl).
+    ''' </summary>
+    Private Function FnJLCash_GetLdgrDetl(ByVal strUnqID As String, ByVal ValueDt As String, ByVal StrLoginID As String, ByVal StrBrID As String, ByVal strXML As String) As String()
+        Return FnRtnLdgrDetl(strUnqID, "JLCash_sGetLdgrDetl", ValueDt, StrLoginID, StrBrID, strXML)
+    End Function
+
+    ''' <summary>
+    ''' The P&amp;L ledger entries of the branch for the value date (PL_sGetLdgrDetl).
+    ''' </summary>
+    Private Function FnPL_GetLdgrDetl(ByVal strUnqID As String, ByVal ValueDt As String, ByVal StrLoginID As String, ByVal StrBrID As String) As String()
+        Return FnRtnLdgrDetl(strUnqID, "PL_sGetLdgrDetl", ValueDt, StrLoginID, StrBrID)
+    End Function
+
+    ''' <summary>
+    ''' Runs a procedure that returns the header, detail and transaction-detail rows of a posting:
+    ''' "-1" and their XML as HeaderLdgr, DetailLdgr and TransactionDetails, or "0" when it returns
+    ''' no header row.
+    ''' </summary>
+    Private Function FnRtnLdgrDetl(ByVal strUnqID As String, ByVal strSPName As String, ByVal ParamArray objParams() As Object) As String()
+        Dim colParam As New Collection
+        For Each objParam As Object In objParams
+            colParam.Add(objParam)
+        Next
+        Dim dsLdgr As DataSet = objTxn.FuncSPRtnDS(strUnqID, strSPName, colParam)
+        If dsLdgr.Tables.Count < 3 OrElse dsLdgr.Tables(0).Rows.Count = 0 Then Return New String() {"0", "", ""}
+        dsLdgr.Tables(0).TableName = "HeaderLdgr"
+        dsLdgr.Tables(1).TableName = "DetailLdgr"
+        dsLdgr.Tables(2).TableName = "TransactionDetails"
+        Return New String() {"-1", dsLdgr.GetXml(), ""}
+    End Function
+#End Region
 End Class

@@ -1432,4 +1432,102 @@ next2:
             Throw
         End Try
     End Function
+
+#Region "Data calls."
+    ''' <summary>
+    ''' A pay-out type (SAM_sPayOutTypeDetl): its products, operations, settlement and amount field.
+    ''' </summary>
+    Private Function Fn_SAM_sPayOutTypeDetl(ByVal strUniqueID As String, ByVal strPayOutTypeID As String) As DataSet
+        Return FnRtnDS(strUniqueID, "SAM_sPayOutTypeDetl", strPayOutTypeID)
+    End Function
+
+    ''' <summary>
+    ''' The accounts due for a pay-out at the branch on strBusnsDt, of one distribution account
+    ''' (PrdID, AcctID) or of every one when both are "" (SAM_sSelPayOutAccts).
+    ''' </summary>
+    Private Function Fn_SAM_sSelPayOutAccts(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String, ByVal strBusnsDt As String) As DataSet
+        Return FnRtnDS(strUniqueID, "SAM_sSelPayOutAccts", strBrID, strPrdID, strAcctID, strBusnsDt)
+    End Function
+
+    ''' <summary>
+    ''' The distribution accounts (PrdID, AcctID) of the branch (SAM_sSelPayOutDistAcct).
+    ''' </summary>
+    Private Function Fn_SAM_sSelPayOutDistAcct(ByVal strUniqueID As String, ByVal strBrID As String) As DataSet
+        Return FnRtnDS(strUniqueID, "SAM_sSelPayOutDistAcct", strBrID)
+    End Function
+
+    ''' <summary>
+    ''' The heads of the debit operation on the debit account (SAM_sSelPayOutDrOprAcctDetl).
+    ''' </summary>
+    Private Function Fn_SAM_sSelPayOutDrOprAcctDetl(ByVal strUniqueID As String, ByVal strBrID As Object, ByVal strPrdID As Object, ByVal strAcctID As Object, ByVal strOprID As String, ByVal strAmtField As String) As DataSet
+        Return FnRtnDS(strUniqueID, "SAM_sSelPayOutDrOprAcctDetl", strBrID, strPrdID, strAcctID, strOprID, strAmtField)
+    End Function
+
+    ''' <summary>
+    ''' The heads of the credit operation on the credit account (SAM_sSelPayOutCrOprAcctDetl).
+    ''' </summary>
+    Private Function Fn_SAM_sSelPayOutCrOprAcctDetl(ByVal strUniqueID As String, ByVal strBrID As Object, ByVal strPrdID As Object, ByVal strAcctID As Object, ByVal strOprID As Object) As DataSet
+        Return FnRtnDS(strUniqueID, "SAM_sSelPayOutCrOprAcctDetl", strBrID, strPrdID, strAcctID, strOprID)
+    End Function
+
+    ''' <summary>
+    ''' The credit of the excess amount of a distribution account (SAM_sSelPayOutExcessAmtCr).
+    ''' </summary>
+    Private Function Fn_SAM_sSelPayOutExcessAmtCr(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As Object) As DataSet
+        Return FnRtnDS(strUniqueID, "SAM_sSelPayOutExcessAmtCr", strBrID, strPrdID, strAcctID)
+    End Function
+
+    ''' <summary>
+    ''' The general-ledger heads of an operation (SAM_sSelOprsOptions with no settlement option).
+    ''' </summary>
+    Private Function Fn_SAM_sSelOprsOptions(ByVal strUniqueID As String, ByVal strOprID As String) As DataSet
+        Return FnRtnDS(strUniqueID, "SAM_sSelOprsOptions", strOprID, "")
+    End Function
+
+    ''' <summary>
+    ''' The type of an operation (SAM_sSelOprtnType).
+    ''' </summary>
+    Private Function Fn_SAM_sSelOprtnType(ByVal strUniqueID As String, ByVal strOprID As String) As String
+        Return FnRtnValue(strUniqueID, "SAM_sSelOprtnType", strOprID)
+    End Function
+
+    ''' <summary>
+    ''' The ledger (DEP, LON, ...) an operation posts to (SAM_sSelPayOutCrLdgr).
+    ''' </summary>
+    Private Function Fn_SAM_sSelPayOutCrLdgr(ByVal strUniqueID As String, ByVal strOprID As String) As String
+        Return FnRtnValue(strUniqueID, "SAM_sSelPayOutCrLdgr", strOprID)
+    End Function
+
+    ''' <summary>
+    ''' The name of a settlement option (SAM_sSelPayOutOppSetlmnt).
+    ''' </summary>
+    Private Function Fn_SAM_sSelPayOutOppSetlmnt(ByVal strUniqueID As String, ByVal strSetlmntID As String) As Object
+        Return FnRtnValue(strUniqueID, "SAM_sSelPayOutOppSetlmnt", strSetlmntID)
+    End Function
+
+    ''' <summary>
+    ''' The types and ledgers of a debit and a credit operation (SAM_sSelPayOutOprLdgr): "-1" and the
+    ''' XML of one row DrOprtnType, CrOprtnType, DrLdgr, CrLdgr.
+    ''' </summary>
+    Private Function Fn_SAM_sSelPayOutOprLdgr(ByVal strUniqueID As String, ByVal strCrOprID As String, ByVal strDrOprID As String) As String()
+        Return New String() {"-1", FnRtnDS(strUniqueID, "SAM_sSelPayOutOprLdgr", strCrOprID, strDrOprID).GetXml(), ""}
+    End Function
+
+    Private Function FnRtnDS(ByVal strUniqueID As String, ByVal strSPName As String, ByVal ParamArray objParams() As Object) As DataSet
+        colParam = New Collection
+        For Each objParam As Object In objParams
+            colParam.Add(objParam)
+        Next
+        Return objTxn.FuncSPRtnDS(strUniqueID, strSPName, colParam)
+    End Function
+
+    ''' <summary>
+    ''' The first column of the first row a procedure returns, or "" when it returns none.
+    ''' </summary>
+    Private Function FnRtnValue(ByVal strUniqueID As String, ByVal strSPName As String, ByVal ParamArray objParams() As Object) As String
+        Dim ds As DataSet = FnRtnDS(strUniqueID, strSPName, objParams)
+        If ds.Tables.Count = 0 OrElse ds.Tables(0).Rows.Count = 0 Then Return ""
+        Return CStr(ds.Tables(0).Rows(0)(0))
+    End Function
+#End Region
 End Class

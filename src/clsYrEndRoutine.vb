@@ -96,4 +96,36 @@ Partial Public Class clsYrEndRoutine
         strXmlLdgr = strXmlLdgr.Replace(Char.ConvertFromUtf32(10), "")
         Return strXmlLdgr
     End Function
+
+    ''' <summary>
+    ''' Posts the interest accrued on the branch's accounts up to Busndt, or the overdue interest
+    ''' (Purpose ODPROPOSAL), as proposed by IRC_sAccruProposal.
+    ''' </summary>
+    Private Function FNAccruProposalPost(ByVal UniqueId As String, ByVal BrID As String, ByVal Busndt As String, ByVal LoginId As String, ByVal Purpose As String) As String()
+        Return FnAccruPost(UniqueId, "IRC_sAccruProposal", BrID, Busndt, LoginId, Purpose)
+    End Function
+
+    ''' <summary>
+    ''' Posts the reversal of the branch's accruals (IRC_sAccruReversal).
+    ''' </summary>
+    Private Function FNAccruReversalPost(ByVal UniqueId As String, ByVal BrID As String, ByVal Busndt As String, ByVal LoginId As String, ByVal Purpose As String) As String()
+        Return FnAccruPost(UniqueId, "IRC_sAccruReversal", BrID, Busndt, LoginId, Purpose)
+    End Function
+
+    ''' <summary>
+    ''' Runs an accrual procedure, which returns the header, detail and transaction-detail rows to
+    ''' post, and posts them through FnSetLdgrPost and FnSetFASPost: "-1", or "0" when there is
+    ''' nothing to post or the posting fails.
+    ''' </summary>
+    Private Function FnAccruPost(ByVal UniqueId As String, ByVal strSPName As String, ByVal BrID As String, ByVal Busndt As String, ByVal LoginId As String, ByVal Purpose As String) As String()
+        colParam = New Collection
+        colParam.Add(BrID)
+        colParam.Add(Busndt)
+        colParam.Add(LoginId)
+        colParam.Add(Purpose)
+        dsOM = objTxn.FuncSPRtnDS(UniqueId, strSPName, colParam)
+        If dsOM.Tables.Count < 3 OrElse dsOM.Tables(0).Rows.Count = 0 Then Return New String() {"0", "", ""}
+        Dim strTxnDtls As String = "<NewDataSet><BrID>" & BrID & "</BrID><BusnDt>" & Busndt & "</BusnDt><CrtdBy>" & LoginId & "</CrtdBy><CrtdDt>" & Busndt & "</CrtdDt><FASTxnID>" & dsOM.Tables(0).Rows(0)("InsGrpID") & "</FASTxnID></NewDataSet>"
+        Return ObjInstLdgr.FnInsertInstLdgrEntry(UniqueId, FnSetLdgrPost(dsOM.Copy()), "", FnSetFASPost(dsOM.Copy()), strTxnDtls, "SEI", strLang, StrErrMsg, True)
+    End Function
 End Class

@@ -24,6 +24,7 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
             RepeatableRead = IsolationLevel.RepeatableRead
             CursorLib = IsolationLevel.ReadCommitted
             DACXactReadComm = IsolationLevel.ReadCommitted
+            txReadCommitted = IsolationLevel.ReadCommitted
         End Enum
 
         ''' <summary>

@@ -42,4 +42,18 @@ Public Class EODTests
         Assert.Equal("Started,Completed,Started,Failure", TaskStatus("FnLogBackup"))
         Assert.Equal("Started,Completed", TaskStatus("FnLogDelete"))
     End Sub
+    <Fact>
+    Public Sub ALMPutsTheBranchBalancesIntoBucketsOfEachKind()
+        Dim alm As New WELNONO.ClsDalALMCalculation
+        For Each kind As String In {"IR", "Time", "IRTime"}
+            Assert.Equal({"-1", "", Nothing}, alm.FnALMEODTask("EODALM", "admin", "2026-12-15", "1", kind, "N"))
+        Next
+        Dim buckets As String = "SELECT GROUP_CONCAT(Bucket, ':', Amount ORDER BY Bucket) FROM ALM_tResult WHERE BrID = '1' AND ValueDt = '2026-12-15' AND ALMType = ?"
+        Assert.Equal("0-30:20000.00,91-180:12000.00", Browser.Scalar(buckets, "IR"))
+        Assert.Equal("31-90:20000.00,>365:17000.00", Browser.Scalar(buckets, "Time"))
+        Assert.Equal("0-30:20000.00,91-180:12000.00,>365:5000.00", Browser.Scalar(buckets, "IRTime"))
+
+        Assert.Equal({"0", "ALM Not Completed", Nothing}, alm.FnALMEODTask("EODALM", "admin", "2026-12-15", "2", "Time", "N"))
+        Assert.Equal("Started,Completed,Started,Failed", TaskStatus("ALM - Time"))
+    End Sub
 End Class
