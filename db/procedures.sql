@@ -846,3 +846,106 @@ BEGIN
 END //
 
 DELIMITER ;
+
+-- End-of-day tasks
+DELIMITER //
+
+-- The entries an end-of-day task proposes, one row each, for EOD_sLdgrRows.
+CREATE OR REPLACE PROCEDURE EOD_sPostInit()
+BEGIN
+    DROP TEMPORARY TABLE IF EXISTS tmp_EODPost;
+    CREATE TEMPORARY TABLE tmp_EODPost (SlNo INT AUTO_INCREMENT PRIMARY KEY, BrID VARCHAR(10), PrdID VARCHAR(10), AcctID VARCHAR(20),
+        CyID VARCHAR(5), TxnType CHAR(1), Amount DECIMAL(18,2), GLHeadID VARCHAR(20), TxnPrdID VARCHAR(10), TxnACNo VARCHAR(20));
+END //
+
+-- The entries of tmp_EODPost as one approved group of the branch (the next IGRP number): its
+-- HeaderLdgr rows, its DetailLdgr rows (one each, joined by TxnID and HdrUnqID) and its voucher
+-- (TransactionDetails). Nothing when there is no entry.
+CREATE OR REPLACE PROCEDURE EOD_sLdgrRows(IN p_Ldgr VARCHAR(10), IN p_OprID VARCHAR(10), IN p_BrID VARCHAR(10), IN p_BusnsDt VARCHAR(30),
+                                          IN p_LoginID VARCHAR(20), IN p_Narration VARCHAR(200))
+BEGIN
+    DECLARE v_Grp INT;
+    IF EXISTS (SELECT 1 FROM tmp_EODPost) THEN
+        INSERT INTO FRW_tSeq (Purpose, BrID, LastValue) VALUES ('IGRP', p_BrID, 1) ON DUPLICATE KEY UPDATE LastValue = LastValue + 1;
+        SELECT LastValue INTO v_Grp FROM FRW_tSeq WHERE Purpose = 'IGRP' AND BrID = p_BrID;
+        SELECT v_Grp AS InsGrpID, CONCAT(p_OprID, v_Grp, '-', SlNo) AS TxnID, SlNo AS HdrUnqID, p_Ldgr AS Ldgr, BrID, PrdID, AcctID,
+               p_BrID AS OprBrID, p_OprID AS OprID, 'EOD' AS OprType, p_BusnsDt AS BusnsDt, CyID AS CyFK, CONCAT(p_OprID, v_Grp) AS JVNo,
+               '' AS FASTxnID, 'Y' AS Approve, p_LoginID AS CrtdBy, p_BusnsDt AS CrtdDt, '0' AS MnLdgrInsGrpID, '0' AS MnLdgrInsGrpSlNo,
+               '0' AS RVersion
+          FROM tmp_EODPost ORDER BY SlNo;
+        SELECT CONCAT(p_OprID, v_Grp, '-', SlNo) AS TxnID, SlNo AS HdrUnqID, '1' AS OptnTypeID, TxnType, Amount, 'TRF' AS SetlmntID,
+               p_OprID AS ContraOprtnID, BrID AS TxnBrID, TxnPrdID, TxnACNo, p_BusnsDt AS ValueDt, p_Narration AS Narration
+          FROM tmp_EODPost ORDER BY SlNo;
+        SELECT p_BrID AS OprtngBrID, 'JV' AS VchType, CONCAT(p_OprID, v_Grp) AS VchNo, PrdID, GLHeadID, AcctID, BrID AS AcctBrID,
+               p_BusnsDt AS ValDt, TxnType, IF(TxnType = 'D', Amount, 0) AS DrAmt, IF(TxnType = 'C', Amount, 0) AS CrAmt, CyID,
+               p_Narration AS Narration, p_OprID AS InitFrom
+          FROM tmp_EODPost ORDER BY SlNo;
+    END IF;
+END //
+
+-- The P&L transfer of the branch: each income or expense account with a balance is emptied into
+-- the branch's P&L account, which takes the opposite side.
+CREATE OR REPLACE PROCEDURE PL_sGetLdgrDetl(IN p_ValueDt VARCHAR(30), IN p_LoginID VARCHAR(20), IN p_BrID VARCHAR(10))
+BEGIN
+    CALL EOD_sPostInit();
+    INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+    SELECT a.BrID, a.PrdID, a.AcctID, a.CyID, IF(a.Baln > 0, 'D', 'C'), ABS(a.Baln), l.GLHeadID, p.PrdID, p.AcctID
+      FROM PL_tLdgrAcct l
+      JOIN SAM_tInstAcct a ON a.BrID = l.BrID AND a.PrdID = l.PrdID AND a.AcctID = l.AcctID
+      JOIN PL_tLdgrAcct p ON p.BrID = l.BrID AND p.PLAcct = 'Y'
+     WHERE l.BrID = p_BrID AND l.PLAcct = 'N' AND a.Baln <> 0
+     ORDER BY l.PrdID, l.AcctID;
+    INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+    SELECT p.BrID, p.PrdID, p.AcctID, pa.CyID, IF(e.TxnType = 'D', 'C', 'D'), e.Amount, p.GLHeadID, e.PrdID, e.AcctID
+      FROM tmp_EODPost e
+      JOIN PL_tLdgrAcct p ON p.BrID = e.BrID AND p.PLAcct = 'Y'
+      JOIN SAM_tInstAcct pa ON pa.BrID = p.BrID AND pa.PrdID = p.PrdID AND pa.AcctID = p.AcctID
+     ORDER BY e.SlNo;
+    CALL EOD_sLdgrRows('PL', 'PLTRF', p_BrID, p_ValueDt, p_LoginID, 'P&L transfer');
+END //
+
+-- The interest accrued on the branch's accounts of the purpose up to p_Busndt, each against its
+-- interest account; the accrual is kept (AccruedAmt) and the next one runs from p_Busndt.
+CREATE OR REPLACE PROCEDURE IRC_sAccruProposal(IN p_BrID VARCHAR(10), IN p_Busndt VARCHAR(30), IN p_LoginID VARCHAR(20), IN p_Purpose VARCHAR(20))
+BEGIN
+    CALL EOD_sPostInit();
+    INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+    SELECT r.BrID, r.PrdID, r.AcctID, a.CyID, IF(r.Purpose = 'ODPROPOSAL', 'D', 'C'),
+           ROUND(ABS(a.Baln) * r.Rate / 100 * DATEDIFF(p_Busndt, r.FromDt) / 365, 2), r.GLHeadID, r.IntPrdID, r.IntAcctID
+      FROM IRC_tAccrual r JOIN SAM_tInstAcct a ON a.BrID = r.BrID AND a.PrdID = r.PrdID AND a.AcctID = r.AcctID
+     WHERE r.BrID = p_BrID AND r.Purpose = p_Purpose AND ROUND(ABS(a.Baln) * r.Rate / 100 * DATEDIFF(p_Busndt, r.FromDt) / 365, 2) > 0
+     ORDER BY r.PrdID, r.AcctID;
+    CALL IRC_sAccruContra(p_Purpose);
+    UPDATE IRC_tAccrual r JOIN tmp_EODPost e ON e.BrID = r.BrID AND e.PrdID = r.PrdID AND e.AcctID = r.AcctID
+       SET r.AccruedAmt = e.Amount, r.FromDt = p_Busndt
+     WHERE r.Purpose = p_Purpose;
+    CALL EOD_sLdgrRows('IRC', 'ACCRU', p_BrID, p_Busndt, p_LoginID, p_Purpose);
+END //
+
+-- The interest accounts' side of the accruals in tmp_EODPost.
+CREATE OR REPLACE PROCEDURE IRC_sAccruContra(IN p_Purpose VARCHAR(20))
+BEGIN
+    INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+    SELECT e.BrID, r.IntPrdID, r.IntAcctID, e.CyID, IF(e.TxnType = 'D', 'C', 'D'), e.Amount, r.IntGLHeadID, e.PrdID, e.AcctID
+      FROM tmp_EODPost e JOIN IRC_tAccrual r ON r.BrID = e.BrID AND r.PrdID = e.PrdID AND r.AcctID = e.AcctID AND r.Purpose = p_Purpose
+     ORDER BY e.SlNo;
+END //
+
+-- Takes back the branch's accruals still posted, each on the side opposite to its proposal.
+CREATE OR REPLACE PROCEDURE IRC_sAccruReversal(IN p_BrID VARCHAR(10), IN p_Busndt VARCHAR(30), IN p_LoginID VARCHAR(20), IN p_Purpose VARCHAR(20))
+BEGIN
+    CALL EOD_sPostInit();
+    INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+    SELECT r.BrID, r.PrdID, r.AcctID, a.CyID, IF(r.Purpose = 'ODPROPOSAL', 'C', 'D'), r.AccruedAmt, r.GLHeadID, r.IntPrdID, r.IntAcctID
+      FROM IRC_tAccrual r JOIN SAM_tInstAcct a ON a.BrID = r.BrID AND a.PrdID = r.PrdID AND a.AcctID = r.AcctID
+     WHERE r.BrID = p_BrID AND r.AccruedAmt > 0
+     ORDER BY r.Purpose, r.PrdID, r.AcctID;
+    INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+    SELECT e.BrID, r.IntPrdID, r.IntAcctID, e.CyID, IF(e.TxnType = 'D', 'C', 'D'), e.Amount, r.IntGLHeadID, e.PrdID, e.AcctID
+      FROM tmp_EODPost e JOIN IRC_tAccrual r ON r.BrID = e.BrID AND r.PrdID = e.PrdID AND r.AcctID = e.AcctID AND r.AccruedAmt > 0
+     ORDER BY e.SlNo;
+    UPDATE IRC_tAccrual SET AccruedAmt = 0 WHERE BrID = p_BrID AND AccruedAmt > 0;
+    CALL EOD_sLdgrRows('IRC', 'ACCRUREV', p_BrID, p_Busndt, p_LoginID, p_Purpose);
+END //
+
+DELIMITER ;

@@ -528,3 +528,33 @@ CREATE TABLE SAM_tBusRule (
     OprTag VARCHAR(10) NULL,
     RuleSP VARCHAR(50) NOT NULL
 );
+
+-- End-of-day tasks
+-- The P&L ledger accounts of a branch, with the general-ledger head of their voucher rows: the P&L
+-- transfer empties the income and expense accounts into the branch's P&L account (PLAcct 'Y').
+CREATE TABLE PL_tLdgrAcct (
+    BrID     VARCHAR(10) NOT NULL,
+    PrdID    VARCHAR(10) NOT NULL,
+    AcctID   VARCHAR(20) NOT NULL,
+    GLHeadID VARCHAR(20) NOT NULL,
+    PLAcct   CHAR(1)     NOT NULL DEFAULT 'N',
+    PRIMARY KEY (BrID, PrdID, AcctID)
+);
+
+-- Interest accrued on an account at Rate % a year since FromDt, against its interest account:
+-- Purpose ACCRUPROPOSAL credits a deposit, ODPROPOSAL charges an overdrawn account. AccruedAmt is
+-- the last accrual posted, until the reversal takes it back.
+CREATE TABLE IRC_tAccrual (
+    BrID        VARCHAR(10)   NOT NULL,
+    PrdID       VARCHAR(10)   NOT NULL,
+    AcctID      VARCHAR(20)   NOT NULL,
+    Purpose     VARCHAR(20)   NOT NULL,
+    Rate        DECIMAL(9,4)  NOT NULL,
+    FromDt      DATE          NOT NULL,
+    GLHeadID    VARCHAR(20)   NOT NULL,
+    IntPrdID    VARCHAR(10)   NOT NULL,
+    IntAcctID   VARCHAR(20)   NOT NULL,
+    IntGLHeadID VARCHAR(20)   NOT NULL,
+    AccruedAmt  DECIMAL(18,2) NOT NULL DEFAULT 0,
+    PRIMARY KEY (BrID, PrdID, AcctID, Purpose)
+);

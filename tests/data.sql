@@ -32,3 +32,19 @@ VALUES ('ILPCH1', 'ILPWDL', 'CASH', 10, 0, 'N', 'Y', '3', 'CHGINC', 'GL01', '400
 INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES
     ('1', 'ILPSB', 'ILP0001', 'INR', 1000), ('1', 'ILPSB', 'ILP0002', 'INR', 50), ('1', 'ILPSB', 'ILP0003', 'INR', 500),
     ('1', 'ILPSB', 'ILP0004', 'INR', 500);
+
+-- End-of-day tasks
+-- P&L ledger accounts of the head office: income EODINC1 (credit balance 1500) and expense
+-- EODEXP1 (debit balance 400), emptied into the P&L account EODPL01.
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES
+    ('1', 'EODPL', 'EODINC1', 'INR', 1500), ('1', 'EODPL', 'EODEXP1', 'INR', -400), ('1', 'EODPL', 'EODPL01', 'INR', 0);
+INSERT INTO PL_tLdgrAcct (BrID, PrdID, AcctID, GLHeadID, PLAcct) VALUES
+    ('1', 'EODPL', 'EODINC1', 'INC001', 'N'), ('1', 'EODPL', 'EODEXP1', 'EXP001', 'N'), ('1', 'EODPL', 'EODPL01', 'PL001', 'Y');
+-- Interest accruals: deposit EODSB01 (36500 at 10 % since 2026-11-15) against interest paid
+-- EODINTP, overdrawn loan EODLN01 (7300 at 12 % since 2026-10-16) against interest earned EODINTE.
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES
+    ('1', 'EODSB', 'EODSB01', 'INR', 36500), ('1', 'EODLN', 'EODLN01', 'INR', -7300),
+    ('1', 'EODIN', 'EODINTP', 'INR', 0), ('1', 'EODIN', 'EODINTE', 'INR', 0);
+INSERT INTO IRC_tAccrual (BrID, PrdID, AcctID, Purpose, Rate, FromDt, GLHeadID, IntPrdID, IntAcctID, IntGLHeadID) VALUES
+    ('1', 'EODSB', 'EODSB01', 'ACCRUPROPOSAL', 10, '2026-11-15', 'SB001', 'EODIN', 'EODINTP', 'INTEXP'),
+    ('1', 'EODLN', 'EODLN01', 'ODPROPOSAL', 12, '2026-10-16', 'LN001', 'EODIN', 'EODINTE', 'INTINC');

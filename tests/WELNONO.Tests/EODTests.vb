@@ -15,6 +15,10 @@ Public Class EODTests
         Return CStr(Browser.Scalar("SELECT GROUP_CONCAT(Status ORDER BY TaskStatusID SEPARATOR ',') FROM SAM_tTaskStatus WHERE TaskName = ?", task))
     End Function
 
+    Private Shared Function Baln(ByVal acct As String) As Decimal
+        Return CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE BrID = '1' AND AcctID = ?", acct))
+    End Function
+
     <Fact>
     Public Sub AuditBackupWritesEveryRowToADatedFileAndPurgesThem()
         Browser.Scalar("INSERT INTO SAM_tAudit (AccessType, UserId, ResId, OprnTime, Oprn) VALUES ('LOGIN', 'eoduser', 'UI_login', '2026-12-15 09:00', 'Login')")
@@ -55,5 +59,35 @@ Public Class EODTests
 
         Assert.Equal({"0", "ALM Not Completed", Nothing}, alm.FnALMEODTask("EODALM", "admin", "2026-12-15", "2", "Time", "N"))
         Assert.Equal("Started,Completed,Started,Failed", TaskStatus("ALM - Time"))
+    End Sub
+
+    <Fact>
+    Public Sub PLTransferEmptiesTheIncomeAndExpenseAccountsIntoThePLAccount()
+        Dim pl As New WELNONO.ClsPLPosting
+        Assert.Equal({"-1", ""}, pl.FnPLEODTask("EODPL", "admin", "2026-12-15", "1", "N").Take(2))
+        ' 1500 of income less 400 of expense.
+        Assert.Equal({0D, 0D, 1100D}, {Baln("EODINC1"), Baln("EODEXP1"), Baln("EODPL01")})
+        Assert.Equal("400.00/1500.00", Browser.Scalar("SELECT CONCAT(SUM(DrAmt), '/', SUM(CrAmt)) FROM FAS_tVoucher WHERE GLHeadID = 'PL001'"))
+        Assert.Equal("1900.00/1900.00", Browser.Scalar("SELECT CONCAT(SUM(DrAmt), '/', SUM(CrAmt)) FROM FAS_tVoucher WHERE BrID = '1' AND TxnID IN (SELECT FASTxnID FROM SAM_tInstLdgrHdr WHERE AcctID = 'EODPL01')"))
+
+        ' Nothing is left to transfer.
+        Assert.Equal({"0", "P&L Not Completed"}, pl.FnPLEODTask("EODPL", "admin", "2026-12-15", "1", "N").Take(2))
+        Assert.Equal("Started,Completed,Started,Failed", TaskStatus("PLPosting"))
+    End Sub
+
+    <Fact>
+    Public Sub AccrualsArePostedAgainstTheInterestAccountsAndReversed()
+        Dim yr As New WELNONO.clsYrEndRoutine
+        Assert.Equal({"-1", ""}, yr.FnAccruEODTask("EODACR", "1", "2026-12-15", "admin", "ACCRUPROPOSAL").Take(2))
+        ' 36500 at 10 % for the 30 days since 2026-11-15.
+        Assert.Equal({36800D, -300D}, {Baln("EODSB01"), Baln("EODINTP")})
+        Assert.Equal({"-1", ""}, yr.FnAccruEODTask("EODACR", "1", "2026-12-15", "admin", "ODPROPOSAL").Take(2))
+        ' 7300 at 12 % for the 60 days since 2026-10-16.
+        Assert.Equal({-7444D, 144D}, {Baln("EODLN01"), Baln("EODINTE")})
+        Assert.Equal({"-1", ""}, yr.FnAccruEODTask("EODACR", "1", "2026-12-16", "admin", "ACCRUREVERSAL").Take(2))
+        Assert.Equal({36500D, -7300D, 0D, 0D}, {Baln("EODSB01"), Baln("EODLN01"), Baln("EODINTP"), Baln("EODINTE")})
+
+        Assert.Equal({"0", "AccruPosting Not Completed"}, yr.FnAccruEODTask("EODACR", "1", "2026-12-16", "admin", "ACCRUREVERSAL").Take(2))
+        Assert.Equal("Started,Completed,Started,Completed,Started,Completed,Started,Failed", TaskStatus("AccruPosting"))
     End Sub
 End Class
