@@ -948,4 +948,96 @@ BEGIN
     CALL EOD_sLdgrRows('IRC', 'ACCRUREV', p_BrID, p_Busndt, p_LoginID, p_Purpose);
 END //
 
+-- Renews the term deposits due on p_BusnsDt: those of the screen's DataSet XML (its
+-- DEP_tDepAcctMst rows), or with no XML every one of the branch and product (or the one account).
+-- Each renewed deposit is credited its interest for the term from its interest account and runs
+-- another period. A screen call that is not approved only proposes the entries.
+CREATE OR REPLACE PROCEDURE ARC_sAutoRenewal(IN p_BusnsDt VARCHAR(30), IN p_ValueDt VARCHAR(30), IN p_UsrID VARCHAR(20), IN p_BrID VARCHAR(10),
+        IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_Approve CHAR(1), IN p_DsXML LONGTEXT, IN p_Source VARCHAR(10))
+BEGIN
+    DECLARE n, i INT;
+    DROP TEMPORARY TABLE IF EXISTS tmp_ARCAcct;
+    CREATE TEMPORARY TABLE tmp_ARCAcct (BrID VARCHAR(10), PrdID VARCHAR(10), AcctID VARCHAR(20));
+    IF IFNULL(p_DsXML, '') = '' THEN
+        INSERT INTO tmp_ARCAcct SELECT BrID, PrdID, AcctID FROM DEP_tDepAcctMst
+         WHERE BrID = p_BrID AND PrdID = p_PrdID AND (IFNULL(p_AcctID, '') = '' OR AcctID = p_AcctID);
+    ELSE
+        SET n = ExtractValue(p_DsXML, 'count(//DEP_tDepAcctMst)'), i = 1;
+        WHILE i <= n DO
+            INSERT INTO tmp_ARCAcct VALUES (ExtractValue(p_DsXML, CONCAT('/descendant::DEP_tDepAcctMst[', i, ']/BrID')),
+                ExtractValue(p_DsXML, CONCAT('/descendant::DEP_tDepAcctMst[', i, ']/PrdID')),
+                ExtractValue(p_DsXML, CONCAT('/descendant::DEP_tDepAcctMst[', i, ']/AcctID')));
+            SET i = i + 1;
+        END WHILE;
+    END IF;
+    CALL EOD_sPostInit();
+    INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+    SELECT d.BrID, d.PrdID, d.AcctID, a.CyID, 'C', ROUND(d.DepAmt * d.IntRate / 100 * d.PeriodDays / 365, 2), d.GLHeadID, d.IntPrdID, d.IntAcctID
+      FROM tmp_ARCAcct t
+      JOIN DEP_tDepAcctMst d ON d.BrID = t.BrID AND d.PrdID = t.PrdID AND d.AcctID = t.AcctID
+      JOIN SAM_tInstAcct a ON a.BrID = d.BrID AND a.PrdID = d.PrdID AND a.AcctID = d.AcctID
+     WHERE d.AutoRenew = 'Y' AND d.MaturityDt <= p_BusnsDt
+     ORDER BY d.BrID, d.PrdID, d.AcctID;
+    INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+    SELECT e.BrID, d.IntPrdID, d.IntAcctID, e.CyID, 'D', e.Amount, d.IntGLHeadID, e.PrdID, e.AcctID
+      FROM tmp_EODPost e JOIN DEP_tDepAcctMst d ON d.BrID = e.BrID AND d.PrdID = e.PrdID AND d.AcctID = e.AcctID
+     ORDER BY e.SlNo;
+    IF IFNULL(p_Source, '') <> 'SCR' OR p_Approve = 'Y' THEN
+        UPDATE DEP_tDepAcctMst d JOIN tmp_EODPost e ON e.BrID = d.BrID AND e.PrdID = d.PrdID AND e.AcctID = d.AcctID
+           SET d.DepAmt = d.DepAmt + e.Amount, d.MaturityDt = DATE_ADD(d.MaturityDt, INTERVAL d.PeriodDays DAY);
+    END IF;
+    CALL EOD_sLdgrRows('DEP', 'ARENEW', IF(IFNULL(p_BrID, '') = '', (SELECT MIN(BrID) FROM tmp_ARCAcct), p_BrID), p_BusnsDt, p_UsrID, 'Deposit renewal');
+END //
+
+-- The lines of a screen's journal (its ITEMDET rows: BrID, PrdID, AcctID, TxnType D or C,
+-- TxnAmount, GLHeadID) as entries of tmp_EODPost.
+CREATE OR REPLACE PROCEDURE EOD_sScrLines(IN p_Xml LONGTEXT)
+BEGIN
+    DECLARE n, i INT;
+    CALL EOD_sPostInit();
+    SET n = ExtractValue(p_Xml, 'count(//ITEMDET)'), i = 1;
+    WHILE i <= n DO
+        INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+        SELECT a.BrID, a.PrdID, a.AcctID, a.CyID, ExtractValue(p_Xml, CONCAT('/descendant::ITEMDET[', i, ']/TxnType')),
+               CAST(ExtractValue(p_Xml, CONCAT('/descendant::ITEMDET[', i, ']/TxnAmount')) AS DECIMAL(18,2)),
+               ExtractValue(p_Xml, CONCAT('/descendant::ITEMDET[', i, ']/GLHeadID')), '', ''
+          FROM SAM_tInstAcct a
+         WHERE a.BrID = ExtractValue(p_Xml, CONCAT('/descendant::ITEMDET[', i, ']/BrID'))
+           AND a.PrdID = ExtractValue(p_Xml, CONCAT('/descendant::ITEMDET[', i, ']/PrdID'))
+           AND a.AcctID = ExtractValue(p_Xml, CONCAT('/descendant::ITEMDET[', i, ']/AcctID'));
+        SET i = i + 1;
+    END WHILE;
+END //
+
+-- The journal, dividend, fixed-asset and cash entries of a screen, as one group of the branch.
+CREATE OR REPLACE PROCEDURE JL_sGetLdgrDetl(IN p_ValueDt VARCHAR(30), IN p_LoginID VARCHAR(20), IN p_BrID VARCHAR(10), IN p_Xml LONGTEXT)
+BEGIN
+    CALL EOD_sScrLines(p_Xml);
+    CALL EOD_sLdgrRows('JL', 'JLPOST', p_BrID, p_ValueDt, p_LoginID, 'Journal');
+END //
+
+CREATE OR REPLACE PROCEDURE JL_sGetLdgrDetl_DIV(IN p_ValueDt VARCHAR(30), IN p_LoginID VARCHAR(20), IN p_BrID VARCHAR(10), IN p_Xml LONGTEXT)
+BEGIN
+    CALL EOD_sScrLines(p_Xml);
+    CALL EOD_sLdgrRows('JL', 'JLDIV', p_BrID, p_ValueDt, p_LoginID, 'Dividend');
+END //
+
+CREATE OR REPLACE PROCEDURE FAM_sGetLdgrDetl(IN p_ValueDt VARCHAR(30), IN p_LoginID VARCHAR(20), IN p_BrID VARCHAR(10), IN p_Xml LONGTEXT)
+BEGIN
+    CALL EOD_sScrLines(p_Xml);
+    CALL EOD_sLdgrRows('FAM', 'FAMPOST', p_BrID, p_ValueDt, p_LoginID, 'Fixed assets');
+END //
+
+CREATE OR REPLACE PROCEDURE FAM_sGetLdgrDetlDEP(IN p_ValueDt VARCHAR(30), IN p_LoginID VARCHAR(20), IN p_BrID VARCHAR(10), IN p_Xml LONGTEXT)
+BEGIN
+    CALL EOD_sScrLines(p_Xml);
+    CALL EOD_sLdgrRows('DEP', 'FAMDEP', p_BrID, p_ValueDt, p_LoginID, 'Fixed assets');
+END //
+
+CREATE OR REPLACE PROCEDURE JLCash_sGetLdgrDetl(IN p_ValueDt VARCHAR(30), IN p_LoginID VARCHAR(20), IN p_BrID VARCHAR(10), IN p_Xml LONGTEXT)
+BEGIN
+    CALL EOD_sScrLines(p_Xml);
+    CALL EOD_sLdgrRows('CSH', 'JLCASH', p_BrID, p_ValueDt, p_LoginID, 'Cash journal');
+END //
+
 DELIMITER ;

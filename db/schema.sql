@@ -558,3 +558,23 @@ CREATE TABLE IRC_tAccrual (
     AccruedAmt  DECIMAL(18,2) NOT NULL DEFAULT 0,
     PRIMARY KEY (BrID, PrdID, AcctID, Purpose)
 );
+
+-- Term deposits: the amount, yearly rate and period (days) of the running term and its maturity;
+-- an account with AutoRenew 'Y' is renewed for another period on maturity, its interest for the
+-- term credited from the interest account (IntPrdID, IntAcctID). GLHeadID and IntGLHeadID are the
+-- heads of their voucher rows.
+CREATE TABLE DEP_tDepAcctMst (
+    BrID        VARCHAR(10)   NOT NULL,
+    PrdID       VARCHAR(10)   NOT NULL,
+    AcctID      VARCHAR(20)   NOT NULL,
+    DepAmt      DECIMAL(18,2) NOT NULL,
+    IntRate     DECIMAL(9,4)  NOT NULL,
+    PeriodDays  INT           NOT NULL,
+    MaturityDt  DATE          NOT NULL,
+    AutoRenew   CHAR(1)       NOT NULL DEFAULT 'Y',
+    GLHeadID    VARCHAR(20)   NOT NULL,
+    IntPrdID    VARCHAR(10)   NOT NULL,
+    IntAcctID   VARCHAR(20)   NOT NULL,
+    IntGLHeadID VARCHAR(20)   NOT NULL,
+    PRIMARY KEY (BrID, PrdID, AcctID)
+);

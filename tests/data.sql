@@ -48,3 +48,12 @@ INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES
 INSERT INTO IRC_tAccrual (BrID, PrdID, AcctID, Purpose, Rate, FromDt, GLHeadID, IntPrdID, IntAcctID, IntGLHeadID) VALUES
     ('1', 'EODSB', 'EODSB01', 'ACCRUPROPOSAL', 10, '2026-11-15', 'SB001', 'EODIN', 'EODINTP', 'INTEXP'),
     ('1', 'EODLN', 'EODLN01', 'ODPROPOSAL', 12, '2026-10-16', 'LN001', 'EODIN', 'EODINTE', 'INTINC');
+-- Term deposits of product EODTD renewed every 90 and 180 days at 7.3 %: EODTD01 (10000) due on
+-- 2026-12-15, EODTD02 (20000) due on 2026-12-20, interest paid from EODINTD (which may go into
+-- debit); journal accounts EODJL01 and EODJL02.
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln, AllowNeg) VALUES
+    ('1', 'EODTD', 'EODTD01', 'INR', 10000, 'N'), ('1', 'EODTD', 'EODTD02', 'INR', 20000, 'N'), ('1', 'EODIN', 'EODINTD', 'INR', 0, 'Y'),
+    ('1', 'EODJL', 'EODJL01', 'INR', 0, 'N'), ('1', 'EODJL', 'EODJL02', 'INR', 0, 'N');
+INSERT INTO DEP_tDepAcctMst (BrID, PrdID, AcctID, DepAmt, IntRate, PeriodDays, MaturityDt, GLHeadID, IntPrdID, IntAcctID, IntGLHeadID) VALUES
+    ('1', 'EODTD', 'EODTD01', 10000, 7.3, 90, '2026-12-15', 'TD001', 'EODIN', 'EODINTD', 'INTEXP'),
+    ('1', 'EODTD', 'EODTD02', 20000, 7.3, 180, '2026-12-20', 'TD001', 'EODIN', 'EODINTD', 'INTEXP');

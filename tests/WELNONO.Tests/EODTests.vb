@@ -19,6 +19,20 @@ Public Class EODTests
         Return CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE BrID = '1' AND AcctID = ?", acct))
     End Function
 
+    ''' <summary>
+    ''' The screen XML of a screen on 2026-12-20 with the DataSet ds.
+    ''' </summary>
+    Private Shared Function ScrXml(ByVal ds As DataSet) As String
+        Dim vars As New List(Of Collection)
+        For Each pair As String() In {({"evUsrId", "admin"}), ({"evMnuId", "EODMNU"}), ({"evLogDt", "2026-12-20"}), ({"evUsrBrwLang", "en-US"}), ({"evBusnsDt", "2026-12-20"})}
+            Dim var As New Collection
+            var.Add(pair(0), "NAME")
+            var.Add(pair(1), "INNERTEXT")
+            vars.Add(var)
+        Next
+        Return New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage().FuncSetXMLString(vars.ToArray(), ds, "")
+    End Function
+
     <Fact>
     Public Sub AuditBackupWritesEveryRowToADatedFileAndPurgesThem()
         Browser.Scalar("INSERT INTO SAM_tAudit (AccessType, UserId, ResId, OprnTime, Oprn) VALUES ('LOGIN', 'eoduser', 'UI_login', '2026-12-15 09:00', 'Login')")
@@ -89,5 +103,45 @@ Public Class EODTests
 
         Assert.Equal({"0", "AccruPosting Not Completed"}, yr.FnAccruEODTask("EODACR", "1", "2026-12-16", "admin", "ACCRUREVERSAL").Take(2))
         Assert.Equal("Started,Completed,Started,Completed,Started,Completed,Started,Failed", TaskStatus("AccruPosting"))
+    End Sub
+
+    <Fact>
+    Public Sub DepositsDueAreRenewedWithTheirInterestInABatchAndFromTheScreen()
+        Dim arc As New WELNONO.clsAutoRenewal
+        Assert.Equal("-1", arc.FnAutoRenewal("EODARC", "2026-12-15", "admin", "1", "EODTD", "N")(0))
+        ' 10000 at 7.3 % for 90 days; EODTD02 is not due yet.
+        Assert.Equal({10180D, 20000D, -180D}, {Baln("EODTD01"), Baln("EODTD02"), Baln("EODINTD")})
+        Assert.Equal("10180.00 2027-03-15", Browser.Scalar("SELECT CONCAT(DepAmt, ' ', MaturityDt) FROM DEP_tDepAcctMst WHERE AcctID = 'EODTD01'"))
+
+        Dim ds As New DataSet
+        ds.Tables.Add("DEP_tDepAcctMst").Columns.AddRange({New DataColumn("BrID"), New DataColumn("PrdID"), New DataColumn("AcctID")})
+        ds.Tables(0).Rows.Add("1", "EODTD", "EODTD02")
+        ds.Tables.Add("TBLCONTROL").Columns.Add("OldAcctID")
+        ds.Tables(1).Rows.Add("EODTD02")
+        ' Not approved: the renewal is only proposed.
+        Assert.Equal("-1", arc.FnAutoRenewal("EODARC", ScrXml(ds), "N", False)(0))
+        Assert.Equal(20000D, Baln("EODTD02"))
+        ' 20000 at 7.3 % for 180 days.
+        Assert.Equal("-1", arc.FnAutoRenewal("EODARC", ScrXml(ds), "Y", False)(0))
+        Assert.Equal({20720D, -900D}, {Baln("EODTD02"), Baln("EODINTD")})
+    End Sub
+
+    <Fact>
+    Public Sub JournalsFromAScreenArePostedWithAndWithoutAVoucher()
+        Dim ds As New DataSet
+        Dim lines As DataTable = ds.Tables.Add("ITEMDET")
+        lines.Columns.AddRange({New DataColumn("BrID"), New DataColumn("PrdID"), New DataColumn("AcctID"), New DataColumn("TxnType"), New DataColumn("TxnAmount"), New DataColumn("GLHeadID")})
+        lines.Rows.Add("1", "EODJL", "EODJL01", "D", "250", "JL001")
+        lines.Rows.Add("1", "EODJL", "EODJL02", "C", "250", "JL002")
+        Dim arc As New WELNONO.clsAutoRenewal
+        Dim ret As String() = arc.FnJLPosting("EODJL", "admin", "2026-12-20", "1", ScrXml(ds), "N")
+        Assert.Equal("-1", ret(0))
+        Assert.Equal({-250D, 250D}, {Baln("EODJL01"), Baln("EODJL02")})
+        Assert.Equal("250.00/250.00", Browser.Scalar("SELECT CONCAT(SUM(DrAmt), '/', SUM(CrAmt)) FROM FAS_tVoucher WHERE BrID = '1' AND TxnID = ?", ret(1)))
+
+        ret = arc.FnJLCashPosting("EODJL", "admin", "2026-12-20", "1", ScrXml(ds), "N")
+        Assert.Equal("-1", ret(0))
+        Assert.Equal({-500D, 500D}, {Baln("EODJL01"), Baln("EODJL02")})
+        Assert.Equal(0L, Browser.Scalar("SELECT COUNT(*) FROM FAS_tVoucher WHERE BrID = '1' AND TxnID = ?", ret(1)))
     End Sub
 End Class
