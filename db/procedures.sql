@@ -1129,4 +1129,66 @@ BEGIN
     CALL EOD_sLdgrRows('CSH', 'JLCASH', p_BrID, p_ValueDt, p_LoginID, 'Cash journal');
 END //
 
+-- The distinct debit accounts of the branch's standing instructions due on p_BusnsDt and not yet
+-- run that day.
+CREATE OR REPLACE PROCEDURE SAM_sSelSIDistAcct(IN p_BrID VARCHAR(10), IN p_BusnsDt VARCHAR(30))
+BEGIN
+    SELECT DISTINCT DrPrdID AS PrdID, DrAcctID AS AcctID FROM SI_tSettings
+     WHERE BrID = p_BrID AND NextDt <= p_BusnsDt AND (LastRunDt IS NULL OR LastRunDt < p_BusnsDt)
+     ORDER BY DrPrdID, DrAcctID;
+END //
+
+-- The due instructions of one debit account, with the type of their credit operation.
+CREATE OR REPLACE PROCEDURE SAM_sSelCrAccts(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_BusnsDt VARCHAR(30))
+BEGIN
+    SELECT s.SIID, s.DrBOID, s.CrBOID, s.AmtSetlmnt, s.DrBrID, s.CrBrID, s.DrPrdID, s.CrPrdID, s.DrAcctID, s.CrAcctID, s.TxnAmount,
+           IFNULL(t.OprType, '') AS OprtnType
+      FROM SI_tSettings s LEFT JOIN SAM_tOprType t ON t.OprID = s.CrBOID
+     WHERE s.BrID = p_BrID AND s.DrPrdID = p_PrdID AND s.DrAcctID = p_AcctID AND s.NextDt <= p_BusnsDt
+       AND (s.LastRunDt IS NULL OR s.LastRunDt < p_BusnsDt)
+     ORDER BY s.SIID;
+END //
+
+-- The ledger (the type of its product: DEP, LON, ...) an operation posts to.
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutCrLdgr(IN p_OprID VARCHAR(10))
+BEGIN
+    SELECT p.PrdType FROM SAM_tOprtn o JOIN SAM_tPrdType p ON p.PrdID = o.PrdID WHERE o.OprID = p_OprID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutOppSetlmnt(IN p_SetlmntID VARCHAR(10))
+BEGIN
+    SELECT SetlmntName FROM SAM_tSetlmntOptn WHERE SetlmntID = p_SetlmntID;
+END //
+
+-- The main head of an operation on an account (OptnType, OptnTypeID) with its general-ledger head
+-- and side, which the instruction's amount is taken up by.
+CREATE OR REPLACE PROCEDURE SAM_sSIDrOprAcctDetl(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_OprID VARCHAR(10),
+                                                 IN p_Amount DECIMAL(18,2))
+BEGIN
+    SELECT h.GLHeadName AS OptnType, h.OptnTypeID, g.GLHeadID, g.GLHeadIdCD AS GLHeadIDCD
+      FROM SAM_tOprHead h JOIN SAM_tOprGLHead g ON g.OprID = h.OprID AND g.OptnTypeID = h.OptnTypeID
+     WHERE h.OprID = p_OprID AND h.MainHead = 'Y'
+     ORDER BY h.SlNo;
+END //
+
+-- The heads of the credit operation on the credit account, with their general-ledger heads.
+CREATE OR REPLACE PROCEDURE SAM_sSelSICrOprAcctDetl(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_OprID VARCHAR(10))
+BEGIN
+    SELECT h.GLHeadName AS OptnType, h.OptnTypeID, g.GLHeadID, g.GLHeadIdCD AS GLHeadIDCD
+      FROM SAM_tOprHead h JOIN SAM_tOprGLHead g ON g.OprID = h.OprID AND g.OptnTypeID = h.OptnTypeID
+     WHERE h.OprID = p_OprID
+     ORDER BY h.SlNo;
+END //
+
+-- Records the run of a standing instruction on p_BusnsDt: executed (S, it is next due
+-- FreqMonths later) or failed (F).
+CREATE OR REPLACE PROCEDURE SI_sUPDTSKStat(IN p_BrID VARCHAR(10), IN p_SIID VARCHAR(20), IN p_TxnBrID VARCHAR(10), IN p_CrOprID VARCHAR(10),
+                                           IN p_TxnAcctID VARCHAR(20), IN p_Status CHAR(1), IN p_BusnsDt VARCHAR(30))
+BEGIN
+    UPDATE SI_tSettings
+       SET Status = p_Status, LastRunDt = p_BusnsDt,
+           NextDt = IF(p_Status = 'S', DATE_ADD(NextDt, INTERVAL FreqMonths MONTH), NextDt)
+     WHERE SIID = p_SIID;
+END //
+
 DELIMITER ;

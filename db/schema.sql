@@ -638,3 +638,25 @@ CREATE TABLE IBT_tAutoBO (
     TxnAcNo    VARCHAR(20) NOT NULL,
     PRIMARY KEY (AutoBO, BrID)
 );
+
+-- Standing instructions: each moves TxnAmount from a debit account (by operation DrBOID) to a
+-- credit account (CrBOID), settled by AmtSetlmnt, every FreqMonths months from NextDt; the status
+-- (S executed, F failed) and date of its last run.
+CREATE TABLE SI_tSettings (
+    SIID       VARCHAR(20)   NOT NULL PRIMARY KEY,
+    BrID       VARCHAR(10)   NOT NULL,
+    DrBOID     VARCHAR(10)   NOT NULL,
+    DrBrID     VARCHAR(10)   NOT NULL,
+    DrPrdID    VARCHAR(10)   NOT NULL,
+    DrAcctID   VARCHAR(20)   NOT NULL,
+    CrBOID     VARCHAR(10)   NOT NULL,
+    CrBrID     VARCHAR(10)   NOT NULL,
+    CrPrdID    VARCHAR(10)   NOT NULL,
+    CrAcctID   VARCHAR(20)   NOT NULL,
+    TxnAmount  DECIMAL(18,2) NOT NULL,
+    AmtSetlmnt VARCHAR(10)   NOT NULL,
+    NextDt     DATE          NOT NULL,
+    FreqMonths INT           NOT NULL DEFAULT 1,
+    Status     CHAR(1)       NULL,
+    LastRunDt  DATE          NULL
+);

@@ -1478,10 +1478,11 @@ next2:
     End Function
 
     ''' <summary>
-    ''' The general-ledger heads of an operation (SAM_sSelOprsOptions with no settlement option).
+    ''' The heads of an operation with their general-ledger heads (OptnTypeID, GLHeadID,
+    ''' GLHeadIdCD), as SAM_sSelGLHeadDetls gives them for any option.
     ''' </summary>
     Private Function Fn_SAM_sSelOprsOptions(ByVal strUniqueID As String, ByVal strOprID As String) As DataSet
-        Return FnRtnDS(strUniqueID, "SAM_sSelOprsOptions", strOprID, "")
+        Return FnRtnDS(strUniqueID, "SAM_sSelGLHeadDetls", strOprID, "", "")
     End Function
 
     ''' <summary>

@@ -69,3 +69,19 @@ INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln, AllowNeg) VALUES
 INSERT INTO DEP_tDepAcctMst (BrID, PrdID, AcctID, DepAmt, IntRate, PeriodDays, MaturityDt, GLHeadID, IntPrdID, IntAcctID, IntGLHeadID) VALUES
     ('1', 'EODTD', 'EODTD01', 10000, 7.3, 90, '2026-12-15', 'TD001', 'EODIN', 'EODINTD', 'INTEXP'),
     ('1', 'EODTD', 'EODTD02', 20000, 7.3, 180, '2026-12-20', 'TD001', 'EODIN', 'EODINTD', 'INTEXP');
+-- Standing instructions of the head office due on 2026-12-15: EODSI01 moves 300 from savings
+-- EODSB11 (1000) to EODSB12; EODSI02 moves 250 from EODSB13, which holds only 100. The debit
+-- operation EODSIW checks the balance (BR001), the credit operation EODSID credits the account.
+INSERT INTO SAM_tPrdType (PrdID, PrdType, BalnType) VALUES ('EODSI', 'DEP', 'C');
+INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES ('EODSIW', 'EOD SI Debit', 'EODSI'), ('EODSID', 'EOD SI Credit', 'EODSI');
+INSERT INTO SAM_tOprType (OprID, OprType) VALUES ('EODSIW', 'WDL'), ('EODSID', 'DEP');
+INSERT INTO SAM_tOprHead (OprID, SlNo, GLHeadName, OptnTypeID, MainHead, WaiveAllowed, `Default`) VALUES
+    ('EODSIW', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('EODSID', 1, 'Principal', '1', 'Y', 'N', 'Y');
+INSERT INTO SAM_tOprGLHead (OprID, OptnTypeID, GLHeadID, GLHeadIdCD, VchType) VALUES
+    ('EODSIW', '1', 'SB001', 'D', 'JV'), ('EODSID', '1', 'SB001', 'C', 'JV');
+INSERT INTO SAM_tBusRule (OprID, OprTag, RuleSP) VALUES ('EODSIW', 'NC', 'SAM_sBRChkBaln');
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES
+    ('1', 'EODSI', 'EODSB11', 'INR', 1000), ('1', 'EODSI', 'EODSB12', 'INR', 0), ('1', 'EODSI', 'EODSB13', 'INR', 100);
+INSERT INTO SI_tSettings (SIID, BrID, DrBOID, DrBrID, DrPrdID, DrAcctID, CrBOID, CrBrID, CrPrdID, CrAcctID, TxnAmount, AmtSetlmnt, NextDt) VALUES
+    ('EODSI01', '1', 'EODSIW', '1', 'EODSI', 'EODSB11', 'EODSID', '1', 'EODSI', 'EODSB12', 300, 'TTFR', '2026-12-15'),
+    ('EODSI02', '1', 'EODSIW', '1', 'EODSI', 'EODSB13', 'EODSID', '1', 'EODSI', 'EODSB12', 250, 'TTFR', '2026-12-15');

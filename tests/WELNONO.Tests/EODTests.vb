@@ -144,4 +144,15 @@ Public Class EODTests
         Assert.Equal({-500D, 500D}, {Baln("EODJL01"), Baln("EODJL02")})
         Assert.Equal(0L, Browser.Scalar("SELECT COUNT(*) FROM FAS_tVoucher WHERE BrID = '1' AND TxnID = ?", ret(1)))
     End Sub
+
+    <Fact>
+    Public Sub StandingInstructionsDueAreExecutedOrMarkedFailed()
+        Call New WELNONO.ClsDALSISettings().FnReturnBOXML("EODSI", "2026-12-15", "1", "INR", "admin", "en-US")
+        Assert.Equal({700D, 300D, 100D}, {Baln("EODSB11"), Baln("EODSB12"), Baln("EODSB13")})
+        Assert.Equal("S 2027-01-15", Browser.Scalar("SELECT CONCAT(Status, ' ', NextDt) FROM SI_tSettings WHERE SIID = 'EODSI01'"))
+        Assert.Equal("F 2026-12-15", Browser.Scalar("SELECT CONCAT(Status, ' ', NextDt) FROM SI_tSettings WHERE SIID = 'EODSI02'"))
+        Assert.Equal("300.00/300.00", Browser.Scalar("SELECT CONCAT(SUM(DrAmt), '/', SUM(CrAmt)) FROM FAS_tVoucher WHERE BrID = '1' AND TxnID IN (SELECT FASTxnID FROM SAM_tInstLdgrHdr WHERE AcctID = 'EODSB11')"))
+        Assert.Equal("Failed: The balance of the account is not enough for this debit.", Browser.Scalar("SELECT CONCAT(Status, ': ', ErrMsg) FROM SAM_tTaskStatus WHERE TaskID = 'EODSI02' AND Status = 'Failed'"))
+        Assert.Equal("Completed,Started,Failed,Started", TaskStatus("Standing Instruction Settings"))
+    End Sub
 End Class
