@@ -1191,4 +1191,63 @@ BEGIN
      WHERE SIID = p_SIID;
 END //
 
+CREATE OR REPLACE PROCEDURE SAM_sPayOutTypeDetl(IN p_PayOutTypeID VARCHAR(10))
+BEGIN
+    SELECT t.DrBOID, t.CrBOID, t.AmtLdgr, t.AmtSetlmnt, IFNULL(o.SetlmntName, '') AS SetlmntName, t.AmtField
+      FROM SAM_tPayOutType t LEFT JOIN SAM_tSetlmntOptn o ON o.SetlmntID = t.AmtSetlmnt
+     WHERE t.PayOutTypeID = p_PayOutTypeID;
+END //
+
+-- The pay-outs of the branch (or of one paying account) or its excess credits, with the
+-- paying account's balance as their amount.
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutRows(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_Excess CHAR(1))
+BEGIN
+    SELECT p.PayOutTypeID AS PayOutType, t.DrBOID, t.CrBOID, t.AmtLdgr, t.AmtSetlmnt, IFNULL(o.SetlmntName, '') AS SetlmntName, t.AmtField,
+           p.BrID AS DrBrID, p.DrPrdID, p.DrAcctID, p.CrBrID, p.CrPrdID, p.CrAcctID, a.Baln AS TxnAmount, p.CreditPercentage
+      FROM SAM_tPayOutAcct p
+      JOIN SAM_tPayOutType t ON t.PayOutTypeID = p.PayOutTypeID
+      JOIN SAM_tInstAcct a ON a.BrID = p.BrID AND a.PrdID = p.DrPrdID AND a.AcctID = p.DrAcctID
+      LEFT JOIN SAM_tSetlmntOptn o ON o.SetlmntID = t.AmtSetlmnt
+     WHERE p.BrID = p_BrID AND p.Excess = p_Excess AND a.Baln > 0
+       AND (IFNULL(p_PrdID, '') = '' OR p.DrPrdID = p_PrdID) AND (IFNULL(p_AcctID, '') = '' OR p.DrAcctID = p_AcctID)
+     ORDER BY p.DrPrdID, p.DrAcctID, p.CrAcctID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutAccts(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_BusnsDt VARCHAR(30))
+BEGIN
+    CALL SAM_sSelPayOutRows(p_BrID, p_PrdID, p_AcctID, 'N');
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutExcessAmtCr(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    CALL SAM_sSelPayOutRows(p_BrID, p_PrdID, p_AcctID, 'Y');
+END //
+
+-- The distribution accounts of the branch: the accounts whose balance is shared out.
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutDistAcct(IN p_BrID VARCHAR(10))
+BEGIN
+    SELECT DISTINCT DrPrdID AS PrdID, DrAcctID AS AcctID FROM SAM_tPayOutAcct WHERE BrID = p_BrID AND Excess = 'Y' ORDER BY DrPrdID, DrAcctID;
+END //
+
+-- The main head of an operation on the paying account, with its general-ledger head and side.
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutDrOprAcctDetl(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_OprID VARCHAR(10),
+                                                        IN p_AmtField VARCHAR(20))
+BEGIN
+    CALL SAM_sSIDrOprAcctDetl(p_BrID, p_PrdID, p_AcctID, p_OprID, 0);
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutCrOprAcctDetl(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_OprID VARCHAR(10))
+BEGIN
+    CALL SAM_sSelSICrOprAcctDetl(p_BrID, p_PrdID, p_AcctID, p_OprID);
+END //
+
+-- The types and ledgers of a pay-out's debit and credit operations.
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutOprLdgr(IN p_CrOprID VARCHAR(10), IN p_DrOprID VARCHAR(10))
+BEGIN
+    SELECT IFNULL((SELECT OprType FROM SAM_tOprType WHERE OprID = p_DrOprID), '') AS DrOprtnType,
+           IFNULL((SELECT OprType FROM SAM_tOprType WHERE OprID = p_CrOprID), '') AS CrOprtnType,
+           IFNULL((SELECT p.PrdType FROM SAM_tOprtn o JOIN SAM_tPrdType p ON p.PrdID = o.PrdID WHERE o.OprID = p_DrOprID), '') AS DrLdgr,
+           IFNULL((SELECT p.PrdType FROM SAM_tOprtn o JOIN SAM_tPrdType p ON p.PrdID = o.PrdID WHERE o.OprID = p_CrOprID), '') AS CrLdgr;
+END //
+
 DELIMITER ;

@@ -660,3 +660,31 @@ CREATE TABLE SI_tSettings (
     Status     CHAR(1)       NULL,
     LastRunDt  DATE          NULL
 );
+
+-- Pay-out types: the operations that debit the paying account and credit the receiving one, the
+-- settlement, and whether an account receives the whole amount (AmtLdgr 'C') or its
+-- CreditPercentage share of it ('D'); AmtField names the amount paid.
+CREATE TABLE SAM_tPayOutType (
+    PayOutTypeID VARCHAR(10) NOT NULL PRIMARY KEY,
+    DrBOID       VARCHAR(10) NOT NULL,
+    CrBOID       VARCHAR(10) NOT NULL,
+    AmtLdgr      CHAR(1)     NOT NULL,
+    AmtSetlmnt   VARCHAR(10) NOT NULL,
+    AmtField     VARCHAR(20) NOT NULL
+);
+
+-- The pay-outs of a branch: the balance of the paying account (Dr...) goes to the receiving one
+-- (Cr...), whole or by its CreditPercentage share; the row with Excess 'Y' receives what the
+-- shares leave of a distribution account.
+CREATE TABLE SAM_tPayOutAcct (
+    PayOutTypeID     VARCHAR(10)  NOT NULL,
+    BrID             VARCHAR(10)  NOT NULL,
+    DrPrdID          VARCHAR(10)  NOT NULL,
+    DrAcctID         VARCHAR(20)  NOT NULL,
+    CrBrID           VARCHAR(10)  NOT NULL,
+    CrPrdID          VARCHAR(10)  NOT NULL,
+    CrAcctID         VARCHAR(20)  NOT NULL,
+    CreditPercentage DECIMAL(9,4) NOT NULL DEFAULT 0,
+    Excess           CHAR(1)      NOT NULL DEFAULT 'N',
+    PRIMARY KEY (PayOutTypeID, BrID, DrAcctID, CrAcctID)
+);

@@ -85,3 +85,16 @@ INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES
 INSERT INTO SI_tSettings (SIID, BrID, DrBOID, DrBrID, DrPrdID, DrAcctID, CrBOID, CrBrID, CrPrdID, CrAcctID, TxnAmount, AmtSetlmnt, NextDt) VALUES
     ('EODSI01', '1', 'EODSIW', '1', 'EODSI', 'EODSB11', 'EODSID', '1', 'EODSI', 'EODSB12', 300, 'TTFR', '2026-12-15'),
     ('EODSI02', '1', 'EODSIW', '1', 'EODSI', 'EODSB13', 'EODSID', '1', 'EODSI', 'EODSB12', 250, 'TTFR', '2026-12-15');
+-- Pay-outs at branch 3 with the standing instructions' operations: the interest payable EODIP01
+-- (450) is paid whole into savings EODSV01 (type EODINT); the pool EODPOOL (1000) is shared 40 % to
+-- EODMEM1 and 25 % to EODMEM2 (type EODDIV), the rest going to EODRES (EODEXC).
+INSERT INTO SAM_tPayOutType (PayOutTypeID, DrBOID, CrBOID, AmtLdgr, AmtSetlmnt, AmtField) VALUES
+    ('EODINT', 'EODSIW', 'EODSID', 'C', 'TTFR', 'Baln'), ('EODDIV', 'EODSIW', 'EODSID', 'D', 'TTFR', 'Baln'),
+    ('EODEXC', 'EODSIW', 'EODSID', 'C', 'TTFR', 'Baln');
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES
+    ('3', 'EODSI', 'EODIP01', 'INR', 450), ('3', 'EODSI', 'EODSV01', 'INR', 0), ('3', 'EODSI', 'EODPOOL', 'INR', 1000),
+    ('3', 'EODSI', 'EODMEM1', 'INR', 0), ('3', 'EODSI', 'EODMEM2', 'INR', 0), ('3', 'EODSI', 'EODRES', 'INR', 0);
+INSERT INTO SAM_tPayOutAcct (PayOutTypeID, BrID, DrPrdID, DrAcctID, CrBrID, CrPrdID, CrAcctID, CreditPercentage, Excess) VALUES
+    ('EODINT', '3', 'EODSI', 'EODIP01', '3', 'EODSI', 'EODSV01', 0, 'N'),
+    ('EODDIV', '3', 'EODSI', 'EODPOOL', '3', 'EODSI', 'EODMEM1', 40, 'N'), ('EODDIV', '3', 'EODSI', 'EODPOOL', '3', 'EODSI', 'EODMEM2', 25, 'N'),
+    ('EODEXC', '3', 'EODSI', 'EODPOOL', '3', 'EODSI', 'EODRES', 0, 'Y');

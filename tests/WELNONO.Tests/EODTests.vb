@@ -16,7 +16,15 @@ Public Class EODTests
     End Function
 
     Private Shared Function Baln(ByVal acct As String) As Decimal
-        Return CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE BrID = '1' AND AcctID = ?", acct))
+        Return BalnAt("1", acct)
+    End Function
+
+    Private Shared Function BalnAt(ByVal br As String, ByVal acct As String) As Decimal
+        Return CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE BrID = ? AND AcctID = ?", br, acct))
+    End Function
+
+    Private Shared Function TaskStatusOf(ByVal taskID As String) As String
+        Return CStr(Browser.Scalar("SELECT GROUP_CONCAT(Status ORDER BY TaskStatusID SEPARATOR ',') FROM SAM_tTaskStatus WHERE TaskID = ?", taskID))
     End Function
 
     ''' <summary>
@@ -154,5 +162,18 @@ Public Class EODTests
         Assert.Equal("300.00/300.00", Browser.Scalar("SELECT CONCAT(SUM(DrAmt), '/', SUM(CrAmt)) FROM FAS_tVoucher WHERE BrID = '1' AND TxnID IN (SELECT FASTxnID FROM SAM_tInstLdgrHdr WHERE AcctID = 'EODSB11')"))
         Assert.Equal("Failed: The balance of the account is not enough for this debit.", Browser.Scalar("SELECT CONCAT(Status, ': ', ErrMsg) FROM SAM_tTaskStatus WHERE TaskID = 'EODSI02' AND Status = 'Failed'"))
         Assert.Equal("Completed,Started,Failed,Started", TaskStatus("Standing Instruction Settings"))
+    End Sub
+
+    <Fact>
+    Public Sub PayOutsShareADistributionAccountOutWithItsExcessAndPayWholeBalances()
+        Dim po As New WELNONO.clsDALPayOuts
+        po.FnReturnBOXML("EODPO", "2026-12-15", "3", "INR", "admin", "en-US")
+        ' 40 % and 25 % of 1000; the remaining 350 to the excess account.
+        Assert.Equal({400D, 250D, 350D, 0D}, {BalnAt("3", "EODMEM1"), BalnAt("3", "EODMEM2"), BalnAt("3", "EODRES"), BalnAt("3", "EODPOOL")})
+        Assert.Equal("1000.00/1000.00", Browser.Scalar("SELECT CONCAT(SUM(DrAmt), '/', SUM(CrAmt)) FROM FAS_tVoucher WHERE BrID = '3'"))
+
+        po.FnReturnBOXMLPayOut("EODPO", "2026-12-15", "3", "EODSI", "EODINT", "INR", "admin", "en-US")
+        Assert.Equal({0D, 450D}, {BalnAt("3", "EODIP01"), BalnAt("3", "EODSV01")})
+        Assert.Equal("Started,Completed,Completed", TaskStatusOf("EODINT"))
     End Sub
 End Class
