@@ -96,8 +96,8 @@ Partial Public Class clsInstLdgrPosting
                 Case Is = "IBT"
                     ' IBT headers are sent with all four routing flags set to N, and the detail
                     ' with InstPost N.
-                    Call FnAssignToDS(DsHdr, "ShwToHO", strShwToHO, 0, "N")
-                    Call FnAssignToDS(DsHdr, "ShwToResBr", strShwToResBr, 0, "N")
+                    Call FnAssignToDS(DsHdr, "ShowToHO", strShwToHO, 0, "N")
+                    Call FnAssignToDS(DsHdr, "ShowToResBr", strShwToResBr, 0, "N")
                     Call FnAssignToDS(DsHdr, "ResEntry", strResEntry, 0, "N")
                     Call FnAssignToDS(DsHdr, "OrgEntry", strOrgEntry, 0, "N")
                     Call FnAssignToDS(DsDet, "InstPost", strInstPost, 0, "N")
@@ -363,8 +363,8 @@ Partial Public Class clsInstLdgrPosting
                         strRtData = ObjIDHilp.FnInsertInstLdgrEntry(StrUnqID, FnXMLInAttrFrmt(DsHdr(Indx)), FnXMLInAttrFrmt(DsDet(Indx)), strAppTag, strAppXml, AllowOverride)
                     Case Is = 6
                         'THIS CALL IS TO HANDLE SUNDRY LDGR ENTRIES IN  IBT TRANSACTIONS
-                        Call FnAssignToDS(DsHdr(Indx), "ShwToHO", strShwToHO, 0, "N")
-                        Call FnAssignToDS(DsHdr(Indx), "ShwToResBr", strShwToResBr, 0, "N")
+                        Call FnAssignToDS(DsHdr(Indx), "ShowToHO", strShwToHO, 0, "N")
+                        Call FnAssignToDS(DsHdr(Indx), "ShowToResBr", strShwToResBr, 0, "N")
                         Call FnAssignToDS(DsHdr(Indx), "ResEntry", strResEntry, 0, "N")
                         Call FnAssignToDS(DsHdr(Indx), "OrgEntry", strOrgEntry, 0, "N")
                         Call FnAssignToDS(DsDet(Indx), "InstPost", strDetInstPost, 0, "N")

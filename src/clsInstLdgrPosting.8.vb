@@ -162,8 +162,8 @@ Partial Public Class clsInstLdgrPosting
                     Case 6
                         ' These four flags are never changed from their "N" defaults, so module 6
                         ' always posts them as "N".
-                        Call FnAssignToDS(DsHdr(Indx), "ShwToHO", strShwToHO, 0, "N")
-                        Call FnAssignToDS(DsHdr(Indx), "ShwToResBr", strShwToResBr, 0, "N")
+                        Call FnAssignToDS(DsHdr(Indx), "ShowToHO", strShwToHO, 0, "N")
+                        Call FnAssignToDS(DsHdr(Indx), "ShowToResBr", strShwToResBr, 0, "N")
                         Call FnAssignToDS(DsHdr(Indx), "ResEntry", strReslEntryAlwd, 0, "N")
                         Call FnAssignToDS(DsHdr(Indx), "OrgEntry", strOrgEntry, 0, "N")
                         Call FnAssignToDS(DsDet(Indx), "InstPost", strInstPost, 0, "N")

@@ -114,24 +114,25 @@ Public Class LedgerPostingTests
     ''' The business row (XMLMain) of one entry for a ledger class, as the dispatch hands it on.
     ''' </summary>
     Private Shared Function Business(ByVal grp As Integer, ByVal opr As String, ByVal prd As String, ByVal acct As String, ByVal amount As Decimal,
-                                     ByVal contraOpr As String, ByVal contraPrd As String, ByVal contraAcct As String, ByVal jv As String) As String
+                                     ByVal contraOpr As String, ByVal contraPrd As String, ByVal contraAcct As String, ByVal jv As String, Optional ByVal ldgr As String = "") As String
         Return "<NewDataSet><Table HdrUnqID=""1"" BrID=""1"" PrdID=""" & prd & """ AcctID=""" & acct & """ OprBrID=""1"" OprID=""" & opr & """ OprType="""" " &
             "BusnsDt=""2026-12-15"" CrtdBy=""ilpuser"" CrtdDt=""2026-12-15"" CshrID=""C1"" CyFK=""INR"" CyID=""INR"" FASTxnID="""" FrmIDH=""N"" " &
             "GrdRecStatus=""I"" InsGrpID=""" & grp & """ InsGrpSlNo=""1"" LstIGrpSlNo=""1"" JVNo=""" & jv & """ Lang=""en-US"" LstApprvdBy="""" LstApprvdDt="""" " &
             "MnLdgr="""" MnLdgrInsGrpID=""0"" MnLdgrInsGrpSlNo=""0"" Narration=""ILP"" Option=""CASH"" ScrID=""ILPSCR"" TokenNo=""0"" TxnSrc=""ILPSCR"" " &
             "TxnAmount=""" & amount & """ TxnBranch=""1"" TxnProduct=""" & contraPrd & """ TxnACNo=""" & contraAcct & """ AOprtnID=""" & contraOpr & """ " &
             "ValueDt=""2026-12-15"" AvailDt=""2026-12-15"" VchType=""CVR"" HeadName=""Principal"" TxnChqDt="""" TxnChqNo="""" TxnDraweeBnk="""" " &
-            "TxnDraweeBrn="""" TxnInFavour="""" CBOChequeType="""" TXTMICRNO="""" /></NewDataSet>"
+            "TxnDraweeBrn="""" TxnInFavour="""" CBOChequeType="""" TXTMICRNO="""" IBTNo="""" Ldgr=""" & ldgr & """ OLedgr=""" & ldgr & """ ActMnLdgr="""" " &
+            "Principal=""" & amount & """ Baln=""Y"" TmpVch=""N"" IsExists=""N"" ShowToHO=""N"" ShowToResBr=""N"" ResEntry=""N"" OrgEntry=""N"" /></NewDataSet>"
     End Function
 
     ''' <summary>
     ''' The settlement row (XMLSetlmt) of that entry: the amount and the contra account.
     ''' </summary>
-    Private Shared Function Settlement(ByVal amount As Decimal, ByVal contraOpr As String, ByVal contraPrd As String, ByVal contraAcct As String) As String
+    Private Shared Function Settlement(ByVal amount As Decimal, ByVal contraOpr As String, ByVal contraPrd As String, ByVal contraAcct As String, Optional ByVal extra As String = "") As String
         Return "<NewDataSet><Table HdrUnqID=""1"" SetlmntID=""CASH"" SetlmntOptnName=""Cash"" SetlmntOptnID=""CASH"" TxnAmount=""" & amount & """ ValueDt=""2026-12-15"" " &
             "AvailDt=""2026-12-15"" Narration=""ILP"" TxnBrID=""1"" TxnPrdID=""" & contraPrd & """ TxnACNo=""" & contraAcct & """ ContraOprtnID=""" & contraOpr & """ " &
-            "TokenNo=""0"" TxnChqNo="""" TxnChqDt="""" TxnDraweeBnk="""" TxnDraweeBrn="""" TxnInFavourof="""" Realised=""N"" RealisedDt="""" FASTxnID="""" " &
-            "GrdRecStatus=""I"" InsGrpSlNo=""1"" MnLdgrInsGrpID=""0"" MnLdgrInsGrpSlNo=""0"" OptnType="""" TXTMICRNO="""" CBOChequeType="""" /></NewDataSet>"
+            "TokenNo=""0"" TxnChqNo="""" TxnChqSlNo="""" TxnChqDt="""" TxnDraweeBnk="""" TxnDraweeBrn="""" TxnInFavourof="""" Realised=""N"" RealisedDt="""" FASTxnID="""" " &
+            "GrdRecStatus=""I"" InsGrpSlNo=""1"" MnLdgrInsGrpID=""0"" MnLdgrInsGrpSlNo=""0"" OptnType="""" TXTMICRNO="""" CBOChequeType="""" InstPost=""N"" Amount=""" & amount & """ " & extra & " /></NewDataSet>"
     End Function
 
     <Fact>
@@ -148,5 +149,41 @@ Public Class LedgerPostingTests
         Assert.Equal(300D, Baln("ILP0005"))
         Assert.Equal(300D, CDec(Browser.Scalar("SELECT DrAmt FROM FAS_tVoucher WHERE TxnID = 'F52001' AND GLHeadID = 'CSH001'")))
         Assert.Equal(300D, CDec(Browser.Scalar("SELECT CrAmt FROM FAS_tVoucher WHERE TxnID = 'F52001' AND GLHeadID = 'SB001'")))
+    End Sub
+    ''' <summary>
+    ''' Each ledger class, as the dispatch picks it, builds its entry and voucher for a credit
+    ''' of 100 paid in cash; posted with the cash leg, the voucher balances.
+    ''' </summary>
+    <Theory>
+    <InlineData("LON", 55001)>
+    <InlineData("INS", 55002)>
+    <InlineData("CUS", 56001)>
+    <InlineData("INT", 57001)>
+    <InlineData("BRS", 53001)>
+    <InlineData("IDH", 58001)>
+    <InlineData("IBT", 59001)>
+    <InlineData("FAM", 54001)>
+    Public Sub EachLedgerClassBuildsAnEntryThatPostsWithTheCashLeg(ByVal ldgr As String, ByVal grp As Integer)
+        Dim ilp As Object
+        Select Case ldgr
+            Case "LON", "INS" : ilp = New clsLONInstLdgrPosting
+            Case "CUS" : ilp = New clsCUSInstLdgrPosting
+            Case "INT" : ilp = New clsINTInstLdgrPosting
+            Case "BRS" : ilp = New clsBRSInstLdgrPosting
+            Case "IDH" : ilp = New clsIDHInstLdgrPosting
+            Case "IBT" : ilp = New clsIBRInstLdgrPosting
+            Case Else : ilp = New clsDEPInstLdgrPosting
+        End Select
+        Dim acct As String = "ILP" & ldgr & "1"
+        Dim own() As String = ilp.FnInsertInstLdgrEntry(UnqID(), Business(grp, "ILP" & ldgr & "C", "ILP" & ldgr, acct, 100, "ILPCIN", "ILPCS", "ILPCSH1", "J" & grp, If(ldgr = "IDH", "DEP", ldgr)),
+            Settlement(100, "ILPCIN", "ILPCS", "ILPCSH1", If(ldgr = "IDH", "GLHeadName=""Principal"" OptnName=""Principal"" OptnID=""GLIDH"" TxnType=""C"" AcctSlNo=""0"" OptnTypeID=""1"" GLHeadID=""GLIDH"" GLHeadIdCD=""C"" VchType=""CVR""", "")), "Y", "", False)
+        Assert.Equal("-1", own(0))
+        Dim csh() As String = New clsCSHInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Business(grp, "ILPCIN", "ILPCS", "ILPCSH1", 100, "ILP" & ldgr & "C", "ILP" & ldgr, acct, "J" & grp),
+            Settlement(100, "ILP" & ldgr & "C", "ILP" & ldgr, acct), "Y", "", False)
+        Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), csh(1) & own(1), "", csh(2) & own(2), TxnDetail("F" & grp),
+            "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)
+        Assert.Equal({"-1", CStr(grp), "0"}, ret)
+        Assert.Equal(100D, CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = ?", acct)))
+        Assert.Equal(100D, CDec(Browser.Scalar("SELECT CrAmt FROM FAS_tVoucher WHERE TxnID = ? AND GLHeadID = ?", "F" & grp, "GL" & ldgr)))
     End Sub
 End Class
