@@ -44,26 +44,28 @@ INSERT INTO SAM_tOprGLHead (OprID, OptnTypeID, GLHeadID, GLHeadIdCD, VchType) VA
     ('ILPDEP', '1', 'SB001', 'C', 'CVR'), ('ILPWDL', '1', 'SB001', 'D', 'CVR'),
     ('ILPCIN', '1', 'CSH001', 'D', 'CVR'), ('ILPCOUT', '1', 'CSH001', 'C', 'CVR');
 INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln, AllowNeg) VALUES ('1', 'ILPCS', 'ILPCSH1', 'INR', 10000, 'Y');
--- For each other ledger (LON, INS, CUS, INT, BRS, IDH, IBT, FAM): a product ILP<ledger>, an account ILP<ledger>1 and an operation
+-- For each ledger besides cash (LON, INS, CUS, INT, BRS, IDH, IBT, FAM, DEP): a product ILP<ledger>, an account ILP<ledger>1 and an operation
 -- ILP<ledger>C that credits it through general-ledger head GL<ledger>.
 INSERT INTO SAM_tPrdType (PrdID, PrdType, BalnType) VALUES
     ('ILPLON', 'LON', 'D'), ('ILPINS', 'INS', 'D'), ('ILPCUS', 'CUS', 'C'), ('ILPINT', 'INT', 'C'), ('ILPBRS', 'BRS', 'C'),
-    ('ILPIDH', 'IDH', 'C'), ('ILPIBT', 'IBT', 'C'), ('ILPFAM', 'FAM', 'C');
+    ('ILPIDH', 'IDH', 'C'), ('ILPIBT', 'IBT', 'C'), ('ILPFAM', 'FAM', 'C'), ('ILPDEP', 'DEP', 'C');
 INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES
     ('ILPLONC', 'ILP LON Credit', 'ILPLON'), ('ILPINSC', 'ILP INS Credit', 'ILPINS'), ('ILPCUSC', 'ILP CUS Credit', 'ILPCUS'),
     ('ILPINTC', 'ILP INT Credit', 'ILPINT'), ('ILPBRSC', 'ILP BRS Credit', 'ILPBRS'), ('ILPIDHC', 'ILP IDH Credit', 'ILPIDH'),
-    ('ILPIBTC', 'ILP IBT Credit', 'ILPIBT'), ('ILPFAMC', 'ILP FAM Credit', 'ILPFAM');
+    ('ILPIBTC', 'ILP IBT Credit', 'ILPIBT'), ('ILPFAMC', 'ILP FAM Credit', 'ILPFAM'), ('ILPDEPC', 'ILP DEP Credit', 'ILPDEP');
 INSERT INTO SAM_tOprType (OprID, OprType) VALUES
-    ('ILPLONC', 'REP'), ('ILPINSC', 'REP'), ('ILPCUSC', 'DEP'), ('ILPINTC', 'DEP'), ('ILPBRSC', 'DEP'), ('ILPIDHC', 'DEP'), ('ILPIBTC', 'DEP'), ('ILPFAMC', 'DEP');
+    ('ILPLONC', 'REP'), ('ILPINSC', 'REP'), ('ILPCUSC', 'DEP'), ('ILPINTC', 'DEP'), ('ILPBRSC', 'DEP'), ('ILPIDHC', 'DEP'), ('ILPIBTC', 'DEP'), ('ILPFAMC', 'DEP'), ('ILPDEPC', 'DEP');
 INSERT INTO SAM_tOprHead (OprID, SlNo, GLHeadName, OptnTypeID, MainHead, WaiveAllowed, `Default`) VALUES
     ('ILPLONC', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('ILPINSC', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('ILPCUSC', 1, 'Principal', '1', 'Y', 'N', 'Y'),
     ('ILPINTC', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('ILPBRSC', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('ILPIDHC', 1, 'Principal', '1', 'Y', 'N', 'Y'),
-    ('ILPIBTC', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('ILPFAMC', 1, 'Principal', '1', 'Y', 'N', 'Y');
+    ('ILPIBTC', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('ILPFAMC', 1, 'Principal', '1', 'Y', 'N', 'Y'),
+    ('ILPDEPC', 1, 'Principal', '1', 'Y', 'N', 'Y');
 INSERT INTO SAM_tOprGLHead (OprID, OptnTypeID, GLHeadID, GLHeadIdCD, VchType) VALUES
     ('ILPLONC', '1', 'GLLON', 'C', 'CVR'), ('ILPINSC', '1', 'GLINS', 'C', 'CVR'), ('ILPCUSC', '1', 'GLCUS', 'C', 'CVR'),
     ('ILPINTC', '1', 'GLINT', 'C', 'CVR'), ('ILPBRSC', '1', 'GLBRS', 'C', 'CVR'), ('ILPIDHC', '1', 'GLIDH', 'C', 'CVR'),
-    ('ILPIBTC', '1', 'GLIBT', 'C', 'CVR'), ('ILPFAMC', '1', 'GLFAM', 'C', 'CVR');
+    ('ILPIBTC', '1', 'GLIBT', 'C', 'CVR'), ('ILPFAMC', '1', 'GLFAM', 'C', 'CVR'), ('ILPDEPC', '1', 'GLDEP', 'C', 'CVR');
 INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln, AllowNeg) VALUES
     ('1', 'ILPLON', 'ILPLON1', 'INR', 0, 'Y'), ('1', 'ILPINS', 'ILPINS1', 'INR', 0, 'Y'), ('1', 'ILPCUS', 'ILPCUS1', 'INR', 0, 'N'),
     ('1', 'ILPINT', 'ILPINT1', 'INR', 0, 'N'), ('1', 'ILPBRS', 'ILPBRS1', 'INR', 0, 'N'), ('1', 'ILPIDH', 'ILPIDH1', 'INR', 0, 'N'),
-    ('1', 'ILPIBT', 'ILPIBT1', 'INR', 0, 'N'), ('1', 'ILPFAM', 'ILPFAM1', 'INR', 0, 'N');
+    ('1', 'ILPIBT', 'ILPIBT1', 'INR', 0, 'N'), ('1', 'ILPFAM', 'ILPFAM1', 'INR', 0, 'N'),
+    ('1', 'ILPDEP', 'ILPDEP1', 'INR', 0, 'N');

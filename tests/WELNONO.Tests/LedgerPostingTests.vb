@@ -164,26 +164,76 @@ Public Class LedgerPostingTests
     <InlineData("IBT", 59001)>
     <InlineData("FAM", 54001)>
     Public Sub EachLedgerClassBuildsAnEntryThatPostsWithTheCashLeg(ByVal ldgr As String, ByVal grp As Integer)
-        Dim ilp As Object
-        Select Case ldgr
-            Case "LON", "INS" : ilp = New clsLONInstLdgrPosting
-            Case "CUS" : ilp = New clsCUSInstLdgrPosting
-            Case "INT" : ilp = New clsINTInstLdgrPosting
-            Case "BRS" : ilp = New clsBRSInstLdgrPosting
-            Case "IDH" : ilp = New clsIDHInstLdgrPosting
-            Case "IBT" : ilp = New clsIBRInstLdgrPosting
-            Case Else : ilp = New clsDEPInstLdgrPosting
-        End Select
         Dim acct As String = "ILP" & ldgr & "1"
-        Dim own() As String = ilp.FnInsertInstLdgrEntry(UnqID(), Business(grp, "ILP" & ldgr & "C", "ILP" & ldgr, acct, 100, "ILPCIN", "ILPCS", "ILPCSH1", "J" & grp, If(ldgr = "IDH", "DEP", ldgr)),
-            Settlement(100, "ILPCIN", "ILPCS", "ILPCSH1", If(ldgr = "IDH", "GLHeadName=""Principal"" OptnName=""Principal"" OptnID=""GLIDH"" TxnType=""C"" AcctSlNo=""0"" OptnTypeID=""1"" GLHeadID=""GLIDH"" GLHeadIdCD=""C"" VchType=""CVR""", "")), "Y", "", False)
+        Dim own() As String = LedgerClass(ldgr).FnInsertInstLdgrEntry(UnqID(), OwnBusiness(ldgr, grp, 100), OwnSettlement(ldgr, 100), "Y", "", False)
         Assert.Equal("-1", own(0))
-        Dim csh() As String = New clsCSHInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Business(grp, "ILPCIN", "ILPCS", "ILPCSH1", 100, "ILP" & ldgr & "C", "ILP" & ldgr, acct, "J" & grp),
-            Settlement(100, "ILP" & ldgr & "C", "ILP" & ldgr, acct), "Y", "", False)
+        Dim csh() As String = New clsCSHInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), CashBusiness(ldgr, grp, 100), CashSettlement(ldgr, 100), "Y", "", False)
         Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), csh(1) & own(1), "", csh(2) & own(2), TxnDetail("F" & grp),
             "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)
         Assert.Equal({"-1", CStr(grp), "0"}, ret)
         Assert.Equal(100D, CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = ?", acct)))
         Assert.Equal(100D, CDec(Browser.Scalar("SELECT CrAmt FROM FAS_tVoucher WHERE TxnID = ? AND GLHeadID = ?", "F" & grp, "GL" & ldgr)))
+    End Sub
+    Private Shared Function LedgerClass(ByVal ldgr As String) As Object
+        Select Case ldgr
+            Case "LON", "INS" : Return New clsLONInstLdgrPosting
+            Case "CUS" : Return New clsCUSInstLdgrPosting
+            Case "INT" : Return New clsINTInstLdgrPosting
+            Case "BRS" : Return New clsBRSInstLdgrPosting
+            Case "IDH" : Return New clsIDHInstLdgrPosting
+            Case "IBT" : Return New clsIBRInstLdgrPosting
+            Case Else : Return New clsDEPInstLdgrPosting
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' The rows of a credit of an amount to account ILP<ledger>1 paid in cash (the own side) and
+    ''' of its cash leg; an IDH entry stands for a deposit and carries its heads in its rows.
+    ''' </summary>
+    Private Shared Function OwnBusiness(ByVal ldgr As String, ByVal grp As Integer, ByVal amount As Decimal, Optional ByVal fasTxn As String = "") As String
+        Return Business(grp, "ILP" & ldgr & "C", "ILP" & ldgr, "ILP" & ldgr & "1", amount, "ILPCIN", "ILPCS", "ILPCSH1", "J" & grp, If(ldgr = "IDH", "DEP", ldgr)).Replace("FASTxnID=""""", "FASTxnID=""" & fasTxn & """")
+    End Function
+
+    Private Shared Function OwnSettlement(ByVal ldgr As String, ByVal amount As Decimal) As String
+        Return Settlement(amount, "ILPCIN", "ILPCS", "ILPCSH1", If(ldgr = "IDH", "GLHeadName=""Principal"" OptnName=""Principal"" OptnID=""GLIDH"" TxnType=""C"" AcctSlNo=""0"" OptnTypeID=""1"" GLHeadID=""GLIDH"" GLHeadIdCD=""C"" VchType=""CVR""", ""))
+    End Function
+
+    Private Shared Function CashBusiness(ByVal ldgr As String, ByVal grp As Integer, ByVal amount As Decimal, Optional ByVal fasTxn As String = "") As String
+        Return Business(grp, "ILPCIN", "ILPCS", "ILPCSH1", amount, "ILP" & ldgr & "C", "ILP" & ldgr, "ILP" & ldgr & "1", "J" & grp).Replace("FASTxnID=""""", "FASTxnID=""" & fasTxn & """")
+    End Function
+
+    Private Shared Function CashSettlement(ByVal ldgr As String, ByVal amount As Decimal) As String
+        Return Settlement(amount, "ILP" & ldgr & "C", "ILP" & ldgr, "ILP" & ldgr & "1")
+    End Function
+
+    ''' <summary>
+    ''' An entry of each ledger class with an approval step is posted unapproved, which moves no
+    ''' balance, then approved through the class: the approved entry takes the place of the
+    ''' unapproved one and posts with a balanced voucher.
+    ''' </summary>
+    <Theory>
+    <InlineData("DEP", 54101)>
+    <InlineData("CUS", 56101)>
+    <InlineData("INT", 57101)>
+    <InlineData("BRS", 53101)>
+    <InlineData("IDH", 58101)>
+    <InlineData("IBT", 59101)>
+    Public Sub EachLedgerClassApprovesAnEntry(ByVal ldgr As String, ByVal grp As Integer)
+        Dim acct As String = "ILP" & ldgr & "1"
+        Dim own() As String = LedgerClass(ldgr).FnInsertInstLdgrEntry(UnqID(), OwnBusiness(ldgr, grp, 30), OwnSettlement(ldgr, 30), "N", "", False)
+        Dim csh() As String = New clsCSHInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), CashBusiness(ldgr, grp, 30), CashSettlement(ldgr, 30), "N", "", False)
+        Assert.Equal({"-1", CStr(grp), "0"}, New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), csh(1) & own(1), "", "", TxnDetail(""),
+            "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False))
+        Dim before As Decimal = CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = ?", acct))
+        Assert.Equal("N", Browser.Scalar("SELECT Approve FROM SAM_tInstLdgrHdr WHERE InsGrpID = ? AND AcctID = ?", grp, acct))
+
+        Dim ownA() As String = LedgerClass(ldgr).FnApproveInstLdgrEntry(UnqID(), OwnBusiness(ldgr, grp, 30, "F" & grp), OwnSettlement(ldgr, 30), "Y", "", False)
+        Assert.Equal("-1", ownA(0))
+        Dim cshA() As String = New clsCSHInstLdgrPosting().FnApproveInstLdgrEntry(UnqID(), CashBusiness(ldgr, grp, 30, "F" & grp), CashSettlement(ldgr, 30), "Y", "", False)
+        Assert.Equal({"-1", CStr(grp), "0"}, New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), cshA(1) & ownA(1), csh(1) & own(1), cshA(2) & ownA(2), TxnDetail("F" & grp),
+            "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False))
+        Assert.Equal(before + 30D, CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = ?", acct)))
+        Assert.Equal(1, CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tInstLdgrHdr WHERE InsGrpID = ? AND AcctID = ? AND Approve = 'Y'", grp, acct)))
+        Assert.Equal(30D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE TxnID = ?", "F" & grp)))
     End Sub
 End Class
