@@ -69,3 +69,6 @@ INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln, AllowNeg) VALUES
     ('1', 'ILPINT', 'ILPINT1', 'INR', 0, 'N'), ('1', 'ILPBRS', 'ILPBRS1', 'INR', 0, 'N'), ('1', 'ILPIDH', 'ILPIDH1', 'INR', 0, 'N'),
     ('1', 'ILPIBT', 'ILPIBT1', 'INR', 0, 'N'), ('1', 'ILPFAM', 'ILPFAM1', 'INR', 0, 'N'),
     ('1', 'ILPDEP', 'ILPDEP1', 'INR', 0, 'N');
+-- A withdrawal is checked against business rule BR001 (the balance) before it is posted.
+INSERT INTO SAM_tBusRule (OprID, OprTag, RuleSP) VALUES ('ILPWDL', NULL, 'SAM_sBRChkBaln');
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES ('1', 'ILPSB', 'ILP0006', 'INR', 20);

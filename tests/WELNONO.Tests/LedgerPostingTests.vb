@@ -236,4 +236,39 @@ Public Class LedgerPostingTests
         Assert.Equal(1, CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tInstLdgrHdr WHERE InsGrpID = ? AND AcctID = ? AND Approve = 'Y'", grp, acct)))
         Assert.Equal(30D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE TxnID = ?", "F" & grp)))
     End Sub
+    ''' <summary>
+    ''' An unapproved entry of each ledger class with a modify step is modified through the
+    ''' class to a new amount; the modified entry takes the place of the old one.
+    ''' </summary>
+    <Theory>
+    <InlineData("DEP", 54201)>
+    <InlineData("CUS", 56201)>
+    <InlineData("INT", 57201)>
+    <InlineData("BRS", 53201)>
+    <InlineData("IDH", 58201)>
+    <InlineData("IBT", 59201)>
+    Public Sub EachLedgerClassModifiesAnEntry(ByVal ldgr As String, ByVal grp As Integer)
+        Dim acct As String = "ILP" & ldgr & "1"
+        Dim own() As String = LedgerClass(ldgr).FnInsertInstLdgrEntry(UnqID(), OwnBusiness(ldgr, grp, 30), OwnSettlement(ldgr, 30), "N", "", False)
+        Dim csh() As String = New clsCSHInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), CashBusiness(ldgr, grp, 30), CashSettlement(ldgr, 30), "N", "", False)
+        Assert.Equal("-1", New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), csh(1) & own(1), "", "", TxnDetail(""), "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)(0))
+
+        Dim ownM() As String = LedgerClass(ldgr).FnUpdateInstLdgrEntry(UnqID(), OwnBusiness(ldgr, grp, 45), OwnSettlement(ldgr, 45), "N", "", False)
+        Assert.Equal("-1", ownM(0))
+        Dim cshM() As String = New clsCSHInstLdgrPosting().FnUpdateInstLdgrEntry(UnqID(), CashBusiness(ldgr, grp, 45), CashSettlement(ldgr, 45), "N", "", False)
+        Assert.Equal("-1", New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), cshM(1) & ownM(1), csh(1) & own(1), "", TxnDetail(""), "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)(0))
+        Assert.Equal(45D, CDec(Browser.Scalar("SELECT SUM(d.Amount) FROM SAM_tInstLdgrDet d JOIN SAM_tInstLdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.Ldgr = d.Ldgr AND h.TxnID = d.TxnID " &
+                                              "WHERE h.InsGrpID = ? AND h.AcctID = ?", grp, acct)))
+        Assert.Equal(2, CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tInstLdgrHdr WHERE InsGrpID = ?", grp)))
+    End Sub
+    <Fact>
+    Public Sub ALedgerClassReturnsTheBusinessRuleMessageUnlessOverridden()
+        Dim biz As String = Business(54301, "ILPWDL", "ILPSB", "ILP0006", 100, "ILPCOUT", "ILPCS", "ILPCSH1", "J54301", "DEP")
+        Dim ret() As String = New clsDEPInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), biz, Settlement(100, "ILPCOUT", "ILPCS", "ILPCSH1"), "Y", "", False)
+        Assert.Equal("0", ret(0))
+        Assert.Contains("<BRExceptions><MSGID>BR001</MSGID><MSGVALUE>The balance of the account is not enough for this debit.</MSGVALUE>", ret(1))
+        ret = New clsDEPInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), biz, Settlement(100, "ILPCOUT", "ILPCS", "ILPCSH1"), "Y", "", True)
+        Assert.Equal("-1", ret(0))
+        Assert.Contains("AcctID=""ILP0006""", ret(1))
+    End Sub
 End Class
