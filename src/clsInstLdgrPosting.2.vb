@@ -42,6 +42,9 @@ Partial Public Class clsInstLdgrPosting
             DsDet = DmL.Copy
             DsHdr.Tables.Remove("DetailLdgr")
             DsDet.Tables.Remove("HeaderLdgr")
+            ' The own header is the business row whose contra operation (AOprtnID) the IBT
+            ' check below reads.
+            DsBO = DsHdr.Copy
 
             strBrID = DsHdr.Tables(0).Rows(0)("BrID")
             strBrDate = DsHdr.Tables(0).Rows(0)("BusnsDt")

@@ -271,4 +271,27 @@ Public Class LedgerPostingTests
         Assert.Equal("-1", ret(0))
         Assert.Contains("AcctID=""ILP0006""", ret(1))
     End Sub
+    ''' <summary>
+    ''' The ledger XML of one side of a pair, as the screens hand it to the pair posting: the
+    ''' business row as HeaderLdgr and its settlement as DetailLdgr.
+    ''' </summary>
+    Private Shared Function Side(ByVal biz As String, ByVal setl As String) As String
+        Return "<NewDataSet>" & biz.Replace("<NewDataSet><Table ", "<HeaderLdgr ").Replace("</NewDataSet>", "") &
+            setl.Replace("<NewDataSet><Table ", "<DetailLdgr ").Replace("</NewDataSet>", "") & "</NewDataSet>"
+    End Function
+
+    <Fact>
+    Public Sub PostsAnOwnAndOppositeLedgerPairWithItsVoucher()
+        Dim own As String = Side(Business(48001, "ILPCIN", "ILPCS", "ILPCSH1", 60, "ILPDEPC", "ILPDEP", "ILPDEP1", "J48001", "CSH").Replace("FASTxnID=""""", "FASTxnID=""F48001"""), CashSettlement("DEP", 60))
+        Dim opp As String = Side(Business(48001, "ILPDEPC", "ILPDEP", "ILPDEP1", 60, "ILPCIN", "ILPCS", "ILPCSH1", "J48001", "DEP"), OwnSettlement("DEP", 60))
+        Dim before As Decimal = CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = 'ILPDEP1'"))
+        Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), own, opp, "ILPMNU", "ONSCR")
+        Assert.Equal("-1", ret(0))
+        Assert.Equal("48001", ret(1))
+        Assert.Equal(before + 60D, CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = 'ILPDEP1'")))
+        Dim fasTxn As String = CStr(Browser.Scalar("SELECT FASTxnID FROM SAM_tInstLdgrHdr WHERE InsGrpID = 48001 AND Ldgr = 'DEP'"))
+        Assert.Equal("F48001", fasTxn)
+        Assert.Equal(60D, CDec(Browser.Scalar("SELECT SUM(DrAmt) FROM FAS_tVoucher WHERE TxnID = ?", fasTxn)))
+        Assert.Equal(60D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE TxnID = ?", fasTxn)))
+    End Sub
 End Class
