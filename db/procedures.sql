@@ -1513,3 +1513,372 @@ BEGIN
 END //
 
 DELIMITER ;
+
+-- End-of-day tasks
+DELIMITER //
+
+CREATE OR REPLACE PROCEDURE SAM_sTaskStatusInsert(IN p_TaskID VARCHAR(20), IN p_TaskName VARCHAR(100), IN p_TaskLevel VARCHAR(10),
+                                                  IN p_ParamNames VARCHAR(500), IN p_ParamValues VARCHAR(500), IN p_RecordCount INT,
+                                                  IN p_FailedCount INT, IN p_BusnsDt VARCHAR(30), IN p_Status VARCHAR(500),
+                                                  IN p_ErrMsg VARCHAR(500), IN p_UserID VARCHAR(20))
+BEGIN
+    INSERT INTO SAM_tTaskStatus (TaskID, TaskName, TaskLevel, ParamNames, ParamValues, RecordCount, FailedCount, BusnsDt, Status, ErrMsg, UserID)
+    VALUES (p_TaskID, p_TaskName, p_TaskLevel, p_ParamNames, p_ParamValues, p_RecordCount, p_FailedCount, p_BusnsDt, p_Status, p_ErrMsg, p_UserID);
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sAuditSelect()
+BEGIN
+    SELECT AccessType, UserId, ResId, OprnTime, Oprn FROM SAM_tAudit ORDER BY AuditID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sAuditDelete()
+BEGIN
+    DELETE FROM SAM_tAudit;
+END //
+
+-- Puts the branch's balances into buckets by the days from the value date to p_Dt of each balance
+-- (its repricing, maturity or the earlier of both), replacing an earlier run of the same kind.
+CREATE OR REPLACE PROCEDURE ALM_sBucket(IN p_ValueDt DATE, IN p_BrID VARCHAR(10), IN p_ALMType VARCHAR(10))
+BEGIN
+    DELETE FROM ALM_tResult WHERE BrID = p_BrID AND ValueDt = p_ValueDt AND ALMType = p_ALMType;
+    INSERT INTO ALM_tResult (BrID, ValueDt, ALMType, Bucket, Amount)
+    SELECT p_BrID, p_ValueDt, p_ALMType,
+           CASE WHEN d <= 30 THEN '0-30' WHEN d <= 90 THEN '31-90' WHEN d <= 180 THEN '91-180'
+                WHEN d <= 365 THEN '181-365' ELSE '>365' END AS Bucket, SUM(Balance)
+    FROM (SELECT Balance, DATEDIFF(CASE p_ALMType WHEN 'IR' THEN RepriceDt WHEN 'Time' THEN MaturityDt
+                                                  ELSE LEAST(COALESCE(RepriceDt, MaturityDt), MaturityDt) END, p_ValueDt) AS d
+          FROM ALM_tBalance WHERE BrID = p_BrID AND (p_ALMType <> 'IR' OR RepriceDt IS NOT NULL)) b
+    GROUP BY Bucket;
+    SELECT COUNT(*) AS Balances FROM ALM_tBalance WHERE BrID = p_BrID AND (p_ALMType <> 'IR' OR RepriceDt IS NOT NULL);
+END //
+
+CREATE OR REPLACE PROCEDURE ALM_sIRALMCalc(IN p_ValueDt DATE, IN p_BrID VARCHAR(10))
+BEGIN
+    CALL ALM_sBucket(p_ValueDt, p_BrID, 'IR');
+END //
+
+CREATE OR REPLACE PROCEDURE ALM_sTimeALMCalc(IN p_ValueDt DATE, IN p_BrID VARCHAR(10))
+BEGIN
+    CALL ALM_sBucket(p_ValueDt, p_BrID, 'Time');
+END //
+
+CREATE OR REPLACE PROCEDURE ALM_sIRTimeALMCalc(IN p_ValueDt DATE, IN p_BrID VARCHAR(10))
+BEGIN
+    CALL ALM_sBucket(p_ValueDt, p_BrID, 'IRTime');
+END //
+
+-- End-of-day tasks
+DELIMITER //
+
+-- The entries an end-of-day task proposes, one row each, for EOD_sLdgrRows.
+CREATE OR REPLACE PROCEDURE EOD_sPostInit()
+BEGIN
+    DROP TEMPORARY TABLE IF EXISTS tmp_EODPost;
+    CREATE TEMPORARY TABLE tmp_EODPost (SlNo INT AUTO_INCREMENT PRIMARY KEY, BrID VARCHAR(10), PrdID VARCHAR(10), AcctID VARCHAR(20),
+        CyID VARCHAR(5), TxnType CHAR(1), Amount DECIMAL(18,2), GLHeadID VARCHAR(20), TxnPrdID VARCHAR(10), TxnACNo VARCHAR(20));
+END //
+
+-- The entries of tmp_EODPost as one approved group of the branch (the next IGRP number): its
+-- HeaderLdgr rows, its DetailLdgr rows (one each, joined by TxnID and HdrUnqID) and its voucher
+-- (TransactionDetails). Nothing when there is no entry.
+CREATE OR REPLACE PROCEDURE EOD_sLdgrRows(IN p_Ldgr VARCHAR(10), IN p_OprID VARCHAR(10), IN p_BrID VARCHAR(10), IN p_BusnsDt VARCHAR(30),
+                                          IN p_LoginID VARCHAR(20), IN p_Narration VARCHAR(200))
+BEGIN
+    DECLARE v_Grp INT;
+    IF EXISTS (SELECT 1 FROM tmp_EODPost) THEN
+        INSERT INTO FRW_tSeq (Purpose, BrID, LastValue) VALUES ('IGRP', p_BrID, 1) ON DUPLICATE KEY UPDATE LastValue = LastValue + 1;
+        SELECT LastValue INTO v_Grp FROM FRW_tSeq WHERE Purpose = 'IGRP' AND BrID = p_BrID;
+        SELECT v_Grp AS InsGrpID, CONCAT(p_OprID, v_Grp, '-', SlNo) AS TxnID, SlNo AS HdrUnqID, p_Ldgr AS Ldgr, BrID, PrdID, AcctID,
+               p_BrID AS OprBrID, p_OprID AS OprID, 'EOD' AS OprType, p_BusnsDt AS BusnsDt, CyID AS CyFK, CONCAT(p_OprID, v_Grp) AS JVNo,
+               '' AS FASTxnID, 'Y' AS Approve, p_LoginID AS CrtdBy, p_BusnsDt AS CrtdDt, '0' AS MnLdgrInsGrpID, '0' AS MnLdgrInsGrpSlNo,
+               '0' AS RVersion
+          FROM tmp_EODPost ORDER BY SlNo;
+        SELECT CONCAT(p_OprID, v_Grp, '-', SlNo) AS TxnID, SlNo AS HdrUnqID, p_Ldgr AS Ldgr, '1' AS OptnTypeID, TxnType, Amount, 'TRF' AS SetlmntID,
+               p_OprID AS ContraOprtnID, BrID AS TxnBrID, TxnPrdID, TxnACNo, p_BusnsDt AS ValueDt, p_Narration AS Narration
+          FROM tmp_EODPost ORDER BY SlNo;
+        SELECT p_BrID AS OprtngBrID, 'JV' AS VchType, CONCAT(p_OprID, v_Grp) AS VchNo, PrdID, GLHeadID, AcctID, BrID AS AcctBrID,
+               p_BusnsDt AS ValDt, TxnType, IF(TxnType = 'D', Amount, 0) AS DrAmt, IF(TxnType = 'C', Amount, 0) AS CrAmt, CyID,
+               p_Narration AS Narration, p_OprID AS InitFrom
+          FROM tmp_EODPost ORDER BY SlNo;
+    END IF;
+END //
+
+-- The P&L transfer of the branch: each income or expense account with a balance is emptied into
+-- the branch's P&L account, which takes the opposite side.
+CREATE OR REPLACE PROCEDURE PL_sGetLdgrDetl(IN p_ValueDt VARCHAR(30), IN p_LoginID VARCHAR(20), IN p_BrID VARCHAR(10))
+BEGIN
+    CALL EOD_sPostInit();
+    INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+    SELECT a.BrID, a.PrdID, a.AcctID, a.CyID, IF(a.Baln > 0, 'D', 'C'), ABS(a.Baln), l.GLHeadID, p.PrdID, p.AcctID
+      FROM PL_tLdgrAcct l
+      JOIN SAM_tInstAcct a ON a.BrID = l.BrID AND a.PrdID = l.PrdID AND a.AcctID = l.AcctID
+      JOIN PL_tLdgrAcct p ON p.BrID = l.BrID AND p.PLAcct = 'Y'
+     WHERE l.BrID = p_BrID AND l.PLAcct = 'N' AND a.Baln <> 0
+     ORDER BY l.PrdID, l.AcctID;
+    INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+    SELECT p.BrID, p.PrdID, p.AcctID, pa.CyID, IF(e.TxnType = 'D', 'C', 'D'), e.Amount, p.GLHeadID, e.PrdID, e.AcctID
+      FROM tmp_EODPost e
+      JOIN PL_tLdgrAcct p ON p.BrID = e.BrID AND p.PLAcct = 'Y'
+      JOIN SAM_tInstAcct pa ON pa.BrID = p.BrID AND pa.PrdID = p.PrdID AND pa.AcctID = p.AcctID
+     ORDER BY e.SlNo;
+    CALL EOD_sLdgrRows('PL', 'PLTRF', p_BrID, p_ValueDt, p_LoginID, 'P&L transfer');
+END //
+
+-- The interest accrued on the branch's accounts of the purpose up to p_Busndt, each against its
+-- interest account; the accrual is kept (AccruedAmt) and the next one runs from p_Busndt.
+CREATE OR REPLACE PROCEDURE IRC_sAccruProposal(IN p_BrID VARCHAR(10), IN p_Busndt VARCHAR(30), IN p_LoginID VARCHAR(20), IN p_Purpose VARCHAR(20))
+BEGIN
+    CALL EOD_sPostInit();
+    INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+    SELECT r.BrID, r.PrdID, r.AcctID, a.CyID, IF(r.Purpose = 'ODPROPOSAL', 'D', 'C'),
+           ROUND(ABS(a.Baln) * r.Rate / 100 * DATEDIFF(p_Busndt, r.FromDt) / 365, 2), r.GLHeadID, r.IntPrdID, r.IntAcctID
+      FROM IRC_tAccrual r JOIN SAM_tInstAcct a ON a.BrID = r.BrID AND a.PrdID = r.PrdID AND a.AcctID = r.AcctID
+     WHERE r.BrID = p_BrID AND r.Purpose = p_Purpose AND ROUND(ABS(a.Baln) * r.Rate / 100 * DATEDIFF(p_Busndt, r.FromDt) / 365, 2) > 0
+     ORDER BY r.PrdID, r.AcctID;
+    CALL IRC_sAccruContra(p_Purpose);
+    UPDATE IRC_tAccrual r JOIN tmp_EODPost e ON e.BrID = r.BrID AND e.PrdID = r.PrdID AND e.AcctID = r.AcctID
+       SET r.AccruedAmt = e.Amount, r.FromDt = p_Busndt
+     WHERE r.Purpose = p_Purpose;
+    CALL EOD_sLdgrRows('IRC', 'ACCRU', p_BrID, p_Busndt, p_LoginID, p_Purpose);
+END //
+
+-- The interest accounts' side of the accruals in tmp_EODPost.
+CREATE OR REPLACE PROCEDURE IRC_sAccruContra(IN p_Purpose VARCHAR(20))
+BEGIN
+    INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+    SELECT e.BrID, r.IntPrdID, r.IntAcctID, e.CyID, IF(e.TxnType = 'D', 'C', 'D'), e.Amount, r.IntGLHeadID, e.PrdID, e.AcctID
+      FROM tmp_EODPost e JOIN IRC_tAccrual r ON r.BrID = e.BrID AND r.PrdID = e.PrdID AND r.AcctID = e.AcctID AND r.Purpose = p_Purpose
+     ORDER BY e.SlNo;
+END //
+
+-- Takes back the branch's accruals still posted, each on the side opposite to its proposal.
+CREATE OR REPLACE PROCEDURE IRC_sAccruReversal(IN p_BrID VARCHAR(10), IN p_Busndt VARCHAR(30), IN p_LoginID VARCHAR(20), IN p_Purpose VARCHAR(20))
+BEGIN
+    CALL EOD_sPostInit();
+    INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+    SELECT r.BrID, r.PrdID, r.AcctID, a.CyID, IF(r.Purpose = 'ODPROPOSAL', 'C', 'D'), r.AccruedAmt, r.GLHeadID, r.IntPrdID, r.IntAcctID
+      FROM IRC_tAccrual r JOIN SAM_tInstAcct a ON a.BrID = r.BrID AND a.PrdID = r.PrdID AND a.AcctID = r.AcctID
+     WHERE r.BrID = p_BrID AND r.AccruedAmt > 0
+     ORDER BY r.Purpose, r.PrdID, r.AcctID;
+    INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+    SELECT e.BrID, r.IntPrdID, r.IntAcctID, e.CyID, IF(e.TxnType = 'D', 'C', 'D'), e.Amount, r.IntGLHeadID, e.PrdID, e.AcctID
+      FROM tmp_EODPost e JOIN IRC_tAccrual r ON r.BrID = e.BrID AND r.PrdID = e.PrdID AND r.AcctID = e.AcctID AND r.AccruedAmt > 0
+     ORDER BY e.SlNo;
+    UPDATE IRC_tAccrual SET AccruedAmt = 0 WHERE BrID = p_BrID AND AccruedAmt > 0;
+    CALL EOD_sLdgrRows('IRC', 'ACCRUREV', p_BrID, p_Busndt, p_LoginID, p_Purpose);
+END //
+
+-- Renews the term deposits due on p_BusnsDt: those of the screen's DataSet XML (its
+-- DEP_tDepAcctMst rows), or with no XML every one of the branch and product (or the one account).
+-- Each renewed deposit is credited its interest for the term from its interest account and runs
+-- another period. A screen call that is not approved only proposes the entries.
+CREATE OR REPLACE PROCEDURE ARC_sAutoRenewal(IN p_BusnsDt VARCHAR(30), IN p_ValueDt VARCHAR(30), IN p_UsrID VARCHAR(20), IN p_BrID VARCHAR(10),
+        IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_Approve CHAR(1), IN p_DsXML LONGTEXT, IN p_Source VARCHAR(10))
+BEGIN
+    DECLARE n, i INT;
+    DROP TEMPORARY TABLE IF EXISTS tmp_ARCAcct;
+    CREATE TEMPORARY TABLE tmp_ARCAcct (BrID VARCHAR(10), PrdID VARCHAR(10), AcctID VARCHAR(20));
+    IF IFNULL(p_DsXML, '') = '' THEN
+        INSERT INTO tmp_ARCAcct SELECT BrID, PrdID, AcctID FROM DEP_tDepAcctMst
+         WHERE BrID = p_BrID AND PrdID = p_PrdID AND (IFNULL(p_AcctID, '') = '' OR AcctID = p_AcctID);
+    ELSE
+        SET n = ExtractValue(p_DsXML, 'count(//DEP_tDepAcctMst)'), i = 1;
+        WHILE i <= n DO
+            INSERT INTO tmp_ARCAcct VALUES (ExtractValue(p_DsXML, CONCAT('/descendant::DEP_tDepAcctMst[', i, ']/BrID')),
+                ExtractValue(p_DsXML, CONCAT('/descendant::DEP_tDepAcctMst[', i, ']/PrdID')),
+                ExtractValue(p_DsXML, CONCAT('/descendant::DEP_tDepAcctMst[', i, ']/AcctID')));
+            SET i = i + 1;
+        END WHILE;
+    END IF;
+    CALL EOD_sPostInit();
+    INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+    SELECT d.BrID, d.PrdID, d.AcctID, a.CyID, 'C', ROUND(d.DepAmt * d.IntRate / 100 * d.PeriodDays / 365, 2), d.GLHeadID, d.IntPrdID, d.IntAcctID
+      FROM tmp_ARCAcct t
+      JOIN DEP_tDepAcctMst d ON d.BrID = t.BrID AND d.PrdID = t.PrdID AND d.AcctID = t.AcctID
+      JOIN SAM_tInstAcct a ON a.BrID = d.BrID AND a.PrdID = d.PrdID AND a.AcctID = d.AcctID
+     WHERE d.AutoRenew = 'Y' AND d.MaturityDt <= p_BusnsDt
+     ORDER BY d.BrID, d.PrdID, d.AcctID;
+    INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+    SELECT e.BrID, d.IntPrdID, d.IntAcctID, e.CyID, 'D', e.Amount, d.IntGLHeadID, e.PrdID, e.AcctID
+      FROM tmp_EODPost e JOIN DEP_tDepAcctMst d ON d.BrID = e.BrID AND d.PrdID = e.PrdID AND d.AcctID = e.AcctID
+     ORDER BY e.SlNo;
+    IF IFNULL(p_Source, '') <> 'SCR' OR p_Approve = 'Y' THEN
+        UPDATE DEP_tDepAcctMst d JOIN tmp_EODPost e ON e.BrID = d.BrID AND e.PrdID = d.PrdID AND e.AcctID = d.AcctID
+           SET d.DepAmt = d.DepAmt + e.Amount, d.MaturityDt = DATE_ADD(d.MaturityDt, INTERVAL d.PeriodDays DAY);
+    END IF;
+    CALL EOD_sLdgrRows('DEP', 'ARENEW', IF(IFNULL(p_BrID, '') = '', (SELECT MIN(BrID) FROM tmp_ARCAcct), p_BrID), p_BusnsDt, p_UsrID, 'Deposit renewal');
+END //
+
+-- The lines of a screen's journal (its ITEMDET rows: BrID, PrdID, AcctID, TxnType D or C,
+-- TxnAmount, GLHeadID) as entries of tmp_EODPost.
+CREATE OR REPLACE PROCEDURE EOD_sScrLines(IN p_Xml LONGTEXT)
+BEGIN
+    DECLARE n, i INT;
+    CALL EOD_sPostInit();
+    SET n = ExtractValue(p_Xml, 'count(//ITEMDET)'), i = 1;
+    WHILE i <= n DO
+        INSERT INTO tmp_EODPost (BrID, PrdID, AcctID, CyID, TxnType, Amount, GLHeadID, TxnPrdID, TxnACNo)
+        SELECT a.BrID, a.PrdID, a.AcctID, a.CyID, ExtractValue(p_Xml, CONCAT('/descendant::ITEMDET[', i, ']/TxnType')),
+               CAST(ExtractValue(p_Xml, CONCAT('/descendant::ITEMDET[', i, ']/TxnAmount')) AS DECIMAL(18,2)),
+               ExtractValue(p_Xml, CONCAT('/descendant::ITEMDET[', i, ']/GLHeadID')), '', ''
+          FROM SAM_tInstAcct a
+         WHERE a.BrID = ExtractValue(p_Xml, CONCAT('/descendant::ITEMDET[', i, ']/BrID'))
+           AND a.PrdID = ExtractValue(p_Xml, CONCAT('/descendant::ITEMDET[', i, ']/PrdID'))
+           AND a.AcctID = ExtractValue(p_Xml, CONCAT('/descendant::ITEMDET[', i, ']/AcctID'));
+        SET i = i + 1;
+    END WHILE;
+END //
+
+-- The journal, dividend, fixed-asset and cash entries of a screen, as one group of the branch.
+CREATE OR REPLACE PROCEDURE JL_sGetLdgrDetl(IN p_ValueDt VARCHAR(30), IN p_LoginID VARCHAR(20), IN p_BrID VARCHAR(10), IN p_Xml LONGTEXT)
+BEGIN
+    CALL EOD_sScrLines(p_Xml);
+    CALL EOD_sLdgrRows('JL', 'JLPOST', p_BrID, p_ValueDt, p_LoginID, 'Journal');
+END //
+
+CREATE OR REPLACE PROCEDURE JL_sGetLdgrDetl_DIV(IN p_ValueDt VARCHAR(30), IN p_LoginID VARCHAR(20), IN p_BrID VARCHAR(10), IN p_Xml LONGTEXT)
+BEGIN
+    CALL EOD_sScrLines(p_Xml);
+    CALL EOD_sLdgrRows('JL', 'JLDIV', p_BrID, p_ValueDt, p_LoginID, 'Dividend');
+END //
+
+CREATE OR REPLACE PROCEDURE FAM_sGetLdgrDetl(IN p_ValueDt VARCHAR(30), IN p_LoginID VARCHAR(20), IN p_BrID VARCHAR(10), IN p_Xml LONGTEXT)
+BEGIN
+    CALL EOD_sScrLines(p_Xml);
+    CALL EOD_sLdgrRows('FAM', 'FAMPOST', p_BrID, p_ValueDt, p_LoginID, 'Fixed assets');
+END //
+
+CREATE OR REPLACE PROCEDURE FAM_sGetLdgrDetlDEP(IN p_ValueDt VARCHAR(30), IN p_LoginID VARCHAR(20), IN p_BrID VARCHAR(10), IN p_Xml LONGTEXT)
+BEGIN
+    CALL EOD_sScrLines(p_Xml);
+    CALL EOD_sLdgrRows('DEP', 'FAMDEP', p_BrID, p_ValueDt, p_LoginID, 'Fixed assets');
+END //
+
+CREATE OR REPLACE PROCEDURE JLCash_sGetLdgrDetl(IN p_ValueDt VARCHAR(30), IN p_LoginID VARCHAR(20), IN p_BrID VARCHAR(10), IN p_Xml LONGTEXT)
+BEGIN
+    CALL EOD_sScrLines(p_Xml);
+    CALL EOD_sLdgrRows('CSH', 'JLCASH', p_BrID, p_ValueDt, p_LoginID, 'Cash journal');
+END //
+
+-- The distinct debit accounts of the branch's standing instructions due on p_BusnsDt and not yet
+-- run that day.
+CREATE OR REPLACE PROCEDURE SAM_sSelSIDistAcct(IN p_BrID VARCHAR(10), IN p_BusnsDt VARCHAR(30))
+BEGIN
+    SELECT DISTINCT DrPrdID AS PrdID, DrAcctID AS AcctID FROM SI_tSettings
+     WHERE BrID = p_BrID AND NextDt <= p_BusnsDt AND (LastRunDt IS NULL OR LastRunDt < p_BusnsDt)
+     ORDER BY DrPrdID, DrAcctID;
+END //
+
+-- The due instructions of one debit account, with the type of their credit operation.
+CREATE OR REPLACE PROCEDURE SAM_sSelCrAccts(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_BusnsDt VARCHAR(30))
+BEGIN
+    SELECT s.SIID, s.DrBOID, s.CrBOID, s.AmtSetlmnt, s.DrBrID, s.CrBrID, s.DrPrdID, s.CrPrdID, s.DrAcctID, s.CrAcctID, s.TxnAmount,
+           IFNULL(t.OprType, '') AS OprtnType
+      FROM SI_tSettings s LEFT JOIN SAM_tOprType t ON t.OprID = s.CrBOID
+     WHERE s.BrID = p_BrID AND s.DrPrdID = p_PrdID AND s.DrAcctID = p_AcctID AND s.NextDt <= p_BusnsDt
+       AND (s.LastRunDt IS NULL OR s.LastRunDt < p_BusnsDt)
+     ORDER BY s.SIID;
+END //
+
+-- The ledger (the type of its product: DEP, LON, ...) an operation posts to.
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutCrLdgr(IN p_OprID VARCHAR(10))
+BEGIN
+    SELECT p.PrdType FROM SAM_tOprtn o JOIN SAM_tPrdType p ON p.PrdID = o.PrdID WHERE o.OprID = p_OprID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutOppSetlmnt(IN p_SetlmntID VARCHAR(10))
+BEGIN
+    SELECT SetlmntName FROM SAM_tSetlmntOptn WHERE SetlmntID = p_SetlmntID;
+END //
+
+-- The main head of an operation on an account (OptnType, OptnTypeID) with its general-ledger head
+-- and side, which the instruction's amount is taken up by.
+CREATE OR REPLACE PROCEDURE SAM_sSIDrOprAcctDetl(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_OprID VARCHAR(10),
+                                                 IN p_Amount DECIMAL(18,2))
+BEGIN
+    SELECT h.GLHeadName AS OptnType, h.OptnTypeID, g.GLHeadID, g.GLHeadIdCD AS GLHeadIDCD
+      FROM SAM_tOprHead h JOIN SAM_tOprGLHead g ON g.OprID = h.OprID AND g.OptnTypeID = h.OptnTypeID
+     WHERE h.OprID = p_OprID AND h.MainHead = 'Y'
+     ORDER BY h.SlNo;
+END //
+
+-- The heads of the credit operation on the credit account, with their general-ledger heads.
+CREATE OR REPLACE PROCEDURE SAM_sSelSICrOprAcctDetl(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_OprID VARCHAR(10))
+BEGIN
+    SELECT h.GLHeadName AS OptnType, h.OptnTypeID, g.GLHeadID, g.GLHeadIdCD AS GLHeadIDCD
+      FROM SAM_tOprHead h JOIN SAM_tOprGLHead g ON g.OprID = h.OprID AND g.OptnTypeID = h.OptnTypeID
+     WHERE h.OprID = p_OprID
+     ORDER BY h.SlNo;
+END //
+
+-- Records the run of a standing instruction on p_BusnsDt: executed (S, it is next due
+-- FreqMonths later) or failed (F).
+CREATE OR REPLACE PROCEDURE SI_sUPDTSKStat(IN p_BrID VARCHAR(10), IN p_SIID VARCHAR(20), IN p_TxnBrID VARCHAR(10), IN p_CrOprID VARCHAR(10),
+                                           IN p_TxnAcctID VARCHAR(20), IN p_Status CHAR(1), IN p_BusnsDt VARCHAR(30))
+BEGIN
+    UPDATE SI_tSettings
+       SET Status = p_Status, LastRunDt = p_BusnsDt,
+           NextDt = IF(p_Status = 'S', DATE_ADD(NextDt, INTERVAL FreqMonths MONTH), NextDt)
+     WHERE SIID = p_SIID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sPayOutTypeDetl(IN p_PayOutTypeID VARCHAR(10))
+BEGIN
+    SELECT t.DrBOID, t.CrBOID, t.AmtLdgr, t.AmtSetlmnt, IFNULL(o.SetlmntName, '') AS SetlmntName, t.AmtField
+      FROM SAM_tPayOutType t LEFT JOIN SAM_tSetlmntOptn o ON o.SetlmntID = t.AmtSetlmnt
+     WHERE t.PayOutTypeID = p_PayOutTypeID;
+END //
+
+-- The pay-outs of the branch (or of one paying account) or its excess credits, with the
+-- paying account's balance as their amount.
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutRows(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_Excess CHAR(1))
+BEGIN
+    SELECT p.PayOutTypeID AS PayOutType, t.DrBOID, t.CrBOID, t.AmtLdgr, t.AmtSetlmnt, IFNULL(o.SetlmntName, '') AS SetlmntName, t.AmtField,
+           p.BrID AS DrBrID, p.DrPrdID, p.DrAcctID, p.CrBrID, p.CrPrdID, p.CrAcctID, a.Baln AS TxnAmount, p.CreditPercentage
+      FROM SAM_tPayOutAcct p
+      JOIN SAM_tPayOutType t ON t.PayOutTypeID = p.PayOutTypeID
+      JOIN SAM_tInstAcct a ON a.BrID = p.BrID AND a.PrdID = p.DrPrdID AND a.AcctID = p.DrAcctID
+      LEFT JOIN SAM_tSetlmntOptn o ON o.SetlmntID = t.AmtSetlmnt
+     WHERE p.BrID = p_BrID AND p.Excess = p_Excess AND a.Baln > 0
+       AND (IFNULL(p_PrdID, '') = '' OR p.DrPrdID = p_PrdID) AND (IFNULL(p_AcctID, '') = '' OR p.DrAcctID = p_AcctID)
+     ORDER BY p.DrPrdID, p.DrAcctID, p.CrAcctID;
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutAccts(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_BusnsDt VARCHAR(30))
+BEGIN
+    CALL SAM_sSelPayOutRows(p_BrID, p_PrdID, p_AcctID, 'N');
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutExcessAmtCr(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20))
+BEGIN
+    CALL SAM_sSelPayOutRows(p_BrID, p_PrdID, p_AcctID, 'Y');
+END //
+
+-- The distribution accounts of the branch: the accounts whose balance is shared out.
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutDistAcct(IN p_BrID VARCHAR(10))
+BEGIN
+    SELECT DISTINCT DrPrdID AS PrdID, DrAcctID AS AcctID FROM SAM_tPayOutAcct WHERE BrID = p_BrID AND Excess = 'Y' ORDER BY DrPrdID, DrAcctID;
+END //
+
+-- The main head of an operation on the paying account, with its general-ledger head and side.
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutDrOprAcctDetl(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_OprID VARCHAR(10),
+                                                        IN p_AmtField VARCHAR(20))
+BEGIN
+    CALL SAM_sSIDrOprAcctDetl(p_BrID, p_PrdID, p_AcctID, p_OprID, 0);
+END //
+
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutCrOprAcctDetl(IN p_BrID VARCHAR(10), IN p_PrdID VARCHAR(10), IN p_AcctID VARCHAR(20), IN p_OprID VARCHAR(10))
+BEGIN
+    CALL SAM_sSelSICrOprAcctDetl(p_BrID, p_PrdID, p_AcctID, p_OprID);
+END //
+
+-- The types and ledgers of a pay-out's debit and credit operations.
+CREATE OR REPLACE PROCEDURE SAM_sSelPayOutOprLdgr(IN p_CrOprID VARCHAR(10), IN p_DrOprID VARCHAR(10))
+BEGIN
+    SELECT IFNULL((SELECT OprType FROM SAM_tOprType WHERE OprID = p_DrOprID), '') AS DrOprtnType,
+           IFNULL((SELECT OprType FROM SAM_tOprType WHERE OprID = p_CrOprID), '') AS CrOprtnType,
+           IFNULL((SELECT p.PrdType FROM SAM_tOprtn o JOIN SAM_tPrdType p ON p.PrdID = o.PrdID WHERE o.OprID = p_DrOprID), '') AS DrLdgr,
+           IFNULL((SELECT p.PrdType FROM SAM_tOprtn o JOIN SAM_tPrdType p ON p.PrdID = o.PrdID WHERE o.OprID = p_CrOprID), '') AS CrLdgr;
+END //
+
+DELIMITER ;

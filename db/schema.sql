@@ -820,3 +820,141 @@ CREATE TABLE CLG_tClrType (
     OpenCloseScr CHAR(1)     NOT NULL,
     PRIMARY KEY (ClrOption, ClrTypeID)
 );
+
+-- End-of-day tasks
+-- One row per step of an end-of-day task (clsTaskStatusUpdation).
+CREATE TABLE SAM_tTaskStatus (
+    TaskStatusID INT          NOT NULL AUTO_INCREMENT PRIMARY KEY,
+    TaskID       VARCHAR(20)  NULL,
+    TaskName     VARCHAR(100) NULL,
+    TaskLevel    VARCHAR(10)  NULL,
+    ParamNames   VARCHAR(500) NULL,
+    ParamValues  VARCHAR(500) NULL,
+    RecordCount  INT          NOT NULL,
+    FailedCount  INT          NOT NULL,
+    BusnsDt      VARCHAR(30)  NULL,
+    Status       VARCHAR(500) NULL,
+    ErrMsg       VARCHAR(500) NULL,
+    UserID       VARCHAR(20)  NULL,
+    LoggedAt     DATETIME     NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+-- End-of-day tasks
+-- The balances the ALM calculation puts into buckets: RepriceDt is NULL for a fixed-rate balance.
+CREATE TABLE ALM_tBalance (
+    BrID       VARCHAR(10)   NOT NULL,
+    AcctID     VARCHAR(20)   NOT NULL,
+    Balance    DECIMAL(18,2) NOT NULL,
+    MaturityDt DATE          NOT NULL,
+    RepriceDt  DATE          NULL
+);
+
+-- The buckets of an ALM run: ALMType IR, Time or IRTime.
+CREATE TABLE ALM_tResult (
+    BrID    VARCHAR(10)   NOT NULL,
+    ValueDt DATE          NOT NULL,
+    ALMType VARCHAR(10)   NOT NULL,
+    Bucket  VARCHAR(10)   NOT NULL,
+    Amount  DECIMAL(18,2) NOT NULL,
+    PRIMARY KEY (BrID, ValueDt, ALMType, Bucket)
+);
+
+-- End-of-day tasks
+-- The P&L ledger accounts of a branch, with the general-ledger head of their voucher rows: the P&L
+-- transfer empties the income and expense accounts into the branch's P&L account (PLAcct 'Y').
+CREATE TABLE PL_tLdgrAcct (
+    BrID     VARCHAR(10) NOT NULL,
+    PrdID    VARCHAR(10) NOT NULL,
+    AcctID   VARCHAR(20) NOT NULL,
+    GLHeadID VARCHAR(20) NOT NULL,
+    PLAcct   CHAR(1)     NOT NULL DEFAULT 'N',
+    PRIMARY KEY (BrID, PrdID, AcctID)
+);
+
+-- Interest accrued on an account at Rate % a year since FromDt, against its interest account:
+-- Purpose ACCRUPROPOSAL credits a deposit, ODPROPOSAL charges an overdrawn account. AccruedAmt is
+-- the last accrual posted, until the reversal takes it back.
+CREATE TABLE IRC_tAccrual (
+    BrID        VARCHAR(10)   NOT NULL,
+    PrdID       VARCHAR(10)   NOT NULL,
+    AcctID      VARCHAR(20)   NOT NULL,
+    Purpose     VARCHAR(20)   NOT NULL,
+    Rate        DECIMAL(9,4)  NOT NULL,
+    FromDt      DATE          NOT NULL,
+    GLHeadID    VARCHAR(20)   NOT NULL,
+    IntPrdID    VARCHAR(10)   NOT NULL,
+    IntAcctID   VARCHAR(20)   NOT NULL,
+    IntGLHeadID VARCHAR(20)   NOT NULL,
+    AccruedAmt  DECIMAL(18,2) NOT NULL DEFAULT 0,
+    PRIMARY KEY (BrID, PrdID, AcctID, Purpose)
+);
+
+-- Term deposits: the amount, yearly rate and period (days) of the running term and its maturity;
+-- an account with AutoRenew 'Y' is renewed for another period on maturity, its interest for the
+-- term credited from the interest account (IntPrdID, IntAcctID). GLHeadID and IntGLHeadID are the
+-- heads of their voucher rows.
+CREATE TABLE DEP_tDepAcctMst (
+    BrID        VARCHAR(10)   NOT NULL,
+    PrdID       VARCHAR(10)   NOT NULL,
+    AcctID      VARCHAR(20)   NOT NULL,
+    DepAmt      DECIMAL(18,2) NOT NULL,
+    IntRate     DECIMAL(9,4)  NOT NULL,
+    PeriodDays  INT           NOT NULL,
+    MaturityDt  DATE          NOT NULL,
+    AutoRenew   CHAR(1)       NOT NULL DEFAULT 'Y',
+    GLHeadID    VARCHAR(20)   NOT NULL,
+    IntPrdID    VARCHAR(10)   NOT NULL,
+    IntAcctID   VARCHAR(20)   NOT NULL,
+    IntGLHeadID VARCHAR(20)   NOT NULL,
+    PRIMARY KEY (BrID, PrdID, AcctID)
+);
+
+-- Standing instructions: each moves TxnAmount from a debit account (by operation DrBOID) to a
+-- credit account (CrBOID), settled by AmtSetlmnt, every FreqMonths months from NextDt; the status
+-- (S executed, F failed) and date of its last run.
+CREATE TABLE SI_tSettings (
+    SIID       VARCHAR(20)   NOT NULL PRIMARY KEY,
+    BrID       VARCHAR(10)   NOT NULL,
+    DrBOID     VARCHAR(10)   NOT NULL,
+    DrBrID     VARCHAR(10)   NOT NULL,
+    DrPrdID    VARCHAR(10)   NOT NULL,
+    DrAcctID   VARCHAR(20)   NOT NULL,
+    CrBOID     VARCHAR(10)   NOT NULL,
+    CrBrID     VARCHAR(10)   NOT NULL,
+    CrPrdID    VARCHAR(10)   NOT NULL,
+    CrAcctID   VARCHAR(20)   NOT NULL,
+    TxnAmount  DECIMAL(18,2) NOT NULL,
+    AmtSetlmnt VARCHAR(10)   NOT NULL,
+    NextDt     DATE          NOT NULL,
+    FreqMonths INT           NOT NULL DEFAULT 1,
+    Status     CHAR(1)       NULL,
+    LastRunDt  DATE          NULL
+);
+
+-- Pay-out types: the operations that debit the paying account and credit the receiving one, the
+-- settlement, and whether an account receives the whole amount (AmtLdgr 'C') or its
+-- CreditPercentage share of it ('D'); AmtField names the amount paid.
+CREATE TABLE SAM_tPayOutType (
+    PayOutTypeID VARCHAR(10) NOT NULL PRIMARY KEY,
+    DrBOID       VARCHAR(10) NOT NULL,
+    CrBOID       VARCHAR(10) NOT NULL,
+    AmtLdgr      CHAR(1)     NOT NULL,
+    AmtSetlmnt   VARCHAR(10) NOT NULL,
+    AmtField     VARCHAR(20) NOT NULL
+);
+
+-- The pay-outs of a branch: the balance of the paying account (Dr...) goes to the receiving one
+-- (Cr...), whole or by its CreditPercentage share; the row with Excess 'Y' receives what the
+-- shares leave of a distribution account.
+CREATE TABLE SAM_tPayOutAcct (
+    PayOutTypeID     VARCHAR(10)  NOT NULL,
+    BrID             VARCHAR(10)  NOT NULL,
+    DrPrdID          VARCHAR(10)  NOT NULL,
+    DrAcctID         VARCHAR(20)  NOT NULL,
+    CrBrID           VARCHAR(10)  NOT NULL,
+    CrPrdID          VARCHAR(10)  NOT NULL,
+    CrAcctID         VARCHAR(20)  NOT NULL,
+    CreditPercentage DECIMAL(9,4) NOT NULL DEFAULT 0,
+    Excess           CHAR(1)      NOT NULL DEFAULT 'N',
+    PRIMARY KEY (PayOutTypeID, BrID, DrAcctID, CrAcctID)
+);

@@ -282,3 +282,10 @@ INSERT INTO REM_tParam (AutoGenFlag) VALUES ('Y');
 INSERT INTO CLG_tClrType (ClrOption, ClrTypeID, ClrTypeName, EntryScr, OpenCloseScr) VALUES
     ('O', 'NOR', 'Normal', 'Y', 'Y'), ('O', 'HVL', 'High Value', 'Y', 'N'), ('O', 'RET', 'Return', 'N', 'Y'),
     ('I', 'NOR', 'Normal', 'Y', 'Y');
+
+-- End-of-day tasks
+-- The head office's balances for the ALM calculation.
+INSERT INTO ALM_tBalance (BrID, AcctID, Balance, MaturityDt, RepriceDt) VALUES
+    ('1', 'SB0001', 5000.00, '2027-12-31', NULL),
+    ('1', 'FD0001', 20000.00, '2027-02-15', '2027-01-10'),
+    ('1', 'LN0001', 12000.00, '2029-06-30', '2027-05-01');

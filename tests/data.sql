@@ -20,31 +20,6 @@ INSERT INTO SAM_tUser (UserID, Pwd, PwdStatus, PwdExpDt, UserGroupId, BrID, Lang
     ('menuuser', MD5(CONCAT('Welnono@1', 'YOUR_SALT_HERE')), 'A', DATE_ADD(CURDATE(), INTERVAL 1 YEAR), 'ADMIN', '1', 'en-US');
 INSERT INTO SAM_tUserRole (UserID, GrpID) VALUES ('menuuser', 'ADMIN');
 
--- ledger posting (ILP)
--- Savings product ILPSB (deposit ledger) and inter-branch product ILPIB; deposits, withdrawals
--- (cash takes a charge of 10) and a transfer to the other branch; three savings accounts.
-INSERT INTO SAM_tPrdType (PrdID, PrdType, BalnType) VALUES ('ILPSB', 'DEP', 'C'), ('ILPIB', 'IBT', 'C');
-INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES
-    ('ILPDEP', 'ILP Deposit', 'ILPSB'), ('ILPWDL', 'ILP Withdrawal', 'ILPSB'), ('ILPIBT', 'ILP Branch Transfer', 'ILPIB');
-INSERT INTO SAM_tOprType (OprID, OprType) VALUES ('ILPDEP', 'DEP'), ('ILPWDL', 'WDL'), ('ILPIBT', 'IBT');
-INSERT INTO SAM_tOprChrg (PrdChrgID, OprID, SetlmntID, Amt, Pct, IsAdjChrg, AllowSingleTime, OptnTypeID, ChrgBOID, ChrgPrdID, ChrgAcctID)
-VALUES ('ILPCH1', 'ILPWDL', 'CASH', 10, 0, 'N', 'Y', '3', 'CHGINC', 'GL01', '40001');
-INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES
-    ('1', 'ILPSB', 'ILP0001', 'INR', 1000), ('1', 'ILPSB', 'ILP0002', 'INR', 50), ('1', 'ILPSB', 'ILP0003', 'INR', 500),
-    ('1', 'ILPSB', 'ILP0004', 'INR', 500), ('1', 'ILPSB', 'ILP0005', 'INR', 0);
--- The heads of the ILP operations and their general-ledger heads: a deposit credits the savings
--- head, a withdrawal debits it; cash in (ILPCIN) debits the cash head, cash out (ILPCOUT) credits it.
-INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES ('ILPCIN', 'ILP Cash In', 'ILPCS'), ('ILPCOUT', 'ILP Cash Out', 'ILPCS');
-INSERT INTO SAM_tPrdType (PrdID, PrdType, BalnType) VALUES ('ILPCS', 'CSH', 'D');
-INSERT INTO SAM_tOprType (OprID, OprType) VALUES ('ILPCIN', 'CIN'), ('ILPCOUT', 'COUT');
-INSERT INTO SAM_tOprHead (OprID, SlNo, GLHeadName, OptnTypeID, MainHead, WaiveAllowed, `Default`) VALUES
-    ('ILPDEP', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('ILPWDL', 1, 'Principal', '1', 'Y', 'N', 'Y'),
-    ('ILPCIN', 1, 'Cash', '1', 'Y', 'N', 'Y'), ('ILPCOUT', 1, 'Cash', '1', 'Y', 'N', 'Y');
-INSERT INTO SAM_tOprGLHead (OprID, OptnTypeID, GLHeadID, GLHeadIdCD, VchType) VALUES
-    ('ILPDEP', '1', 'SB001', 'C', 'CVR'), ('ILPWDL', '1', 'SB001', 'D', 'CVR'),
-    ('ILPCIN', '1', 'CSH001', 'D', 'CVR'), ('ILPCOUT', '1', 'CSH001', 'C', 'CVR');
-INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln, AllowNeg) VALUES ('1', 'ILPCS', 'ILPCSH1', 'INR', 10000, 'Y');
-
 -- Customer images and data export
 -- Customers of the image tests: IMG16B and IMG16E have an approved photo, IMG16C a signature and
 -- IMG16D a photo that wait for approval (uploaded by img16maker).
@@ -106,3 +81,110 @@ INSERT INTO SAM_tTxn (TxnID, BrID, PrdID, AcctID, TxnDt, CrDr, Amount, Ledger, E
     ('OWT002', '1', 'SD01', '1001', CURDATE(), 'C', 700, 'SB', 'admin', 'admin');
 INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES ('DDTST', 'Draft Issue Test', NULL);
 INSERT INTO REM_tDDSeries (BrID, OprID, AcctID, CurValue) VALUES ('1', 'DDTST', '9001', 500);
+
+-- ledger posting (ILP)
+-- Savings product ILPSB (deposit ledger) and inter-branch product ILPIB; deposits, withdrawals
+-- (cash takes a charge of 10) and a transfer to the other branch; three savings accounts.
+INSERT INTO SAM_tPrdType (PrdID, PrdType, BalnType) VALUES ('ILPSB', 'DEP', 'C'), ('ILPIB', 'IBT', 'C');
+INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES
+    ('ILPDEP', 'ILP Deposit', 'ILPSB'), ('ILPWDL', 'ILP Withdrawal', 'ILPSB'), ('ILPIBT', 'ILP Branch Transfer', 'ILPIB');
+INSERT INTO SAM_tOprType (OprID, OprType) VALUES ('ILPDEP', 'DEP'), ('ILPWDL', 'WDL'), ('ILPIBT', 'IBT');
+INSERT INTO SAM_tOprChrg (PrdChrgID, OprID, SetlmntID, Amt, Pct, IsAdjChrg, AllowSingleTime, OptnTypeID, ChrgBOID, ChrgPrdID, ChrgAcctID)
+VALUES ('ILPCH1', 'ILPWDL', 'CASH', 10, 0, 'N', 'Y', '3', 'CHGINC', 'GL01', '40001');
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES
+    ('1', 'ILPSB', 'ILP0001', 'INR', 1000), ('1', 'ILPSB', 'ILP0002', 'INR', 50), ('1', 'ILPSB', 'ILP0003', 'INR', 500),
+    ('1', 'ILPSB', 'ILP0004', 'INR', 500), ('1', 'ILPSB', 'ILP0005', 'INR', 0);
+-- The heads of the ILP operations and their general-ledger heads: a deposit credits the savings
+-- head, a withdrawal debits it; cash in (ILPCIN) debits the cash head, cash out (ILPCOUT) credits it.
+INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES ('ILPCIN', 'ILP Cash In', 'ILPCS'), ('ILPCOUT', 'ILP Cash Out', 'ILPCS');
+INSERT INTO SAM_tPrdType (PrdID, PrdType, BalnType) VALUES ('ILPCS', 'CSH', 'D');
+INSERT INTO SAM_tOprType (OprID, OprType) VALUES ('ILPCIN', 'CIN'), ('ILPCOUT', 'COUT');
+INSERT INTO SAM_tOprHead (OprID, SlNo, GLHeadName, OptnTypeID, MainHead, WaiveAllowed, `Default`) VALUES
+    ('ILPDEP', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('ILPWDL', 1, 'Principal', '1', 'Y', 'N', 'Y'),
+    ('ILPCIN', 1, 'Cash', '1', 'Y', 'N', 'Y'), ('ILPCOUT', 1, 'Cash', '1', 'Y', 'N', 'Y');
+INSERT INTO SAM_tOprGLHead (OprID, OptnTypeID, GLHeadID, GLHeadIdCD, VchType) VALUES
+    ('ILPDEP', '1', 'SB001', 'C', 'CVR'), ('ILPWDL', '1', 'SB001', 'D', 'CVR'),
+    ('ILPCIN', '1', 'CSH001', 'D', 'CVR'), ('ILPCOUT', '1', 'CSH001', 'C', 'CVR');
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln, AllowNeg) VALUES ('1', 'ILPCS', 'ILPCSH1', 'INR', 10000, 'Y');
+-- For each ledger besides cash (LON, INS, CUS, INT, BRS, IDH, IBT, FAM, DEP): a product ILP<ledger>, an account ILP<ledger>1 and an operation
+-- ILP<ledger>C that credits it through general-ledger head GL<ledger>.
+INSERT INTO SAM_tPrdType (PrdID, PrdType, BalnType) VALUES
+    ('ILPLON', 'LON', 'D'), ('ILPINS', 'INS', 'D'), ('ILPCUS', 'CUS', 'C'), ('ILPINT', 'INT', 'C'), ('ILPBRS', 'BRS', 'C'),
+    ('ILPIDH', 'IDH', 'C'), ('ILPIBT', 'IBT', 'C'), ('ILPFAM', 'FAM', 'C'), ('ILPDEP', 'DEP', 'C');
+INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES
+    ('ILPLONC', 'ILP LON Credit', 'ILPLON'), ('ILPINSC', 'ILP INS Credit', 'ILPINS'), ('ILPCUSC', 'ILP CUS Credit', 'ILPCUS'),
+    ('ILPINTC', 'ILP INT Credit', 'ILPINT'), ('ILPBRSC', 'ILP BRS Credit', 'ILPBRS'), ('ILPIDHC', 'ILP IDH Credit', 'ILPIDH'),
+    ('ILPIBTC', 'ILP IBT Credit', 'ILPIBT'), ('ILPFAMC', 'ILP FAM Credit', 'ILPFAM'), ('ILPDEPC', 'ILP DEP Credit', 'ILPDEP');
+INSERT INTO SAM_tOprType (OprID, OprType) VALUES
+    ('ILPLONC', 'REP'), ('ILPINSC', 'REP'), ('ILPCUSC', 'DEP'), ('ILPINTC', 'DEP'), ('ILPBRSC', 'DEP'), ('ILPIDHC', 'DEP'), ('ILPIBTC', 'DEP'), ('ILPFAMC', 'DEP'), ('ILPDEPC', 'DEP');
+INSERT INTO SAM_tOprHead (OprID, SlNo, GLHeadName, OptnTypeID, MainHead, WaiveAllowed, `Default`) VALUES
+    ('ILPLONC', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('ILPINSC', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('ILPCUSC', 1, 'Principal', '1', 'Y', 'N', 'Y'),
+    ('ILPINTC', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('ILPBRSC', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('ILPIDHC', 1, 'Principal', '1', 'Y', 'N', 'Y'),
+    ('ILPIBTC', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('ILPFAMC', 1, 'Principal', '1', 'Y', 'N', 'Y'),
+    ('ILPDEPC', 1, 'Principal', '1', 'Y', 'N', 'Y');
+INSERT INTO SAM_tOprGLHead (OprID, OptnTypeID, GLHeadID, GLHeadIdCD, VchType) VALUES
+    ('ILPLONC', '1', 'GLLON', 'C', 'CVR'), ('ILPINSC', '1', 'GLINS', 'C', 'CVR'), ('ILPCUSC', '1', 'GLCUS', 'C', 'CVR'),
+    ('ILPINTC', '1', 'GLINT', 'C', 'CVR'), ('ILPBRSC', '1', 'GLBRS', 'C', 'CVR'), ('ILPIDHC', '1', 'GLIDH', 'C', 'CVR'),
+    ('ILPIBTC', '1', 'GLIBT', 'C', 'CVR'), ('ILPFAMC', '1', 'GLFAM', 'C', 'CVR'), ('ILPDEPC', '1', 'GLDEP', 'C', 'CVR');
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln, AllowNeg) VALUES
+    ('1', 'ILPLON', 'ILPLON1', 'INR', 0, 'Y'), ('1', 'ILPINS', 'ILPINS1', 'INR', 0, 'Y'), ('1', 'ILPCUS', 'ILPCUS1', 'INR', 0, 'N'),
+    ('1', 'ILPINT', 'ILPINT1', 'INR', 0, 'N'), ('1', 'ILPBRS', 'ILPBRS1', 'INR', 0, 'N'), ('1', 'ILPIDH', 'ILPIDH1', 'INR', 0, 'N'),
+    ('1', 'ILPIBT', 'ILPIBT1', 'INR', 0, 'N'), ('1', 'ILPFAM', 'ILPFAM1', 'INR', 0, 'N'),
+    ('1', 'ILPDEP', 'ILPDEP1', 'INR', 0, 'N');
+-- A withdrawal is checked against business rule BR001 (the balance) before it is posted.
+INSERT INTO SAM_tBusRule (OprID, OprTag, RuleSP) VALUES ('ILPWDL', NULL, 'SAM_sBRChkBaln');
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES ('1', 'ILPSB', 'ILP0006', 'INR', 20);
+
+-- End-of-day tasks
+-- P&L ledger accounts of the head office: income EODINC1 (credit balance 1500) and expense
+-- EODEXP1 (debit balance 400), emptied into the P&L account EODPL01.
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES
+    ('1', 'EODPL', 'EODINC1', 'INR', 1500), ('1', 'EODPL', 'EODEXP1', 'INR', -400), ('1', 'EODPL', 'EODPL01', 'INR', 0);
+INSERT INTO PL_tLdgrAcct (BrID, PrdID, AcctID, GLHeadID, PLAcct) VALUES
+    ('1', 'EODPL', 'EODINC1', 'INC001', 'N'), ('1', 'EODPL', 'EODEXP1', 'EXP001', 'N'), ('1', 'EODPL', 'EODPL01', 'PL001', 'Y');
+-- Interest accruals: deposit EODSB01 (36500 at 10 % since 2026-11-15) against interest paid
+-- EODINTP, overdrawn loan EODLN01 (7300 at 12 % since 2026-10-16) against interest earned EODINTE.
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES
+    ('1', 'EODSB', 'EODSB01', 'INR', 36500), ('1', 'EODLN', 'EODLN01', 'INR', -7300),
+    ('1', 'EODIN', 'EODINTP', 'INR', 0), ('1', 'EODIN', 'EODINTE', 'INR', 0);
+INSERT INTO IRC_tAccrual (BrID, PrdID, AcctID, Purpose, Rate, FromDt, GLHeadID, IntPrdID, IntAcctID, IntGLHeadID) VALUES
+    ('1', 'EODSB', 'EODSB01', 'ACCRUPROPOSAL', 10, '2026-11-15', 'SB001', 'EODIN', 'EODINTP', 'INTEXP'),
+    ('1', 'EODLN', 'EODLN01', 'ODPROPOSAL', 12, '2026-10-16', 'LN001', 'EODIN', 'EODINTE', 'INTINC');
+-- Term deposits of product EODTD renewed every 90 and 180 days at 7.3 %: EODTD01 (10000) due on
+-- 2026-12-15, EODTD02 (20000) due on 2026-12-20, interest paid from EODINTD (which may go into
+-- debit); journal accounts EODJL01 and EODJL02.
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln, AllowNeg) VALUES
+    ('1', 'EODTD', 'EODTD01', 'INR', 10000, 'N'), ('1', 'EODTD', 'EODTD02', 'INR', 20000, 'N'), ('1', 'EODIN', 'EODINTD', 'INR', 0, 'Y'),
+    ('1', 'EODJL', 'EODJL01', 'INR', 0, 'N'), ('1', 'EODJL', 'EODJL02', 'INR', 0, 'N');
+INSERT INTO DEP_tDepAcctMst (BrID, PrdID, AcctID, DepAmt, IntRate, PeriodDays, MaturityDt, GLHeadID, IntPrdID, IntAcctID, IntGLHeadID) VALUES
+    ('1', 'EODTD', 'EODTD01', 10000, 7.3, 90, '2026-12-15', 'TD001', 'EODIN', 'EODINTD', 'INTEXP'),
+    ('1', 'EODTD', 'EODTD02', 20000, 7.3, 180, '2026-12-20', 'TD001', 'EODIN', 'EODINTD', 'INTEXP');
+-- Standing instructions of the head office due on 2026-12-15: EODSI01 moves 300 from savings
+-- EODSB11 (1000) to EODSB12; EODSI02 moves 250 from EODSB13, which holds only 100. The debit
+-- operation EODSIW checks the balance (BR001), the credit operation EODSID credits the account.
+INSERT INTO SAM_tPrdType (PrdID, PrdType, BalnType) VALUES ('EODSI', 'DEP', 'C');
+INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES ('EODSIW', 'EOD SI Debit', 'EODSI'), ('EODSID', 'EOD SI Credit', 'EODSI');
+INSERT INTO SAM_tOprType (OprID, OprType) VALUES ('EODSIW', 'WDL'), ('EODSID', 'DEP');
+INSERT INTO SAM_tOprHead (OprID, SlNo, GLHeadName, OptnTypeID, MainHead, WaiveAllowed, `Default`) VALUES
+    ('EODSIW', 1, 'Principal', '1', 'Y', 'N', 'Y'), ('EODSID', 1, 'Principal', '1', 'Y', 'N', 'Y');
+INSERT INTO SAM_tOprGLHead (OprID, OptnTypeID, GLHeadID, GLHeadIdCD, VchType) VALUES
+    ('EODSIW', '1', 'SB001', 'D', 'JV'), ('EODSID', '1', 'SB001', 'C', 'JV');
+INSERT INTO SAM_tBusRule (OprID, OprTag, RuleSP) VALUES ('EODSIW', 'NC', 'SAM_sBRChkBaln');
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES
+    ('1', 'EODSI', 'EODSB11', 'INR', 1000), ('1', 'EODSI', 'EODSB12', 'INR', 0), ('1', 'EODSI', 'EODSB13', 'INR', 100);
+INSERT INTO SI_tSettings (SIID, BrID, DrBOID, DrBrID, DrPrdID, DrAcctID, CrBOID, CrBrID, CrPrdID, CrAcctID, TxnAmount, AmtSetlmnt, NextDt) VALUES
+    ('EODSI01', '1', 'EODSIW', '1', 'EODSI', 'EODSB11', 'EODSID', '1', 'EODSI', 'EODSB12', 300, 'TTFR', '2026-12-15'),
+    ('EODSI02', '1', 'EODSIW', '1', 'EODSI', 'EODSB13', 'EODSID', '1', 'EODSI', 'EODSB12', 250, 'TTFR', '2026-12-15');
+-- Pay-outs at branch 3 with the standing instructions' operations: the interest payable EODIP01
+-- (450) is paid whole into savings EODSV01 (type EODINT); the pool EODPOOL (1000) is shared 40 % to
+-- EODMEM1 and 25 % to EODMEM2 (type EODDIV), the rest going to EODRES (EODEXC).
+INSERT INTO SAM_tPayOutType (PayOutTypeID, DrBOID, CrBOID, AmtLdgr, AmtSetlmnt, AmtField) VALUES
+    ('EODINT', 'EODSIW', 'EODSID', 'C', 'TTFR', 'Baln'), ('EODDIV', 'EODSIW', 'EODSID', 'D', 'TTFR', 'Baln'),
+    ('EODEXC', 'EODSIW', 'EODSID', 'C', 'TTFR', 'Baln');
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES
+    ('3', 'EODSI', 'EODIP01', 'INR', 450), ('3', 'EODSI', 'EODSV01', 'INR', 0), ('3', 'EODSI', 'EODPOOL', 'INR', 1000),
+    ('3', 'EODSI', 'EODMEM1', 'INR', 0), ('3', 'EODSI', 'EODMEM2', 'INR', 0), ('3', 'EODSI', 'EODRES', 'INR', 0);
+INSERT INTO SAM_tPayOutAcct (PayOutTypeID, BrID, DrPrdID, DrAcctID, CrBrID, CrPrdID, CrAcctID, CreditPercentage, Excess) VALUES
+    ('EODINT', '3', 'EODSI', 'EODIP01', '3', 'EODSI', 'EODSV01', 0, 'N'),
+    ('EODDIV', '3', 'EODSI', 'EODPOOL', '3', 'EODSI', 'EODMEM1', 40, 'N'), ('EODDIV', '3', 'EODSI', 'EODPOOL', '3', 'EODSI', 'EODMEM2', 25, 'N'),
+    ('EODEXC', '3', 'EODSI', 'EODPOOL', '3', 'EODSI', 'EODRES', 0, 'Y');

@@ -114,24 +114,25 @@ Public Class LedgerPostingTests
     ''' The business row (XMLMain) of one entry for a ledger class, as the dispatch hands it on.
     ''' </summary>
     Private Shared Function Business(ByVal grp As Integer, ByVal opr As String, ByVal prd As String, ByVal acct As String, ByVal amount As Decimal,
-                                     ByVal contraOpr As String, ByVal contraPrd As String, ByVal contraAcct As String, ByVal jv As String) As String
+                                     ByVal contraOpr As String, ByVal contraPrd As String, ByVal contraAcct As String, ByVal jv As String, Optional ByVal ldgr As String = "") As String
         Return "<NewDataSet><Table HdrUnqID=""1"" BrID=""1"" PrdID=""" & prd & """ AcctID=""" & acct & """ OprBrID=""1"" OprID=""" & opr & """ OprType="""" " &
             "BusnsDt=""2026-12-15"" CrtdBy=""ilpuser"" CrtdDt=""2026-12-15"" CshrID=""C1"" CyFK=""INR"" CyID=""INR"" FASTxnID="""" FrmIDH=""N"" " &
             "GrdRecStatus=""I"" InsGrpID=""" & grp & """ InsGrpSlNo=""1"" LstIGrpSlNo=""1"" JVNo=""" & jv & """ Lang=""en-US"" LstApprvdBy="""" LstApprvdDt="""" " &
             "MnLdgr="""" MnLdgrInsGrpID=""0"" MnLdgrInsGrpSlNo=""0"" Narration=""ILP"" Option=""CASH"" ScrID=""ILPSCR"" TokenNo=""0"" TxnSrc=""ILPSCR"" " &
             "TxnAmount=""" & amount & """ TxnBranch=""1"" TxnProduct=""" & contraPrd & """ TxnACNo=""" & contraAcct & """ AOprtnID=""" & contraOpr & """ " &
             "ValueDt=""2026-12-15"" AvailDt=""2026-12-15"" VchType=""CVR"" HeadName=""Principal"" TxnChqDt="""" TxnChqNo="""" TxnDraweeBnk="""" " &
-            "TxnDraweeBrn="""" TxnInFavour="""" CBOChequeType="""" TXTMICRNO="""" /></NewDataSet>"
+            "TxnDraweeBrn="""" TxnInFavour="""" CBOChequeType="""" TXTMICRNO="""" IBTNo="""" Ldgr=""" & ldgr & """ OLedgr=""" & ldgr & """ ActMnLdgr="""" " &
+            "Principal=""" & amount & """ Baln=""Y"" TmpVch=""N"" IsExists=""N"" ShowToHO=""N"" ShowToResBr=""N"" ResEntry=""N"" OrgEntry=""N"" /></NewDataSet>"
     End Function
 
     ''' <summary>
     ''' The settlement row (XMLSetlmt) of that entry: the amount and the contra account.
     ''' </summary>
-    Private Shared Function Settlement(ByVal amount As Decimal, ByVal contraOpr As String, ByVal contraPrd As String, ByVal contraAcct As String) As String
+    Private Shared Function Settlement(ByVal amount As Decimal, ByVal contraOpr As String, ByVal contraPrd As String, ByVal contraAcct As String, Optional ByVal extra As String = "") As String
         Return "<NewDataSet><Table HdrUnqID=""1"" SetlmntID=""CASH"" SetlmntOptnName=""Cash"" SetlmntOptnID=""CASH"" TxnAmount=""" & amount & """ ValueDt=""2026-12-15"" " &
             "AvailDt=""2026-12-15"" Narration=""ILP"" TxnBrID=""1"" TxnPrdID=""" & contraPrd & """ TxnACNo=""" & contraAcct & """ ContraOprtnID=""" & contraOpr & """ " &
-            "TokenNo=""0"" TxnChqNo="""" TxnChqDt="""" TxnDraweeBnk="""" TxnDraweeBrn="""" TxnInFavourof="""" Realised=""N"" RealisedDt="""" FASTxnID="""" " &
-            "GrdRecStatus=""I"" InsGrpSlNo=""1"" MnLdgrInsGrpID=""0"" MnLdgrInsGrpSlNo=""0"" OptnType="""" TXTMICRNO="""" CBOChequeType="""" /></NewDataSet>"
+            "TokenNo=""0"" TxnChqNo="""" TxnChqSlNo="""" TxnChqDt="""" TxnDraweeBnk="""" TxnDraweeBrn="""" TxnInFavourof="""" Realised=""N"" RealisedDt="""" FASTxnID="""" " &
+            "GrdRecStatus=""I"" InsGrpSlNo=""1"" MnLdgrInsGrpID=""0"" MnLdgrInsGrpSlNo=""0"" OptnType="""" TXTMICRNO="""" CBOChequeType="""" InstPost=""N"" Amount=""" & amount & """ " & extra & " /></NewDataSet>"
     End Function
 
     <Fact>
@@ -148,5 +149,149 @@ Public Class LedgerPostingTests
         Assert.Equal(300D, Baln("ILP0005"))
         Assert.Equal(300D, CDec(Browser.Scalar("SELECT DrAmt FROM FAS_tVoucher WHERE TxnID = 'F52001' AND GLHeadID = 'CSH001'")))
         Assert.Equal(300D, CDec(Browser.Scalar("SELECT CrAmt FROM FAS_tVoucher WHERE TxnID = 'F52001' AND GLHeadID = 'SB001'")))
+    End Sub
+    ''' <summary>
+    ''' Each ledger class, as the dispatch picks it, builds its entry and voucher for a credit
+    ''' of 100 paid in cash; posted with the cash leg, the voucher balances.
+    ''' </summary>
+    <Theory>
+    <InlineData("LON", 55001)>
+    <InlineData("INS", 55002)>
+    <InlineData("CUS", 56001)>
+    <InlineData("INT", 57001)>
+    <InlineData("BRS", 53001)>
+    <InlineData("IDH", 58001)>
+    <InlineData("IBT", 59001)>
+    <InlineData("FAM", 54001)>
+    Public Sub EachLedgerClassBuildsAnEntryThatPostsWithTheCashLeg(ByVal ldgr As String, ByVal grp As Integer)
+        Dim acct As String = "ILP" & ldgr & "1"
+        Dim own() As String = LedgerClass(ldgr).FnInsertInstLdgrEntry(UnqID(), OwnBusiness(ldgr, grp, 100), OwnSettlement(ldgr, 100), "Y", "", False)
+        Assert.Equal("-1", own(0))
+        Dim csh() As String = New clsCSHInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), CashBusiness(ldgr, grp, 100), CashSettlement(ldgr, 100), "Y", "", False)
+        Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), csh(1) & own(1), "", csh(2) & own(2), TxnDetail("F" & grp),
+            "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)
+        Assert.Equal({"-1", CStr(grp), "0"}, ret)
+        Assert.Equal(100D, CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = ?", acct)))
+        Assert.Equal(100D, CDec(Browser.Scalar("SELECT CrAmt FROM FAS_tVoucher WHERE TxnID = ? AND GLHeadID = ?", "F" & grp, "GL" & ldgr)))
+    End Sub
+    Private Shared Function LedgerClass(ByVal ldgr As String) As Object
+        Select Case ldgr
+            Case "LON", "INS" : Return New clsLONInstLdgrPosting
+            Case "CUS" : Return New clsCUSInstLdgrPosting
+            Case "INT" : Return New clsINTInstLdgrPosting
+            Case "BRS" : Return New clsBRSInstLdgrPosting
+            Case "IDH" : Return New clsIDHInstLdgrPosting
+            Case "IBT" : Return New clsIBRInstLdgrPosting
+            Case Else : Return New clsDEPInstLdgrPosting
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' The rows of a credit of an amount to account ILP<ledger>1 paid in cash (the own side) and
+    ''' of its cash leg; an IDH entry stands for a deposit and carries its heads in its rows.
+    ''' </summary>
+    Private Shared Function OwnBusiness(ByVal ldgr As String, ByVal grp As Integer, ByVal amount As Decimal, Optional ByVal fasTxn As String = "") As String
+        Return Business(grp, "ILP" & ldgr & "C", "ILP" & ldgr, "ILP" & ldgr & "1", amount, "ILPCIN", "ILPCS", "ILPCSH1", "J" & grp, If(ldgr = "IDH", "DEP", ldgr)).Replace("FASTxnID=""""", "FASTxnID=""" & fasTxn & """")
+    End Function
+
+    Private Shared Function OwnSettlement(ByVal ldgr As String, ByVal amount As Decimal) As String
+        Return Settlement(amount, "ILPCIN", "ILPCS", "ILPCSH1", If(ldgr = "IDH", "GLHeadName=""Principal"" OptnName=""Principal"" OptnID=""GLIDH"" TxnType=""C"" AcctSlNo=""0"" OptnTypeID=""1"" GLHeadID=""GLIDH"" GLHeadIdCD=""C"" VchType=""CVR""", ""))
+    End Function
+
+    Private Shared Function CashBusiness(ByVal ldgr As String, ByVal grp As Integer, ByVal amount As Decimal, Optional ByVal fasTxn As String = "") As String
+        Return Business(grp, "ILPCIN", "ILPCS", "ILPCSH1", amount, "ILP" & ldgr & "C", "ILP" & ldgr, "ILP" & ldgr & "1", "J" & grp).Replace("FASTxnID=""""", "FASTxnID=""" & fasTxn & """")
+    End Function
+
+    Private Shared Function CashSettlement(ByVal ldgr As String, ByVal amount As Decimal) As String
+        Return Settlement(amount, "ILP" & ldgr & "C", "ILP" & ldgr, "ILP" & ldgr & "1")
+    End Function
+
+    ''' <summary>
+    ''' An entry of each ledger class with an approval step is posted unapproved, which moves no
+    ''' balance, then approved through the class: the approved entry takes the place of the
+    ''' unapproved one and posts with a balanced voucher.
+    ''' </summary>
+    <Theory>
+    <InlineData("DEP", 54101)>
+    <InlineData("CUS", 56101)>
+    <InlineData("INT", 57101)>
+    <InlineData("BRS", 53101)>
+    <InlineData("IDH", 58101)>
+    <InlineData("IBT", 59101)>
+    Public Sub EachLedgerClassApprovesAnEntry(ByVal ldgr As String, ByVal grp As Integer)
+        Dim acct As String = "ILP" & ldgr & "1"
+        Dim own() As String = LedgerClass(ldgr).FnInsertInstLdgrEntry(UnqID(), OwnBusiness(ldgr, grp, 30), OwnSettlement(ldgr, 30), "N", "", False)
+        Dim csh() As String = New clsCSHInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), CashBusiness(ldgr, grp, 30), CashSettlement(ldgr, 30), "N", "", False)
+        Assert.Equal({"-1", CStr(grp), "0"}, New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), csh(1) & own(1), "", "", TxnDetail(""),
+            "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False))
+        Dim before As Decimal = CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = ?", acct))
+        Assert.Equal("N", Browser.Scalar("SELECT Approve FROM SAM_tInstLdgrHdr WHERE InsGrpID = ? AND AcctID = ?", grp, acct))
+
+        Dim ownA() As String = LedgerClass(ldgr).FnApproveInstLdgrEntry(UnqID(), OwnBusiness(ldgr, grp, 30, "F" & grp), OwnSettlement(ldgr, 30), "Y", "", False)
+        Assert.Equal("-1", ownA(0))
+        Dim cshA() As String = New clsCSHInstLdgrPosting().FnApproveInstLdgrEntry(UnqID(), CashBusiness(ldgr, grp, 30, "F" & grp), CashSettlement(ldgr, 30), "Y", "", False)
+        Assert.Equal({"-1", CStr(grp), "0"}, New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), cshA(1) & ownA(1), csh(1) & own(1), cshA(2) & ownA(2), TxnDetail("F" & grp),
+            "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False))
+        Assert.Equal(before + 30D, CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = ?", acct)))
+        Assert.Equal(1, CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tInstLdgrHdr WHERE InsGrpID = ? AND AcctID = ? AND Approve = 'Y'", grp, acct)))
+        Assert.Equal(30D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE TxnID = ?", "F" & grp)))
+    End Sub
+    ''' <summary>
+    ''' An unapproved entry of each ledger class with a modify step is modified through the
+    ''' class to a new amount; the modified entry takes the place of the old one.
+    ''' </summary>
+    <Theory>
+    <InlineData("DEP", 54201)>
+    <InlineData("CUS", 56201)>
+    <InlineData("INT", 57201)>
+    <InlineData("BRS", 53201)>
+    <InlineData("IDH", 58201)>
+    <InlineData("IBT", 59201)>
+    Public Sub EachLedgerClassModifiesAnEntry(ByVal ldgr As String, ByVal grp As Integer)
+        Dim acct As String = "ILP" & ldgr & "1"
+        Dim own() As String = LedgerClass(ldgr).FnInsertInstLdgrEntry(UnqID(), OwnBusiness(ldgr, grp, 30), OwnSettlement(ldgr, 30), "N", "", False)
+        Dim csh() As String = New clsCSHInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), CashBusiness(ldgr, grp, 30), CashSettlement(ldgr, 30), "N", "", False)
+        Assert.Equal("-1", New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), csh(1) & own(1), "", "", TxnDetail(""), "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)(0))
+
+        Dim ownM() As String = LedgerClass(ldgr).FnUpdateInstLdgrEntry(UnqID(), OwnBusiness(ldgr, grp, 45), OwnSettlement(ldgr, 45), "N", "", False)
+        Assert.Equal("-1", ownM(0))
+        Dim cshM() As String = New clsCSHInstLdgrPosting().FnUpdateInstLdgrEntry(UnqID(), CashBusiness(ldgr, grp, 45), CashSettlement(ldgr, 45), "N", "", False)
+        Assert.Equal("-1", New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), cshM(1) & ownM(1), csh(1) & own(1), "", TxnDetail(""), "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)(0))
+        Assert.Equal(45D, CDec(Browser.Scalar("SELECT SUM(d.Amount) FROM SAM_tInstLdgrDet d JOIN SAM_tInstLdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.Ldgr = d.Ldgr AND h.TxnID = d.TxnID " &
+                                              "WHERE h.InsGrpID = ? AND h.AcctID = ?", grp, acct)))
+        Assert.Equal(2, CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tInstLdgrHdr WHERE InsGrpID = ?", grp)))
+    End Sub
+    <Fact>
+    Public Sub ALedgerClassReturnsTheBusinessRuleMessageUnlessOverridden()
+        Dim biz As String = Business(54301, "ILPWDL", "ILPSB", "ILP0006", 100, "ILPCOUT", "ILPCS", "ILPCSH1", "J54301", "DEP")
+        Dim ret() As String = New clsDEPInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), biz, Settlement(100, "ILPCOUT", "ILPCS", "ILPCSH1"), "Y", "", False)
+        Assert.Equal("0", ret(0))
+        Assert.Contains("<BRExceptions><MSGID>BR001</MSGID><MSGVALUE>The balance of the account is not enough for this debit.</MSGVALUE>", ret(1))
+        ret = New clsDEPInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), biz, Settlement(100, "ILPCOUT", "ILPCS", "ILPCSH1"), "Y", "", True)
+        Assert.Equal("-1", ret(0))
+        Assert.Contains("AcctID=""ILP0006""", ret(1))
+    End Sub
+    ''' <summary>
+    ''' The ledger XML of one side of a pair, as the screens hand it to the pair posting: the
+    ''' business row as HeaderLdgr and its settlement as DetailLdgr.
+    ''' </summary>
+    Private Shared Function Side(ByVal biz As String, ByVal setl As String) As String
+        Return "<NewDataSet>" & biz.Replace("<NewDataSet><Table ", "<HeaderLdgr ").Replace("</NewDataSet>", "") &
+            setl.Replace("<NewDataSet><Table ", "<DetailLdgr ").Replace("</NewDataSet>", "") & "</NewDataSet>"
+    End Function
+
+    <Fact>
+    Public Sub PostsAnOwnAndOppositeLedgerPairWithItsVoucher()
+        Dim own As String = Side(Business(48001, "ILPCIN", "ILPCS", "ILPCSH1", 60, "ILPDEPC", "ILPDEP", "ILPDEP1", "J48001", "CSH").Replace("FASTxnID=""""", "FASTxnID=""F48001"""), CashSettlement("DEP", 60))
+        Dim opp As String = Side(Business(48001, "ILPDEPC", "ILPDEP", "ILPDEP1", 60, "ILPCIN", "ILPCS", "ILPCSH1", "J48001", "DEP"), OwnSettlement("DEP", 60))
+        Dim before As Decimal = CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = 'ILPDEP1'"))
+        Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), own, opp, "ILPMNU", "ONSCR")
+        Assert.Equal("-1", ret(0))
+        Assert.Equal("48001", ret(1))
+        Assert.Equal(before + 60D, CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = 'ILPDEP1'")))
+        Dim fasTxn As String = CStr(Browser.Scalar("SELECT FASTxnID FROM SAM_tInstLdgrHdr WHERE InsGrpID = 48001 AND Ldgr = 'DEP'"))
+        Assert.Equal("F48001", fasTxn)
+        Assert.Equal(60D, CDec(Browser.Scalar("SELECT SUM(DrAmt) FROM FAS_tVoucher WHERE TxnID = ?", fasTxn)))
+        Assert.Equal(60D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE TxnID = ?", fasTxn)))
     End Sub
 End Class
