@@ -145,7 +145,8 @@ Partial Public Class UL_TxnEnquiry_Rpt
 
     ''' <summary>
     ''' Hands the screen XML of the form to an OM function and takes its answer back: the entity
-    ''' variables, the fields and the messages (StrRtnErrMsg). Returns the OM's status.
+    ''' variables and the fields, kept for the next postback, and the messages (StrRtnErrMsg).
+    ''' Returns the OM's status.
     ''' </summary>
     Private Function FnCallOM(ByVal strFunction As String, Optional ByVal CtlName As String = "", Optional ByVal EventName As String = "") As String
         Dim SAM_31 As String()
@@ -160,6 +161,8 @@ Partial Public Class UL_TxnEnquiry_Rpt
                 SAM_31 = objOMan.FnSetToDB(strXml, blnAllowOverride)
         End Select
         objXmlMsg.FuncGetXMLString(SAM_31(1), ColnEntVar, dsFlds, StrRtnErrMsg, StrDetXmlSchema)
+        AsgnEntColintoStorage()
+        AsgnDsfldsintoSession()
         FnExecuteTask()
         Return SAM_31(0)
     End Function
