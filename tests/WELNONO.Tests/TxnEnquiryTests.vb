@@ -70,6 +70,15 @@ Public Class TxnEnquiryTests
         Assert.DoesNotContain("OpenReport", web.Page)
     End Sub
 
+    <Fact>
+    Public Sub ARoleWithoutTheMenuIsRefusedTheScreen()
+        Dim web As New Browser
+        web.LogIn("enqteller", "Welnono@1")
+        web.Open(TxnEnquiry)
+        Assert.Contains("You are not allowed to open this screen", web.Page)
+        Assert.DoesNotContain("CREDIT</option>", web.Page)
+    End Sub
+
     ''' <summary>
     ''' The screen XML an account enquiry screen hands OM_AccountEnquiry: its entity variables
     ''' and one TBLCONTROL row of the form's fields.
