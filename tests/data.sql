@@ -56,11 +56,6 @@ INSERT INTO FRW_tUnAuth (MnuID, ScrID, ScrMVal, OprBrID, PendLvl, XmlStr, CrtdBy
     ('SAMQRYVW', 'SAMQRYVW', 'Q8KEY', '1', 2, '<SCRXML />', 'admin', ''),
     ('SAMQRYVW', 'Q8SCR', 'Q8GRP', '1', 1, '<SCRXML />', 'admin', '');
 
--- Accounts and their enquiries, customer images
--- An account with no transactions, schedule, cheques or images.
-INSERT INTO CUS_tCusMst (CusID, BrID, CusName) VALUES ('ENQCUS', '1', 'Enquiry Customer');
-INSERT INTO SAM_tAcctMst (BrID, PrdID, AcctID, CusID, OpenDt, Status) VALUES ('1', 'SB', 'ENQ1', 'ENQCUS', CURDATE(), 'A');
-
 -- transaction look-ups
 -- Loan account OW5002 has cheques to present at two branches, OW5003 is paid up, and operation
 -- DPTWO has two settlement options.
@@ -188,3 +183,12 @@ INSERT INTO SAM_tPayOutAcct (PayOutTypeID, BrID, DrPrdID, DrAcctID, CrBrID, CrPr
     ('EODINT', '3', 'EODSI', 'EODIP01', '3', 'EODSI', 'EODSV01', 0, 'N'),
     ('EODDIV', '3', 'EODSI', 'EODPOOL', '3', 'EODSI', 'EODMEM1', 40, 'N'), ('EODDIV', '3', 'EODSI', 'EODPOOL', '3', 'EODSI', 'EODMEM2', 25, 'N'),
     ('EODEXC', '3', 'EODSI', 'EODPOOL', '3', 'EODSI', 'EODRES', 0, 'Y');
+
+-- Accounts and their enquiries, customer images
+-- An account with no transactions, schedule, cheques or images.
+INSERT INTO CUS_tCusMst (CusID, BrID, CusName) VALUES ('ENQCUS', '1', 'Enquiry Customer');
+INSERT INTO SAM_tAcctMst (BrID, PrdID, AcctID, CusID, OpenDt, Status) VALUES ('1', 'SB', 'ENQ1', 'ENQCUS', CURDATE(), 'A');
+-- A teller, whose role has no transaction enquiry.
+INSERT INTO SAM_tUser (UserID, Pwd, PwdStatus, PwdExpDt, UserGroupId, BrID, Lang) VALUES
+    ('enqteller', MD5(CONCAT('Welnono@1', 'YOUR_SALT_HERE')), 'A', DATE_ADD(CURDATE(), INTERVAL 1 YEAR), 'TELLER', '1', 'en-US');
+INSERT INTO SAM_tUserRole (UserID, GrpID) VALUES ('enqteller', 'TELLER');

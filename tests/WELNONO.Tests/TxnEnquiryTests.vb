@@ -36,7 +36,10 @@ Public Class TxnEnquiryTests
         Assert.Contains("<td>T0003</td>", found)
         Assert.DoesNotContain("<td>T0001</td>", found)
         Assert.DoesNotContain("<td>T0004</td>", found)
-        found = Toolbar(web, "E", "CHKTdyTxn", "", "TTDStrtDt", Date.Today.AddDays(-40).ToString("dd/MM/yyyy"), "TTDEndDt", Date.Today.AddDays(-5).ToString("dd/MM/yyyy"), "CBOCrDr", "D")
+        Assert.Contains("name=""TTDStrtDt"" disabled=""disabled""", web.Page)
+        web.Submit("CHKTdyTxn", "", "__EVENTTARGET", "CHKTdyTxn")
+        found = Toolbar(web, "E", "TTDStrtDt", Date.Today.AddDays(-40).ToString("dd/MM/yyyy"), "TTDEndDt", Date.Today.AddDays(-5).ToString("dd/MM/yyyy"), "CBOCrDr", "D")
+        Assert.DoesNotContain("name=""TTDStrtDt"" disabled=""disabled""", found)
         Assert.Contains("<td>T0002</td>", found)
         Assert.DoesNotContain("<td>T0001</td>", found)
         Assert.Contains("<td>T0004</td>", Toolbar(web, "E", "CHKTdyTxn", "on", "CHKUnauthTxns", "on"))
@@ -65,6 +68,15 @@ Public Class TxnEnquiryTests
         Toolbar(web, "P", "TTNLowAmt", "500", "TTNUpAmt", "100")
         Assert.Contains("Upper Amount should not be less than Lower Amt", web.Page)
         Assert.DoesNotContain("OpenReport", web.Page)
+    End Sub
+
+    <Fact>
+    Public Sub ARoleWithoutTheMenuIsRefusedTheScreen()
+        Dim web As New Browser
+        web.LogIn("enqteller", "Welnono@1")
+        web.Open(TxnEnquiry)
+        Assert.Contains("You are not allowed to open this screen", web.Page)
+        Assert.DoesNotContain("CREDIT</option>", web.Page)
     End Sub
 
     ''' <summary>
