@@ -249,12 +249,12 @@ BEGIN
      WHERE OprID = p_OprID AND SetlmntID = p_SetlmntID AND (MnuID IS NULL OR MnuID = p_MnuID) AND UIMap = 'Y';
 END //
 
--- The general-ledger heads of the operation, in order; they are the same for each of its options
--- (p_SetlmntID '' for all).
+-- The general-ledger heads of the operation, in order, with the general-ledger head each posts to;
+-- they are the same for each of its options (p_SetlmntID '' for all).
 CREATE OR REPLACE PROCEDURE SAM_sSelOprsOptions(IN p_OprID VARCHAR(10), IN p_SetlmntID VARCHAR(10))
 BEGIN
-    SELECT h.GLHeadName, h.OptnTypeID, h.MainHead, h.WaiveAllowed, h.`Default`
-      FROM SAM_tOprHead h
+    SELECT h.GLHeadName, h.OptnTypeID, h.MainHead, h.WaiveAllowed, h.`Default`, h.GLHeadName AS OptnType, g.GLHeadID, g.GLHeadIdCD, g.VchType
+      FROM SAM_tOprHead h LEFT JOIN SAM_tOprGLHead g ON g.OprID = h.OprID AND g.OptnTypeID = h.OptnTypeID
      WHERE h.OprID = p_OprID
        AND (IFNULL(p_SetlmntID, '') = '' OR EXISTS (SELECT 1 FROM SAM_tOprSetlmnt s WHERE s.OprID = p_OprID AND s.SetlmntID = p_SetlmntID))
      ORDER BY h.SlNo;
@@ -485,7 +485,8 @@ BEGIN
 END //
 
 -- Business rule BR001: the entries of the ledger XML read into tmp_LdgrHdr/tmp_LdgrDet take an
--- account that may not go below zero below its balance. One row per account that breaks it.
+-- account that may not go below zero below its balance (kept on the side of its product's
+-- BalnType: credits raise a credit-side balance, debits a debit-side one). One row per account that breaks it.
 CREATE OR REPLACE PROCEDURE SAM_sLdgrBalnBreach()
 BEGIN
     SELECT 'BR001' AS MsgID, a.BrID, a.PrdID, a.AcctID
@@ -493,7 +494,8 @@ BEGIN
               FROM tmp_LdgrHdr h JOIN tmp_LdgrDet d ON d.TxnID = h.TxnID AND d.Ldgr = h.Ldgr
              GROUP BY h.BrID, h.PrdID, h.AcctID) t
       JOIN SAM_tInstAcct a ON a.BrID = t.BrID AND a.PrdID = t.PrdID AND a.AcctID = t.AcctID
-     WHERE a.AllowNeg = 'N' AND a.Baln + t.Net < 0;
+      LEFT JOIN SAM_tPrdType p ON p.PrdID = a.PrdID
+     WHERE a.AllowNeg = 'N' AND a.Baln + t.Net * IF(p.BalnType = 'D', -1, 1) < 0;
 END //
 
 -- The business rule check of FnBrValidation for BR001, on the operation's XML.
@@ -517,7 +519,8 @@ BEGIN
               FROM tmp_LdgrHdr h JOIN tmp_LdgrDet d ON d.TxnID = h.TxnID AND d.Ldgr = h.Ldgr
              WHERE h.Approve = 'Y'
              GROUP BY h.BrID, h.PrdID, h.AcctID) t ON a.BrID = t.BrID AND a.PrdID = t.PrdID AND a.AcctID = t.AcctID
-       SET a.Baln = a.Baln + p_Sign * t.Net, a.RVersion = a.RVersion + 1;
+      LEFT JOIN SAM_tPrdType p ON p.PrdID = a.PrdID
+       SET a.Baln = a.Baln + p_Sign * t.Net * IF(p.BalnType = 'D', -1, 1), a.RVersion = a.RVersion + 1;
 END //
 
 -- Posts the entries of a ledger XML after taking out those of the delete XML (by group and
@@ -543,7 +546,8 @@ proc: BEGIN
                   FROM tmp_LdgrHdr h JOIN tmp_LdgrDet d ON d.TxnID = h.TxnID AND d.Ldgr = h.Ldgr
                  GROUP BY h.BrID, h.PrdID, h.AcctID) t
           JOIN SAM_tInstAcct a ON a.BrID = t.BrID AND a.PrdID = t.PrdID AND a.AcctID = t.AcctID
-         WHERE a.AllowNeg = 'N' AND a.Baln + t.Net < 0;
+          LEFT JOIN SAM_tPrdType p ON p.PrdID = a.PrdID
+         WHERE a.AllowNeg = 'N' AND a.Baln + t.Net * IF(p.BalnType = 'D', -1, 1) < 0;
         IF v_Breach IS NOT NULL THEN
             SELECT '0' AS Status, v_Breach AS MsgCode;
             LEAVE proc;
@@ -657,10 +661,21 @@ BEGIN
 END //
 
 -- The general-ledger heads an operation posts to (the same for each of its options).
+CREATE OR REPLACE PROCEDURE SAM_sGetGLHeadDetl(IN p_OprID VARCHAR(10), IN p_SetlmntID VARCHAR(10), IN p_PrdID VARCHAR(10))
+BEGIN
+    SELECT h.GLHeadName, h.GLHeadName AS OptnType, h.OptnTypeID, g.GLHeadID, g.GLHeadIdCD, g.VchType
+      FROM SAM_tOprHead h JOIN SAM_tOprGLHead g ON g.OprID = h.OprID AND g.OptnTypeID = h.OptnTypeID
+     WHERE h.OprID = p_OprID
+     ORDER BY h.SlNo;
+END //
+
+-- The settlement side of an operation's heads: for each head, the general-ledger head of the
+-- option it is settled by, on the other side.
 CREATE OR REPLACE PROCEDURE SAM_sSelGLHeadDetls(IN p_OprID VARCHAR(10), IN p_SetlmntID VARCHAR(10), IN p_PrdID VARCHAR(10))
 BEGIN
-    SELECT h.GLHeadName, h.OptnTypeID, g.GLHeadID, g.GLHeadIdCD, g.VchType
+    SELECT h.GLHeadName, h.GLHeadName AS OptnType, h.OptnTypeID, s.GLHeadID, IF(g.GLHeadIdCD = 'C', 'D', 'C') AS GLHeadIdCD, s.VchType
       FROM SAM_tOprHead h JOIN SAM_tOprGLHead g ON g.OprID = h.OprID AND g.OptnTypeID = h.OptnTypeID
+      JOIN SAM_tSetlmntOptn s ON s.SetlmntID = p_SetlmntID
      WHERE h.OprID = p_OprID
      ORDER BY h.SlNo;
 END //

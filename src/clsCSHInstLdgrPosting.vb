@@ -1542,9 +1542,9 @@ Partial Public Class clsCSHInstLdgrPosting
     End Function
 
     ''' <summary>
-    ''' The general-ledger heads that an operation and option post to, for a product when one
-    ''' is given (SAM_sSelGLHeadDetls): "-1" and the XML of their rows (GLHeadName, OptnTypeID,
-    ''' GLHeadID, GLHeadIdCD).
+    ''' The settlement side of an operation's heads: the general-ledger head of the option, on
+    ''' the other side of each head (SAM_sSelGLHeadDetls): "-1" and the XML of their rows
+    ''' (GLHeadName, OptnTypeID, GLHeadID, GLHeadIdCD).
     ''' </summary>
     Private Function Fn_SAM_sSelGLHeadDetls(ByVal strUniqueID As String, ByVal strOprID As String, ByVal StrSetlmntID As String, ByVal strPrdID As String) As String()
         colParam = New Collection

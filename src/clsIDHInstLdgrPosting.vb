@@ -1659,16 +1659,16 @@ Partial Public Class clsIDHInstLdgrPosting
     End Function
 
     ''' <summary>
-    ''' The general-ledger heads that an operation and option post to, for a product when one
-    ''' is given (SAM_sSelGLHeadDetls): "-1" and the XML of their rows (GLHeadName, OptnTypeID,
-    ''' GLHeadID, GLHeadIdCD).
+    ''' The general-ledger heads that an operation posts to, for a product when one is given
+    ''' (SAM_sGetGLHeadDetl): "-1" and the XML of their rows (GLHeadName, OptnTypeID, GLHeadID,
+    ''' GLHeadIdCD).
     ''' </summary>
     Private Function FnGetGLHeadDetl(ByVal strUniqueID As String, ByVal strOprID As String, ByVal StrSetlmntID As String, ByVal strPrdID As String) As String()
         colParam = New Collection
         colParam.Add(strOprID)
         colParam.Add(StrSetlmntID)
         colParam.Add(strPrdID)
-        Return New String() {"-1", objTxn.FuncSPRtnDS(strUniqueID, "SAM_sSelGLHeadDetls", colParam).GetXml()}
+        Return New String() {"-1", objTxn.FuncSPRtnDS(strUniqueID, "SAM_sGetGLHeadDetl", colParam).GetXml()}
     End Function
 
     ''' <summary>

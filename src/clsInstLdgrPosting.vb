@@ -512,8 +512,8 @@ Partial Public Class clsInstLdgrPosting
     End Function
 
     ''' <summary>
-    ''' The general-ledger heads of an operation and option (SAM_sSelGLHeadDetls): "-1" and
-    ''' the XML of their rows.
+    ''' The settlement side of an operation's heads: the general-ledger head of the option, on
+    ''' the other side of each head (SAM_sSelGLHeadDetls): "-1" and the XML of their rows.
     ''' </summary>
     Private Function Fn_SAM_sSelGLHeadDetls(ByVal strUnqID As String, ByVal strOprID As String, ByVal strSetlmntID As String, ByVal strPrdID As String) As String()
         Return FnRtnXml(strUnqID, "SAM_sSelGLHeadDetls", strOprID, strSetlmntID, strPrdID)

@@ -72,3 +72,8 @@ INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln, AllowNeg) VALUES
 -- A withdrawal is checked against business rule BR001 (the balance) before it is posted.
 INSERT INTO SAM_tBusRule (OprID, OprTag, RuleSP) VALUES ('ILPWDL', NULL, 'SAM_sBRChkBaln');
 INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES ('1', 'ILPSB', 'ILP0006', 'INR', 20);
+INSERT INTO SAM_tOprSetlmnt (OprID, SetlmntID, BrID, MnuID) VALUES ('ILPCIN', 'CASH', NULL, NULL), ('ILPDEPC', 'CASH', NULL, NULL);
+INSERT INTO CSH_tCashAcct (BrID, CshrID, CyID, AcctID, PrdID) VALUES ('1', 'C1', 'INR', 'ILPCSH1', 'ILPCS');
+INSERT INTO SAM_tSetlmntOptn (SetlmntID, SetlmntName, GLHeadIdCD, GLHeadID, GLHeadGrp, AutoCr, IDHID, VchType) VALUES
+    ('TCSH', 'Teller Cash', 'GL', 'CSH001', 'CSHINFO', 'Y', 'N', 'CVR');
+INSERT INTO SAM_tOprSetlmnt (OprID, SetlmntID, BrID, MnuID) VALUES ('ILPDEPC', 'TCSH', NULL, NULL);

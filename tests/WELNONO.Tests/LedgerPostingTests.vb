@@ -137,7 +137,7 @@ Public Class LedgerPostingTests
 
     <Fact>
     Public Sub CashAndDepositLedgersBuildAPairThatPostsWithABalancedVoucher()
-        Dim csh() As String = New clsCSHInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Business(52001, "ILPCIN", "ILPCS", "ILPCSH1", 300, "ILPDEP", "ILPSB", "ILP0005", "J52001"),
+        Dim csh() As String = New clsCSHInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Business(52001, "ILPDEP", "ILPCS", "ILPCSH1", 300, "ILPDEP", "ILPSB", "ILP0005", "J52001"),
             Settlement(300, "ILPDEP", "ILPSB", "ILP0005"), "Y", "", False)
         Assert.Equal("-1", csh(0))
         Dim dep() As String = New clsDEPInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Business(52001, "ILPDEP", "ILPSB", "ILP0005", 300, "ILPCIN", "ILPCS", "ILPCSH1", "J52001"),
@@ -171,7 +171,7 @@ Public Class LedgerPostingTests
         Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), csh(1) & own(1), "", csh(2) & own(2), TxnDetail("F" & grp),
             "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)
         Assert.Equal({"-1", CStr(grp), "0"}, ret)
-        Assert.Equal(100D, CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = ?", acct)))
+        Assert.Equal(If(ldgr = "LON" Or ldgr = "INS", -100D, 100D), CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = ?", acct)))
         Assert.Equal(100D, CDec(Browser.Scalar("SELECT CrAmt FROM FAS_tVoucher WHERE TxnID = ? AND GLHeadID = ?", "F" & grp, "GL" & ldgr)))
     End Sub
     Private Shared Function LedgerClass(ByVal ldgr As String) As Object
@@ -199,7 +199,7 @@ Public Class LedgerPostingTests
     End Function
 
     Private Shared Function CashBusiness(ByVal ldgr As String, ByVal grp As Integer, ByVal amount As Decimal, Optional ByVal fasTxn As String = "") As String
-        Return Business(grp, "ILPCIN", "ILPCS", "ILPCSH1", amount, "ILP" & ldgr & "C", "ILP" & ldgr, "ILP" & ldgr & "1", "J" & grp).Replace("FASTxnID=""""", "FASTxnID=""" & fasTxn & """")
+        Return Business(grp, "ILP" & ldgr & "C", "ILPCS", "ILPCSH1", amount, "ILP" & ldgr & "C", "ILP" & ldgr, "ILP" & ldgr & "1", "J" & grp).Replace("FASTxnID=""""", "FASTxnID=""" & fasTxn & """")
     End Function
 
     Private Shared Function CashSettlement(ByVal ldgr As String, ByVal amount As Decimal) As String
@@ -282,7 +282,7 @@ Public Class LedgerPostingTests
 
     <Fact>
     Public Sub PostsAnOwnAndOppositeLedgerPairWithItsVoucher()
-        Dim own As String = Side(Business(48001, "ILPCIN", "ILPCS", "ILPCSH1", 60, "ILPDEPC", "ILPDEP", "ILPDEP1", "J48001", "CSH").Replace("FASTxnID=""""", "FASTxnID=""F48001"""), CashSettlement("DEP", 60))
+        Dim own As String = Side(Business(48001, "ILPDEPC", "ILPCS", "ILPCSH1", 60, "ILPDEPC", "ILPDEP", "ILPDEP1", "J48001", "CSH").Replace("FASTxnID=""""", "FASTxnID=""F48001"""), CashSettlement("DEP", 60))
         Dim opp As String = Side(Business(48001, "ILPDEPC", "ILPDEP", "ILPDEP1", 60, "ILPCIN", "ILPCS", "ILPCSH1", "J48001", "DEP"), OwnSettlement("DEP", 60))
         Dim before As Decimal = CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = 'ILPDEP1'"))
         Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), own, opp, "ILPMNU", "ONSCR")
@@ -293,5 +293,31 @@ Public Class LedgerPostingTests
         Assert.Equal("F48001", fasTxn)
         Assert.Equal(60D, CDec(Browser.Scalar("SELECT SUM(DrAmt) FROM FAS_tVoucher WHERE TxnID = ?", fasTxn)))
         Assert.Equal(60D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE TxnID = ?", fasTxn)))
+    End Sub
+    ''' <summary>
+    ''' The screen XML of a posting on main ledger ldgr: the session values, the ledger table
+    ''' of the screen and TBLCONTROL with the business-option rows (BOXML).
+    ''' </summary>
+    Private Shared Function ScreenXml(ByVal ldgr As String, ByVal opr As String, ByVal boRows As String, ByVal busnColumns As String) As String
+        Return "<SCRXML><ENTITY><EVBRID>1</EVBRID><evUsrId>ilpuser</evUsrId><evMnuId>ILPMNU</evMnuId><evLogDt>2026-12-15</evLogDt>" &
+            "<evUsrBrwLang>en-US</evUsrBrwLang><EVBUSNSDT>2026-12-15</EVBUSNSDT><evOprtnTag>N</evOprtnTag></ENTITY><DATA><NewDataSet>" &
+            "<" & ldgr & "_tInstLdgrHdr><OprID>" & opr & "</OprID><InsGrpID>0</InsGrpID></" & ldgr & "_tInstLdgrHdr><TBLCONTROL><BOXML>" &
+            Security.SecurityElement.Escape("<NewDataSet>" & boRows & "</NewDataSet>") & "</BOXML><ActualApp></ActualApp><DeletedRec></DeletedRec>" &
+            "<CHKForIDH>N</CHKForIDH><TxnSrc>ILPSCR</TxnSrc><BusnColumns>" & busnColumns & "</BusnColumns><BusnHdnColumns></BusnHdnColumns></TBLCONTROL>" &
+            "</NewDataSet></DATA><ERRMSG></ERRMSG></SCRXML>"
+    End Function
+
+    <Fact>
+    Public Sub PostsFromTheScreenBusinessOptions()
+        Dim bo As String = Business(0, "ILPDEPC", "ILPDEP", "ILPDEP1", 70, "ILPDEPC", "ILPDEP", "ILPDEP1", "J48101", "CSH").Replace("Option=""CASH""", "Option=""TCSH""").Replace("<NewDataSet><Table ", "<Table TxnID="""" IsIDH=""N"" TxnJVNo=""J48101"" PKID=""1"" AutoCr=""Y"" Cash=""70"" ").Replace("</NewDataSet>", "")
+        Dim before As Decimal = CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = 'ILPCSH1'"))
+        Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), ScreenXml("CSH", "ILPDEPC", bo, "BrID,PrdID,AcctID,OprID,OprBrID,CshrID"), "CSH", "CSH", False)
+        Assert.Equal("-1", ret(0))
+        Dim grp As String = ret(1)
+        Assert.Equal(before + 70D, CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = 'ILPCSH1'")))
+        Assert.Equal("C", Browser.Scalar("SELECT d.TxnType FROM SAM_tInstLdgrDet d JOIN SAM_tInstLdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.Ldgr = d.Ldgr AND h.TxnID = d.TxnID " &
+                                         "WHERE h.InsGrpID = ? AND h.AcctID = 'ILPDEP1' AND d.Amount = 70", grp))
+        Assert.Equal(70D, CDec(Browser.Scalar("SELECT DrAmt FROM FAS_tVoucher WHERE TxnID = ? AND VchNo = 'J48101' AND GLHeadID = 'CSH001'", grp)))
+        Assert.Equal(70D, CDec(Browser.Scalar("SELECT CrAmt FROM FAS_tVoucher WHERE TxnID = ? AND VchNo = 'J48101' AND GLHeadID = 'GLDEP'", grp)))
     End Sub
 End Class
