@@ -523,8 +523,8 @@ BEGIN
        SET a.Baln = a.Baln + p_Sign * t.Net * IF(p.BalnType = 'D', -1, 1), a.RVersion = a.RVersion + 1;
 END //
 
--- Posts the entries of a ledger XML after taking out those of the delete XML (by group and
--- transaction). Status '-1', or '0' and the code of the business rule broken (BR001) when
+-- Posts the entries of a ledger XML after taking out those of the delete XML (by group, ledger and
+-- transaction); an entry already posted under the same keys is replaced. Status '-1', or '0' and the code of the business rule broken (BR001) when
 -- p_AllowOverride is 0; nothing is written then.
 CREATE OR REPLACE PROCEDURE SAM_sInstLdgrPost(IN p_Xml LONGTEXT, IN p_DelXml LONGTEXT, IN p_AllowOverride INT)
 proc: BEGIN
@@ -553,6 +553,30 @@ proc: BEGIN
             LEAVE proc;
         END IF;
     END IF;
+    -- An entry that comes without its transaction (an approval) is the waiting entry of its group
+    -- on the same account and ledger.
+    UPDATE tmp_LdgrDet d JOIN tmp_LdgrHdr h ON h.TxnID = d.TxnID AND h.Ldgr = d.Ldgr
+      JOIN SAM_tInstLdgrHdr s ON s.InsGrpID = h.InsGrpID AND s.Ldgr = h.Ldgr AND s.BrID = h.BrID AND s.PrdID = h.PrdID AND s.AcctID = h.AcctID AND s.Approve = 'N'
+       SET d.TxnID = s.TxnID
+     WHERE TRIM(h.TxnID) = '';
+    UPDATE tmp_LdgrHdr h
+      JOIN SAM_tInstLdgrHdr s ON s.InsGrpID = h.InsGrpID AND s.Ldgr = h.Ldgr AND s.BrID = h.BrID AND s.PrdID = h.PrdID AND s.AcctID = h.AcctID AND s.Approve = 'N'
+       SET h.TxnID = s.TxnID
+     WHERE TRIM(h.TxnID) = '';
+    -- An entry posted again (an approval, a modification) takes the place of the one already there.
+    DROP TEMPORARY TABLE IF EXISTS tmp_LdgrOld;
+    CREATE TEMPORARY TABLE tmp_LdgrOld AS
+    SELECT s.InsGrpID, s.Ldgr, s.TxnID, s.BrID, s.PrdID, s.AcctID, s.Approve
+      FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrHdr h ON h.InsGrpID = s.InsGrpID AND h.Ldgr = s.Ldgr AND h.TxnID = s.TxnID;
+    UPDATE SAM_tInstAcct a
+      JOIN (SELECT o.BrID, o.PrdID, o.AcctID, SUM(IF(d.TxnType = 'C', d.Amount, -d.Amount)) AS Net
+              FROM tmp_LdgrOld o JOIN SAM_tInstLdgrDet d ON d.InsGrpID = o.InsGrpID AND d.Ldgr = o.Ldgr AND d.TxnID = o.TxnID
+             WHERE o.Approve = 'Y'
+             GROUP BY o.BrID, o.PrdID, o.AcctID) t ON a.BrID = t.BrID AND a.PrdID = t.PrdID AND a.AcctID = t.AcctID
+      LEFT JOIN SAM_tPrdType p ON p.PrdID = a.PrdID
+       SET a.Baln = a.Baln - t.Net * IF(p.BalnType = 'D', -1, 1);
+    DELETE d FROM SAM_tInstLdgrDet d JOIN tmp_LdgrOld o ON o.InsGrpID = d.InsGrpID AND o.Ldgr = d.Ldgr AND o.TxnID = d.TxnID;
+    DELETE s FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrOld o ON o.InsGrpID = s.InsGrpID AND o.Ldgr = s.Ldgr AND o.TxnID = s.TxnID;
     INSERT INTO SAM_tInstLdgrHdr (InsGrpID, TxnID, Ldgr, BrID, PrdID, AcctID, OprBrID, OprID, OprType, BusnsDt, CyID, JVNo, FASTxnID,
                                   Approve, CrtdBy, CrtdDt, LstApprvdBy, LstApprvdDt)
     SELECT InsGrpID, TxnID, Ldgr, BrID, PrdID, AcctID, OprBrID, OprID, OprType, BusnsDt, CyID, JVNo, FASTxnID, IF(Approve = 'Y', 'Y', 'N'),

@@ -77,3 +77,5 @@ INSERT INTO CSH_tCashAcct (BrID, CshrID, CyID, AcctID, PrdID) VALUES ('1', 'C1',
 INSERT INTO SAM_tSetlmntOptn (SetlmntID, SetlmntName, GLHeadIdCD, GLHeadID, GLHeadGrp, AutoCr, IDHID, VchType) VALUES
     ('TCSH', 'Teller Cash', 'GL', 'CSH001', 'CSHINFO', 'Y', 'N', 'CVR');
 INSERT INTO SAM_tOprSetlmnt (OprID, SetlmntID, BrID, MnuID) VALUES ('ILPDEPC', 'TCSH', NULL, NULL);
+-- On menu ILPAPR a deposit waits for one approval.
+INSERT INTO SAM_tApprvLvl (ScrID, OprID, BrID, ApprvLvl, GrpID) VALUES ('ILPAPR', 'ILPDEPC', '1', 1, 'ADMIN');

@@ -298,11 +298,12 @@ Public Class LedgerPostingTests
     ''' The screen XML of a posting on main ledger ldgr: the session values, the ledger table
     ''' of the screen and TBLCONTROL with the business-option rows (BOXML).
     ''' </summary>
-    Private Shared Function ScreenXml(ByVal ldgr As String, ByVal opr As String, ByVal boRows As String, ByVal busnColumns As String) As String
-        Return "<SCRXML><ENTITY><EVBRID>1</EVBRID><evUsrId>ilpuser</evUsrId><evMnuId>ILPMNU</evMnuId><evLogDt>2026-12-15</evLogDt>" &
+    Private Shared Function ScreenXml(ByVal ldgr As String, ByVal opr As String, ByVal boRows As String, ByVal busnColumns As String,
+                                      Optional ByVal mnu As String = "ILPMNU", Optional ByVal grp As String = "0", Optional ByVal deleted As String = "") As String
+        Return "<SCRXML><ENTITY><EVBRID>1</EVBRID><evUsrId>ilpuser</evUsrId><evMnuId>" & mnu & "</evMnuId><evLogDt>2026-12-15</evLogDt>" &
             "<evUsrBrwLang>en-US</evUsrBrwLang><EVBUSNSDT>2026-12-15</EVBUSNSDT><evOprtnTag>N</evOprtnTag></ENTITY><DATA><NewDataSet>" &
-            "<" & ldgr & "_tInstLdgrHdr><OprID>" & opr & "</OprID><InsGrpID>0</InsGrpID></" & ldgr & "_tInstLdgrHdr><TBLCONTROL><BOXML>" &
-            Security.SecurityElement.Escape("<NewDataSet>" & boRows & "</NewDataSet>") & "</BOXML><ActualApp></ActualApp><DeletedRec></DeletedRec>" &
+            "<" & ldgr & "_tInstLdgrHdr><OprID>" & opr & "</OprID><InsGrpID>" & grp & "</InsGrpID></" & ldgr & "_tInstLdgrHdr><TBLCONTROL><BOXML>" &
+            Security.SecurityElement.Escape("<NewDataSet>" & boRows & "</NewDataSet>") & "</BOXML><ActualApp></ActualApp><DeletedRec>" & Security.SecurityElement.Escape(deleted) & "</DeletedRec>" &
             "<CHKForIDH>N</CHKForIDH><TxnSrc>ILPSCR</TxnSrc><BusnColumns>" & busnColumns & "</BusnColumns><BusnHdnColumns></BusnHdnColumns></TBLCONTROL>" &
             "</NewDataSet></DATA><ERRMSG></ERRMSG></SCRXML>"
     End Function
@@ -319,5 +320,27 @@ Public Class LedgerPostingTests
                                          "WHERE h.InsGrpID = ? AND h.AcctID = 'ILPDEP1' AND d.Amount = 70", grp))
         Assert.Equal(70D, CDec(Browser.Scalar("SELECT DrAmt FROM FAS_tVoucher WHERE TxnID = ? AND VchNo = 'J48101' AND GLHeadID = 'CSH001'", grp)))
         Assert.Equal(70D, CDec(Browser.Scalar("SELECT CrAmt FROM FAS_tVoucher WHERE TxnID = ? AND VchNo = 'J48101' AND GLHeadID = 'GLDEP'", grp)))
+    End Sub
+    Private Shared Function ScreenBO(ByVal amount As Decimal, ByVal jv As String, Optional ByVal txn As String = "", Optional ByVal status As String = "I") As String
+        Return Business(0, "ILPDEPC", "ILPDEP", "ILPDEP1", amount, "ILPDEPC", "ILPDEP", "ILPDEP1", jv, "CSH").Replace("Option=""CASH""", "Option=""TCSH""").Replace("GrdRecStatus=""I""", "GrdRecStatus=""" & status & """").Replace("<NewDataSet><Table ", "<Table TxnID=""" & txn & """ IsIDH=""N"" TxnJVNo=""" & jv & """ PKID=""1"" AutoCr=""Y"" ").Replace("</NewDataSet>", "")
+    End Function
+
+    <Fact>
+    Public Sub ApprovesAnEntryPostedFromTheScreen()
+        Dim ilp As New clsInstLdgrPosting
+        Dim ret() As String = ilp.FnInsertInstLdgrEntry(UnqID(), ScreenXml("CSH", "ILPDEPC", ScreenBO(80, "J50001"), "BrID,PrdID,AcctID,OprID,OprBrID,CshrID", "ILPAPR"), "CSH", "CSH", False)
+        Assert.Equal("-1", ret(0))
+        Dim grp As String = ret(1)
+        Assert.Equal(2, CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tInstLdgrHdr WHERE InsGrpID = ? AND Approve = 'N'", grp)))
+        Dim before As Decimal = CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = 'ILPDEP1'"))
+        Dim txn As String = CStr(Browser.Scalar("SELECT TxnID FROM SAM_tInstLdgrHdr WHERE InsGrpID = ? AND Ldgr = 'CSH'", grp))
+
+        ret = New clsInstLdgrPosting().FnApproveInstLdgrEntry(UnqID(), ScreenXml("CSH", "ILPDEPC", ScreenBO(80, "J50001", txn, "A"), "BrID,PrdID,AcctID,OprID,OprBrID,CshrID", "ILPAPR", grp), "CSH", "CSH", False)
+        Assert.Equal("-1", ret(0))
+        Assert.Equal(grp, ret(1))
+        Assert.Equal(before + 80D, CDec(Browser.Scalar("SELECT Baln FROM SAM_tInstAcct WHERE AcctID = 'ILPDEP1'")))
+        Assert.Equal(0, CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tInstLdgrHdr WHERE InsGrpID = ? AND Approve = 'N'", grp)))
+        Assert.Equal(80D, CDec(Browser.Scalar("SELECT SUM(DrAmt) FROM FAS_tVoucher WHERE VchNo = 'J50001' AND GLHeadID = 'CSH001'")))
+        Assert.Equal(80D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE VchNo = 'J50001' AND GLHeadID = 'GLDEP'")))
     End Sub
 End Class
