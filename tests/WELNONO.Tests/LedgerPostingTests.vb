@@ -343,4 +343,16 @@ Public Class LedgerPostingTests
         Assert.Equal(80D, CDec(Browser.Scalar("SELECT SUM(DrAmt) FROM FAS_tVoucher WHERE VchNo = 'J50001' AND GLHeadID = 'CSH001'")))
         Assert.Equal(80D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE VchNo = 'J50001' AND GLHeadID = 'GLDEP'")))
     End Sub
+    <Fact>
+    Public Sub ModifiesAnEntryPostedFromTheScreen()
+        Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), ScreenXml("CSH", "ILPDEPC", ScreenBO(40, "J49001"), "BrID,PrdID,AcctID,OprID,OprBrID,CshrID", "ILPAPR"), "CSH", "CSH", False)
+        Dim grp As String = ret(1)
+        Dim txn As String = CStr(Browser.Scalar("SELECT TxnID FROM SAM_tInstLdgrHdr WHERE InsGrpID = ? AND Ldgr = 'CSH'", grp))
+
+        ret = New clsInstLdgrPosting().FnUpdateInstLdgrEntry(UnqID(), ScreenXml("CSH", "ILPDEPC", ScreenBO(95, "J49001", txn, "M"), "BrID,PrdID,AcctID,OprID,OprBrID,CshrID", "ILPAPR", grp), "CSH", "CSH", False)
+        Assert.Equal("-1", ret(0))
+        Assert.Equal(2, CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tInstLdgrHdr WHERE InsGrpID = ?", grp)))
+        Assert.Equal(190D, CDec(Browser.Scalar("SELECT SUM(Amount) FROM SAM_tInstLdgrDet WHERE InsGrpID = ?", grp)))
+        Assert.Equal(0, CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tInstLdgrHdr WHERE InsGrpID = ? AND Approve = 'Y'", grp)))
+    End Sub
 End Class
