@@ -1573,9 +1573,8 @@ FnRtn:
     End Function
 
     ''' <summary>
-    ''' The general-ledger heads that an operation posts to, for a product when one is given
-    ''' (SAM_sGetGLHeadDetl): "-1" and the XML of their rows (GLHeadName, OptnTypeID, GLHeadID,
-    ''' GLHeadIdCD).
+    ''' The general-ledger heads that an operation posts to (SAM_sGetGLHeadDetl): "-1" and the
+    ''' XML of their rows (GLHeadName, OptnType, OptnTypeID, GLHeadID, GLHeadIdCD, VchType).
     ''' </summary>
     Private Function FnGetGLHeadDetl(ByVal strUniqueID As String, ByVal strOprID As String, ByVal StrSetlmntID As String, ByVal strPrdID As String) As String()
         colParam = New Collection
