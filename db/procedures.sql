@@ -249,12 +249,12 @@ BEGIN
      WHERE OprID = p_OprID AND SetlmntID = p_SetlmntID AND (MnuID IS NULL OR MnuID = p_MnuID) AND UIMap = 'Y';
 END //
 
--- The general-ledger heads of the operation, in order; they are the same for each of its options
--- (p_SetlmntID '' for all).
+-- The general-ledger heads of the operation, in order, with the general-ledger head each posts to;
+-- they are the same for each of its options (p_SetlmntID '' for all).
 CREATE OR REPLACE PROCEDURE SAM_sSelOprsOptions(IN p_OprID VARCHAR(10), IN p_SetlmntID VARCHAR(10))
 BEGIN
-    SELECT h.GLHeadName, h.OptnTypeID, h.MainHead, h.WaiveAllowed, h.`Default`
-      FROM SAM_tOprHead h
+    SELECT h.GLHeadName, h.OptnTypeID, h.MainHead, h.WaiveAllowed, h.`Default`, h.GLHeadName AS OptnType, g.GLHeadID, g.GLHeadIdCD, g.VchType
+      FROM SAM_tOprHead h LEFT JOIN SAM_tOprGLHead g ON g.OprID = h.OprID AND g.OptnTypeID = h.OptnTypeID
      WHERE h.OprID = p_OprID
        AND (IFNULL(p_SetlmntID, '') = '' OR EXISTS (SELECT 1 FROM SAM_tOprSetlmnt s WHERE s.OprID = p_OprID AND s.SetlmntID = p_SetlmntID))
      ORDER BY h.SlNo;
@@ -540,7 +540,8 @@ BEGIN
 END //
 
 -- Business rule BR001: the entries of the ledger XML read into tmp_LdgrHdr/tmp_LdgrDet take an
--- account that may not go below zero below its balance. One row per account that breaks it.
+-- account that may not go below zero below its balance (kept on the side of its product's
+-- BalnType: credits raise a credit-side balance, debits a debit-side one). One row per account that breaks it.
 CREATE OR REPLACE PROCEDURE SAM_sLdgrBalnBreach()
 BEGIN
     SELECT 'BR001' AS MsgID, a.BrID, a.PrdID, a.AcctID
@@ -548,7 +549,8 @@ BEGIN
               FROM tmp_LdgrHdr h JOIN tmp_LdgrDet d ON d.TxnID = h.TxnID AND d.Ldgr = h.Ldgr
              GROUP BY h.BrID, h.PrdID, h.AcctID) t
       JOIN SAM_tInstAcct a ON a.BrID = t.BrID AND a.PrdID = t.PrdID AND a.AcctID = t.AcctID
-     WHERE a.AllowNeg = 'N' AND a.Baln + t.Net < 0;
+      LEFT JOIN SAM_tPrdType p ON p.PrdID = a.PrdID
+     WHERE a.AllowNeg = 'N' AND a.Baln + t.Net * IF(p.BalnType = 'D', -1, 1) < 0;
 END //
 
 -- The business rule check of FnBrValidation for BR001, on the operation's XML.
@@ -572,11 +574,12 @@ BEGIN
               FROM tmp_LdgrHdr h JOIN tmp_LdgrDet d ON d.TxnID = h.TxnID AND d.Ldgr = h.Ldgr
              WHERE h.Approve = 'Y'
              GROUP BY h.BrID, h.PrdID, h.AcctID) t ON a.BrID = t.BrID AND a.PrdID = t.PrdID AND a.AcctID = t.AcctID
-       SET a.Baln = a.Baln + p_Sign * t.Net, a.RVersion = a.RVersion + 1;
+      LEFT JOIN SAM_tPrdType p ON p.PrdID = a.PrdID
+       SET a.Baln = a.Baln + p_Sign * t.Net * IF(p.BalnType = 'D', -1, 1), a.RVersion = a.RVersion + 1;
 END //
 
--- Posts the entries of a ledger XML after taking out those of the delete XML (by group and
--- transaction). Status '-1', or '0' and the code of the business rule broken (BR001) when
+-- Posts the entries of a ledger XML after taking out those of the delete XML (by group, ledger and
+-- transaction); an entry already posted under the same keys is replaced. Status '-1', or '0' and the code of the business rule broken (BR001) when
 -- p_AllowOverride is 0; nothing is written then.
 CREATE OR REPLACE PROCEDURE SAM_sInstLdgrPost(IN p_Xml LONGTEXT, IN p_DelXml LONGTEXT, IN p_AllowOverride INT)
 proc: BEGIN
@@ -598,12 +601,37 @@ proc: BEGIN
                   FROM tmp_LdgrHdr h JOIN tmp_LdgrDet d ON d.TxnID = h.TxnID AND d.Ldgr = h.Ldgr
                  GROUP BY h.BrID, h.PrdID, h.AcctID) t
           JOIN SAM_tInstAcct a ON a.BrID = t.BrID AND a.PrdID = t.PrdID AND a.AcctID = t.AcctID
-         WHERE a.AllowNeg = 'N' AND a.Baln + t.Net < 0;
+          LEFT JOIN SAM_tPrdType p ON p.PrdID = a.PrdID
+         WHERE a.AllowNeg = 'N' AND a.Baln + t.Net * IF(p.BalnType = 'D', -1, 1) < 0;
         IF v_Breach IS NOT NULL THEN
             SELECT '0' AS Status, v_Breach AS MsgCode;
             LEAVE proc;
         END IF;
     END IF;
+    -- An entry that comes without its transaction (an approval) is the waiting entry of its group
+    -- on the same account and ledger.
+    UPDATE tmp_LdgrDet d JOIN tmp_LdgrHdr h ON h.TxnID = d.TxnID AND h.Ldgr = d.Ldgr
+      JOIN SAM_tInstLdgrHdr s ON s.InsGrpID = h.InsGrpID AND s.Ldgr = h.Ldgr AND s.BrID = h.BrID AND s.PrdID = h.PrdID AND s.AcctID = h.AcctID AND s.Approve = 'N'
+       SET d.TxnID = s.TxnID
+     WHERE TRIM(h.TxnID) = '';
+    UPDATE tmp_LdgrHdr h
+      JOIN SAM_tInstLdgrHdr s ON s.InsGrpID = h.InsGrpID AND s.Ldgr = h.Ldgr AND s.BrID = h.BrID AND s.PrdID = h.PrdID AND s.AcctID = h.AcctID AND s.Approve = 'N'
+       SET h.TxnID = s.TxnID
+     WHERE TRIM(h.TxnID) = '';
+    -- An entry posted again (an approval, a modification) takes the place of the one already there.
+    DROP TEMPORARY TABLE IF EXISTS tmp_LdgrOld;
+    CREATE TEMPORARY TABLE tmp_LdgrOld AS
+    SELECT s.InsGrpID, s.Ldgr, s.TxnID, s.BrID, s.PrdID, s.AcctID, s.Approve
+      FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrHdr h ON h.InsGrpID = s.InsGrpID AND h.Ldgr = s.Ldgr AND h.TxnID = s.TxnID;
+    UPDATE SAM_tInstAcct a
+      JOIN (SELECT o.BrID, o.PrdID, o.AcctID, SUM(IF(d.TxnType = 'C', d.Amount, -d.Amount)) AS Net
+              FROM tmp_LdgrOld o JOIN SAM_tInstLdgrDet d ON d.InsGrpID = o.InsGrpID AND d.Ldgr = o.Ldgr AND d.TxnID = o.TxnID
+             WHERE o.Approve = 'Y'
+             GROUP BY o.BrID, o.PrdID, o.AcctID) t ON a.BrID = t.BrID AND a.PrdID = t.PrdID AND a.AcctID = t.AcctID
+      LEFT JOIN SAM_tPrdType p ON p.PrdID = a.PrdID
+       SET a.Baln = a.Baln - t.Net * IF(p.BalnType = 'D', -1, 1);
+    DELETE d FROM SAM_tInstLdgrDet d JOIN tmp_LdgrOld o ON o.InsGrpID = d.InsGrpID AND o.Ldgr = d.Ldgr AND o.TxnID = d.TxnID;
+    DELETE s FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrOld o ON o.InsGrpID = s.InsGrpID AND o.Ldgr = s.Ldgr AND o.TxnID = s.TxnID;
     INSERT INTO SAM_tInstLdgrHdr (InsGrpID, TxnID, Ldgr, BrID, PrdID, AcctID, OprBrID, OprID, OprType, BusnsDt, CyID, JVNo, FASTxnID,
                                   Approve, CrtdBy, CrtdDt, LstApprvdBy, LstApprvdDt)
     SELECT InsGrpID, TxnID, Ldgr, BrID, PrdID, AcctID, OprBrID, OprID, OprType, BusnsDt, CyID, JVNo, FASTxnID, IF(Approve = 'Y', 'Y', 'N'),
@@ -712,10 +740,21 @@ BEGIN
 END //
 
 -- The general-ledger heads an operation posts to (the same for each of its options).
+CREATE OR REPLACE PROCEDURE SAM_sGetGLHeadDetl(IN p_OprID VARCHAR(10), IN p_SetlmntID VARCHAR(10), IN p_PrdID VARCHAR(10))
+BEGIN
+    SELECT h.GLHeadName, h.GLHeadName AS OptnType, h.OptnTypeID, g.GLHeadID, g.GLHeadIdCD, g.VchType
+      FROM SAM_tOprHead h JOIN SAM_tOprGLHead g ON g.OprID = h.OprID AND g.OptnTypeID = h.OptnTypeID
+     WHERE h.OprID = p_OprID
+     ORDER BY h.SlNo;
+END //
+
+-- The settlement side of an operation's heads: for each head, the general-ledger head of the
+-- option it is settled by, on the other side.
 CREATE OR REPLACE PROCEDURE SAM_sSelGLHeadDetls(IN p_OprID VARCHAR(10), IN p_SetlmntID VARCHAR(10), IN p_PrdID VARCHAR(10))
 BEGIN
-    SELECT h.GLHeadName, h.OptnTypeID, g.GLHeadID, g.GLHeadIdCD, g.VchType
+    SELECT h.GLHeadName, h.GLHeadName AS OptnType, h.OptnTypeID, s.GLHeadID, IF(g.GLHeadIdCD = 'C', 'D', 'C') AS GLHeadIdCD, s.VchType
       FROM SAM_tOprHead h JOIN SAM_tOprGLHead g ON g.OprID = h.OprID AND g.OptnTypeID = h.OptnTypeID
+      JOIN SAM_tSetlmntOptn s ON s.SetlmntID = p_SetlmntID
      WHERE h.OprID = p_OprID
      ORDER BY h.SlNo;
 END //

@@ -1072,10 +1072,10 @@ Last:
 
     ''' <summary>
     ''' The heads of an operation with their general-ledger heads (OptnTypeID, GLHeadID,
-    ''' GLHeadIdCD), as SAM_sSelGLHeadDetls gives them for any option.
+    ''' GLHeadIdCD), the same for any option (SAM_sSelOprsOptions).
     ''' </summary>
     Private Function Fn_SAM_sSelOprsOptions(ByVal strUniqueID As String, ByVal strOprID As String) As DataSet
-        Return FnRtnDS(strUniqueID, "SAM_sSelGLHeadDetls", strOprID, "", "")
+        Return FnRtnDS(strUniqueID, "SAM_sSelOprsOptions", strOprID, "")
     End Function
 
     ''' <summary>
