@@ -587,12 +587,12 @@ proc: BEGIN
     CALL SAM_sLdgrRead(p_DelXml);
     DELETE FROM tmp_LdgrDet;
     INSERT INTO tmp_LdgrDet (TxnID, Ldgr, TxnType, Amount)
-    SELECT d.TxnID, d.Ldgr, d.TxnType, d.Amount FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.Ldgr = d.Ldgr AND h.TxnID = d.TxnID;
-    UPDATE tmp_LdgrHdr h JOIN SAM_tInstLdgrHdr s ON s.InsGrpID = h.InsGrpID AND s.Ldgr = h.Ldgr AND s.TxnID = h.TxnID
+    SELECT d.TxnID, d.Ldgr, d.TxnType, d.Amount FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.OprBrID = d.OprBrID AND h.Ldgr = d.Ldgr AND h.TxnID = d.TxnID;
+    UPDATE tmp_LdgrHdr h JOIN SAM_tInstLdgrHdr s ON s.InsGrpID = h.InsGrpID AND s.OprBrID = h.OprBrID AND s.Ldgr = h.Ldgr AND s.TxnID = h.TxnID
        SET h.BrID = s.BrID, h.PrdID = s.PrdID, h.AcctID = s.AcctID, h.Approve = s.Approve;
     CALL SAM_sLdgrBaln(-1);
-    DELETE d FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.Ldgr = d.Ldgr AND h.TxnID = d.TxnID;
-    DELETE s FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrHdr h ON h.InsGrpID = s.InsGrpID AND h.Ldgr = s.Ldgr AND h.TxnID = s.TxnID;
+    DELETE d FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.OprBrID = d.OprBrID AND h.Ldgr = d.Ldgr AND h.TxnID = d.TxnID;
+    DELETE s FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrHdr h ON h.InsGrpID = s.InsGrpID AND h.OprBrID = s.OprBrID AND h.Ldgr = s.Ldgr AND h.TxnID = s.TxnID;
 
     CALL SAM_sLdgrRead(p_Xml);
     IF p_AllowOverride = 0 THEN
@@ -611,35 +611,35 @@ proc: BEGIN
     -- An entry that comes without its transaction (an approval) is the waiting entry of its group
     -- on the same account and ledger.
     UPDATE tmp_LdgrDet d JOIN tmp_LdgrHdr h ON h.TxnID = d.TxnID AND h.Ldgr = d.Ldgr
-      JOIN SAM_tInstLdgrHdr s ON s.InsGrpID = h.InsGrpID AND s.Ldgr = h.Ldgr AND s.BrID = h.BrID AND s.PrdID = h.PrdID AND s.AcctID = h.AcctID AND s.Approve = 'N'
+      JOIN SAM_tInstLdgrHdr s ON s.InsGrpID = h.InsGrpID AND s.OprBrID = h.OprBrID AND s.Ldgr = h.Ldgr AND s.BrID = h.BrID AND s.PrdID = h.PrdID AND s.AcctID = h.AcctID AND s.Approve = 'N'
        SET d.TxnID = s.TxnID
      WHERE TRIM(h.TxnID) = '';
     UPDATE tmp_LdgrHdr h
-      JOIN SAM_tInstLdgrHdr s ON s.InsGrpID = h.InsGrpID AND s.Ldgr = h.Ldgr AND s.BrID = h.BrID AND s.PrdID = h.PrdID AND s.AcctID = h.AcctID AND s.Approve = 'N'
+      JOIN SAM_tInstLdgrHdr s ON s.InsGrpID = h.InsGrpID AND s.OprBrID = h.OprBrID AND s.Ldgr = h.Ldgr AND s.BrID = h.BrID AND s.PrdID = h.PrdID AND s.AcctID = h.AcctID AND s.Approve = 'N'
        SET h.TxnID = s.TxnID
      WHERE TRIM(h.TxnID) = '';
     -- An entry posted again (an approval, a modification) takes the place of the one already there.
     DROP TEMPORARY TABLE IF EXISTS tmp_LdgrOld;
     CREATE TEMPORARY TABLE tmp_LdgrOld AS
-    SELECT s.InsGrpID, s.Ldgr, s.TxnID, s.BrID, s.PrdID, s.AcctID, s.Approve
-      FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrHdr h ON h.InsGrpID = s.InsGrpID AND h.Ldgr = s.Ldgr AND h.TxnID = s.TxnID;
+    SELECT s.InsGrpID, s.OprBrID, s.Ldgr, s.TxnID, s.BrID, s.PrdID, s.AcctID, s.Approve
+      FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrHdr h ON h.InsGrpID = s.InsGrpID AND h.OprBrID = s.OprBrID AND h.Ldgr = s.Ldgr AND h.TxnID = s.TxnID;
     UPDATE SAM_tInstAcct a
       JOIN (SELECT o.BrID, o.PrdID, o.AcctID, SUM(IF(d.TxnType = 'C', d.Amount, -d.Amount)) AS Net
-              FROM tmp_LdgrOld o JOIN SAM_tInstLdgrDet d ON d.InsGrpID = o.InsGrpID AND d.Ldgr = o.Ldgr AND d.TxnID = o.TxnID
+              FROM tmp_LdgrOld o JOIN SAM_tInstLdgrDet d ON d.InsGrpID = o.InsGrpID AND d.OprBrID = o.OprBrID AND d.Ldgr = o.Ldgr AND d.TxnID = o.TxnID
              WHERE o.Approve = 'Y'
              GROUP BY o.BrID, o.PrdID, o.AcctID) t ON a.BrID = t.BrID AND a.PrdID = t.PrdID AND a.AcctID = t.AcctID
       LEFT JOIN SAM_tPrdType p ON p.PrdID = a.PrdID
        SET a.Baln = a.Baln - t.Net * IF(p.BalnType = 'D', -1, 1);
-    DELETE d FROM SAM_tInstLdgrDet d JOIN tmp_LdgrOld o ON o.InsGrpID = d.InsGrpID AND o.Ldgr = d.Ldgr AND o.TxnID = d.TxnID;
-    DELETE s FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrOld o ON o.InsGrpID = s.InsGrpID AND o.Ldgr = s.Ldgr AND o.TxnID = s.TxnID;
+    DELETE d FROM SAM_tInstLdgrDet d JOIN tmp_LdgrOld o ON o.InsGrpID = d.InsGrpID AND o.OprBrID = d.OprBrID AND o.Ldgr = d.Ldgr AND o.TxnID = d.TxnID;
+    DELETE s FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrOld o ON o.InsGrpID = s.InsGrpID AND o.OprBrID = s.OprBrID AND o.Ldgr = s.Ldgr AND o.TxnID = s.TxnID;
     INSERT INTO SAM_tInstLdgrHdr (InsGrpID, TxnID, Ldgr, BrID, PrdID, AcctID, OprBrID, OprID, OprType, BusnsDt, CyID, JVNo, FASTxnID,
                                   Approve, CrtdBy, CrtdDt, LstApprvdBy, LstApprvdDt)
     SELECT InsGrpID, TxnID, Ldgr, BrID, PrdID, AcctID, OprBrID, OprID, OprType, BusnsDt, CyID, JVNo, FASTxnID, IF(Approve = 'Y', 'Y', 'N'),
            CrtdBy, CrtdDt, IF(Approve = 'Y', CrtdBy, NULL), IF(Approve = 'Y', CrtdDt, NULL)
       FROM tmp_LdgrHdr;
-    INSERT INTO SAM_tInstLdgrDet (InsGrpID, Ldgr, TxnID, SlNo, OptnTypeID, TxnType, Amount, SetlmntID, ContraOprtnID, TxnBrID, TxnPrdID,
+    INSERT INTO SAM_tInstLdgrDet (InsGrpID, OprBrID, Ldgr, TxnID, SlNo, OptnTypeID, TxnType, Amount, SetlmntID, ContraOprtnID, TxnBrID, TxnPrdID,
                                   TxnACNo, ValueDt, Narration)
-    SELECT h.InsGrpID, d.Ldgr, d.TxnID, d.SlNo, d.OptnTypeID, d.TxnType, d.Amount, d.SetlmntID, d.ContraOprtnID, d.TxnBrID, d.TxnPrdID,
+    SELECT h.InsGrpID, h.OprBrID, d.Ldgr, d.TxnID, d.SlNo, d.OptnTypeID, d.TxnType, d.Amount, d.SetlmntID, d.ContraOprtnID, d.TxnBrID, d.TxnPrdID,
            d.TxnACNo, d.ValueDt, d.Narration
       FROM tmp_LdgrDet d JOIN tmp_LdgrHdr h ON h.TxnID = d.TxnID AND h.Ldgr = d.Ldgr;
     CALL SAM_sLdgrBaln(1);
@@ -649,7 +649,8 @@ END //
 -- Links the voucher's FAS transaction to the posted group.
 CREATE OR REPLACE PROCEDURE SAM_sILFASTxnID_UPD(IN p_FASXml LONGTEXT, IN p_InsGrpID VARCHAR(20), IN p_BusnDt VARCHAR(30), IN p_FASTxnID VARCHAR(20))
 BEGIN
-    UPDATE SAM_tInstLdgrHdr SET FASTxnID = p_FASTxnID WHERE InsGrpID = p_InsGrpID;
+    UPDATE SAM_tInstLdgrHdr SET FASTxnID = p_FASTxnID
+     WHERE InsGrpID = p_InsGrpID AND OprBrID = ExtractValue(p_FASXml, '/descendant::TransactionDetails[1]/@OprtngBrID');
     SELECT '-1' AS Status;
 END //
 
@@ -729,13 +730,13 @@ BEGIN
     DROP TEMPORARY TABLE IF EXISTS tmp_LdgrHdr;
     DROP TEMPORARY TABLE IF EXISTS tmp_LdgrDet;
     CREATE TEMPORARY TABLE tmp_LdgrHdr AS
-    SELECT InsGrpID, Ldgr, TxnID, BrID, PrdID, AcctID, Approve FROM SAM_tInstLdgrHdr
+    SELECT InsGrpID, OprBrID, Ldgr, TxnID, BrID, PrdID, AcctID, Approve FROM SAM_tInstLdgrHdr
      WHERE InsGrpID = p_InsGrpID AND OprBrID = p_OprBrID AND (p_UnAuth <> 'Y' OR Approve <> 'Y');
     CREATE TEMPORARY TABLE tmp_LdgrDet AS
-    SELECT d.TxnID, d.Ldgr, d.TxnType, d.Amount FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.Ldgr = d.Ldgr AND h.TxnID = d.TxnID;
+    SELECT d.TxnID, d.Ldgr, d.TxnType, d.Amount FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.OprBrID = d.OprBrID AND h.Ldgr = d.Ldgr AND h.TxnID = d.TxnID;
     CALL SAM_sLdgrBaln(-1);
-    DELETE d FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.Ldgr = d.Ldgr AND h.TxnID = d.TxnID;
-    DELETE s FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrHdr h ON h.InsGrpID = s.InsGrpID AND h.Ldgr = s.Ldgr AND h.TxnID = s.TxnID;
+    DELETE d FROM SAM_tInstLdgrDet d JOIN tmp_LdgrHdr h ON h.InsGrpID = d.InsGrpID AND h.OprBrID = d.OprBrID AND h.Ldgr = d.Ldgr AND h.TxnID = d.TxnID;
+    DELETE s FROM SAM_tInstLdgrHdr s JOIN tmp_LdgrHdr h ON h.InsGrpID = s.InsGrpID AND h.OprBrID = s.OprBrID AND h.Ldgr = s.Ldgr AND h.TxnID = s.TxnID;
     SELECT '-1' AS Status, ROW_COUNT() AS Deleted;
 END //
 
@@ -821,7 +822,7 @@ BEGIN
            d.TxnBrID, d.TxnPrdID, d.TxnACNo, d.TxnACNo AS TxnAcctNo, h.JVNo AS TxnJVNo, '' AS TxnChqNo, '' AS TxnChqDt, '' AS TxnChqSlno,
            '' AS instrslno, '' AS InstrNo, '' AS InstrDt, '' AS TxnDraweeBnk, '' AS TxnDraweeBrn, '' AS DrawnBnk, '' AS DrawnBr,
            '' AS TxnInFavourof, '' AS InFavourOf, d.ValueDt, d.ValueDt AS AvailDt, d.Narration
-      FROM SAM_tInstLdgrHdr h JOIN SAM_tInstLdgrDet d ON d.InsGrpID = h.InsGrpID AND d.Ldgr = h.Ldgr AND d.TxnID = h.TxnID
+      FROM SAM_tInstLdgrHdr h JOIN SAM_tInstLdgrDet d ON d.InsGrpID = h.InsGrpID AND d.OprBrID = h.OprBrID AND d.Ldgr = h.Ldgr AND d.TxnID = h.TxnID
      WHERE h.InsGrpID = p_InsGrpID AND h.OprBrID = p_OprBrID AND h.OprID = p_OprID AND h.Ldgr = 'DEP';
 END //
 

@@ -425,11 +425,12 @@ CREATE TABLE SAM_tInstLdgrHdr (
     CrtdDt       VARCHAR(30) NOT NULL,
     LstApprvdBy  VARCHAR(20) NULL,
     LstApprvdDt  VARCHAR(30) NULL,
-    PRIMARY KEY (InsGrpID, Ldgr, TxnID)
+    PRIMARY KEY (OprBrID, InsGrpID, Ldgr, TxnID)
 );
 
 CREATE TABLE SAM_tInstLdgrDet (
     InsGrpID      BIGINT        NOT NULL,
+    OprBrID       VARCHAR(10)   NOT NULL,
     Ldgr          VARCHAR(10)   NOT NULL,
     TxnID         VARCHAR(20)   NOT NULL,
     SlNo          INT           NOT NULL,
@@ -443,7 +444,7 @@ CREATE TABLE SAM_tInstLdgrDet (
     TxnACNo       VARCHAR(20)   NOT NULL,
     ValueDt       VARCHAR(30)   NOT NULL,
     Narration     VARCHAR(200)  NOT NULL,
-    PRIMARY KEY (InsGrpID, Ldgr, TxnID, SlNo)
+    PRIMARY KEY (OprBrID, InsGrpID, Ldgr, TxnID, SlNo)
 );
 
 -- Charges demanded from an account on a transaction (SAM_sOnTxnDmdChrg_INS).

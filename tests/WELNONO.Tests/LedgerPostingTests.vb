@@ -53,6 +53,17 @@ Public Class LedgerPostingTests
     End Sub
 
     <Fact>
+    Public Sub TheSameGroupAndTransactionNumbersAtTwoBranchesAreTwoEntries()
+        For Each br As String In {"1", "2"}
+            Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(),
+                Ledger(47100, "T47100", "ILPDEP", "ILP0003", "C", 30, "Y").Replace("OprBrID=""1""", "OprBrID=""" & br & """"), "",
+                Voucher("V47100", 30, 30).Replace("OprtngBrID=""1""", "OprtngBrID=""" & br & """"), TxnDetail("F47100" & br), "ONSCR", "en-US", "<ERRMSG></ERRMSG>", True)
+            Assert.Equal("-1", ret(0))
+        Next
+        Assert.Equal("1:F471001,2:F471002", Browser.Scalar("SELECT GROUP_CONCAT(OprBrID, ':', FASTxnID ORDER BY OprBrID) FROM SAM_tInstLdgrHdr WHERE InsGrpID = 47100"))
+    End Sub
+
+    <Fact>
     Public Sub ABusinessRuleBreachComesBackAsItsMessageUnlessOverridden()
         Dim ret() As String = New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), Ledger(47002, "T47002", "ILPDEP", "ILP0002", "D", 80, "Y"), "",
             Voucher("V47002", 80, 80), TxnDetail("F47002"), "ONSCR", "en-US", "<ERRMSG></ERRMSG>", False)
