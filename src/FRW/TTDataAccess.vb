@@ -126,13 +126,7 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         Public Function FuncExecuteSP(ByVal UniqueID As String, ByVal strSPName As String, ByVal udtCnnType As UdtCnnType) As Integer
             Dim blnOwnConnection As Boolean = FuncCreateConnection(UniqueID, "COMMON")
             Try
-                Dim cmd As MySqlCommand
-                SyncLock Connections
-                    Dim txn As MySqlTransaction = Nothing
-                    Transactions.TryGetValue(UniqueID, txn)
-                    cmd = New MySqlCommand("CALL `" & strSPName.Replace("`", "``") & "`()", Connections(UniqueID), txn)
-                End SyncLock
-                Return cmd.ExecuteNonQuery()
+                Return FnCommand(UniqueID, "CALL `" & strSPName.Replace("`", "``") & "`()").ExecuteNonQuery()
             Finally
                 If blnOwnConnection Then FuncCloseConnection(UniqueID)
             End Try
@@ -159,6 +153,17 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         End Function
 
         ''' <summary>
+        ''' A command of strSQL on the open connection of UniqueId, in its transaction when it has one.
+        ''' </summary>
+        Private Function FnCommand(ByVal UniqueId As String, ByVal strSQL As String) As MySqlCommand
+            SyncLock Connections
+                Dim txn As MySqlTransaction = Nothing
+                Transactions.TryGetValue(UniqueId, txn)
+                Return New MySqlCommand(strSQL, Connections(UniqueId), txn)
+            End SyncLock
+        End Function
+
+        ''' <summary>
         ''' Runs strSQL with the values of ColParam for its ? marks. An id with no open connection,
         ''' or no id (Nothing), gets one (COMMON) for this call only.
         ''' </summary>
@@ -166,12 +171,7 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
             If UniqueId Is Nothing Then UniqueId = Guid.NewGuid().ToString()
             Dim blnOwnConnection As Boolean = FuncCreateConnection(UniqueId, "COMMON")
             Try
-                Dim cmd As MySqlCommand
-                SyncLock Connections
-                    Dim txn As MySqlTransaction = Nothing
-                    Transactions.TryGetValue(UniqueId, txn)
-                    cmd = New MySqlCommand(strSQL, Connections(UniqueId), txn)
-                End SyncLock
+                Dim cmd As MySqlCommand = FnCommand(UniqueId, strSQL)
                 If ColParam IsNot Nothing Then
                     For Each value As Object In ColParam
                         cmd.Parameters.Add(New MySqlParameter With {.Value = If(value, DBNull.Value)})
