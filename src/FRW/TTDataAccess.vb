@@ -6,14 +6,29 @@ Imports MySqlConnector
 Namespace Global.TTDataAccess.FRW.TTDataAccess
     ''' <summary>
     ''' The framework's data access: one open MariaDB connection per id that the caller names, shared
-    ''' by every DAComCon instance, with at most one transaction on it. A procedure runs as
+    ''' by every DAComCon instance of the request, with at most one transaction on it. A procedure runs as
     ''' CALL name(?, ...) with the Collection's values in order; each result set becomes one DataTable.
     ''' </summary>
     Public Class DAComCon
-        Private Shared ReadOnly Connections As New Dictionary(Of String, MySqlConnection)
-        Private Shared ReadOnly Transactions As New Dictionary(Of String, MySqlTransaction)
-        ' Ids whose connection FuncBeginTransaction opened: it closes when the transaction ends.
-        Private Shared ReadOnly TransactionConnections As New HashSet(Of String)
+        ' The open connections and transactions by id. In a web request the ids are that request's
+        ' own, so two requests that name the same id (a selector opened before a screen set the
+        ' session's UNQID, say) never share a connection; outside one they are shared.
+        Private Class Store
+            Public ReadOnly Connections As New Dictionary(Of String, MySqlConnection)
+            Public ReadOnly Transactions As New Dictionary(Of String, MySqlTransaction)
+            ' Ids whose connection FuncBeginTransaction opened: it closes when the transaction ends.
+            Public ReadOnly TransactionConnections As New HashSet(Of String)
+        End Class
+
+        Private Shared ReadOnly SharedStore As New Store
+
+        Private Shared ReadOnly Property Current As Store
+            Get
+                If HttpContext.Current Is Nothing Then Return SharedStore
+                If HttpContext.Current.Items(GetType(Store)) Is Nothing Then HttpContext.Current.Items(GetType(Store)) = New Store
+                Return HttpContext.Current.Items(GetType(Store))
+            End Get
+        End Property
 
         ''' <summary>
         ''' Isolation levels of FuncBeginTransaction, numbered as System.Data.IsolationLevel.
@@ -42,12 +57,12 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         ''' is kept as it is, and False is returned.
         ''' </summary>
         Public Function FuncCreateConnection(ByVal strUnqID As String, ByVal strconn As String) As Boolean
-            SyncLock Connections
-                If Connections.ContainsKey(strUnqID) Then Return False
+            SyncLock Current.Connections
+                If Current.Connections.ContainsKey(strUnqID) Then Return False
                 Dim cnSetting As ConnectionStringSettings = ConfigurationManager.ConnectionStrings(strconn)
                 Dim cn As New MySqlConnection(If(cnSetting Is Nothing, strconn, cnSetting.ConnectionString))
                 cn.Open()
-                Connections(strUnqID) = cn
+                Current.Connections(strUnqID) = cn
                 Return True
             End SyncLock
         End Function
@@ -58,10 +73,10 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         Public Sub FuncCloseConnection(ByVal strUnqID As String)
             If strUnqID Is Nothing Then Exit Sub
             Dim cn As MySqlConnection = Nothing
-            SyncLock Connections
-                If Not Connections.TryGetValue(strUnqID, cn) Then Exit Sub
-                Connections.Remove(strUnqID)
-                Transactions.Remove(strUnqID)
+            SyncLock Current.Connections
+                If Not Current.Connections.TryGetValue(strUnqID, cn) Then Exit Sub
+                Current.Connections.Remove(strUnqID)
+                Current.Transactions.Remove(strUnqID)
             End SyncLock
             cn.Dispose()
         End Sub
@@ -72,12 +87,12 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         ''' </summary>
         Public Function FuncBeginTransaction(ByVal strUnqID As String, ByVal udtTransactionLevel As UdtTransactionLevel) As Boolean
             If FuncCreateConnection(strUnqID, "COMMON") Then
-                SyncLock Connections
-                    TransactionConnections.Add(strUnqID)
+                SyncLock Current.Connections
+                    Current.TransactionConnections.Add(strUnqID)
                 End SyncLock
             End If
-            SyncLock Connections
-                Transactions(strUnqID) = Connections(strUnqID).BeginTransaction(CType(udtTransactionLevel, IsolationLevel))
+            SyncLock Current.Connections
+                Current.Transactions(strUnqID) = Current.Connections(strUnqID).BeginTransaction(CType(udtTransactionLevel, IsolationLevel))
             End SyncLock
             Return True
         End Function
@@ -98,8 +113,8 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
 
         Private Function FnEndTransaction(ByVal strUnqID As String) As MySqlTransaction
             Dim txn As MySqlTransaction = Nothing
-            SyncLock Connections
-                If strUnqID IsNot Nothing AndAlso Transactions.TryGetValue(strUnqID, txn) Then Transactions.Remove(strUnqID)
+            SyncLock Current.Connections
+                If strUnqID IsNot Nothing AndAlso Current.Transactions.TryGetValue(strUnqID, txn) Then Current.Transactions.Remove(strUnqID)
             End SyncLock
             Return txn
         End Function
@@ -114,8 +129,8 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
                 If blnCommit Then txn.Commit() Else txn.Rollback()
             End If
             Dim blnOwned As Boolean
-            SyncLock Connections
-                blnOwned = strUnqID IsNot Nothing AndAlso TransactionConnections.Remove(strUnqID)
+            SyncLock Current.Connections
+                blnOwned = strUnqID IsNot Nothing AndAlso Current.TransactionConnections.Remove(strUnqID)
             End SyncLock
             If blnOwned Then FuncCloseConnection(strUnqID)
         End Sub
@@ -156,10 +171,10 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         ''' A command of strSQL on the open connection of UniqueId, in its transaction when it has one.
         ''' </summary>
         Private Function FnCommand(ByVal UniqueId As String, ByVal strSQL As String) As MySqlCommand
-            SyncLock Connections
+            SyncLock Current.Connections
                 Dim txn As MySqlTransaction = Nothing
-                Transactions.TryGetValue(UniqueId, txn)
-                Return New MySqlCommand(strSQL, Connections(UniqueId), txn)
+                Current.Transactions.TryGetValue(UniqueId, txn)
+                Return New MySqlCommand(strSQL, Current.Connections(UniqueId), txn)
             End SyncLock
         End Function
 
