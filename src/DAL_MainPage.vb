@@ -11,35 +11,26 @@ Public Class DAL_MainPage
     ''' parent's id, the second its own id.
     ''' </summary>
     Public Function FuncFetchMenu(ByVal strUniqID As String, ByVal Mnulvl As String, ByVal strId As String, ByVal strRoleId As String, ByVal strMdlid As String) As DataSet
-        Return FnFetch(strUniqID, "SAM_sFetchMenu", Mnulvl, strId, strRoleId, strMdlid)
+        Return FnRtnDS(strUniqID, "SAM_sFetchMenu", Mnulvl, strId, strRoleId, strMdlid)
     End Function
 
     Public Function FuncFetchTopMenu(ByVal strUniqID As String, ByVal StrMnuId As String, ByVal StrUserId As String, ByVal StrRoleId As String) As DataSet
-        Return FnFetch(strUniqID, "SAM_sFetchTopMenu", StrMnuId, StrUserId, StrRoleId)
+        Return FnRtnDS(strUniqID, "SAM_sFetchTopMenu", StrMnuId, StrUserId, StrRoleId)
     End Function
 
     Public Function FuncFetchUpMenu(ByVal strUniqID As String, ByVal StrMnuId As String, ByVal StrUserId As String, ByVal StrRoleId As String) As DataSet
-        Return FnFetch(strUniqID, "SAM_sFetchUpMenu", StrMnuId, StrUserId, StrRoleId)
+        Return FnRtnDS(strUniqID, "SAM_sFetchUpMenu", StrMnuId, StrUserId, StrRoleId)
     End Function
 
     Public Function FuncFetchChildMenu(ByVal strUniqID As String, ByVal Mnulvl As String, ByVal strId As String, ByVal strMdlid As String, ByVal StrRoleId As String) As DataSet
-        Return FnFetch(strUniqID, "SAM_sFetchChildMenu", Mnulvl, strId, strMdlid, StrRoleId)
+        Return FnRtnDS(strUniqID, "SAM_sFetchChildMenu", Mnulvl, strId, strMdlid, StrRoleId)
     End Function
 
     Public Function FuncFetchChildMnu(ByVal strUniqID As String, ByVal StrToolTxt As String, ByVal strId As String, ByVal strMdlid As String, ByVal StrRoleId As String) As DataSet
-        Return FnFetch(strUniqID, "SAM_sFetchChildMnu", StrToolTxt, strId, strMdlid, StrRoleId)
+        Return FnRtnDS(strUniqID, "SAM_sFetchChildMnu", StrToolTxt, strId, strMdlid, StrRoleId)
     End Function
 
     Public Function FuncFetchMenu2(ByVal strId As String) As DataSet
-        Return FnFetch(strId, "SAM_sFetchMenu2", strId)
-    End Function
-
-    Private Function FnFetch(ByVal strUniqID As String, ByVal strSPName As String, ByVal ParamArray Values() As String) As DataSet
-        Dim colParam As New Collection
-        For Each strValue As String In Values
-            colParam.Add(strValue)
-        Next
-        DSobj = objTxn.FuncSPRtnDS(strUniqID, strSPName, colParam)
-        Return DSobj
+        Return FnRtnDS(strId, "SAM_sFetchMenu2", strId)
     End Function
 End Class

@@ -871,11 +871,7 @@ Public Class clsAutoRenewal
     ''' no header row.
     ''' </summary>
     Private Function FnRtnLdgrDetl(ByVal strUnqID As String, ByVal strSPName As String, ByVal ParamArray objParams() As Object) As String()
-        Dim colParam As New Collection
-        For Each objParam As Object In objParams
-            colParam.Add(objParam)
-        Next
-        Dim dsLdgr As DataSet = objTxn.FuncSPRtnDS(strUnqID, strSPName, colParam)
+        Dim dsLdgr As DataSet = FnRtnDS(strUnqID, strSPName, objParams)
         If dsLdgr.Tables.Count < 3 OrElse dsLdgr.Tables(0).Rows.Count = 0 Then Return New String() {"0", "", ""}
         dsLdgr.Tables(0).TableName = "HeaderLdgr"
         dsLdgr.Tables(1).TableName = "DetailLdgr"

@@ -1224,33 +1224,4 @@ Partial Public Class clsBRSInstLdgrPosting
             Throw
         End Try
     End Function
-
-    ''' <summary>
-    ''' The type of an operation (SAM_sSelOprtnType), such as DEP or WDL.
-    ''' </summary>
-    Private Function FnSelOprtnType(ByVal StrUnqID As String, ByVal strOprID As String) As String
-        Return FnSAM_sSelOprtnType(StrUnqID, strOprID)(1)
-    End Function
-
-    ''' <summary>
-    ''' The type of an operation (SAM_sSelOprtnType): "-1" and the type.
-    ''' </summary>
-    Private Function FnSAM_sSelOprtnType(ByVal strUnqID As String, ByVal strOprID As String) As String()
-        colParam = New Collection
-        colParam.Add(strOprID)
-        Return New String() {"-1", CStr(objTxn.FuncSPRtnDS(strUnqID, "SAM_sSelOprtnType", colParam).Tables(0).Rows(0)(0))}
-    End Function
-
-    ''' <summary>
-    ''' The general-ledger heads that an operation posts to (SAM_sGetGLHeadDetl): "-1" and the
-    ''' XML of their rows (GLHeadName, OptnType, OptnTypeID, GLHeadID, GLHeadIdCD, VchType).
-    ''' </summary>
-    Private Function FnGetGLHeadDetl(ByVal strUniqueID As String, ByVal strOprID As String, ByVal StrSetlmntID As String, ByVal strPrdID As String) As String()
-        colParam = New Collection
-        colParam.Add(strOprID)
-        colParam.Add(StrSetlmntID)
-        colParam.Add(strPrdID)
-        Return New String() {"-1", objTxn.FuncSPRtnDS(strUniqueID, "SAM_sGetGLHeadDetl", colParam).GetXml()}
-    End Function
-
 End Class

@@ -1533,15 +1533,6 @@ Partial Public Class clsCSHInstLdgrPosting
     End Function
 
     ''' <summary>
-    ''' The type of an operation (SAM_sSelOprtnType), such as DEP or WDL.
-    ''' </summary>
-    Private Function FnSelOprtnType(ByVal StrUnqID As String, ByVal strOprID As String) As String
-        colParam = New Collection
-        colParam.Add(strOprID)
-        Return CStr(objTxn.FuncSPRtnDS(StrUnqID, "SAM_sSelOprtnType", colParam).Tables(0).Rows(0)(0))
-    End Function
-
-    ''' <summary>
     ''' The settlement side of an operation's heads: the general-ledger head of the option, on
     ''' the other side of each head (SAM_sSelGLHeadDetls): "-1" and the XML of their rows
     ''' (GLHeadName, OptnTypeID, GLHeadID, GLHeadIdCD).
@@ -1553,5 +1544,4 @@ Partial Public Class clsCSHInstLdgrPosting
         colParam.Add(strPrdID)
         Return New String() {"-1", objTxn.FuncSPRtnDS(strUniqueID, "SAM_sSelGLHeadDetls", colParam).GetXml()}
     End Function
-
 End Class

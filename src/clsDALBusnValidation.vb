@@ -29,11 +29,7 @@ Public Class clsDALBusnValidation
     ''' gives none.
     ''' </summary>
     Private Function FnSelName(ByVal strUniqueID As String, ByVal strSPName As String, ByVal ParamArray strValues() As String) As String
-        colParam = New Collection
-        For inti = 0 To strValues.Length - 1
-            colParam.Add(strValues(inti))
-        Next
-        DSObj = objDB.FuncSPRtnDS(strUniqueID, strSPName, colParam)
+        DSObj = FnRtnDS(strUniqueID, strSPName, strValues)
         If DSObj.Tables(0).Rows.Count = 0 Then Return ""
         Return CStr(DSObj.Tables(0).Rows(0)(0))
     End Function

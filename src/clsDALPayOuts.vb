@@ -1478,35 +1478,6 @@ next2:
     End Function
 
     ''' <summary>
-    ''' The heads of an operation with their general-ledger heads (OptnTypeID, GLHeadID,
-    ''' GLHeadIdCD), the same for any option (SAM_sSelOprsOptions).
-    ''' </summary>
-    Private Function Fn_SAM_sSelOprsOptions(ByVal strUniqueID As String, ByVal strOprID As String) As DataSet
-        Return FnRtnDS(strUniqueID, "SAM_sSelOprsOptions", strOprID, "")
-    End Function
-
-    ''' <summary>
-    ''' The type of an operation (SAM_sSelOprtnType).
-    ''' </summary>
-    Private Function Fn_SAM_sSelOprtnType(ByVal strUniqueID As String, ByVal strOprID As String) As String
-        Return FnRtnValue(strUniqueID, "SAM_sSelOprtnType", strOprID)
-    End Function
-
-    ''' <summary>
-    ''' The ledger (DEP, LON, ...) an operation posts to (SAM_sSelPayOutCrLdgr).
-    ''' </summary>
-    Private Function Fn_SAM_sSelPayOutCrLdgr(ByVal strUniqueID As String, ByVal strOprID As String) As String
-        Return FnRtnValue(strUniqueID, "SAM_sSelPayOutCrLdgr", strOprID)
-    End Function
-
-    ''' <summary>
-    ''' The name of a settlement option (SAM_sSelPayOutOppSetlmnt).
-    ''' </summary>
-    Private Function Fn_SAM_sSelPayOutOppSetlmnt(ByVal strUniqueID As String, ByVal strSetlmntID As String) As Object
-        Return FnRtnValue(strUniqueID, "SAM_sSelPayOutOppSetlmnt", strSetlmntID)
-    End Function
-
-    ''' <summary>
     ''' The types and ledgers of a debit and a credit operation (SAM_sSelPayOutOprLdgr): "-1" and the
     ''' XML of one row DrOprtnType, CrOprtnType, DrLdgr, CrLdgr.
     ''' </summary>
@@ -1514,21 +1485,5 @@ next2:
         Return New String() {"-1", FnRtnDS(strUniqueID, "SAM_sSelPayOutOprLdgr", strCrOprID, strDrOprID).GetXml(), ""}
     End Function
 
-    Private Function FnRtnDS(ByVal strUniqueID As String, ByVal strSPName As String, ByVal ParamArray objParams() As Object) As DataSet
-        colParam = New Collection
-        For Each objParam As Object In objParams
-            colParam.Add(objParam)
-        Next
-        Return objTxn.FuncSPRtnDS(strUniqueID, strSPName, colParam)
-    End Function
-
-    ''' <summary>
-    ''' The first column of the first row a procedure returns, or "" when it returns none.
-    ''' </summary>
-    Private Function FnRtnValue(ByVal strUniqueID As String, ByVal strSPName As String, ByVal ParamArray objParams() As Object) As String
-        Dim ds As DataSet = FnRtnDS(strUniqueID, strSPName, objParams)
-        If ds.Tables.Count = 0 OrElse ds.Tables(0).Rows.Count = 0 Then Return ""
-        Return CStr(ds.Tables(0).Rows(0)(0))
-    End Function
 #End Region
 End Class

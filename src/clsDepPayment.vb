@@ -21,45 +21,20 @@ Public Class clsDepPayment
 
     Dim strUniqueID As String
 
-    ''' <summary>
-    ''' Runs the look-up procedure strSPName with the values in order: "-1" and the XML of its rows,
-    ''' or "0" when it finds none.
-    ''' </summary>
-    Private Function FnLookUp(ByVal strSPName As String, ByVal ParamArray strValues() As String) As String()
-        Dim arrResult(2) As String
-        Dim colParam As New Collection
-        For Each strValue As String In strValues
-            colParam.Add(strValue)
-        Next
-        strUniqueID = Guid.NewGuid().ToString
-        Try
-            ObjTxn.FuncCreateConnection(strUniqueID, objBConfg.GetCnStr)
-            Dim ds As DataSet = ObjTxn.FuncSPRtnDS(strUniqueID, strSPName, colParam)
-            arrResult(0) = "0"
-            If ds.Tables.Count > 0 AndAlso ds.Tables(0).Rows.Count > 0 Then
-                arrResult(0) = "-1"
-                arrResult(1) = objTdll.FnDSToXML(ds)
-            End If
-            Return arrResult
-        Finally
-            ObjTxn.FuncCloseConnection(strUniqueID)
-        End Try
-    End Function
-
     Public Function FnDALOperationId(ByVal OprId As String) As String()
-        Return FnLookUp("SAM_sSelOperation", OprId)
+        Return FnLookUp(Nothing, "SAM_sSelOperation", OprId)
     End Function
 
     Public Function FnDALPrid(ByVal PrdID As String) As String()
-        Return FnLookUp("SAM_sSelProductName", PrdID)
+        Return FnLookUp(Nothing, "SAM_sSelProductName", PrdID)
     End Function
 
     Public Function FnDALBrid(ByVal BrID As String) As String()
-        Return FnLookUp("SAM_sSelBrName", BrID)
+        Return FnLookUp(Nothing, "SAM_sSelBrName", BrID)
     End Function
 
     Public Function FnDALAcctid(ByVal BrId As String, ByVal PrdID As String, ByVal AcctId As String) As String()
-        Return FnLookUp("SAM_sSelAccount", BrId, PrdID, AcctId)
+        Return FnLookUp(Nothing, "SAM_sSelAccount", BrId, PrdID, AcctId)
     End Function
 
     ''' <summary>
@@ -67,7 +42,7 @@ Public Class clsDepPayment
     ''' there is no such account.
     ''' </summary>
     Public Function FnDALAcctid_DueDt(ByVal BrId As String, ByVal PrdID As String, ByVal AcctId As String) As String()
-        Dim arrResult() As String = FnLookUp("LON_sSelDueDt", BrId, PrdID, AcctId)
+        Dim arrResult() As String = FnLookUp(Nothing, "LON_sSelDueDt", BrId, PrdID, AcctId)
         If arrResult(0) = "-1" AndAlso Not objTdll.FnXMLToDS(arrResult(1)).Tables(0).Columns.Contains("DueDt") Then arrResult(0) = "1"
         Return arrResult
     End Function
@@ -76,25 +51,25 @@ Public Class clsDepPayment
     ''' The operation when it has a settlement option at the branch on the screen of menu MnuId.
     ''' </summary>
     Public Function FnDALCollecOperationId(ByVal MnuId As String, ByVal BrId As String, ByVal OprId As String) As String()
-        Return FnLookUp("SAM_sSelMnuOperation", MnuId, BrId, OprId)
+        Return FnLookUp(Nothing, "SAM_sSelMnuOperation", MnuId, BrId, OprId)
     End Function
 
     Public Function FnDALCollectionBrid(ByVal Param As String, ByVal BrId As String, ByVal MnuId As String) As String()
-        Return FnLookUp("SAM_sSelBrName", BrId)
+        Return FnLookUp(Nothing, "SAM_sSelBrName", BrId)
     End Function
 
     ''' <summary>
     ''' The settlement options of the operation at the branch, on the screen of menu ScrId.
     ''' </summary>
     Public Function FnBusinessSettlementOption(ByVal OprId As String, ByVal ScrId As String, ByVal BrId As String) As String()
-        Return FnLookUp("SAM_sSelOprsSetlmntOptns", OprId, BrId, ScrId)
+        Return FnLookUp(Nothing, "SAM_sSelOprsSetlmntOptns", OprId, BrId, ScrId)
     End Function
 
     ''' <summary>
     ''' The operation with its products, one row a product.
     ''' </summary>
     Public Function FnDALOprtnwthPrdid(ByVal OprId As String) As String()
-        Return FnLookUp("SAM_sSelOprProduct", OprId)
+        Return FnLookUp(Nothing, "SAM_sSelOprProduct", OprId)
     End Function
 
 End Class

@@ -547,11 +547,7 @@ Partial Public Class clsInstLdgrPosting
     ''' returns none.
     ''' </summary>
     Private Function FnRtnRow(ByVal strUnqID As String, ByVal strSPName As String, ByVal ParamArray objParams() As Object) As String()
-        colParam = New Collection
-        For Each objParam As Object In objParams
-            colParam.Add(objParam)
-        Next
-        DsObj = objTxn.FuncSPRtnDS(strUnqID, strSPName, colParam)
+        DsObj = FnRtnDS(strUnqID, strSPName, objParams)
         If DsObj.Tables.Count = 0 OrElse DsObj.Tables(0).Rows.Count = 0 Then Return New String() {"0", "", ""}
         Dim strRow As New System.Collections.Generic.List(Of String)
         strRow.Add("-1")
@@ -576,11 +572,7 @@ Partial Public Class clsInstLdgrPosting
     ''' none.
     ''' </summary>
     Private Function FnRtnXml(ByVal strUnqID As String, ByVal strSPName As String, ByVal ParamArray objParams() As Object) As String()
-        colParam = New Collection
-        For Each objParam As Object In objParams
-            colParam.Add(objParam)
-        Next
-        DsObj = objTxn.FuncSPRtnDS(strUnqID, strSPName, colParam)
+        DsObj = FnRtnDS(strUnqID, strSPName, objParams)
         If DsObj.Tables.Count = 0 OrElse DsObj.Tables(0).Rows.Count = 0 Then Return New String() {"0", "", ""}
         Return New String() {"-1", DsObj.GetXml(), ""}
     End Function

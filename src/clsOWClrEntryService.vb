@@ -14,116 +14,91 @@ Public Class clsOWClrEntryService
     Dim ObjTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
     Dim strUniqueID As String
 
-    ''' <summary>
-    ''' Runs the look-up procedure strSPName with the values in order: "-1" and the XML of its rows,
-    ''' or "0" when it finds none.
-    ''' </summary>
-    Private Function FnLookUp(ByVal strSPName As String, ByVal ParamArray strValues() As String) As String()
-        Dim arrResult(2) As String
-        Dim colParam As New Collection
-        For Each strValue As String In strValues
-            colParam.Add(strValue)
-        Next
-        strUniqueID = Guid.NewGuid().ToString
-        Try
-            ObjTxn.FuncCreateConnection(strUniqueID, objBConfg.GetCnStr)
-            Dim ds As DataSet = ObjTxn.FuncSPRtnDS(strUniqueID, strSPName, colParam)
-            arrResult(0) = "0"
-            If ds.Tables.Count > 0 AndAlso ds.Tables(0).Rows.Count > 0 Then
-                arrResult(0) = "-1"
-                arrResult(1) = objTdll.FnDSToXML(ds)
-            End If
-            Return arrResult
-        Finally
-            ObjTxn.FuncCloseConnection(strUniqueID)
-        End Try
-    End Function
-
     Public Function FnDALBrid(ByVal BrID As String) As String()
-        Return FnLookUp("SAM_sSelBrName", BrID)
+        Return FnLookUp(Nothing, "SAM_sSelBrName", BrID)
     End Function
 
     ''' <summary>
     ''' The product when the screen of menu MnuId accepts it.
     ''' </summary>
     Public Function FnDALValidPrdid(ByVal Prdid As String, ByVal MnuId As String) As String()
-        Return FnLookUp("SAM_sSelPrdInList", MnuId, Prdid)
+        Return FnLookUp(Nothing, "SAM_sSelPrdInList", MnuId, Prdid)
     End Function
 
     Public Function FnDALPrid(ByVal PrdID As String) As String()
-        Return FnLookUp("SAM_sSelProductName", PrdID)
+        Return FnLookUp(Nothing, "SAM_sSelProductName", PrdID)
     End Function
 
     ''' <summary>
     ''' The customer of a loan account whose post-dated cheques are on file, at any branch.
     ''' </summary>
     Public Function FnPdcAcctid(ByVal Acctid As String) As String()
-        Return FnLookUp("CLG_sSelPDCAcct", Acctid)
+        Return FnLookUp(Nothing, "CLG_sSelPDCAcct", Acctid)
     End Function
 
     Public Function FnDALBPVPrid(ByVal PrdID As String) As String()
-        Return FnLookUp("SAM_sSelPrdInList", "BPV", PrdID)
+        Return FnLookUp(Nothing, "SAM_sSelPrdInList", "BPV", PrdID)
     End Function
 
     Public Function FnDALBPVPridST(ByVal PrdID As String) As String()
-        Return FnLookUp("SAM_sSelPrdInList", "BPVST", PrdID)
+        Return FnLookUp(Nothing, "SAM_sSelPrdInList", "BPVST", PrdID)
     End Function
 
     ''' <summary>
     ''' A GL head: a product of type GL.
     ''' </summary>
     Public Function FnDALglheadid(ByVal glheadid As String) As String()
-        Return FnLookUp("SAM_sSelGLHead", glheadid)
+        Return FnLookUp(Nothing, "SAM_sSelGLHead", glheadid)
     End Function
 
     Public Function FnDALglheadidST(ByVal glheadid As String) As String()
-        Return FnLookUp("SAM_sSelPrdInList", "GLST", glheadid)
+        Return FnLookUp(Nothing, "SAM_sSelPrdInList", "GLST", glheadid)
     End Function
 
     ''' <summary>
     ''' The GL head glheadid as a head of the product PrdId, with its option type.
     ''' </summary>
     Public Function FnDALglheadid_CRV(ByVal glheadid As String, ByVal PrdId As String) As String()
-        Return FnLookUp("SAM_sSelPrdGLHead", glheadid, PrdId)
+        Return FnLookUp(Nothing, "SAM_sSelPrdGLHead", glheadid, PrdId)
     End Function
 
     ''' <summary>
     ''' The account when its product has the GL head GlheadID.
     ''' </summary>
     Public Function FnDALAcctid3(ByVal BrId As String, ByVal PrdID As String, ByVal GlheadID As String, ByVal AcctId As String) As String()
-        Return FnLookUp("SAM_sSelAcctGLHead", BrId, PrdID, GlheadID, AcctId)
+        Return FnLookUp(Nothing, "SAM_sSelAcctGLHead", BrId, PrdID, GlheadID, AcctId)
     End Function
 
     Public Function FnDALAcctid(ByVal BrId As String, ByVal PrdID As String, ByVal AcctId As String) As String()
-        Return FnLookUp("SAM_sSelAccount", BrId, PrdID, AcctId)
+        Return FnLookUp(Nothing, "SAM_sSelAccount", BrId, PrdID, AcctId)
     End Function
 
     Public Function FnDALDrwBankCode(ByVal BankCode As String) As String()
-        Return FnLookUp("CLG_sSelDrwBank", BankCode)
+        Return FnLookUp(Nothing, "CLG_sSelDrwBank", BankCode)
     End Function
 
     Public Function FnDALDrwBankBrCode(ByVal BankCode As String, ByVal BankBrCode As String) As String()
-        Return FnLookUp("CLG_sSelDrwBankBr", BankCode, BankBrCode)
+        Return FnLookUp(Nothing, "CLG_sSelDrwBankBr", BankCode, BankBrCode)
     End Function
 
     ''' <summary>
     ''' The loan account with its post-dated cheques, one row a cheque.
     ''' </summary>
     Public Function FnDALAcctIDValCCC(ByVal BrId As String, ByVal PrdID As String, ByVal AcctId As String) As String()
-        Return FnLookUp("CLG_sSelPDCCheques", BrId, PrdID, AcctId)
+        Return FnLookUp(Nothing, "CLG_sSelPDCCheques", BrId, PrdID, AcctId)
     End Function
 
     ''' <summary>
     ''' The branch when it has a BRS (clearing) account.
     ''' </summary>
     Public Function FnDALBridCCC(ByVal BrID As String) As String()
-        Return FnLookUp("CLG_sSelClrBranch", BrID)
+        Return FnLookUp(Nothing, "CLG_sSelClrBranch", BrID)
     End Function
 
     ''' <summary>
     ''' The BRS (clearing) account of the branch.
     ''' </summary>
     Public Function FnDALBRSAcctCCC(ByVal BrID As String) As String()
-        Return FnLookUp("CLG_sSelBRSAcct", BrID)
+        Return FnLookUp(Nothing, "CLG_sSelBRSAcct", BrID)
     End Function
 End Class

@@ -861,20 +861,9 @@ Public Class clsUIFunctions
     ''' Runs strSPName with the values in order on a connection of its own under strUniqueId.
     ''' </summary>
     Private Function FnEnquiryRows(ByVal strUniqueId As String, ByVal strSPName As String, ByVal ParamArray arrParam() As Object) As String()
-        Dim arrResult(2) As String
-        Dim colParam As New Collection
         Try
-            For Each objParam As Object In arrParam
-                colParam.Add(objParam)
-            Next
-            arrResult(0) = "0"
             objTxn.FuncCreateConnection(strUniqueId, objBConfg.GetCnStr)
-            Dim DsEnq As DataSet = objTxn.FuncSPRtnDS(strUniqueId, strSPName, colParam)
-            If DsEnq.Tables.Count > 0 AndAlso DsEnq.Tables(0).Rows.Count > 0 Then
-                arrResult(0) = "-1"
-                arrResult(1) = objTTDepr.FnDSToXML(DsEnq)
-            End If
-            Return arrResult
+            Return FnLookUp(strUniqueId, strSPName, arrParam)
         Finally
             objTxn.FuncCloseConnection(strUniqueId)
         End Try
@@ -897,28 +886,10 @@ Public Class clsUIFunctions
     End Function
 
     ''' <summary>
-    ''' Runs the procedure strSPName with the values in order: its result sets, on a connection of
-    ''' their own.
-    ''' </summary>
-    Private Function FnRunSP(ByVal strSPName As String, ByVal ParamArray strValues() As String) As DataSet
-        Dim colParam As New Collection
-        For Each strValue As String In strValues
-            colParam.Add(strValue)
-        Next
-        Dim rndId As String = Guid.NewGuid().ToString
-        Try
-            objTxn.FuncCreateConnection(rndId, objBConfg.GetCnStr)
-            Return objTxn.FuncSPRtnDS(rndId, strSPName, colParam)
-        Finally
-            objTxn.FuncCloseConnection(rndId)
-        End Try
-    End Function
-
-    ''' <summary>
     ''' The XML of the rows of the procedure, or "0" when it gives none.
     ''' </summary>
     Private Function FnSPRtnXML(ByVal strSPName As String, ByVal ParamArray strValues() As String) As String
-        Dim ds As DataSet = FnRunSP(strSPName, strValues)
+        Dim ds As DataSet = FnRtnDS(Nothing, strSPName, strValues)
         If ds.Tables.Count = 0 OrElse ds.Tables(0).Rows.Count = 0 Then Return "0"
         Return objTTDepr.FnDSToXML(ds)
     End Function
@@ -927,7 +898,7 @@ Public Class clsUIFunctions
     ''' The column 0 of the first row of the procedure, or "0" when it gives none.
     ''' </summary>
     Private Function FnSPRtnValue(ByVal strSPName As String, ByVal ParamArray strValues() As String) As String
-        Dim ds As DataSet = FnRunSP(strSPName, strValues)
+        Dim ds As DataSet = FnRtnDS(Nothing, strSPName, strValues)
         If ds.Tables.Count = 0 OrElse ds.Tables(0).Rows.Count = 0 Then Return "0"
         Return CStr(ds.Tables(0).Rows(0)(0))
     End Function

@@ -142,9 +142,7 @@ Public Class DAL_ImageDetl
     ''' "-1" and the product's row as XML when the product exists (SAM_sPrdIDChk), else "0".
     ''' </summary>
     Public Function FunPrdIDChk(ByVal struniqueid As String, ByVal PrdID As String) As String()
-        colParam = New Collection
-        colParam.Add(PrdID)
-        Return FnRtnRows(struniqueid, "SAM_sPrdIDChk", colParam)
+        Return FnLookUp(struniqueid, "SAM_sPrdIDChk", PrdID)
     End Function
 
     ''' <summary>
@@ -152,29 +150,21 @@ Public Class DAL_ImageDetl
     ''' (SAM_sAcctIDChk), else "0".
     ''' </summary>
     Public Function FunAcctIDChk(ByVal struniqueid As String, ByVal BrID As String, ByVal PrdID As String, ByVal AcctID As String) As String()
-        colParam = New Collection
-        colParam.Add(BrID)
-        colParam.Add(PrdID)
-        colParam.Add(AcctID)
-        Return FnRtnRows(struniqueid, "SAM_sAcctIDChk", colParam)
+        Return FnLookUp(struniqueid, "SAM_sAcctIDChk", BrID, PrdID, AcctID)
     End Function
 
     ''' <summary>
     ''' "-1" and the customer's row when the customer exists (CUS_sCusIDChk), else "0".
     ''' </summary>
     Public Function FunCusIDChk(ByVal struniqueid As String, ByVal StrCusId As String) As String()
-        colParam = New Collection
-        colParam.Add(StrCusId)
-        Return FnRtnRows(struniqueid, "CUS_sCusIDChk", colParam)
+        Return FnLookUp(struniqueid, "CUS_sCusIDChk", StrCusId)
     End Function
 
     ''' <summary>
     ''' "-1" and the customer's images when at least one is stored (CUS_sImgIDChk), else "0".
     ''' </summary>
     Public Function FunImgIDChk(ByVal struniqueid As String, ByVal StrCusId As String) As String()
-        colParam = New Collection
-        colParam.Add(StrCusId)
-        Return FnRtnRows(struniqueid, "CUS_sImgIDChk", colParam)
+        Return FnLookUp(struniqueid, "CUS_sImgIDChk", StrCusId)
     End Function
 
     ''' <summary>
@@ -182,30 +172,9 @@ Public Class DAL_ImageDetl
     ''' ImgPath, the file's name under the ImgUpPath folder. "0" when there is none.
     ''' </summary>
     Public Function FunImgSel(ByVal strrandom As String, ByVal CustomerID As String, ByVal Purpose As String, ByVal ImgType As String) As String()
-        colParam = New Collection
-        colParam.Add(CustomerID)
-        colParam.Add(Purpose)
-        colParam.Add(ImgType)
-        Return FnRtnRows(strrandom, "CUS_sImgSel", colParam)
+        Return FnLookUp(strrandom, "CUS_sImgSel", CustomerID, Purpose, ImgType)
     End Function
 
-    Private Function FnRtnRows(ByVal struniqueid As String, ByVal strSPName As String, ByVal colParam As Collection) As String()
-        Dim StrRet(2) As String
-        Try
-            DSobj = objTxn.FuncSPRtnDS(struniqueid, strSPName, colParam)
-            If DSobj.Tables.Count <> 0 AndAlso DSobj.Tables(0).Rows.Count <> 0 Then
-                StrRet(0) = "-1"
-                StrRet(1) = objTTDll.FnDSToXML(DSobj)
-            Else
-                StrRet(0) = "0"
-            End If
-            Return StrRet
-        Catch ex As Exception
-            Throw
-        Finally
-            DSobj = Nothing
-        End Try
-    End Function
 #End Region
 
 End Class

@@ -210,21 +210,6 @@ Public Class DAL_Image_Approve
         End With
     End Function
 
-    ''' <summary>
-    ''' Runs the procedure with the values on the connection of strUnqID: "-1" when it gives a row,
-    ''' else "0", and its XML.
-    ''' </summary>
-    Private Function FnRun(ByVal strUnqID As String, ByVal strSPName As String, ByVal ParamArray Values() As Object) As String()
-        colParam = New Collection
-        For Each objValue As Object In Values
-            colParam.Add(objValue)
-        Next
-        DSobj = objTxn.FuncSPRtnDS(strUnqID, strSPName, colParam)
-        StrLclRet(0) = If(DSobj.Tables.Count > 0 AndAlso DSobj.Tables(0).Rows.Count > 0, "-1", "0")
-        StrLclRet(1) = objTTDll.FnDSToXML(DSobj)
-        Return StrLclRet
-    End Function
-
 #End Region
 
 End Class

@@ -151,11 +151,7 @@ Public Class clsDAL_PersonalMenu
     End Function
 
     Private Function FnRun(ByVal strUniqueid As String, ByVal strSPName As String, ByVal ParamArray Values() As String) As String
-        colParam = New Collection
-        For Each strValue As String In Values
-            colParam.Add(strValue)
-        Next
-        dsobj = objtxn.FuncSPRtnDS(strUniqueid, strSPName, colParam)
+        dsobj = FnRtnDS(strUniqueid, strSPName, Values)
         Return objtdll.FnDSToXML(dsobj)
     End Function
 End Class
