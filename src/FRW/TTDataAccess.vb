@@ -57,12 +57,13 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         ''' is kept as it is, and False is returned.
         ''' </summary>
         Public Function FuncCreateConnection(ByVal strUnqID As String, ByVal strconn As String) As Boolean
-            SyncLock Current.Connections
-                If Current.Connections.ContainsKey(strUnqID) Then Return False
+            Dim store As Store = Current
+            SyncLock store
+                If store.Connections.ContainsKey(strUnqID) Then Return False
                 Dim cnSetting As ConnectionStringSettings = ConfigurationManager.ConnectionStrings(strconn)
                 Dim cn As New MySqlConnection(If(cnSetting Is Nothing, strconn, cnSetting.ConnectionString))
                 cn.Open()
-                Current.Connections(strUnqID) = cn
+                store.Connections(strUnqID) = cn
                 Return True
             End SyncLock
         End Function
@@ -71,12 +72,13 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         ''' Closes the connection of strUnqID; a transaction still open on it is rolled back.
         ''' </summary>
         Public Sub FuncCloseConnection(ByVal strUnqID As String)
+            Dim store As Store = Current
             If strUnqID Is Nothing Then Exit Sub
             Dim cn As MySqlConnection = Nothing
-            SyncLock Current.Connections
-                If Not Current.Connections.TryGetValue(strUnqID, cn) Then Exit Sub
-                Current.Connections.Remove(strUnqID)
-                Current.Transactions.Remove(strUnqID)
+            SyncLock store
+                If Not store.Connections.TryGetValue(strUnqID, cn) Then Exit Sub
+                store.Connections.Remove(strUnqID)
+                store.Transactions.Remove(strUnqID)
             End SyncLock
             cn.Dispose()
         End Sub
@@ -86,13 +88,14 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         ''' committed or rolled back. An id with no open connection gets one (COMMON) until then.
         ''' </summary>
         Public Function FuncBeginTransaction(ByVal strUnqID As String, ByVal udtTransactionLevel As UdtTransactionLevel) As Boolean
+            Dim store As Store = Current
             If FuncCreateConnection(strUnqID, "COMMON") Then
-                SyncLock Current.Connections
-                    Current.TransactionConnections.Add(strUnqID)
+                SyncLock store
+                    store.TransactionConnections.Add(strUnqID)
                 End SyncLock
             End If
-            SyncLock Current.Connections
-                Current.Transactions(strUnqID) = Current.Connections(strUnqID).BeginTransaction(CType(udtTransactionLevel, IsolationLevel))
+            SyncLock store
+                store.Transactions(strUnqID) = store.Connections(strUnqID).BeginTransaction(CType(udtTransactionLevel, IsolationLevel))
             End SyncLock
             Return True
         End Function
@@ -112,9 +115,10 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         End Sub
 
         Private Function FnEndTransaction(ByVal strUnqID As String) As MySqlTransaction
+            Dim store As Store = Current
             Dim txn As MySqlTransaction = Nothing
-            SyncLock Current.Connections
-                If strUnqID IsNot Nothing AndAlso Current.Transactions.TryGetValue(strUnqID, txn) Then Current.Transactions.Remove(strUnqID)
+            SyncLock store
+                If strUnqID IsNot Nothing AndAlso store.Transactions.TryGetValue(strUnqID, txn) Then store.Transactions.Remove(strUnqID)
             End SyncLock
             Return txn
         End Function
@@ -124,13 +128,14 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         ''' opened for it.
         ''' </summary>
         Private Sub FnEndTransaction(ByVal strUnqID As String, ByVal blnCommit As Boolean)
+            Dim store As Store = Current
             Dim txn As MySqlTransaction = FnEndTransaction(strUnqID)
             If txn IsNot Nothing Then
                 If blnCommit Then txn.Commit() Else txn.Rollback()
             End If
             Dim blnOwned As Boolean
-            SyncLock Current.Connections
-                blnOwned = strUnqID IsNot Nothing AndAlso Current.TransactionConnections.Remove(strUnqID)
+            SyncLock store
+                blnOwned = strUnqID IsNot Nothing AndAlso store.TransactionConnections.Remove(strUnqID)
             End SyncLock
             If blnOwned Then FuncCloseConnection(strUnqID)
         End Sub
@@ -171,10 +176,11 @@ Namespace Global.TTDataAccess.FRW.TTDataAccess
         ''' A command of strSQL on the open connection of UniqueId, in its transaction when it has one.
         ''' </summary>
         Private Function FnCommand(ByVal UniqueId As String, ByVal strSQL As String) As MySqlCommand
-            SyncLock Current.Connections
+            Dim store As Store = Current
+            SyncLock store
                 Dim txn As MySqlTransaction = Nothing
-                Current.Transactions.TryGetValue(UniqueId, txn)
-                Return New MySqlCommand(strSQL, Current.Connections(UniqueId), txn)
+                store.Transactions.TryGetValue(UniqueId, txn)
+                Return New MySqlCommand(strSQL, store.Connections(UniqueId), txn)
             End SyncLock
         End Function
 
