@@ -84,9 +84,8 @@ Partial Public Class TTBusnOptions
                         ctrlCell.Controls(0).ID = "TXT" & result
                         ctrlRow.Cells.Add(ctrlCell)
                         CtrlTable.Rows.Add(ctrlRow)
-                        If i = 0 Then
-                            ctrlRow.ID = "TR" & i
-                        End If
+                        ' The id the hide script names; an ID "TR1" would clash with the markup's Tr1.
+                        ctrlRow.Attributes.Add("id", Me.ClientID & "_TR" & i)
 
                         ' The script is registered under the fixed key "Style". Only the first
                         ' registration per key is emitted, so at most one such script reaches the

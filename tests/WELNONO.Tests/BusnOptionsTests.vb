@@ -76,6 +76,7 @@ Public Class BusnOptionsTests
         web.Open("/Examples/Controls.aspx")
         Assert.Equal("Principal", web.Text(Control & "_LBLPrincipal"))
         Assert.Equal("Other Charges", web.Text(Control & "_LBLOther_Charges"))
+        Assert.Contains("Other Charges", web.Text(Control & "_TR2"))
         Assert.Equal("", web.Text(Control & "_TXTOption"))
         Dim selector As New Browser
         selector.Open("/TTSelector.aspx?VN=SAM_sSelOprsSetlmntOptns%3ALNREC.1.LNRCPT&RTN=" & Control & "_TXTOption&BTN=" & Control & "_btnHdnTTSel")
