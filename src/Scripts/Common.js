@@ -546,6 +546,34 @@ function deleteGridRow(id) {
     fnBindGrid(id);
 }
 
+// Update: the screen fields that the grid's key fields ('control id:field', joined by ',') and
+// display fields (control ids, each bound to a field by the grid's control list) name are
+// written into the selected row.
+function updateGridRow(id) {
+    var hdn = document.getElementById(id + '_hdnXmlString'), recNo = document.getElementById(id + '_hdnRecNo').value;
+    if (recNo === '') return;
+    var doc = new DOMParser().parseFromString(hdn.value, 'text/xml'), record = doc.documentElement.children[recNo];
+    var bound = fnGridCtrlFields(id), pairs = [];
+    document.getElementById(id + '_hdnKeyFlds').value.split(',').forEach(function (key) { pairs.push(key.split(':')); });
+    document.getElementById(id + '_hdnDisplayFld').value.split(',').forEach(function (ctl) { pairs.push([ctl, bound[ctl]]); });
+    pairs.forEach(function (pair) {
+        var ctl = document.getElementById(pair[0]);
+        if (!ctl || !pair[1]) return;
+        var el = record.getElementsByTagName(pair[1])[0];
+        if (el) el.textContent = ctl.value;
+        else record.setAttribute(pair[1], ctl.value);
+    });
+    hdn.value = new XMLSerializer().serializeToString(doc);
+    cancelGridRow(id);
+    if (document.getElementById(id + '_GridTable').ctrlList) gridLoad(id);
+    else fnBindGrid(id);
+}
+
+// Disables (blnDisable true) or enables the grid: the buttons that select its rows.
+function FnEnableGridTbl(id, blnDisable) {
+    document.getElementById(id + '_GridTable').querySelectorAll('input').forEach(function (b) { b.disabled = blnDisable; });
+}
+
 function cancelGridRow(id) {
     var rows = document.getElementById(id + '_GridTable').tBodies[0].rows;
     for (var r = 0; r < rows.length; r++) rows[r].style.backgroundColor = '';
@@ -642,24 +670,58 @@ function FnBOTakeOption(btn) {
     txt.value = txt.value.split('|')[0];
 }
 
-// Shows the control's legs (the grid's XML) in its grid: the grid's body row is repeated for each
-// record, each field (an attribute or element of the record) in the cell bound to it (dataFld).
-function gridLoad(gridId) {
-    if (document.readyState != 'complete') return window.addEventListener('load', function () { gridLoad(gridId); });
-    var xml = document.getElementById(gridId + '_hdnXmlString').value, table = document.getElementById(gridId + '_GridTable');
-    if (!table) return;
+// The rows of table (a grid or the Balance Detail table): its body row is repeated for each
+// record of xml, each field (an attribute or element of the record) in the cell bound to it
+// (dataFld). Returns the records.
+function fnBindRecords(table, xml) {
     var body = table.tBodies[0];
-    if (!table.legRow) table.legRow = body.rows[0];
+    if (!table.gridRow) table.gridRow = body.rows[0];
     while (body.rows.length) body.deleteRow(0);
     var records = xml ? new DOMParser().parseFromString(xml, 'text/xml').documentElement.children : [];
     for (var r = 0; r < records.length; r++) {
-        var row = table.legRow.cloneNode(true);
+        var row = table.gridRow.cloneNode(true);
         row.querySelectorAll('[datafld]').forEach(function (span) {
             var field = span.getAttribute('datafld'), el = records[r].getElementsByTagName(field)[0];
             span.textContent = records[r].hasAttribute(field) ? records[r].getAttribute(field) : (el ? el.textContent : '');
         });
         body.appendChild(row);
     }
+    return records;
+}
+
+// The fields that the grid's control list binds to the screen controls, by control id.
+function fnGridCtrlFields(gridId) {
+    var bound = {};
+    (document.getElementById(gridId + '_GridTable').ctrlList || '').split(':').forEach(function (c) { bound[c.split('.')[0]] = c.split('.')[1]; });
+    return bound;
+}
+
+// Shows the control's legs (the grid's XML) in its grid. The control list (ctrlList, 'control
+// id.field' joined by ':') binds the screen controls to the fields of a leg: Add (addButton)
+// appends a leg (an ITEMDET of the NewDataSet, as the server writes them) of their values, and
+// the footer shows the total of each total column, given by its control id, under its field.
+function gridLoad(gridId, xmlId, ctrlList, addButton) {
+    if (document.readyState != 'complete') return window.addEventListener('load', function () { gridLoad(gridId, xmlId, ctrlList, addButton); });
+    var hdn = document.getElementById(gridId + '_hdnXmlString'), table = document.getElementById(gridId + '_GridTable');
+    if (!table) return;
+    if (ctrlList) table.ctrlList = ctrlList;
+    if (addButton) document.getElementById(addButton).onclick = function () {
+        var doc = new DOMParser().parseFromString(hdn.value || '<NewDataSet />', 'text/xml'), record = doc.createElement('ITEMDET');
+        var bound = fnGridCtrlFields(gridId);
+        for (var ctl in bound) {
+            if (document.getElementById(ctl)) record.setAttribute(bound[ctl], document.getElementById(ctl).value);
+        }
+        doc.documentElement.appendChild(record);
+        hdn.value = new XMLSerializer().serializeToString(doc);
+        gridLoad(gridId);
+    };
+    var records = fnBindRecords(table, hdn.value), bound = fnGridCtrlFields(gridId);
+    document.getElementById(gridId + '_hdnTotalColumns').value.split(',').forEach(function (ctl) {
+        var span = document.getElementById(gridId + '_' + bound[ctl]), total = 0;
+        if (!span) return;
+        for (var r = 0; r < records.length; r++) total += parseFloat(records[r].getAttribute(bound[ctl])) || 0;
+        span.textContent = Math.round(total * 100) / 100;
+    });
 }
 
 // After an appropriation: each head's amount box gets the amount appropriated to it (OptnAmt of
