@@ -725,7 +725,7 @@ function gridLoad(gridId, xmlId, ctrlList, addButton) {
 }
 
 // After an appropriation: each head's amount box gets the amount appropriated to it (OptnAmt of
-// its row in hdnPendingApp).
+// its row in hdnPendingApp), and the Balance Detail table shows the pending heads.
 function FnAssignAppropAmt(id) {
     var xml = document.getElementById(id + '_hdnPendingApp').value;
     if (!xml) return;
@@ -733,6 +733,7 @@ function FnAssignAppropAmt(id) {
         var box = document.getElementById(id + '_TXT' + row.getAttribute('GLHeadName'));
         if (box) box.value = row.getAttribute('OptnAmt');
     });
+    FnShowPendingDet(id);
 }
 
 // Disables (blnDisable true) or enables the control's amount boxes of the heads (hdnTotCtrls).
@@ -741,4 +742,78 @@ function FnEnableAmtFlds(id, blnDisable) {
         var box = document.getElementById(ctl);
         if (box) box.disabled = blnDisable;
     });
+}
+
+// Shows the pending heads that the control keeps (hdnPendingApp) in its Balance Detail table.
+function FnShowPendingDet(id) {
+    fnBindRecords(document.getElementById(id + '_DivPend').querySelector('table'), document.getElementById(id + '_hdnPendingApp').value);
+}
+
+// An option that is not one of the operation's settlement options: its label says so, and the
+// option's name and ledger fields are emptied.
+function FnSetlmntVald(id) {
+    document.getElementById(id + '_VTXTOption').textContent = 'Not a settlement option of this operation';
+    ['TXTOptionName', 'hdnGLType', 'hdnGLHead', 'hdnGLHeadGrp', 'hdnAutoCr', 'hdnIDHID', 'hdnVchType'].forEach(function (f) {
+        document.getElementById(id + '_' + f).value = '';
+    });
+}
+
+// Empties the heads' amount boxes.
+function FnClearAmtFlds(id) {
+    document.getElementById(id + '_hdnTotCtrls').value.split(',').forEach(function (ctl) {
+        var box = document.getElementById(ctl);
+        if (box) box.value = '';
+    });
+}
+
+// After an option is chosen and on each post back, the heads' amount boxes are open for entry
+// (FnEnableAmtFlds locks them after this where the option is not).
+function FnEnableCtrls(id) {
+    FnEnableAmtFlds(id, false);
+}
+
+// HideGrid: the legs grid is hidden (FnHideDetail) or shown (FnShowInDetail).
+function FnHideDetail(id) {
+    document.getElementById(id + '_trGrdTxn').style.display = 'none';
+}
+
+function FnShowInDetail(id) {
+    document.getElementById(id + '_trGrdTxn').style.display = '';
+}
+
+// HideSetlmnt: the settlement option's row is hidden.
+function FnHideSetlmnt(id) {
+    document.getElementById(id + '_trSetlmnt').style.display = 'none';
+}
+
+// The host's header fields (GetHdrFields, control ids joined by ',') can't be changed while the
+// control holds legs, so the legs keep the header they were entered under.
+function FnBOHdrFldsPB(id) {
+    var legs = document.getElementById(id + '_GrdTrans_hdnXmlString').value != '';
+    document.getElementById(id + '_hdnHdrKeyCtrl').value.split(',').forEach(function (ctl) {
+        var box = document.getElementById(ctl);
+        if (box) box.readOnly = legs;
+    });
+}
+
+// A head's amount box: on focus its text is selected, and on leaving it an amount is written
+// with two decimals ('F'). Only digits go in, and a point where decimals are allowed ('Y'), with
+// at most intDec decimals and no amount above dblMax.
+function fnOnFocusTTBsn(ctl, evt) {
+    ctl.select();
+}
+
+function fnOnLostFocus(ctl, strFormat, evt) {
+    if (strFormat == 'F' && ctl.value != '') ctl.value = (parseFloat(ctl.value) || 0).toFixed(2);
+}
+
+function fnNumkeypress(ctl, intDec, intMin, dblMax, strDecimal, evt) {
+    var text = ctl.value.substring(0, ctl.selectionStart) + String.fromCharCode(evt.which || evt.keyCode) + ctl.value.substring(ctl.selectionEnd);
+    var number = strDecimal == 'Y' ? new RegExp('^[0-9]*(\\.[0-9]{0,' + intDec + '})?$') : /^[0-9]*$/;
+    if (!number.test(text) || parseFloat(text) > dblMax) evt.preventDefault();
+}
+
+// A head's amount box keeps only digits and the point (IE's onpropertychange).
+function fnNumonly(ctl, strSign, evt) {
+    ctl.value = ctl.value.replace(/[^0-9.]/g, '');
 }
