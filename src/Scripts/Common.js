@@ -629,6 +629,16 @@ function fnRequiredField(ctl, errLabel, caption) {
     errLabel.textContent = ctl.value == '' ? caption + ' is required' : '';
 }
 
+// A date box takes only a date in the program's date format (the DateFormat setting,
+// dd/MM/yyyy): other text is refused, and the box is emptied and keeps the cursor.
+function fnDateValidation(ctl) {
+    var d = /^(\d{2})\/(\d{2})\/(\d{4})$/.exec(ctl.value), date = d ? new Date(d[3], d[2] - 1, d[1]) : null;
+    if (ctl.value == '' || (date && date.getDate() == d[1] && date.getMonth() == d[2] - 1 && date.getFullYear() == d[3])) return;
+    alert(ctl.value + ' is not a date (dd/MM/yyyy)');
+    ctl.value = '';
+    ctl.focus();
+}
+
 // The tree view control (TTTreeView.ascx with TTTreeView.xsl): a click selects a root or a node
 // (the hidden TXTXMLSelectedID, -Caption, -Value and its path TXTXMLTreePath, read back on post
 // back); restoreStructure opens the path again after a post back.
