@@ -695,6 +695,12 @@ BEGIN
             IFNULL(p_CyID, ''), IFNULL(p_Narration, ''), IFNULL(p_InitFrom, ''), IFNULL(p_CrtdBy, ''), IFNULL(p_CrtdDt, ''));
 END //
 
+-- Takes out the rows of one voucher of a transaction.
+CREATE OR REPLACE PROCEDURE FAS_sVoucher_DEL(IN p_TxnID VARCHAR(20), IN p_BrID VARCHAR(10), IN p_VchNo VARCHAR(20))
+BEGIN
+    DELETE FROM FAS_tVoucher WHERE TxnID = p_TxnID AND BrID = p_BrID AND VchNo = p_VchNo;
+END //
+
 -- Writes the IBTRegister row of a register XML (attributes) for the originating branch (p_Opp
 -- 'N') or the opposite one ('Y'), as responded (p_Resp).
 CREATE OR REPLACE PROCEDURE IBT_sRegisterWrite(IN p_Xml LONGTEXT, IN p_Opp CHAR(1), IN p_Resp CHAR(1))
@@ -955,7 +961,7 @@ BEGIN
        AND (p_AuthBy = '' OR AuthBy = p_AuthBy)
        AND (p_Ledger = '' OR Ledger = p_Ledger)
        AND IF(p_Unauth = 'Y', AuthBy IS NULL, AuthBy IS NOT NULL)
-     ORDER BY TxnDt, TxnID;
+     ORDER BY SAM_tTxn.TxnDt, TxnID;
 END //
 
 CREATE OR REPLACE PROCEDURE SAM_sPrdIDChk(IN p_PrdID VARCHAR(10))

@@ -135,7 +135,7 @@
             <label>Penalty <tt:TTtext id="TTPenalty" runat="server" /></label>
             <label>Expiry ROI <tt:TTtext id="TTExpROI" runat="server" /></label>
             <label>Pre-closure ROI <tt:TTtext id="TTPreClosROI" runat="server" /></label>
-            <input type="button" value="Slabs" onclick="window.open('/PrdIntRateDetail.aspx', 'PrdIntRateDetail')" />
+            <input type="button" value="Slabs" onclick="FnPrdSlabs()" />
             <input type="button" value="Add" onclick="FnPrdAddRow('InterestRateDetails')" />
             <table id="tblIRD">
                 <tr><th>EffDate</th><th>Type</th><th>DurSlabType</th><th>DurSlabLower</th><th>DurSlabUpper</th><th>AmtSlabType</th><th>AmtSlabLower</th><th>AmtSlabUpper</th><th>AmtPercentSlabType</th><th>AmtPercentSlabLower</th><th>AmtPercentSlabUpper</th><th>ROI</th><th>PenalROI</th><th>Penalty</th><th>ExpiryROI</th><th>PreClsROI</th></tr>

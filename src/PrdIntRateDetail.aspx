@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="PrdIntRateDetail.aspx.vb" Inherits="WELNONO.PrdIntRateDetail" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="PrdIntRateDetail.aspx.vb" Inherits="WELNONO.PrdIntRateDetail" ValidateRequest="false" %>
 <%@ Register TagPrefix="uc" TagName="Grid" Src="~/GRID.ascx" %>
 <%@ Register TagPrefix="tt" Namespace="TTtext.FRW" Assembly="WELNONO" %>
 <!DOCTYPE html>

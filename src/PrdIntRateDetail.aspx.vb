@@ -104,11 +104,13 @@ Public Class PrdIntRateDetail
     Dim i As Integer
 
     ''' <summary>
-    ''' Session("sendxml") holds the grid rows built so far. When it is empty there are no rows yet,
+    ''' Session("sendxml") holds the grid rows built so far, as the screen that opens the popup posts
+    ''' them (sendxml). When it is empty there are no rows yet,
     ''' so the columns follow the slab checkboxes. Otherwise they follow the slab types stored in
     ''' the first row.
     ''' </summary>
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        If Request.Form("sendxml") IsNot Nothing Then Session("sendxml") = Request.Form("sendxml")
         hdnxml.Value = Session("sendxml")
         If hdnxml.Value = "" Then
             Fngridcolumns()

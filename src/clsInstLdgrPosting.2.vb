@@ -65,6 +65,7 @@ Partial Public Class clsInstLdgrPosting
                 ' voucher insert and the id update.
                 strFASTxnID = DsHdr.Tables("HeaderLdgr").Rows(0)("FASTxnID")
                 strFASXML = Rst(2)
+                DsML = DsHdr
 
                 DmL = objTdll.FnXMLToDS(OppLdgrXml, "")
                 DsHdr = DmL.Copy
@@ -77,6 +78,7 @@ Partial Public Class clsInstLdgrPosting
 
 
                 Rst = FnCallInsLdgrDetl(strUnqID, DsHdr, DsDet, strMnuId, False)
+                StrRst = Rst
             End If
 
             ' If the own side failed, Rst still holds that failure, so nothing is appended here.

@@ -74,6 +74,12 @@ INSERT INTO SAM_tOprSetlmnt (OprID, SetlmntID, BrID, MnuID) VALUES ('DPTWO', 'DP
 INSERT INTO SAM_tTxn (TxnID, BrID, PrdID, AcctID, TxnDt, CrDr, Amount, Ledger, EntBy, AuthBy) VALUES
     ('OWT001', '1', 'SD01', '1001', CURDATE(), 'C', 500, 'SB', 'admin', NULL),
     ('OWT002', '1', 'SD01', '1001', CURDATE(), 'C', 700, 'SB', 'admin', 'admin');
+-- Transactions of one account on three dates, entered out of date order.
+INSERT INTO SAM_tAcctMst (BrID, PrdID, AcctID, CusID, OpenDt, Status) VALUES ('1', 'SB', 'Q18001', 'CUS001', '2026-01-01', 'A');
+INSERT INTO SAM_tTxn (TxnID, BrID, PrdID, AcctID, TxnDt, CrDr, Amount, Ledger, EntBy, AuthBy) VALUES
+    ('Q18T1', '1', 'SB', 'Q18001', '2026-12-05', 'C', 10, 'SB', 'admin', 'admin'),
+    ('Q18T2', '1', 'SB', 'Q18001', '2026-09-03', 'C', 20, 'SB', 'admin', 'admin'),
+    ('Q18T3', '1', 'SB', 'Q18001', '2026-10-07', 'C', 30, 'SB', 'admin', 'admin');
 INSERT INTO SAM_tOprtn (OprID, OprName, PrdID) VALUES ('DDTST', 'Draft Issue Test', NULL);
 INSERT INTO REM_tDDSeries (BrID, OprID, AcctID, CurValue) VALUES ('1', 'DDTST', '9001', 500);
 
@@ -130,6 +136,12 @@ INSERT INTO SAM_tPayOutAcct (PayOutTypeID, BrID, DrPrdID, DrAcctID, CrBrID, CrPr
     ('EODINT', '3', 'EODSI', 'EODIP01', '3', 'EODSI', 'EODSV01', 0, 'N'),
     ('EODDIV', '3', 'EODSI', 'EODPOOL', '3', 'EODSI', 'EODMEM1', 40, 'N'), ('EODDIV', '3', 'EODSI', 'EODPOOL', '3', 'EODSI', 'EODMEM2', 25, 'N'),
     ('EODEXC', '3', 'EODSI', 'EODPOOL', '3', 'EODSI', 'EODRES', 0, 'Y');
+-- A pay-out that the ledger refuses: EODIP00 (50) into the loan EODLO01, whose balance may not go
+-- below zero.
+INSERT INTO SAM_tPrdType (PrdID, PrdType, BalnType) VALUES ('EODLO', 'LON', 'D');
+INSERT INTO SAM_tInstAcct (BrID, PrdID, AcctID, CyID, Baln) VALUES ('3', 'EODSI', 'EODIP00', 'INR', 50), ('3', 'EODLO', 'EODLO01', 'INR', 0);
+INSERT INTO SAM_tPayOutAcct (PayOutTypeID, BrID, DrPrdID, DrAcctID, CrBrID, CrPrdID, CrAcctID, CreditPercentage, Excess) VALUES
+    ('EODINT', '3', 'EODSI', 'EODIP00', '3', 'EODLO', 'EODLO01', 0, 'N');
 
 -- Accounts and their enquiries, customer images
 -- An account with no transactions, schedule, cheques or images.

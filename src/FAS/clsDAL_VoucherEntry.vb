@@ -201,6 +201,17 @@ Partial Public Class clsDAL_VoucherEntry
             Dim ColChild As New Collection
             ' Modifying a voucher goes through the insert path, and the result is kept in the
             ' shared strRes field.
+            ' The rows stored under the transaction and voucher numbers are replaced by the new ones.
+            Dim dsVch As DataSet = FnVchDS(strVoucherDetails)
+            If dsVch.Tables.Count <> 0 AndAlso FnVchBalanced(dsVch) Then
+                For Each drVch As DataRow In dsVch.Tables(0).Rows
+                    ColChild = New Collection
+                    ColChild.Add(strTxnId)
+                    ColChild.Add(strBranchID)
+                    ColChild.Add(drVch("VchNo"))
+                    objDB.FuncSPRtnDS(UniqueId, "FAS_sVoucher_DEL", ColChild)
+                Next
+            End If
             strRes = FuncInsertVoucherEntry(UniqueId, strBranchID, strBranchDate, strVoucherDetails, CreatedBy, CreatedDate, strTxnId)
             Return strRes
 
@@ -236,7 +247,7 @@ Partial Public Class clsDAL_VoucherEntry
             End If
             ' The reversal is written first, and only then is the replacement entry inserted with
             ' a fresh transaction id.
-            iRet = FuncRevVchDetails(UniqueId, strBranchID, strTxnID, iVchNo, strVchRevDetails, CreatedBy, CreatedDate)
+            iRet = FuncRevVchDetails(UniqueId, strBranchID, strTxnID, iVchNo, strVchRevDetails, CreatedBy, CreatedDate, strBranchDate)
             strRes = FuncInsertVoucherEntry(UniqueId, strBranchID, strBranchDate, strVchNewDetails, CreatedBy, CreatedDate, "")
             Return strRes
 
@@ -259,19 +270,9 @@ Partial Public Class clsDAL_VoucherEntry
         If dsVch.Tables.Count = 0 Then
             Return New String() {"-1", strTxnId, ""}
         End If
-        Dim colTot As New Collection
-        For Each drVch As DataRow In dsVch.Tables(0).Rows
-            Dim strVchNo As String = CStr(If(IsDBNull(drVch("VchNo")), "", drVch("VchNo")))
-            If Not colTot.Contains(strVchNo) Then colTot.Add(0D, strVchNo)
-            Dim decTot As Decimal = colTot(strVchNo) + Val(drVch("DrAmt")) - Val(drVch("CrAmt"))
-            colTot.Remove(strVchNo)
-            colTot.Add(decTot, strVchNo)
-        Next
-        For Each decTot As Decimal In colTot
-            If decTot <> 0 Then
-                Return New String() {"0", objXMLMsg.FuncAppendMessage(StrErrMsg, "FAS001", "Error", objTTDev.FNReadResource("FAS001", strLang, "MSG"), ""), ""}
-            End If
-        Next
+        If Not FnVchBalanced(dsVch) Then
+            Return New String() {"0", objXMLMsg.FuncAppendMessage(StrErrMsg, "FAS001", "Error", objTTDev.FNReadResource("FAS001", strLang, "MSG"), ""), ""}
+        End If
         If strTxnId = "" Then
             strRet = objBnkSys.FuncGetTxnID(UniqueId, "TRN", strBranchID, strBranchDate)
             If strRet(0) <> "-1" Then Return strRet
@@ -283,13 +284,31 @@ Partial Public Class clsDAL_VoucherEntry
 
     ''' <summary>
     ''' Writes the reversal of the voucher rows in strVchRevDetails under the transaction
-    ''' strTxnID and voucher number iVchNo: each row with its debit and credit swapped. Returns
-    ''' the number of rows written.
+    ''' strTxnID and voucher number iVchNo on the business date strBranchDate: each row with its
+    ''' debit and credit, and its side, swapped. Returns the number of rows written.
     ''' </summary>
-    Public Function FuncRevVchDetails(ByVal UniqueId As String, ByVal strBranchID As String, ByVal strTxnID As String, ByVal iVchNo As Integer, ByVal strVchRevDetails As String, ByVal CreatedBy As String, ByVal CreatedDate As String) As Integer
+    Public Function FuncRevVchDetails(ByVal UniqueId As String, ByVal strBranchID As String, ByVal strTxnID As String, ByVal iVchNo As Integer, ByVal strVchRevDetails As String, ByVal CreatedBy As String, ByVal CreatedDate As String, ByVal strBranchDate As String) As Integer
         Dim dsVch As DataSet = FnVchDS(strVchRevDetails)
         If dsVch.Tables.Count = 0 Then Return 0
-        Return FnInsVchRows(UniqueId, strBranchID, "", strTxnID, CStr(iVchNo), dsVch, CreatedBy, CreatedDate, True)
+        Return FnInsVchRows(UniqueId, strBranchID, strBranchDate, strTxnID, CStr(iVchNo), dsVch, CreatedBy, CreatedDate, True)
+    End Function
+
+    ''' <summary>
+    ''' Whether the debits of each voucher of dsVch equal its credits.
+    ''' </summary>
+    Private Function FnVchBalanced(ByVal dsVch As DataSet) As Boolean
+        Dim colTot As New Collection
+        For Each drVch As DataRow In dsVch.Tables(0).Rows
+            Dim strVchNo As String = CStr(If(IsDBNull(drVch("VchNo")), "", drVch("VchNo")))
+            If Not colTot.Contains(strVchNo) Then colTot.Add(0D, strVchNo)
+            Dim decTot As Decimal = colTot(strVchNo) + Val(drVch("DrAmt")) - Val(drVch("CrAmt"))
+            colTot.Remove(strVchNo)
+            colTot.Add(decTot, strVchNo)
+        Next
+        For Each decTot As Decimal In colTot
+            If decTot <> 0 Then Return False
+        Next
+        Return True
     End Function
 
     Private Function FnVchDS(ByVal strVoucherDetails As String) As DataSet
@@ -310,6 +329,7 @@ Partial Public Class clsDAL_VoucherEntry
                 If strCol = "VchNo" And strVchNo <> "" Then objVal = strVchNo
                 If blnReverse And strCol = "DrAmt" Then objVal = drVch("CrAmt")
                 If blnReverse And strCol = "CrAmt" Then objVal = drVch("DrAmt")
+                If blnReverse And strCol = "TxnType" Then objVal = If(drVch("TxnType") = "D", "C", "D")
                 colParam.Add(objVal)
             Next
             colParam.Add(CreatedBy)

@@ -18,7 +18,7 @@ Namespace Global.WELNONOFRW.FRW.TTDeveloper
         Public Function FnXMLToDS(ByVal strBsnsXML As String, Optional ByVal strSchema As String = "") As DataSet
             Dim ds As New DataSet
             If strSchema <> "" Then ds.ReadXmlSchema(New StringReader(strSchema))
-            ds.ReadXml(New StringReader(strBsnsXML))
+            If strBsnsXML <> "" Then ds.ReadXml(New StringReader(strBsnsXML))
             Return ds
         End Function
 

@@ -9,7 +9,7 @@ Namespace Global.WELNONOFRW.FRW.TTXMLMessage
     Public Class clsXMLMessage
         Public Function FuncAppendMessage(ByVal StrErrMsg As String, ByVal ErrorCode As String, ByVal strMsgType As String, ByVal strMsgValue As String, Optional ByVal strCtrlID As String = "") As String
             Dim xmlDoc As New XmlDocument
-            xmlDoc.LoadXml(StrErrMsg)
+            xmlDoc.LoadXml(If(StrErrMsg = "", "<ERRMSG></ERRMSG>", StrErrMsg))
             Dim xeMsg As XmlElement = xmlDoc.DocumentElement.AppendChild(xmlDoc.CreateElement(strMsgType))
             xeMsg.AppendChild(xmlDoc.CreateElement("MSGID")).InnerText = ErrorCode
             xeMsg.AppendChild(xmlDoc.CreateElement("MSGVALUE")).InnerText = strMsgValue

@@ -359,13 +359,30 @@ function FnPrdApproveMod() {
 
 // Downloads the configuration as a workbook.
 function FnPrdExport() {
+    FnPrdPost('/PrdConfigExcel.ashx', 'fileName', FnPrdXml(), '');
+}
+
+// Opens the interest-rate slab popup with the screen's interest-rate rows (none: "").
+function FnPrdSlabs() {
+    var xml = '';
+    if (document.getElementById('tblIRD').rows.length > 1) {
+        var rows = new DOMParser().parseFromString(FnPrdXml(), 'text/xml').getElementsByTagName('InterestRateDetails');
+        for (var i = 0; i < rows.length; i++) xml += new XMLSerializer().serializeToString(rows[i]);
+        xml = '<NewDataSet>' + xml + '</NewDataSet>';
+    }
+    FnPrdPost('/PrdIntRateDetail.aspx', 'sendxml', xml, 'PrdIntRateDetail');
+}
+
+// Posts one field to a page, into the window named target (none: this one).
+function FnPrdPost(action, name, value, target) {
     var form = document.createElement('form');
     form.method = 'post';
-    form.action = '/PrdConfigExcel.ashx';
+    form.action = action;
+    form.target = target;
     var field = document.createElement('input');
     field.type = 'hidden';
-    field.name = 'fileName';
-    field.value = FnPrdXml();
+    field.name = name;
+    field.value = value;
     form.appendChild(field);
     document.body.appendChild(form);
     form.submit();

@@ -173,7 +173,8 @@ Public Class EODTests
         Assert.Equal("1000.00/1000.00", Browser.Scalar("SELECT CONCAT(SUM(DrAmt), '/', SUM(CrAmt)) FROM FAS_tVoucher WHERE BrID = '3'"))
 
         po.FnReturnBOXMLPayOut("EODPO", "2026-12-15", "3", "EODSI", "EODINT", "INR", "admin", "en-US")
-        Assert.Equal({0D, 450D}, {BalnAt("3", "EODIP01"), BalnAt("3", "EODSV01")})
-        Assert.Equal("Started,Completed,Completed", TaskStatusOf("EODINT"))
+        Assert.Equal({0D, 450D, 50D, 0D}, {BalnAt("3", "EODIP01"), BalnAt("3", "EODSV01"), BalnAt("3", "EODIP00"), BalnAt("3", "EODLO01")})
+        Assert.Equal("Started,Failed,Completed,Completed", TaskStatusOf("EODINT"))
+        Assert.Equal("The balance of the account is not enough for this debit.", Browser.Scalar("SELECT ErrMsg FROM SAM_tTaskStatus WHERE TaskID = 'EODINT' AND Status = 'Failed'"))
     End Sub
 End Class

@@ -112,14 +112,15 @@ Public Class LedgerPostingTests
         Dim fas As New WELNONO.FAS.clsDAL_VoucherEntry
         Dim ret() As String = fas.FuncReverseVoucherEntry(UnqID(), "ILPBR", "2026-12-15", Voucher("V60", 100, 100), Voucher("V60N", 120, 120), "ilpuser", "2026-12-15")
         Assert.Equal("-1", ret(0))
-        Assert.Equal(100D, CDec(Browser.Scalar("SELECT SUM(DrAmt) FROM FAS_tVoucher WHERE BrID = 'ILPBR' AND TxnID = '1' AND GLHeadID = 'CSH001' AND VchNo = '1'")))
+        Assert.Equal("100.00 D 2026-12-15", Browser.Scalar("SELECT CONCAT(DrAmt, ' ', TxnType, ' ', BusnDt) FROM FAS_tVoucher WHERE BrID = 'ILPBR' AND TxnID = '1' AND GLHeadID = 'CSH001' AND VchNo = '1'"))
         Assert.Equal(100D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE BrID = 'ILPBR' AND TxnID = '1' AND GLHeadID = 'SB001'")))
         Assert.Equal("2", ret(1))
         Assert.Equal(120D, CDec(Browser.Scalar("SELECT SUM(DrAmt) FROM FAS_tVoucher WHERE BrID = 'ILPBR' AND TxnID = '2' AND VchNo = 'V60N'")))
         Assert.Equal(120D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE BrID = 'ILPBR' AND TxnID = '2'")))
 
-        Assert.Equal({"-1", "F60M", ""}, CType(fas.FuncModifyVoucherEntry(UnqID(), "ILPBR", "2026-12-15", Voucher("V60M", 5, 5), "ilpuser", "2026-12-15", "F60M"), String()))
-        Assert.Equal(2, CInt(Browser.Scalar("SELECT COUNT(*) FROM FAS_tVoucher WHERE TxnID = 'F60M'")))
+        fas.FuncInsertVoucherEntry(UnqID(), "ILPBR", "2026-12-15", Voucher("V60M", 12.34D, 12.34D), "ilpuser", "2026-12-15", "F60M")
+        Assert.Equal({"-1", "F60M", ""}, CType(fas.FuncModifyVoucherEntry(UnqID(), "ILPBR", "2026-12-15", Voucher("V60M", 15, 15), "ilpuser", "2026-12-15", "F60M"), String()))
+        Assert.Equal("2 15.00", Browser.Scalar("SELECT CONCAT(COUNT(*), ' ', SUM(DrAmt)) FROM FAS_tVoucher WHERE TxnID = 'F60M'"))
     End Sub
     ''' <summary>
     ''' The business row (XMLMain) of one entry for a ledger class, as the dispatch hands it on.
@@ -304,6 +305,13 @@ Public Class LedgerPostingTests
         Assert.Equal("F48001", fasTxn)
         Assert.Equal(60D, CDec(Browser.Scalar("SELECT SUM(DrAmt) FROM FAS_tVoucher WHERE TxnID = ?", fasTxn)))
         Assert.Equal(60D, CDec(Browser.Scalar("SELECT SUM(CrAmt) FROM FAS_tVoucher WHERE TxnID = ?", fasTxn)))
+    End Sub
+    <Fact>
+    Public Sub APairAgainstTheInterBranchLedgerWritesItsRegister()
+        Dim own As String = Side(Business(48002, "ILPDEPC", "ILPCS", "ILPCSH1", 65, "ILPIBT", "ILPDEP", "ILPDEP1", "J48002", "CSH").Replace("FASTxnID=""""", "FASTxnID=""F48002"""), CashSettlement("DEP", 65))
+        Dim opp As String = Side(Business(48002, "ILPDEPC", "ILPDEP", "ILPDEP1", 65, "ILPCIN", "ILPCS", "ILPCSH1", "J48002", "DEP"), OwnSettlement("DEP", 65))
+        Assert.Equal({"-1", "48002"}, New clsInstLdgrPosting().FnInsertInstLdgrEntry(UnqID(), own, opp, "ILPMNU", "ONSCR").Take(2))
+        Assert.Equal(65D, CDec(Browser.Scalar("SELECT TxnAmt FROM IBT_tRegister WHERE OrgTxnId = '48002' AND MainAcctId = 'ILPCSH1'")))
     End Sub
     ''' <summary>
     ''' The screen XML of a posting on main ledger ldgr: the session values, the ledger table

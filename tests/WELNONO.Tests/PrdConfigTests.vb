@@ -154,8 +154,22 @@ Public Class PrdConfigTests
         Assert.Contains("<option value=""M"">Months</option>", web.Page)
         Assert.Contains("<option value=""P"">Percentage</option>", web.Page)
         Assert.Contains("ROI:20%:Left:ROI", web.Page)
+        Assert.Contains("<select name=""CBODurType"" disabled=""disabled""", web.Page)
         web.Open("/UL_IRTool_Add.aspx")
         Assert.Equal(HttpStatusCode.OK, web.Status)
+    End Sub
+
+    <Fact>
+    Public Sub InterestRatePopupShowsTheSlabRowsItIsGiven()
+        Dim web As New Browser
+        web.Open("/PrdIntRateDetail.aspx")
+        web.Submit("sendxml", "<NewDataSet><InterestRateDetails EffDate=""01/01/2027"" Type=""GEN"" DurSlabType=""M"" DurSlabLower=""1"" DurSlabUpper=""12"" " &
+                   "AmtSlabType=""NA"" AmtSlabLower="""" AmtSlabUpper="""" AmtPercentSlabType=""NA"" AmtPercentSlabLower="""" AmtPercentSlabUpper="""" " &
+                   "ROI=""7.5"" PenalROI=""1"" Penalty=""0"" ExpiryROI=""4"" PreClsROI=""6"" /></NewDataSet>")
+        web.Open("/PrdIntRateDetail.aspx")
+        Assert.Contains("DurSlabLower:14%:Left:DurSlabLower", web.Page)
+        Assert.Contains("ROI=&quot;7.5&quot;", web.Page)
+        Assert.DoesNotContain("fnshow()", web.Page)
     End Sub
 
     <Fact>

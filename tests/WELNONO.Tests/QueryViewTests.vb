@@ -58,6 +58,14 @@ Public Class QueryViewTests
     End Sub
 
     <Fact>
+    Public Sub ABlankOrUnknownQueryAfterOneHasRunShowsItsMessage()
+        Dim web As Browser = QueryViewOf("admin")
+        View(web, "1", "BRLST")
+        Assert.Contains("Please select the Query", View(web, "1", ""))
+        Assert.Contains("No records found", View(web, "1", "NOSUCH"))
+    End Sub
+
+    <Fact>
     Public Sub QueryWithNoPurposeIsRefusedWithV002()
         Dim objXMLMsg As New clsXMLMessage
         Dim ColnEntVar(3) As Collection
@@ -91,6 +99,12 @@ Public Class QueryViewTests
         web.Submit("txtGetIt", "NOSUCH", "__EVENTTARGET", "btnGetIt")
         Assert.Null(web.Location)
         Assert.Contains("document.getElementById('txtGetIt').focus()", web.Page)
+    End Sub
+
+    <Fact>
+    Public Sub RDPenaltyWithNoAppropriationGivesNoVoucher()
+        Dim appropriation As String = ""
+        Assert.Equal("", New clsCommonToLdgr().FnBOforRDPenalty(Unique(), New DataSet, "<NewDataSet><Table><TxnAmount>25</TxnAmount></Table></NewDataSet>", appropriation, "DEP", "Q8MNU", 0))
     End Sub
 
     <Fact>

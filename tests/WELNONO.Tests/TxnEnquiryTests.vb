@@ -49,6 +49,13 @@ Public Class TxnEnquiryTests
     End Sub
 
     <Fact>
+    Public Sub ExecuteListsTheTransactionsByDate()
+        Dim found As String = Toolbar(TxnEnquiryOf("admin"), "E", "CHKTdyTxn", "", "TTDStrtDt", "01/01/2026", "TTDEndDt", "31/12/2026", "TXTAcctId", "Q18001")
+        Assert.Contains("<td>Q18T2</td>", found)
+        Assert.True(found.IndexOf("<td>Q18T2</td>") < found.IndexOf("<td>Q18T3</td>") AndAlso found.IndexOf("<td>Q18T3</td>") < found.IndexOf("<td>Q18T1</td>"))
+    End Sub
+
+    <Fact>
     Public Sub InvertedRangesAreRefusedWithV004()
         Dim web As Browser = TxnEnquiryOf("admin")
         Toolbar(web, "E", "CHKTdyTxn", "", "TTDStrtDt", Date.Today.ToString("dd/MM/yyyy"), "TTDEndDt", Date.Today.AddDays(-1).ToString("dd/MM/yyyy"))

@@ -355,7 +355,7 @@ Public Class ClsDAL_QryVw
 
     ''' <summary>
     ''' The input type and query configured for the screen's purpose Purp (SAM_SelPurp), put in
-    ''' the InputType and Query columns: "-1" and the screen XML, or "0" when none is configured.
+    ''' the InputType and Query columns: "-1" and the screen XML, or "0" with V017 when none is configured.
     ''' </summary>
     Public Function FnSAM_SelPurp(ByVal UniqueId As String, ByVal strXmlmsg() As String) As String()
         Dim strarr(2) As String
@@ -368,6 +368,9 @@ Public Class ClsDAL_QryVw
             strarr(0) = "-1"
             ds.Tables("TBLCONTROLDEF").Rows(0).Item("InputType") = DSObj.Tables(0).Rows(0).Item("InputType")
             ds.Tables("TBLCONTROLDEF").Rows(0).Item("Query") = DSObj.Tables(0).Rows(0).Item("Query")
+        Else
+            strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(colnEntVar, "evUsrBrwLang")
+            strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V017", "Validation", objtdll.FNReadResource("V017", strlang, "MSG"), "")
         End If
         strarr(1) = objXMLMsg.FuncSetXMLString(colnEntVar, ds, strerrmsg)
         Return strarr
