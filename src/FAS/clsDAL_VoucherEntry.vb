@@ -204,7 +204,7 @@ Partial Public Class clsDAL_VoucherEntry
             ' The rows stored under the transaction and voucher numbers are replaced by the new ones.
             Dim dsVch As DataSet = FnVchDS(strVoucherDetails)
             If dsVch.Tables.Count <> 0 AndAlso FnVchBalanced(dsVch) Then
-                For Each drVch As DataRow In dsVch.Tables(0).Rows
+                For Each drVch As DataRow In dsVch.Tables(0).DefaultView.ToTable(True, "VchNo").Rows
                     ColChild = New Collection
                     ColChild.Add(strTxnId)
                     ColChild.Add(strBranchID)
