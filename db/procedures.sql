@@ -1336,12 +1336,15 @@ BEGIN
     SELECT CusID, Purpose, ImgType, ImgPath FROM CUS_tImgDetl WHERE CusID = p_CusID AND Purpose = p_Purpose AND ImgType = p_ImgType;
 END //
 
--- Records an uploaded image to wait for approval; gives the row when it is recorded.
+-- Records an uploaded image to wait for approval; gives the row when it is recorded, and records
+-- nothing when that customer, purpose and type already wait.
 CREATE OR REPLACE PROCEDURE CUS_sInsImg(IN p_CusID VARCHAR(20), IN p_Purpose VARCHAR(10), IN p_ImgType VARCHAR(30),
                                         IN p_ImgPath VARCHAR(200), IN p_CrtdBy VARCHAR(20))
 BEGIN
-    INSERT INTO CUS_tImgDetlUnAuth (CusID, Purpose, ImgType, ImgPath, CrtdBy) VALUES (p_CusID, p_Purpose, p_ImgType, p_ImgPath, p_CrtdBy);
-    SELECT CusID, Purpose, ImgType, ImgPath FROM CUS_tImgDetlUnAuth WHERE CusID = p_CusID AND Purpose = p_Purpose AND ImgType = p_ImgType;
+    IF NOT EXISTS (SELECT 1 FROM CUS_tImgDetlUnAuth WHERE CusID = p_CusID AND Purpose = p_Purpose AND ImgType = p_ImgType) THEN
+        INSERT INTO CUS_tImgDetlUnAuth (CusID, Purpose, ImgType, ImgPath, CrtdBy) VALUES (p_CusID, p_Purpose, p_ImgType, p_ImgPath, p_CrtdBy);
+        SELECT CusID, Purpose, ImgType, ImgPath FROM CUS_tImgDetlUnAuth WHERE CusID = p_CusID AND Purpose = p_Purpose AND ImgType = p_ImgType;
+    END IF;
 END //
 
 -- Removes an approved image; gives one row when it was there.

@@ -107,12 +107,13 @@ Namespace Examples
         ''' <summary>
         ''' TTBusnOptions: a loan repayment (the operation of ?BOOprtn=, LNREC by default) on the loan
         ''' receipt menu at the head office, for loan account LN0001 with its overdue interest and
-        ''' principal; each leg carries the host's reference (HdnBOHostRef). The heads' amount boxes are
-        ''' built again on each post back.
+        ''' principal; each leg carries the host's reference (HdnBOHostRef). The cursor starts in the
+        ''' settlement option box. The heads' amount boxes are built again on each post back.
         ''' </summary>
         Private Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
             TTBusnOptions1.GrdHdnCtrlList = "HdnBOHostRef.HostRef"
             If Not IsPostBack Then
+                TTBusnOptions1.Focus()
                 TTBusnOptions1.Operation = If(Request.QueryString("BOOprtn"), "LNREC")
                 TTBusnOptions1.GetMnuID = "LNRCPT"
                 TTBusnOptions1.BrID = "1"
@@ -121,6 +122,17 @@ Namespace Examples
                     "<ITEMDET AcctID='LN0001' OptnType='Principal' GLHeadName='Principal' OverDueAmt='80' PendAmt='0' OptnAmt='0' /></Apprptn>"
             Else
                 TTBusnOptions1.FnCreateCtrls()
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' On each post back, after the control's own events (an option chosen, an amount typed), the
+        ''' legs grid is bound to its data again and Add wired with this request's control list.
+        ''' </summary>
+        Private Sub Page_PreRender(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.PreRender
+            If IsPostBack Then
+                TTBusnOptions1.FnBuildGrdProp()
+                TTBusnOptions1.FnGridLoad()
             End If
         End Sub
     End Class

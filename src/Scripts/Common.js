@@ -504,7 +504,8 @@ function fnXmlText(s) {
 }
 
 // The grid control (GRID.ascx). Browsers no longer bind a table to an XML data island (dataSrc,
-// dataFld), so on load the grid's body row is repeated here for each record of its XML: the
+// dataFld), so on load the grid's body row is repeated here for each record of its XML, each
+// field (a child element or attribute of the record) in the cell bound to it: the
 // grid's hidden XML (GetGridXml), or at first the island named by dataSrc (a
 // <script type="text/xml"> element).
 window.addEventListener('load', function () {
@@ -529,6 +530,7 @@ function fnBindGrid(id) {
             for (var c = 0; c < records[r].children.length; c++) {
                 if (records[r].children[c].localName.toLowerCase() == field.toLowerCase()) value = records[r].children[c].textContent;
             }
+            if (records[r].hasAttribute(field)) value = records[r].getAttribute(field);
             span.textContent = value;
             totals[field] = (totals[field] || 0) + (parseFloat(value) || 0);
         });
@@ -783,6 +785,12 @@ function FnSetlmntVald(id) {
     ['TXTOptionName', 'hdnGLType', 'hdnGLHead', 'hdnGLHeadGrp', 'hdnAutoCr', 'hdnIDHID', 'hdnVchType'].forEach(function (f) {
         document.getElementById(id + '_' + f).value = '';
     });
+}
+
+// The control's Focus(): the cursor goes to its settlement option box (the script names no
+// control, so the page's first).
+function SetlmntFocus() {
+    document.querySelector('input[id$="_TXTOption"]').focus();
 }
 
 // Empties the heads' amount boxes.

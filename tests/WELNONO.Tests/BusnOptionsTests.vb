@@ -129,6 +129,7 @@ Public Class BusnOptionsTests
         Assert.Contains("GLHeadName=""Interest"" OverDueAmt=""100"" PendAmt=""0"" OptnAmt=""100""", pending)
         Assert.Contains("GLHeadName=""Principal"" OverDueAmt=""80"" PendAmt=""30"" OptnAmt=""50""", pending)
         Assert.Contains("FnAssignAppropAmt('" & Control & "')", web.Page)
+        Assert.Contains("gridLoad('" & Control & "_GrdTrans','" & Control & "_OPRTN__LNREC','" & Control & "_TXTOptionName.HeadName:", web.Page)
         web.Open("/Examples/Controls.aspx?BOOprtn=SBDEP")
         Assert.Contains("<th>Clear</th><th>Proposed</th>", web.Text(Control & "_DivPend"))
     End Sub

@@ -115,6 +115,10 @@ Public Class ImageExportTests
         Assert.Equal("P032 Image uploaded, to be approved by another user", Messages(result(1)))
         Assert.Equal("ImgUpload/", Read(result(1)).Tables("TBLCONTROL").Rows(0)("GetPath"))
         Assert.Equal("img16maker", Browser.Scalar("SELECT CrtdBy FROM CUS_tImgDetlUnAuth WHERE CusID = 'IMG16A' AND ImgType = 'Photo'"))
+        result = New WELNONO.OMCommon.OM_Image With {.ScrXmlCaption = Caption}.FnSetToDB(ImageScreen("img16maker", "1", "IMG16A", "Photo", "second.png"))
+        Assert.Equal("0", result(0))
+        Assert.Equal("E001 The operation could not be completed", Messages(result(1)))
+        Assert.Equal("IMG16A_Photo.png", Browser.Scalar("SELECT GROUP_CONCAT(ImgPath) FROM CUS_tImgDetlUnAuth WHERE CusID = 'IMG16A' AND ImgType = 'Photo'"))
     End Sub
 
     <Fact>
