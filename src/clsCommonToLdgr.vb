@@ -370,13 +370,7 @@ Partial Public Class clsCommonToLdgr
     ''' takes (SAM_sGetTfrMnuID); "" when the transfer takes none.
     ''' </summary>
     Public Function Fn_SAM_sGetTfrMnuID(ByVal StrUnqID As String, ByVal strOprID As String, ByVal strContraOprtnID As String, ByVal strSetlmntID As String) As String
-        colParam = New Collection
-        colParam.Add(strOprID)
-        colParam.Add(strContraOprtnID)
-        colParam.Add(strSetlmntID)
-        DSObj = objTxn.FuncSPRtnDS(StrUnqID, "SAM_sGetTfrMnuID", colParam)
-        If DSObj.Tables(0).Rows.Count = 0 Then Return ""
-        Return CStr(DSObj.Tables(0).Rows(0)(0))
+        Return FnRtnValue(StrUnqID, "SAM_sGetTfrMnuID", strOprID, strContraOprtnID, strSetlmntID)
     End Function
 
     ''' <summary>

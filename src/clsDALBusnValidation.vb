@@ -25,43 +25,33 @@ Public Class clsDALBusnValidation
 
 
     ''' <summary>
-    ''' Column 0 of the first row that procedure strSPName gives for the values, or "" when it
-    ''' gives none.
-    ''' </summary>
-    Private Function FnSelName(ByVal strUniqueID As String, ByVal strSPName As String, ByVal ParamArray strValues() As String) As String
-        DSObj = FnRtnDS(strUniqueID, strSPName, strValues)
-        If DSObj.Tables(0).Rows.Count = 0 Then Return ""
-        Return CStr(DSObj.Tables(0).Rows(0)(0))
-    End Function
-
-    ''' <summary>
     ''' The head of a product (sSelPrdHeadID).
     ''' </summary>
     Public Function Fn_sSelPrdHeadID(ByVal strUniqueID As String, ByVal strPrdID As String) As String
-        Return FnSelName(strUniqueID, "sSelPrdHeadID", strPrdID)
+        Return FnRtnValue(strUniqueID, "sSelPrdHeadID", strPrdID)
     End Function
 
     Public Function Fn_SAM_sSelBrName(ByVal strUniqueID As String, ByVal strBrID As String) As String
-        Return FnSelName(strUniqueID, "SAM_sSelBrName", strBrID)
+        Return FnRtnValue(strUniqueID, "SAM_sSelBrName", strBrID)
     End Function
 
     Public Function Fn_SAM_sSelProductName(ByVal strUniqueID As String, ByVal strPrdID As String) As String
-        Return FnSelName(strUniqueID, "SAM_sSelProductName", strPrdID)
+        Return FnRtnValue(strUniqueID, "SAM_sSelProductName", strPrdID)
     End Function
 
     Public Function Fn_sCSHSelCashierName(ByVal strUniqueID As String, ByVal strCashierID As String) As String
-        Return FnSelName(strUniqueID, "sCSHSelCashierName", strCashierID)
+        Return FnRtnValue(strUniqueID, "sCSHSelCashierName", strCashierID)
     End Function
 
     ''' <summary>
     ''' The name of the customer who holds a loan account (LON_sSelCustName).
     ''' </summary>
     Public Function Fn_LON_sSelCustName(ByVal strUniqueID As String, ByVal strLnNo As String) As String
-        Return FnSelName(strUniqueID, "LON_sSelCustName", strLnNo)
+        Return FnRtnValue(strUniqueID, "LON_sSelCustName", strLnNo)
     End Function
 
     Public Function Fn_sSelCustName(ByVal strUniqueID As String, ByVal strCustID As String) As String
-        Return FnSelName(strUniqueID, "sSelCustName", strCustID)
+        Return FnRtnValue(strUniqueID, "sSelCustName", strCustID)
     End Function
 
     ''' <summary>
@@ -69,7 +59,7 @@ Public Class clsDALBusnValidation
     ''' (SAM_sSelAcctID).
     ''' </summary>
     Public Function Fn_SAM_sSelAcctID(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcNo As String) As String
-        Return FnSelName(strUniqueID, "SAM_sSelAcctID", strBrID, strPrdID, strAcNo)
+        Return FnRtnValue(strUniqueID, "SAM_sSelAcctID", strBrID, strPrdID, strAcNo)
     End Function
 
 End Class

@@ -305,11 +305,7 @@ Public Class clsTTBusnsOptions
     ''' The balance type of a product (SAM_sSelPrdBalnType), or "" for an unknown product.
     ''' </summary>
     Public Function Fn_SAM_sSelPrdBalnType(ByVal StrSessionID As String, ByVal GetPrdID As String) As String
-        colParam = New Collection
-        colParam.Add(GetPrdID)
-        dsBusn = objTxn.FuncSPRtnDS(StrSessionID, "SAM_sSelPrdBalnType", colParam)
-        If dsBusn.Tables(0).Rows.Count = 0 Then Return ""
-        Return CStr(dsBusn.Tables(0).Rows(0)(0))
+        Return FnRtnValue(StrSessionID, "SAM_sSelPrdBalnType", GetPrdID)
     End Function
 
     ''' <summary>
