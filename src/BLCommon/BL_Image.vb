@@ -121,7 +121,7 @@ Public Class BL_Image
             StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
             strerrmsg1 = ObjTTdll.FNReadResource("V023", strlang, "MSG")
             Dim strerrmsg2 As String = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", strerrmsg2, "")
+            strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", strerrmsg2, "")
             StrLclRet(1) = strerrmsg
             StrRet(0) = "-1"
 
