@@ -90,6 +90,7 @@ Partial Public Class TTBusnOptions
             Next
             Return DsChrgs1
         Catch ex As Exception
+            Throw
         End Try
 
     End Function
