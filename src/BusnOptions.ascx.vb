@@ -75,6 +75,7 @@ Partial Public Class TTBusnOptions
                                                 ' GLHeadName, so that column must already exist in
                                                 ' the pending table.
                                                 dsPend.Tables(0).Rows(j).Item(DSrc.Tables(0).Rows(l).Item("GLHeadName")) = DSrc.Tables(0).Rows(l).Item("PendAmt")
+                                                DSrc.Tables(0).Rows(l).Item("PendAmt") = 0
                                             Else
                                                 DSrc.Tables(0).Rows(l).Item("PendAmt") = DSrc.Tables(0).Rows(l).Item("PendAmt") - dblAmountBal
                                                 dsPend.Tables(0).Rows(j).Item(DSrc.Tables(0).Rows(l).Item("GLHeadName")) = dblAmountBal
@@ -113,7 +114,7 @@ Partial Public Class TTBusnOptions
                                     If dblAmountBal >= DSrc.Tables(0).Rows(k).Item("PendAmt") Then
                                         dblAmountBal = dblAmountBal - DSrc.Tables(0).Rows(k).Item("PendAmt")
                                         DSrc.Tables(0).Rows(k).Item("OptnAmt") = DSrc.Tables(0).Rows(k).Item("PendAmt")
-                                        DSrc.Tables(0).Rows(k).Item("PendAmt") = dblAmountBal
+                                        DSrc.Tables(0).Rows(k).Item("PendAmt") = 0
                                     Else
                                         DSrc.Tables(0).Rows(k).Item("PendAmt") = DSrc.Tables(0).Rows(k).Item("PendAmt") - dblAmountBal
                                         DSrc.Tables(0).Rows(k).Item("OptnAmt") = dblAmountBal
@@ -248,7 +249,7 @@ Partial Public Class TTBusnOptions
     ''' <summary>
     ''' Appends one charge row to dsCharge and fills it through FnAssignToDS at index intChrg. That
     ''' index is the new row only if calls run in order 0, 1, 2… after FnInitChrgDS. Any exception
-    ''' is swallowed and the function returns Nothing, so callers must test the result.
+    ''' is passed on to the caller.
     ''' </summary>
     Private Function FnFrameChrgRows(ByVal StrUnqID As String, ByVal DsChrg As DataSet, ByVal intChrg As Integer) As DataSet
         Dim i As Integer
@@ -354,7 +355,7 @@ Partial Public Class TTBusnOptions
 
                 ' Format is "ControlID.ColumnName" entries separated by ":". Any "_suffix" on the
                 ' control ID is dropped before the lookup in the parent. An entry with no "." or
-                ' an unknown control ID fails here and is swallowed by the catch below.
+                ' an unknown control ID fails here and is passed on by the catch below.
                 Dim val As String = GrdHdnCtrlList
                 Dim ItmsCtrlList() As String = val.Split(":")
                 For ListCnt As Integer = 0 To ItmsCtrlList.Length - 1
@@ -391,6 +392,7 @@ Partial Public Class TTBusnOptions
             intcntch += 1
             Return dsCharge
         Catch ex As Exception
+            Throw
         End Try
 
     End Function
