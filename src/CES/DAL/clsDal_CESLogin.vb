@@ -33,7 +33,7 @@ Public Class clsDal_CESLogin
             DsObj = ObjDb.FuncSPRtnDS(UniqueId, "CES_SVerifyUser", ColParam)
             Return DsObj.GetXml
         Catch Excp As Exception
-
+            Throw
         End Try
     End Function
     Public Function FnWriteEventLog(ByVal LogName As String, ByVal SessionId As String, ByVal UserId As String, ByVal MenuId As String, ByVal UniqueId As String, ByVal FunctionName As String) As String
