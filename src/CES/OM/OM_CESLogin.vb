@@ -48,8 +48,11 @@ Public Class OM_CESLogin
                     retval = ObjSec.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent().Name)
                     If retval Then
                         ObjSec.Logon(Global_asax.MachineName)
-                        success = ADObj.FindUser(abc, Username, password, "")
-                        ObjSec.Logoff()
+                        Try
+                            success = ADObj.FindUser(abc, Username, password, "")
+                        Finally
+                            ObjSec.Logoff()
+                        End Try
                     Else
                         success = ADObj.FindUser(abc, Username, password, "")
                     End If
