@@ -92,7 +92,7 @@ Public Class ClsAuditBackup
             ObjDs = ObjDb.FuncSPRtnDS(UniqueID, "SAM_sAuditSelect")
             ' When the procedure returns no table, no line is written and True is still returned.
             If ObjDs.Tables.Count > 0 Then
-                RecordCount = ObjDs.Tables(0).Rows.Count + 1
+                RecordCount = ObjDs.Tables(0).Rows.Count
                 For intcount = 0 To ObjDs.Tables(0).Rows.Count - 1
                     StrAuditRow = String.Format("{0,-30}", ObjDs.Tables(0).Rows(intcount)("AccessType"))
                     StrAuditRow = StrAuditRow & String.Format("{0,-30}", ObjDs.Tables(0).Rows(intcount)("UserId"))
@@ -108,6 +108,10 @@ Public Class ClsAuditBackup
             Return True
         Catch ex As Exception
             Throw
+        Finally
+            If ObjFile IsNot Nothing Then
+                ObjFile.Close()
+            End If
         End Try
     End Function
     ''' <summary>
