@@ -341,7 +341,7 @@ Partial Public Class ClsDALSISettings
              dsSI.Tables(0).Rows(intPayCnt)("DrPrdID"), dsSI.Tables(0).Rows(intPayCnt)("DrAcctID"), dblTxnAmount), "")
             dsHdrDet = Fn_SAM_sSIDrOprAcctDetl(strUniqueID, dsSI.Tables(0).Rows(intPayCnt)("DrBrID"), dsSI.Tables(0).Rows(intPayCnt)("DrPrdID"), _
                                                  dsSI.Tables(0).Rows(intPayCnt)("DrAcctID"), strDrOprID, dblTxnAmount)
-            ' With no appropriation rows, nothing is returned.
+            ' With no appropriation rows, a refusal with no message key is returned.
             If dsApprop.Tables.Count <> 0 Then
                 If dsApprop.Tables(0).Rows.Count <> 0 Then
                     ' A result with a single column is a refusal rather than a list of amounts.
@@ -405,6 +405,8 @@ Partial Public Class ClsDALSISettings
                 End If
 
             End If
+            strRet(1) = "0"
+            Return strRet
         Catch
             Throw
         End Try
@@ -485,7 +487,7 @@ Partial Public Class ClsDALSISettings
              dsSI.Tables(0).Rows(intPayCnt)("CrAcctID"), dblTxnAmount, dsSI.Tables(0).Rows(intPayCnt)("OprtnType"), strBusnsDt), "")
             dsHdrDet = Fn_SAM_sSelSICrOprAcctDetl(strUniqueID, dsSI.Tables(0).Rows(intPayCnt)("CrBrID"), dsSI.Tables(0).Rows(intPayCnt)("CrPrdID"), _
                                                  dsSI.Tables(0).Rows(intPayCnt)("CrAcctID"), dsSI.Tables(0).Rows(intPayCnt)("CrBOID"))
-            If dsHdrDet.Tables.Count <> 0 Then
+            If dsHdrDet.Tables.Count <> 0 AndAlso dsApprop.Tables.Count <> 0 Then
                 If dsHdrDet.Tables(0).Rows.Count <> 0 Then
                     ' This is the same single-column refusal as on the debit side.
                     If dsApprop.Tables(0).Columns.Count = 1 Then
@@ -548,6 +550,8 @@ Partial Public Class ClsDALSISettings
                     Return strRet
                 End If
             End If
+            strRet(1) = "0"
+            Return strRet
         Catch
             Throw
         End Try
@@ -771,13 +775,11 @@ Partial Public Class ClsDALSISettings
                                 intSICnt = dsSI.Tables(0).Rows.Count
                                 For intPayCnt = 0 To intSICnt - 1
                                     strPayOutTypeID = dsSI.Tables(0).Rows(intPayCnt)("SIID")
-                                    ' Operation IDs and the settlement mode come from the first
-                                    ' row of the account's batch, so every instruction in the
-                                    ' batch uses the first row's values. Branch, product, account
-                                    ' and amount are taken per row.
-                                    strDrOprID = dsSI.Tables(0).Rows(0)("DrBOID")
-                                    strCrOprID = dsSI.Tables(0).Rows(0)("CrBOID")
-                                    strMnSetlmntID = dsSI.Tables(0).Rows(0)("AmtSetlmnt")
+                                    ' Operation IDs, the settlement mode, branch, product, account
+                                    ' and amount are all taken from this instruction's own row.
+                                    strDrOprID = dsSI.Tables(0).Rows(intPayCnt)("DrBOID")
+                                    strCrOprID = dsSI.Tables(0).Rows(intPayCnt)("CrBOID")
+                                    strMnSetlmntID = dsSI.Tables(0).Rows(intPayCnt)("AmtSetlmnt")
                                     ' strBrID is overwritten with this row's debit branch. Lookups
                                     ' for any later accounts therefore use it rather than the
                                     ' branch passed in.
@@ -994,8 +996,9 @@ Last:
                                                              strBrID & "," & strDrPrdID & "," & strAcctID & "," & strCrBrID & "," & strCrPrdID & "," & strTxnAcctID, 0, 0, strBusnsDt, "Failed", strErrMsg, strUserID)
                                         strRet(2) = ""
                                     End If
-                                    ' Reset so each instruction's failure text starts empty.
+                                    ' Reset so each instruction's failure text and voucher text start empty.
                                     strErrMsg = ""
+                                    strFASXML = ""
 
                                 Next
                                 ' After the loop, intPayCnt is one past the last index. A batch of
