@@ -78,6 +78,7 @@ Partial Public Class ClsDalALMCalculation
         Catch ex As Exception
             objTskSc.FnInsertTaskStatus("", StrLclTaskNm, "GRP", "UniqueId|LoginID|ValueDt|BrId|AllowOverride", UniqueId + "|" + LoginID + "|" + ValueDt + "|" + BrId + "|" + AllowOverride, 0, 0, StrBusnsDt, "Failed - " + ex.Message, "", LoginID)
             ObjDB.FuncRollbackTransaction(UniqueId)
+            Return New String() {"0", "ALM Not Completed", Nothing}
         End Try
     End Function
     ''' <summary>
