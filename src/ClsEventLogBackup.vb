@@ -79,13 +79,16 @@ Public Class ClsEventLogBackup
                 Dim strRecord As String
                 ' An existing file with this name is overwritten.
                 ObjFile = New System.IO.StreamWriter(FileName)
-                For intCount = 0 To objLogEventLogEntryCollection.Count - 1
-                    ' The time is left-aligned in a 30-character column, followed by the message
-                    ' text.
-                    strRecord = String.Format("{0,-30}", objLogEventLogEntryCollection(intCount).TimeWritten) & objLogEventLogEntryCollection(intCount).Message
-                    ObjFile.WriteLine(strRecord)
-                Next
-                ObjFile.Close()
+                Try
+                    For intCount = 0 To objLogEventLogEntryCollection.Count - 1
+                        ' The time is left-aligned in a 30-character column, followed by the message
+                        ' text.
+                        strRecord = String.Format("{0,-30}", objLogEventLogEntryCollection(intCount).TimeWritten) & objLogEventLogEntryCollection(intCount).Message
+                        ObjFile.WriteLine(strRecord)
+                    Next
+                Finally
+                    ObjFile.Close()
+                End Try
                 objLogEventLogEntryCollection = Nothing
                 Return True
             Else
