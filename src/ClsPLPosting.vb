@@ -64,6 +64,7 @@ Partial Public Class ClsPLPosting
         Catch Err
             objTskSc.FnInsertTaskStatus("", "PLPosting", "GRP", "UniqueId|LoginID|ValueDt|BrId|AllowOverride", UniqueId & "|" & LoginID & "|" & ValueDt & "|" & BrId & "|" & AllowOverride, 0, 0, StrBusnsDt, "Failed - " & Err.Message, "", LoginID)
             objTxn1.FuncRollbackTransaction(UniqueId)
+            Return New String() {"0", "P&L Not Completed", ""}
         End Try
 
     End Function
