@@ -263,7 +263,7 @@ Public Class CyDenom_can
 
             If lsTable <> "" Then
                 divCSH.InnerHtml = lsTable
-                divCSH.Attributes.Add("Style", "HEIGHT: " & ((32) * (dsDen.Tables(0).Rows.Count - 1)) & "px")
+                divCSH.Attributes.Add("Style", "HEIGHT: " & ((32) * (dsDen.Tables(0).Rows.Count)) & "px")
 
             End If
         Catch ex As Exception
