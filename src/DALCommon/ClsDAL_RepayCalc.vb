@@ -105,6 +105,7 @@ Public Class ClsDAL_RepayCalc
                 Return StrLclRet
             Else
                 StrLclRet(0) = "1"
+                Return StrLclRet
             End If
             ' When an exception is caught, execution falls out of the Try and the function returns
             ' Nothing, so callers must handle a Nothing result.
@@ -206,10 +207,10 @@ Public Class ClsDAL_RepayCalc
                 For i = 0 To IntDurMonth - 1
                     drowGrd = BalDtlDet.Tables(0).NewRow
                     BalDtlDet.Tables(0).Rows.Add(drowGrd)
-                    ' Each row charges one month of interest (DurMonth = 1) on the balance before
+                    ' Each row charges IntPerDur months of interest on the balance before
                     ' this row's principal is taken. The principal share stays fixed at principal
                     ' / instalments.
-                    IntAmt = SimpleInt(dblPrincipalAmt, 1, IntRate)
+                    IntAmt = SimpleInt(dblPrincipalAmt, IntPerDur, IntRate)
                     BalDtlDet.Tables(0).Rows(i)("EMI") = Math.Round((Bal + IntAmt), 0)
                     BalDtlDet.Tables(0).Rows(i)("InterestDemand") = Math.Round(IntAmt, 0)
                     BalDtlDet.Tables(0).Rows(i)("PrincipalDemand") = Math.Round(Bal, 0)
@@ -277,10 +278,14 @@ Public Class ClsDAL_RepayCalc
             ' an EMI of about 888.49.
             EMI1 = Math.Pow((1 + (ROI / IntFrqDur)), duration)
             EMI3 = EMI1 * principal * (ROI / IntFrqDur)
-            ' A zero rate makes this divisor zero. Double division then yields NaN rather than
-            ' raising an error.
+            ' A zero rate makes this divisor zero, so the principal is then split evenly across
+            ' the periods.
             EMI2 = EMI1 - 1
-            EMI = EMI3 / EMI2
+            If EMI2 = 0 Then
+                EMI = principal / duration
+            Else
+                EMI = EMI3 / EMI2
+            End If
             Return EMI
         Catch ex As Exception
             MsgBox(Err.Description, MsgBoxStyle.Information, "EMI DBM Calculations")
@@ -497,14 +502,24 @@ Public Class ClsDAL_RepayCalc
             If RepaymentMethod = "EFI" Then
                 strRet = FnEMI(dblPrincipal, dblDuration, dblROI, strIntFrequency)
             ElseIf RepaymentMethod = "EFIFR" Then
-                strRet = FnCalcEMIFR(dblPrincipal, dblDuration, dblROI, strIntFrequency)
+                strRet = FnCalcEMIFR(dblPrincipal, FnPeriodCount(dblDuration, strIntFrequency), dblROI, strIntFrequency)
             Else
-                strRet = FnDBM(dblPrincipal, dblDuration, dblROI, strIntFrequency)
+                strRet = FnDBM(dblPrincipal, FnPeriodCount(dblDuration, strIntFrequency), dblROI, strIntFrequency)
             End If
             Return strRet
         Catch ex As Exception
             Throw
         End Try
+    End Function
+    Private Function FnPeriodCount(ByVal dblDuration As Double, ByVal strIntFrequency As String) As Double
+        If strIntFrequency = "QLY" Then
+            Return dblDuration / 3
+        ElseIf strIntFrequency = "HLY" Then
+            Return dblDuration / 6
+        ElseIf strIntFrequency = "YLY" Then
+            Return dblDuration / 12
+        End If
+        Return dblDuration
     End Function
 
 End Class

@@ -221,5 +221,10 @@ Public Class PrdConfigTests
         ' Diminishing balance: principal 1000 each month, interest on the balance before it: 30, 20, 10.
         rows = calc.EmiDbmList(3000, 3, 12, "MLY", "DBM", 2026, 3).Tables(0).Rows
         Assert.Equal({"1030", "1020", "1010"}, rows.Cast(Of DataRow).Select(Function(r) CStr(r("EMI"))).ToArray())
+        ' Quarterly over 6 months: two instalments of 1500 principal, each with three months' interest
+        ' on the balance before it (90, then 45); the instalment alone is the principal over the periods.
+        rows = calc.EmiDbmList(3000, 6, 12, "QLY", "DBM", 2026, 3).Tables(0).Rows
+        Assert.Equal({"1590", "1545"}, rows.Cast(Of DataRow).Select(Function(r) CStr(r("EMI"))).ToArray())
+        Assert.Contains("<IstRpyMntAmt>1500</IstRpyMntAmt>", calc.FnCalcRepayments("DBM", 3000, 0, 6, 0, 12, "QLY")(1))
     End Sub
 End Class
