@@ -55,10 +55,12 @@ Public Class DAL_Image
                     Return StrLclRet
                 Else
                     StrLclRet(0) = "0"
+                    StrLclRet(1) = Nothing
                     Return StrLclRet
                 End If
             Else
                 StrLclRet(0) = "0"
+                StrLclRet(1) = Nothing
                 Return StrLclRet
             End If
 
@@ -105,22 +107,31 @@ Public Class DAL_Image
         Try
             If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent.Name) = True Then
                 ObjIMP.Logon(Global_asax.MachineName)
-                Fi = New FileInfo(FilePath)
-                If Fi.Exists Then
-                    Fi.Delete()
-                End If
-                Fs = New FileStream(FilePath, FileMode.CreateNew)
-                Fs.Write(File, 0, File.Length)
-                Fs.Close()
-                ObjIMP.Logoff()
+                Try
+                    Fi = New FileInfo(FilePath)
+                    If Fi.Exists Then
+                        Fi.Delete()
+                    End If
+                    Fs = New FileStream(FilePath, FileMode.CreateNew)
+                    Try
+                        Fs.Write(File, 0, File.Length)
+                    Finally
+                        Fs.Close()
+                    End Try
+                Finally
+                    ObjIMP.Logoff()
+                End Try
             Else
                 Fi = New FileInfo(FilePath)
                 If Fi.Exists Then
                     Fi.Delete()
                 End If
                 Fs = New FileStream(FilePath, FileMode.CreateNew)
-                Fs.Write(File, 0, File.Length)
-                Fs.Close()
+                Try
+                    Fs.Write(File, 0, File.Length)
+                Finally
+                    Fs.Close()
+                End Try
             End If
 
             Return True
@@ -139,9 +150,12 @@ Public Class DAL_Image
         Try
             If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent.Name) = True Then
                 ObjIMP.Logon(Global_asax.MachineName)
-                Fi = New FileInfo(FilePath)
-                If Fi.Exists Then Fi.Delete()
-                ObjIMP.Logoff()
+                Try
+                    Fi = New FileInfo(FilePath)
+                    If Fi.Exists Then Fi.Delete()
+                Finally
+                    ObjIMP.Logoff()
+                End Try
             Else
                 Fi = New FileInfo(FilePath)
                 If Fi.Exists Then Fi.Delete()
@@ -158,7 +172,7 @@ Public Class DAL_Image
         Try
             Dim ds As New DataSet
             ds = objTxn.FuncSPRtnDS(UniqueID, "CUS_sGetImgUploadPath")
-            If ds.Tables.Count > 0 Then
+            If ds.Tables.Count > 0 AndAlso ds.Tables(0).Rows.Count > 0 Then
                 FnGetImgUploadPath = CStr(ds.Tables(0).Rows(0).Item(0))
             Else
                 FnGetImgUploadPath = ""
