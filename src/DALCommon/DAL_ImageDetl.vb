@@ -72,22 +72,28 @@ Public Class DAL_ImageDetl
         Try
             If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent.Name) = True Then
                 ObjIMP.Logon(Global_asax.MachineName)
-                Fi = New FileInfo(FilePath)
-                If Fi.Exists Then
-                    Fi.Delete()
-                End If
-                Fs = New FileStream(FilePath, FileMode.CreateNew)
-                Fs.Write(File, 0, File.Length)
-                Fs.Close()
-                ObjIMP.Logoff()
+                Try
+                    Fi = New FileInfo(FilePath)
+                    If Fi.Exists Then
+                        Fi.Delete()
+                    End If
+                    Fs = New FileStream(FilePath, FileMode.CreateNew)
+                    Fs.Write(File, 0, File.Length)
+                Finally
+                    If Fs IsNot Nothing Then Fs.Close()
+                    ObjIMP.Logoff()
+                End Try
             Else
                 Fi = New FileInfo(FilePath)
                 If Fi.Exists Then
                     Fi.Delete()
                 End If
                 Fs = New FileStream(FilePath, FileMode.CreateNew)
-                Fs.Write(File, 0, File.Length)
-                Fs.Close()
+                Try
+                    Fs.Write(File, 0, File.Length)
+                Finally
+                    Fs.Close()
+                End Try
             End If
             Return True
         Catch
@@ -104,9 +110,12 @@ Public Class DAL_ImageDetl
         Try
             If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent.Name) = True Then
                 ObjIMP.Logon(Global_asax.MachineName)
-                Fi = New FileInfo(FilePath)
-                If Fi.Exists Then Fi.Delete()
-                ObjIMP.Logoff()
+                Try
+                    Fi = New FileInfo(FilePath)
+                    If Fi.Exists Then Fi.Delete()
+                Finally
+                    ObjIMP.Logoff()
+                End Try
             Else
                 Fi = New FileInfo(FilePath)
                 If Fi.Exists Then Fi.Delete()
@@ -123,7 +132,7 @@ Public Class DAL_ImageDetl
         Try
             Dim ds As New DataSet
             ds = objTxn.FuncSPRtnDS(UniqueID, "CUS_sGetImgUploadPath")
-            If ds.Tables.Count > 0 Then
+            If ds.Tables.Count > 0 AndAlso ds.Tables(0).Rows.Count > 0 Then
                 FnGetImgUploadPath = CStr(ds.Tables(0).Rows(0).Item(0))
             Else
                 FnGetImgUploadPath = ""
