@@ -43,6 +43,7 @@ Public Class DAL_Image_Approve
 
     Public Function Fn_sSelBrName(ByVal struniqueid As String, ByVal strBrID As String) As String()
         Try
+            ReDim StrLclRet(2)
             DSobj = New DataSet
             colParam = New Collection
             colParam.Add(strBrID)
@@ -99,28 +100,34 @@ Public Class DAL_Image_Approve
 #Region "SendSignature"
 
     Public Function SendSignature(ByVal UniqueID As String, Optional ByVal File() As Byte = Nothing, Optional ByVal FilePath As String = "") As Boolean
-        Dim Fs As FileStream
+        Dim Fs As FileStream = Nothing
         Dim Fi As FileInfo
 
         Try
             If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent.Name) = True Then
                 ObjIMP.Logon(Global_asax.MachineName)
-                Fi = New FileInfo(FilePath)
-                If Fi.Exists Then
-                    Fi.Delete()
-                End If
-                Fs = New FileStream(FilePath, FileMode.CreateNew)
-                Fs.Write(File, 0, File.Length)
-                Fs.Close()
-                ObjIMP.Logoff()
+                Try
+                    Fi = New FileInfo(FilePath)
+                    If Fi.Exists Then
+                        Fi.Delete()
+                    End If
+                    Fs = New FileStream(FilePath, FileMode.CreateNew)
+                    Fs.Write(File, 0, File.Length)
+                Finally
+                    If Not Fs Is Nothing Then Fs.Close()
+                    ObjIMP.Logoff()
+                End Try
             Else
                 Fi = New FileInfo(FilePath)
                 If Fi.Exists Then
                     Fi.Delete()
                 End If
                 Fs = New FileStream(FilePath, FileMode.CreateNew)
-                Fs.Write(File, 0, File.Length)
-                Fs.Close()
+                Try
+                    Fs.Write(File, 0, File.Length)
+                Finally
+                    Fs.Close()
+                End Try
             End If
 
             Return True
@@ -139,9 +146,12 @@ Public Class DAL_Image_Approve
         Try
             If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent.Name) = True Then
                 ObjIMP.Logon(Global_asax.MachineName)
-                Fi = New FileInfo(FilePath)
-                If Fi.Exists Then Fi.Delete()
-                ObjIMP.Logoff()
+                Try
+                    Fi = New FileInfo(FilePath)
+                    If Fi.Exists Then Fi.Delete()
+                Finally
+                    ObjIMP.Logoff()
+                End Try
             Else
                 Fi = New FileInfo(FilePath)
                 If Fi.Exists Then Fi.Delete()
@@ -158,7 +168,7 @@ Public Class DAL_Image_Approve
         Try
             Dim ds As New DataSet
             ds = objTxn.FuncSPRtnDS(UniqueID, "CUS_sGetImgUploadPath")
-            If ds.Tables.Count > 0 Then
+            If ds.Tables.Count > 0 AndAlso ds.Tables(0).Rows.Count > 0 Then
                 FnGetImgUploadPath = CStr(ds.Tables(0).Rows(0).Item(0))
             Else
                 FnGetImgUploadPath = ""
