@@ -232,8 +232,8 @@ CStr(DsTxn.Tables("HeaderLdgr").Rows(0).Item("CrtdBy")), "BO", CStr(DsTxn.Tables
             Dim i, NoDays, Iter As Integer
             varDate = CDate(strJulienDt)
             Year = varDate.Year
-            If Mid(Year, 2, 3) = "000" Then
-                NoDays = 30
+            If Year Mod 100 = 0 And Year Mod 400 <> 0 Then
+                NoDays = 28
             Else
                 If Year Mod 4 = 0 Then
                     NoDays = 29
