@@ -69,8 +69,11 @@ Partial Class UI_DsTTSelector
 
             If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent.Name) Then
                 ObjIMP.Logon(Global_asax.MachineName)
-                ds = UsersList(ServerName)
-                ObjIMP.Logoff()
+                Try
+                    ds = UsersList(ServerName)
+                Finally
+                    ObjIMP.Logoff()
+                End Try
             Else
                 ds = UsersList(ServerName)
             End If
@@ -95,6 +98,8 @@ Partial Class UI_DsTTSelector
             End If
 
         Catch ex As Exception
+            ExceptionManager.Publish(ex)
+            HdnErrMsgvalue.Value = "1"
         End Try
 
     End Sub
@@ -193,12 +198,16 @@ Partial Class UI_DsTTSelector
                         End If
 
                     Next
+                    UserEntry.Dispose()
                 Next
             End If
+            ColResult.Dispose()
+            ClientUser.Dispose()
+            De.Dispose()
 
             Return ADSDaSet
         Catch Ex As Exception
-            Err.Raise(Err.Number, , , , )
+            Throw
         End Try
 
     End Function
