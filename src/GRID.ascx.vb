@@ -98,10 +98,9 @@ Public MustInherit Class Grid
     Private Function FnEnableCtrl(ByVal strEnable As String)
         Try
             ' strEnable is placed into the script as a bare literal, so it must be "true" or
-            ' "false". The fixed key "EnGrd" means only the first registration per page is
-            ' emitted.
+            ' "false". The key includes ClientID, so each grid instance registers its own script.
             Dim strScript As String = "<SCRIPT language='javascript'>function OnLoad(){FnEnableGridTbl('" & Me.ClientID & "' , " & strEnable & " );} OnLoad() </SCRIPT>"
-            Page.RegisterStartupScript("EnGrd", strScript)
+            Page.RegisterStartupScript("EnGrd" & Me.ClientID, strScript)
         Catch
             Throw
         End Try
@@ -143,7 +142,7 @@ Public MustInherit Class Grid
                 strscript = strscript & "</tr> </TBODY>"
 
                 ''building footer table
-                If _TotalColumns <> "" Then
+                If hdnTotalColumns.Value <> "" Then
                     strscript = strscript & "<tfoot>"
                     strscript = strscript & "<tr class='FGTRTOT'>"
                     strscript = strscript & "<td width='20px' class='FGBTMlocked' > </td>"
@@ -289,8 +288,7 @@ Public MustInherit Class Grid
     End Property
     Public Property TotalColumns() As String
         Get
-            ' This also reads the hidden field, which survives postback, while BuildGrid uses
-            ' _TotalColumns, which does not.
+            ' This also reads the hidden field, which survives postback, as BuildGrid does.
             Return hdnTotalColumns.Value
         End Get
         Set(ByVal Value As String)
