@@ -116,6 +116,7 @@ Public Class Global_asax
             ' The audit text is user/role/UNQID-(item count). For example: "U01/Teller/X9-(12)".
             objAudit.InsertAudit(ActvCon, "Admin", Session("evUsrId") & "/" & Session("evJobRole") & "/" & Session("UNQID") & "-(" & Session.Count & ")", "SessionEnd", Date.Now.ToString("dd-MM-yyyy"), "SessionEnded")
         Catch ex As Exception
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
         Finally
             ''''''''Common is called since UniqueId is not defined
             oDAComCon.FuncCloseConnection(ActvCon)
