@@ -129,8 +129,11 @@ Partial Public Class Mainlogin
                     ' lookup runs between Logon and Logoff on the configured machine.
                     If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent.Name) = True Then
                         ObjIMP.Logon(Global_asax.MachineName)
-                        ADSResult = LgIn.FindUser(strdf, Username, Password, "")
-                        ObjIMP.Logoff()
+                        Try
+                            ADSResult = LgIn.FindUser(strdf, Username, Password, "")
+                        Finally
+                            ObjIMP.Logoff()
+                        End Try
                     Else
                         ADSResult = LgIn.FindUser(strdf, Username, Password, "")
                     End If
@@ -149,8 +152,8 @@ Partial Public Class Mainlogin
                     ' A user whose UsedId equals the UserType app setting goes to the CES login
                     ' page instead of the home page.
                     testVal = System.Configuration.ConfigurationSettings.AppSettings.Get("UserType")
-                    If (ds.Tables("Table").Rows(0).Item("UsedId") = testVal) Then
-                        Response.Redirect("/UI_CES_Login.aspx")
+                    If ds.Tables.Contains("Table") AndAlso ds.Tables("Table").Rows.Count > 0 AndAlso (ds.Tables("Table").Rows(0).Item("UsedId") = testVal) Then
+                        Response.Redirect("/UI_CES_Login.aspx", False)
                         Exit Function
                     End If
 
