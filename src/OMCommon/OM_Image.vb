@@ -261,16 +261,19 @@ Public Class OM_Image
 
                 If objsecurity.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent.Name) Then
                     objsecurity.Logon(Global_asax.MachineName)
+                    Try
 
-                    ' Both branches build the same path and apply the same folder check; they
-                    ' differ only in the identity used for file access.
-                    Dim strImgFile As String = imgFolderPath & "\" & ds.Tables("CUS_tImgDetl").Rows(0)("ImgPath")
-                    Dim objdirimgtodb As New FileInfo(strImgFile)
-                    If FnIsInFolder(imgFolderPath, strImgFile) AndAlso objdirimgtodb.Exists Then
-                        objdirimgtodb.Delete()
-                        Result = True
-                    End If
-                    objsecurity.Logoff()
+                        ' Both branches build the same path and apply the same folder check; they
+                        ' differ only in the identity used for file access.
+                        Dim strImgFile As String = imgFolderPath & "\" & ds.Tables("CUS_tImgDetl").Rows(0)("ImgPath")
+                        Dim objdirimgtodb As New FileInfo(strImgFile)
+                        If FnIsInFolder(imgFolderPath, strImgFile) AndAlso objdirimgtodb.Exists Then
+                            objdirimgtodb.Delete()
+                            Result = True
+                        End If
+                    Finally
+                        objsecurity.Logoff()
+                    End Try
                 Else
                     Dim strImgFile As String = imgFolderPath & "\" & ds.Tables("CUS_tImgDetl").Rows(0)("ImgPath")
                     Dim objdirimgtodb As New FileInfo(strImgFile)
@@ -297,6 +300,10 @@ Public Class OM_Image
                         StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
 
                     End If
+                Else
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
+                    StrLclRet(0) = "0"
+                    StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                 End If
 
             Else

@@ -169,6 +169,11 @@ Public Class ImageExportTests
         result = New WELNONO.OMCommon.OM_Image With {.ScrXmlCaption = Caption}.FnDeleteFrmDB(ImageScreen("img16maker", "1", "IMG16B", "Photo"))
         Assert.Equal("0", result(0))
         Assert.Equal("V017 No records found", Messages(result(1)))
+        ' A photo whose file is missing is refused, and its record stays.
+        result = New WELNONO.OMCommon.OM_Image With {.ScrXmlCaption = Caption}.FnDeleteFrmDB(ImageScreen("img16maker", "1", "IMG16E", "Photo"))
+        Assert.Equal("0", result(0))
+        Assert.Equal("E001 The operation could not be completed", Messages(result(1)))
+        Assert.Equal(1, CInt(Browser.Scalar("SELECT COUNT(*) FROM CUS_tImgDetl WHERE CusID = 'IMG16E'")))
     End Sub
 
     Private Shared Function AccountImageScreen(ByVal product As String, ByVal account As String, ByVal customer As String) As String
