@@ -343,30 +343,38 @@ Namespace OMCommon
                         If ObjImpersonate.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent().Name) = True Then
 
                             ObjImpersonate.Logon(Global_asax.MachineName)
-                            Dim toDeleteFile As System.IO.FileInfo = FnImgFileInBase(Filepath, ds.Tables("CUS_tImgDetl").Rows(0)("ImgPath").ToString())
+                            Try
+                                Dim toDeleteFile As System.IO.FileInfo = FnImgFileInBase(Filepath, ds.Tables("CUS_tImgDetl").Rows(0)("ImgPath").ToString())
 
-                            If toDeleteFile IsNot Nothing AndAlso toDeleteFile.Exists Then
-                                toDeleteFile.Delete()
-                                Result = True
-                            End If
-                            ObjImpersonate.Logoff()
+                                If toDeleteFile IsNot Nothing AndAlso toDeleteFile.Exists Then
+                                    StrLclRet = objdal.FnDelImg(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
+                                    If StrLclRet(0) = "-1" Then
+                                        toDeleteFile.Delete()
+                                    End If
+                                    Result = True
+                                End If
+                            Finally
+                                ObjImpersonate.Logoff()
+                            End Try
 
                         Else
 
                             Dim toDeleteFile As System.IO.FileInfo = FnImgFileInBase(Filepath, ds.Tables("CUS_tImgDetl").Rows(0)("ImgPath").ToString())
 
                             If toDeleteFile IsNot Nothing AndAlso toDeleteFile.Exists Then
-                                toDeleteFile.Delete()
+                                StrLclRet = objdal.FnDelImg(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
+                                If StrLclRet(0) = "-1" Then
+                                    toDeleteFile.Delete()
+                                End If
                                 Result = True
                             End If
 
                         End If
 
-                        ' Result is True only when the file was found inside the upload folder and
-                        ' deleted. The record is removed only after that. A missing file leaves
-                        ' the record in place.
+                        ' Result is True only when the file was found inside the upload folder.
+                        ' The record is removed first and the file only once that succeeds. A
+                        ' missing file leaves the record in place.
                         If Result = True Then
-                            StrLclRet = objdal.FnDelImg(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
 
                             If StrLclRet(0) = "-1" Then
                                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "PROCESS", objTDll.FNReadResource("P002", strlang, "MSG"), "")
@@ -378,6 +386,11 @@ Namespace OMCommon
                                 StrLclRet(1) = strerrmsg
                                 StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                             End If
+                        Else
+                            strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "E001", "ERROR", objTDll.FNReadResource("E001", strlang, "MSG"), "")
+                            StrLclRet(0) = "0"
+                            StrLclRet(1) = strerrmsg
+                            StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                         End If
 
                     Else
