@@ -245,6 +245,7 @@ Public Class OM_AccountEnquiry
                 arrStrSetToDB(0) = "0"
             End If
             arrStrSetToDB(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
+            objTxn.FuncCloseConnection(strUnqID)
             Return arrStrSetToDB
         Catch ex As Exception
             objTxn.FuncRollbackTransaction(strUnqID)
@@ -416,7 +417,7 @@ Public Class OM_AccountEnquiry
             Dim arrView(2) As String
             objXMLMsg.FuncGetXMLString(XMLStr, ColnEntVar, dsOM, StrErrMsg, XMLSchema)
             Select Case strOPRTN
-                Case "V", "M" : If arrView(0) = "-1" Then arrView = FnFetchDetls(strUnqID, XMLStr)
+                Case "V", "M" : arrView = FnFetchDetls(strUnqID, XMLStr)
                 Case "G", "U", "H" : arrView = FnFetchHDU(strUnqID, XMLStr)
             End Select
             Return arrView
@@ -651,7 +652,7 @@ Public Class OM_AccountEnquiry
     Private Function FnApprove(ByVal strUnqID As String, ByVal Xmlstr As String, ByVal AllowOverride As Boolean) As String()
         Try
             Dim arrStrApprove(2) As String
-            Dim strErr As String
+            Dim strErr As String = "Err014"
             Dim PDCDS, dstmp, ds As New DataSet
             Dim k As Integer
             Dim arrStr(2) As String
@@ -824,7 +825,7 @@ Public Class OM_AccountEnquiry
                         If arr2StrRes(0) = "0" Then
                             arr2StrRes = objUnAuth.FnInsertUnAuth(UnqID, ParentMnuId, strScrMVal, strOprBrID, "", strUsrID, strLogDt, ParentXML)
                             If arr2StrRes(0) = "-1" Then
-                                arr2StrRes = objUnAuth.FnInsertUnAuth(UnqID, ParentMnuId, strScrMVal, strOprBrID, "", strUsrID, strLogDt, ParentXML)
+                                arr2StrRes = objUnAuth.FnInsertUnAuth(UnqID, strMnuID, strScrMVal, strOprBrID, "", strUsrID, strLogDt, Xmlstr)
                                 If arr2StrRes(0) <> "-1" Then
                                     arr2StrRes(0) = "0"
                                 End If
@@ -832,14 +833,14 @@ Public Class OM_AccountEnquiry
                                 arr2StrRes(0) = "0"
                             End If
                         Else
-                            arr2StrRes = objUnAuth.FnInsertUnAuth(UnqID, ParentMnuId, strScrMVal, strOprBrID, "", strUsrID, strLogDt, ParentXML)
+                            arr2StrRes = objUnAuth.FnInsertUnAuth(UnqID, strMnuID, strScrMVal, strOprBrID, "", strUsrID, strLogDt, Xmlstr)
                             If arr2StrRes(0) <> "-1" Then
                                 arr2StrRes(0) = "0"
                             End If
                         End If
 
                     Else
-                        arr2StrRes = objUnAuth.FnInsertUnAuth(UnqID, ParentMnuId, strScrMVal, strOprBrID, "", strUsrID, strLogDt, ParentXML)
+                        arr2StrRes = objUnAuth.FnInsertUnAuth(UnqID, strMnuID, strScrMVal, strOprBrID, "", strUsrID, strLogDt, Xmlstr)
                         If arr2StrRes(0) <> "-1" Then
                             arr2StrRes(0) = "0"
                         End If
@@ -994,7 +995,7 @@ Public Class OM_AccountEnquiry
     End Function
     Private Function FnAssignToDS(ByRef DSet As DataSet, ByVal ItmName As String, ByVal ItmVal As String)
         Try
-            DSet.Tables(0).Columns.Add(ItmName, GetType(System.String))
+            If Not DSet.Tables(0).Columns.Contains(ItmName) Then DSet.Tables(0).Columns.Add(ItmName, GetType(System.String))
             For i As Integer = 0 To DSet.Tables(0).Rows.Count - 1
                 If (ItmVal <> "") Then
                     DSet.Tables(0).Rows(i).Item(ItmName) = ItmVal.ToString
