@@ -27,6 +27,7 @@ Public Class OM_MainPage
                 Return DSGetMenu
             End With
         Catch ex As Exception
+            ObjTxn.FuncCloseConnection(strUniqID)
             Throw
         End Try
     End Function
@@ -76,6 +77,7 @@ Public Class OM_MainPage
                 Return DSGetChildmenu
             End With
         Catch ar As Exception
+            ObjTxn.FuncCloseConnection(strUniqID)
             Throw
         End Try
     End Function
@@ -91,6 +93,7 @@ Public Class OM_MainPage
                 Return DSGetChildmenu
             End With
         Catch ar As Exception
+            ObjTxn.FuncCloseConnection(strUniqID)
             Throw
         End Try
     End Function
@@ -106,6 +109,7 @@ Public Class OM_MainPage
                 Return DSGetMenu2
             End With
         Catch ar As Exception
+            ObjTxn.FuncCloseConnection(strId)
             Throw
         End Try
     End Function
