@@ -271,6 +271,7 @@ Partial Public Class OM_TransactionEnquiry
                 DeleteMessage(0) = "0"
             End If
             DeleteMessage(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, StrErrMsg)
+            objTxn.FuncCloseConnection(strUnqID)
             Return DeleteMessage
         Catch
             objTxn.FuncRollbackTransaction(strUnqID)
@@ -582,7 +583,7 @@ Partial Public Class OM_TransactionEnquiry
                 FnAssignToDS(SameDS, "CRTDBY", strUsrID)
                 FnAssignToDS(SameDS, "CRTDDT", strLogDt)
 
-                StrErrMsg = SetReturnMessage(1)
+                If SetReturnMessage(0) = "-1" Then StrErrMsg = SetReturnMessage(1)
                 If strOPRTN = "GC" And SetReturnMessage(0) = "-1" Then
                     SetReturnMessage = objDrafts.FnDeleteDraft(strUnqID, strKeyID)
                     If SetReturnMessage(0) = "0" Then
@@ -953,17 +954,17 @@ Partial Public Class OM_TransactionEnquiry
                         If FetchMessage(0) = "0" Then
                             SetUnAuthMessage = objUnAuth.FnInsertUnAuth(UnqID, _ParentMnuId, strScrMVal, strOprBrID, "", strUsrID, strLogDt, _ParentXML)
                             If SetUnAuthMessage(0) = "-1" Then
-                                SetUnAuthMessage = objUnAuth.FnInsertUnAuth(UnqID, _ParentMnuId, strScrMVal, strOprBrID, "", strUsrID, strLogDt, _ParentXML)
+                                SetUnAuthMessage = objUnAuth.FnInsertUnAuth(UnqID, strMnuID, strScrMVal, strOprBrID, "", strUsrID, strLogDt, Xmlstr)
                                 If SetUnAuthMessage(0) <> "-1" Then SetUnAuthMessage(0) = "0"
                             Else
                                 SetUnAuthMessage(0) = "0"
                             End If
                         Else
-                            SetUnAuthMessage = objUnAuth.FnInsertUnAuth(UnqID, _ParentMnuId, strScrMVal, strOprBrID, "", strUsrID, strLogDt, _ParentXML)
+                            SetUnAuthMessage = objUnAuth.FnInsertUnAuth(UnqID, strMnuID, strScrMVal, strOprBrID, "", strUsrID, strLogDt, Xmlstr)
                             If SetUnAuthMessage(0) <> "-1" Then SetUnAuthMessage(0) = "0"
                         End If
                     Else
-                        SetUnAuthMessage = objUnAuth.FnInsertUnAuth(UnqID, _ParentMnuId, strScrMVal, strOprBrID, "", strUsrID, strLogDt, _ParentXML)
+                        SetUnAuthMessage = objUnAuth.FnInsertUnAuth(UnqID, strMnuID, strScrMVal, strOprBrID, "", strUsrID, strLogDt, Xmlstr)
                         If SetUnAuthMessage(0) <> "-1" Then SetUnAuthMessage(0) = "0"
                     End If
                 End If
