@@ -55,7 +55,7 @@ Partial Public Class PrdConfig
             Dim objStrManip As New WELNONOFRW.FRW.TTDeveloper.StrManip
             Dim strXMLDat As String
 
-            Dim strScript As String = "<script language=javascript> window.setTimeout ('FnSessionEnded()'," & Session.Timeout * 100 * 1000 & ")</script>"
+            Dim strScript As String = "<script language=javascript> window.setTimeout ('FnSessionEnded()'," & Session.Timeout * 60 * 1000 & ")</script>"
             RegisterStartupScript("SessionExp", strScript)
 
             If Session("evUsrId") = "" Then
@@ -224,7 +224,7 @@ Partial Public Class PrdConfig
             FnFillData(objdalUI.FnPrdFetchFromExcel(strpath)(1))
 
         Catch ex As Exception
-
+            Throw
         Finally
             If File.Exists(strpath) Then
                 File.Delete(strpath)
@@ -761,6 +761,7 @@ Partial Public Class PrdConfig
                 End If
             End If
         Catch ex As Exception
+            Throw
         Finally
             If File.Exists(strPath) Then
                 File.Delete(strPath)
