@@ -111,10 +111,13 @@ Public Class PrdConfigExcel
             intSL = 2
             Dim TOName As String
             TOName = checkNodes(0).Attributes("PrdShrtDesc").Value
+            For Each invalidChar As Char In IO.Path.GetInvalidFileNameChars()
+                TOName = TOName.Replace(invalidChar, "_"c)
+            Next
             Dim sFileName As String
             sFileName = TOName & System.DateTime.Now.ToString("dd-MM-yyyy") & ".xls"
 
-            strpath = System.Environment.GetFolderPath(Environment.SpecialFolder.InternetCache) & "\" & checkNodes(0).Attributes("PrdShrtDesc").Value & System.DateTime.Now.ToString("dd-MM-yyyy") & ".xls"
+            strpath = System.Environment.GetFolderPath(Environment.SpecialFolder.InternetCache) & "\" & TOName & System.DateTime.Now.ToString("dd-MM-yyyy") & ".xls"
 
             If (IO.File.Exists(strpath)) Then
                 IO.File.Delete(strpath)
