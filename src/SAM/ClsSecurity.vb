@@ -94,7 +94,8 @@ Public Class ClsSecurity
             newImpersonationContext = newId.Impersonate()
             ' Stored so Logoff can later undo this context.
             TempUser = newImpersonationContext
-            RevertToSelf()
+            CloseHandle(phToken)
+            CloseHandle(phDupeToken)
         Catch ex As Exception
             Throw
         End Try
