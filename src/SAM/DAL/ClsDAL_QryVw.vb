@@ -113,6 +113,7 @@ Public Class ClsDAL_QryVw
             strarr(1) = objXMLMsg.FuncSetXMLString(colnEntVar, ds, strerrmsg)
             Return strarr
         Catch ex As Exception
+            Throw
         End Try
     End Function
 #End Region ' FnSAM_ExecQryVw
@@ -242,7 +243,7 @@ Public Class ClsDAL_QryVw
             End If
             Return dsSwap
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
 
@@ -275,7 +276,7 @@ Public Class ClsDAL_QryVw
             End If
             Return dsSwap
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
     Public Function DataMenuOthersSwapping(ByVal DS As DataSet) As DataSet
