@@ -31,12 +31,13 @@ Public Class ClsDal_Login
             DsObj = ObjDb.FuncSPRtnDS(UniqueId, "SAM_SVerifyUser", ColParam)
             Return DsObj.GetXml
         Catch Excp As Exception
+            Throw
 
         End Try
     End Function
 
     ''' <summary>
-    ''' Returns the XML of the dataset from SAM_SVerifyURL. It returns Nothing on any exception.
+    ''' Returns the XML of the dataset from SAM_SVerifyURL. Any exception is passed to the caller.
     ''' </summary>
     Public Function FnVerifyURL(ByVal UniqueId As String, ByVal UserName As String, ByVal URL As String) As String
         '*************************************************************************************************************
@@ -54,13 +55,14 @@ Public Class ClsDal_Login
             DsObj = ObjDb.FuncSPRtnDS(UniqueId, "SAM_SVerifyURL", ColParam)
             Return DsObj.GetXml
         Catch Excp As Exception
+            Throw
 
         End Try
     End Function
 
     ''' <summary>
     ''' Returns the Status column of the first row. It returns "" when the procedure gives no table
-    ''' or no rows, and Nothing when an exception is swallowed.
+    ''' or no rows, and passes any exception to the caller.
     ''' </summary>
     Public Function FnSAM_sUpdUsrPwd(ByVal UniqueId As String, ByVal UserName As String, ByVal OldPassword As String, ByVal NewPassword As String) As String
         '*************************************************************************************************************
@@ -80,7 +82,7 @@ Public Class ClsDal_Login
             If DsObj.Tables.Count > 0 Then
                 If DsObj.Tables(0).Rows.Count > 0 Then
                     ' The Status value is converted implicitly to String, so a DBNull value here
-                    ' throws into the empty Catch.
+                    ' throws to the caller.
                     FnSAM_sUpdUsrPwd = DsObj.Tables(0).Rows(0).Item("Status")
                 Else
                     FnSAM_sUpdUsrPwd = ""
@@ -90,6 +92,7 @@ Public Class ClsDal_Login
             End If
             FnSAM_sUpdUsrPwd = FnSAM_sUpdUsrPwd
         Catch Excp As Exception
+            Throw
 
         End Try
     End Function
