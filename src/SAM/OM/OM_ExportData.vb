@@ -266,6 +266,7 @@ Partial Public Class OM_ExportData
             'este cierro inmediatamente el archivo
             streamwriter.Close()
         Catch ex As Exception
+            Throw
 
         Finally
             If Not (streamwriter Is Nothing) Then
