@@ -15,62 +15,67 @@ Public Class OM_PersonalMenu
     Dim strreturn As String
 
     Public Function FnGetMenuName(ByVal strUniqueid As String, ByVal strMainVal As String) As String
+        strconn = objBbkConfig.GetCnStr
+        tranmode1 = objtxn.FuncCreateConnection(strUniqueid, strconn)
         Try
-            strconn = objBbkConfig.GetCnStr
-            tranmode1 = objtxn.FuncCreateConnection(strUniqueid, strconn)
             strreturn = objdal.FuncSAM_sGetMenuName(strUniqueid, strMainVal)
-            objtxn.FuncCloseConnection(strUniqueid)
             Return strreturn
         Catch
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUniqueid)
         End Try
     End Function
 
     Public Function FnGetMenuDet(ByVal strUniqueid As String, ByVal strMenuID As String, ByVal strUserId As String) As String
+        strconn = objBbkConfig.GetCnStr
+        tranmode1 = objtxn.FuncCreateConnection(strUniqueid, strconn)
         Try
-            strconn = objBbkConfig.GetCnStr
-            tranmode1 = objtxn.FuncCreateConnection(strUniqueid, strconn)
             strreturn = objdal.FuncSAM_sPersonalMenuSelect(strUniqueid, strMenuID, strUserId)
-            objtxn.FuncCloseConnection(strUniqueid)
             Return strreturn
         Catch
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUniqueid)
         End Try
     End Function
 
     Public Function FnInsertDet(ByVal strUniqueid As String, ByVal strMainVal As String) As String
+        strconn = objBbkConfig.GetCnStr
+        tranmode1 = objtxn.FuncCreateConnection(strUniqueid, strconn)
         Try
-            strconn = objBbkConfig.GetCnStr
-            tranmode1 = objtxn.FuncCreateConnection(strUniqueid, strconn)
             strreturn = CStr(objdal.FuncSAM_sPersonalMenuInsert(strUniqueid, strMainVal))
-            objtxn.FuncCloseConnection(strUniqueid)
             Return strreturn
         Catch
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUniqueid)
         End Try
     End Function
 
     Public Function FnUpdateDet(ByVal strUniqueid As String, ByVal strMainVal As String) As String
+        strconn = objBbkConfig.GetCnStr
+        tranmode1 = objtxn.FuncCreateConnection(strUniqueid, strconn)
         Try
-            strconn = objBbkConfig.GetCnStr
-            tranmode1 = objtxn.FuncCreateConnection(strUniqueid, strconn)
             strreturn = CStr(objdal.FuncSAM_sPersonalMenuUpdate(strUniqueid, strMainVal))
-            objtxn.FuncCloseConnection(strUniqueid)
             Return strreturn
         Catch
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUniqueid)
         End Try
     End Function
 
     Public Function FnDeleteDet(ByVal strUniqueid As String, ByVal strUserID As String, ByVal strMenuid As String) As String
+        strconn = objBbkConfig.GetCnStr
+        tranmode1 = objtxn.FuncCreateConnection(strUniqueid, strconn)
         Try
-            strconn = objBbkConfig.GetCnStr
-            tranmode1 = objtxn.FuncCreateConnection(strUniqueid, strconn)
             strreturn = CStr(objdal.FuncSAM_sPersonalMenuDelete(strUniqueid, strMenuid, strUserID))
-            objtxn.FuncCloseConnection(strUniqueid)
             Return strreturn
         Catch
             Throw
+        Finally
+            objtxn.FuncCloseConnection(strUniqueid)
         End Try
     End Function
 End Class
