@@ -194,7 +194,7 @@ Public Class OM_QryVw
                     strerrmsg = StrLclRet(1)
                     StrLclRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg)
                     Return StrLclRet
-                ElseIf StrLclRet(0) = "-1" Then
+                Else
                     Dim DsTmp1 As New DataSet
                     StrLclRet = objuna.FnFetchFrmUnAuth(struniqueid, strScreen, strScrMnVal, strBranchId)
                     If StrLclRet(0) = "6" Then
