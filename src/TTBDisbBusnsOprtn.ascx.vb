@@ -64,10 +64,9 @@ Partial Class TTBusnOptions
                     LTXTMsg.Text = objXMLMsg.FnGetMsg("P015", Global_asax.language, "", "", "")
                 End If
             End If
-            ' This runs on every request, postbacks included, and Load comes before change events,
-            ' so any date the user typed is replaced with the business date before a handler reads
-            ' it.
-            If GetBusnsDt <> "" Then
+            ' The business date is filled in on first load only, so a date the user typed
+            ' survives postbacks.
+            If Not Page.IsPostBack AndAlso GetBusnsDt <> "" Then
                 TTDValueDt.Text = GetBusnsDt
                 TTDAvailDt.Text = GetBusnsDt
             End If
