@@ -129,7 +129,7 @@ Partial Class TTBusnOptions
                 ElseIf hdnGLHeadGrp.Value = "TFRINFO" Then
                     _GridColumns = _GridColumns + ",Branch:100px:Left:TxnBranch,Product:100px:Left:TxnProduct,AcctID:100px:Left:TxnAcNo,ContraOprtnID:100px:Left:AOprtnID,"
                 ElseIf hdnGLHeadGrp.Value = "INSTRUINFO" Then
-                    _GridColumns = _GridColumns + ",BRSID:100px:Left:BRSID,ChequeSlNo.:100px:Left:TxnChqSlNo,ChequeNo.:100px:Left:TxnChqNo,ChequeDate:100px:Left:TxnChqDt,ChequeDate:100px:Left:TxnChqDt,TXTMICRNO:100px:Left:CBOChequeType,DraweeBank:200px:Left:TxnDraweeBnk,DraweeBr:100px:Left:TxnDraweeBrn,InFavourOf:200px:Left:TxnInFavour,"
+                    _GridColumns = _GridColumns + ",BRSID:100px:Left:BRSID,ChequeSlNo.:100px:Left:TxnChqSlNo,ChequeNo.:100px:Left:TxnChqNo,ChequeDate:100px:Left:TxnChqDt,TXTMICRNO:100px:Left:CBOChequeType,DraweeBank:200px:Left:TxnDraweeBnk,DraweeBr:100px:Left:TxnDraweeBrn,InFavourOf:200px:Left:TxnInFavour,"
                 End If
             End If
             ' When a group is set, the appended block keeps this list from being empty. The
@@ -194,7 +194,7 @@ Partial Class TTBusnOptions
                 End If
             End If
             ' This is a comma-separated list of control ids, not field names.
-            GrdTrans.DisplayValueFld = Me.ClientID + "_HdnHdrUnqID," + Me.ClientID + "_TXTTokenNo," + Me.ClientID + "_TXTOptionName," + Me.ClientID + "_TXTOption," + Me.ClientID + "_TXTJVNo," + Me.ClientID + "_TXTNarration," + Me.ClientID + "_TXTTrnBranch," + Me.ClientID + "_hdnGLType," + Me.ClientID + "_hdnOptID," + Me.ClientID + "_hdnGLHeadGrp," + Me.ClientID + "_hdnAutoCr," + Me.ClientID + "_hdnIDHID," + Me.ClientID + "_hdnVchType," + Me.ClientID + "_TXTCurrID," + "," + Me.ClientID + "_TTDValueDt_TEXT," + Me.ClientID + "_hdnTxnPrdID," + _DisplayFlds
+            GrdTrans.DisplayValueFld = Me.ClientID + "_HdnHdrUnqID," + Me.ClientID + "_TXTTokenNo," + Me.ClientID + "_TXTOptionName," + Me.ClientID + "_TXTOption," + Me.ClientID + "_TXTJVNo," + Me.ClientID + "_TXTNarration," + Me.ClientID + "_TXTTrnBranch," + Me.ClientID + "_hdnGLType," + Me.ClientID + "_hdnOptID," + Me.ClientID + "_hdnGLHeadGrp," + Me.ClientID + "_hdnAutoCr," + Me.ClientID + "_hdnIDHID," + Me.ClientID + "_hdnVchType," + Me.ClientID + "_TXTCurrID," + Me.ClientID + "_TTDValueDt_TEXT," + Me.ClientID + "_hdnTxnPrdID," + _DisplayFlds
 
             ' When FnCheckCy returns "0", the grid shows no totals, but the full total list is
             ' still stored in view state below.
@@ -209,7 +209,7 @@ Partial Class TTBusnOptions
             ' without it.
             GrdTrans.DataSrc = "#" + Me.ClientID + "_OPRTN_" + ScreenID + "_" + Operation
             GrdTrans.GetUniClmn = Me.ClientID + "_HDNHdrUnqID.HdrUnqID"
-            Me.ViewState("DisplayFld") = Me.ClientID + "_HdnHdrUnqID," + Me.ClientID + "_TXTOptionName," + Me.ClientID + "_TXTOption," + Me.ClientID + "_TXTJVNo," + Me.ClientID + "_TXTNarration," + Me.ClientID + "_TXTTrnBranch," + Me.ClientID + "_hdnGLType," + Me.ClientID + "_hdnOptID," + Me.ClientID + "_hdnGLHeadGrp," + Me.ClientID + "_hdnAutoCr," + Me.ClientID + "_hdnIDHID," + Me.ClientID + "_hdnVchType," + Me.ClientID + "_TXTCurrID," + Me.ClientID + "_TTDValueDt_TEXT," + _DisplayFlds
+            Me.ViewState("DisplayFld") = _DisplayFlds
             Me.ViewState("TotColumns") = _TotalColumns
             Me.ViewState("HdnColumns") = _HiddenColumns
             Me.ViewState("DataSrc") = GrdTrans.DataSrc
