@@ -45,7 +45,7 @@ Partial Public Class TTBusnOptions
                     ' when it is empty.
                     If GetXML <> "" Then
                         For intInit = 0 To dsChrg.Tables(0).Rows.Count - 1
-                            If dsChrg.Tables(0).Rows(0).Item("IsAdjChrg") = "N" Then
+                            If dsChrg.Tables(0).Rows(intInit).Item("IsAdjChrg") = "N" Then
                                 If dsChrg.Tables(0).Rows(intInit).Item("AllowSingleTime") = "Y" Then
                                     dsUpdChrg = objTDll.FnXMLToDS(GetXML, "")
                                     Dim DvExChrgs As DataView
@@ -63,6 +63,7 @@ Partial Public Class TTBusnOptions
                                         ' branch, product and account.
                                         If dsUpdChrg.Tables(0).Rows(dsUpdChrg.Tables(0).Rows.Count - 1).Item("BrID") = BrID And dsUpdChrg.Tables(0).Rows(dsUpdChrg.Tables(0).Rows.Count - 1).Item("PrdID") = GetPrdID And dsUpdChrg.Tables(0).Rows(dsUpdChrg.Tables(0).Rows.Count - 1).Item("AcctID") = GetAcctID Then
                                             dsUpdChrg.Tables(0).Rows(dsUpdChrg.Tables(0).Rows.Count - 1).Item("AutoCr") = hdnAutoCr.Value
+                                            GetXML = objTDll.FnXMLInAttrFrmt(dsUpdChrg)
                                         End If
                                     End If
                                 Else
@@ -101,13 +102,14 @@ Partial Public Class TTBusnOptions
                                         ' filter on the next pass then sees them, and a one-time
                                         ' charge listed twice in dsChrg is framed only once.
                                         FnGridLoad()
+                                        dsActChrgs = New DataSet
                                     End If
                                 End If
                             End If
                         Next
                     Else
                         For intInit = 0 To dsChrg.Tables(0).Rows.Count - 1
-                            If dsChrg.Tables(0).Rows(0).Item("IsAdjChrg") = "N" Then
+                            If dsChrg.Tables(0).Rows(intInit).Item("IsAdjChrg") = "N" Then
                                 If dsChrg.Tables(0).Rows(intInit).Item("AllowSingleTime") = "Y" Then
                                     If GetXML <> "" Then
                                         dsUpdChrg = objTDll.FnXMLToDS(GetXML, "")
@@ -126,6 +128,8 @@ Partial Public Class TTBusnOptions
                                     Else
                                         dsActChrgs = FnFrameChrgRows(StrUnqID, dsChrg, intInit)
                                     End If
+                                Else
+                                    dsActChrgs = FnFrameChrgRows(StrUnqID, dsChrg, intInit)
                                 End If
                             Else
                                 DsTxnChrgs = FnAppendChrgs(StrUnqID, dsChrg, intInit)
@@ -320,7 +324,9 @@ Partial Public Class TTBusnOptions
         Get
             Dim strDisplayFlds As String
             strDisplayFlds = hdnDisplayFlds.Value
-            strDisplayFlds = _DisplayFlds
+            If hdnDisplayFlds.Value = "" Then
+                strDisplayFlds = _DisplayFlds
+            End If
             Return strDisplayFlds
         End Get
         Set(ByVal Value As String)
@@ -719,7 +725,7 @@ Partial Public Class TTBusnOptions
         ' This runs at PreRender, after the property setters of this request, so the script sees
         ' the final header field state. ClientID scopes it to this instance.
         jscript = "<SCRIPT language='javascript'>" & "function HdrFldsPB(){FnBOHdrFldsPB('" & Me.ClientID & "');} HdrFldsPB()" & "</SCRIPT>"
-        Me.Page.RegisterStartupScript("HdrFlds", jscript)
+        Me.Page.RegisterStartupScript("HdrFlds" & Me.ClientID, jscript)
     End Sub
 #End Region
 
