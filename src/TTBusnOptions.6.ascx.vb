@@ -264,8 +264,8 @@ Partial Public Class TTBusnOptions
 #Region " Function to  Get Charges for AJAX"
     ''' <summary>
     ''' Builds the charges reply from the raw charge XML, the operation header, the framed charge
-    ''' rows and, for adjusted charges, the updated application XML. Any exception is caught and
-    ''' Nothing is returned, so callers must handle a null reply.
+    ''' rows and, for adjusted charges, the updated application XML. Any exception is passed on
+    ''' to the caller.
     ''' </summary>
     Public Function Fn_SAM_sFrameChrgsForAJAX(ByVal StrSessionID As String, ByVal Operation As String, ByVal GetMnuID As String, ByVal StlOption As String, ByVal BrID As String, ByVal GetPrdID As String, ByVal GetAcctID As String, ByVal GetBusnsDt As String, ByVal GetXML As String, ByVal AutoCr As String, ByVal GetActualApp As String, ByVal TxnAmount As String) As String
         Try
@@ -324,14 +324,14 @@ Partial Public Class TTBusnOptions
                     charge_det = charge_det & "<HdrDet>" & dsHdrDet.GetXml & "</HdrDet>"
                     If (GetXML <> "") Then
                         For i = 0 To dsChrgs.Tables(0).Rows.Count - 1
-                            If dsChrgs.Tables(0).Rows(0).Item("IsAdjChrg") = "N" Then
+                            If dsChrgs.Tables(0).Rows(i).Item("IsAdjChrg") = "N" Then
                                 If dsChrgs.Tables(0).Rows(i).Item("AllowSingleTime") = "Y" Then
                                     dsApp = objTDll.FnXMLToDS(GetXML, "")
                                     Dim dvCharge As DataView = New DataView(dsApp.Tables(0))
                                     'this is Added because in case of PrintAddress only single chage can be there,and during modify response time goes high after click save button
 
                                     Dim strPrdChrdID As String = "AcctID='" & GetAcctID & "' and BrID='" & BrID & "' And PrdID='" & GetPrdID & "' And  ChargeID='" & dsChrgs.Tables(0).Rows(i).Item("PrdChrgID") & "'"
-                                    If dvCharge.Table.DataSet.Tables(0).Columns.Contains("BrID") And dvCharge.Table.DataSet.Tables(0).Columns.Contains("PrdID") And dvCharge.Table.DataSet.Tables(0).Columns.Contains("GetAcctID") And dvCharge.Table.DataSet.Tables(0).Columns.Contains("ChargeID") Then
+                                    If dvCharge.Table.DataSet.Tables(0).Columns.Contains("BrID") And dvCharge.Table.DataSet.Tables(0).Columns.Contains("PrdID") And dvCharge.Table.DataSet.Tables(0).Columns.Contains("AcctID") And dvCharge.Table.DataSet.Tables(0).Columns.Contains("ChargeID") Then
                                         ' The filter is set on the table's DefaultView, and that
                                         ' view is what the count below reads.
                                         dvCharge.Table.DefaultView.RowFilter = strPrdChrdID
@@ -368,9 +368,9 @@ Partial Public Class TTBusnOptions
                                     ChrgDet = dsCharge.Tables(0).NewRow()
                                     dsCharge.Tables(0).Rows.Add(ChrgDet)
                                     dsConChrg = FnChrgRoutineForAJAX(StrSessionID, GetPrdID, dsChrgs.Tables(0).Rows(i).Item("PrdChrgID"), dsChrgs.Tables(0).Rows(i).Item("Amt"), dsChrgs.Tables(0).Rows(i).Item("Yrs"), dsChrgs.Tables(0).Rows(i).Item("Mnths"), dsChrgs.Tables(0).Rows(i).Item("Days"), dsChrgs.Tables(0).Rows(i).Item("CalcDays"), BrID, GetAcctID)
-                                    strondet = strondet & objTDll.FnDSToXML(dsConChrg)
-
                                     dsConChrg.Tables(0).TableName = "ITEMDET"
+
+                                    strondet = strondet & objTDll.FnDSToXML(dsConChrg)
 
                                     consolidated_Cur_det = "<ChrgRoutine>" & strondet & "</ChrgRoutine>"
 
@@ -399,7 +399,7 @@ Partial Public Class TTBusnOptions
 
                     Else
                         For i = 0 To dsChrgs.Tables(0).Rows.Count - 1
-                            If dsChrgs.Tables(0).Rows(0).Item("IsAdjChrg") = "N" Then
+                            If dsChrgs.Tables(0).Rows(i).Item("IsAdjChrg") = "N" Then
                                 ' Without application XML, rows not marked single-time add nothing
                                 ' in this loop.
                                 If dsChrgs.Tables(0).Rows(i).Item("AllowSingleTime") = "Y" Then
@@ -463,7 +463,7 @@ Partial Public Class TTBusnOptions
 
 
         Catch ex As Exception
-
+            Throw
         End Try
 
         Return Nothing
@@ -473,7 +473,7 @@ Partial Public Class TTBusnOptions
 
     ''' <summary>
     ''' Frames the charge with branch 0 and an empty account, then adds its amount to the matching
-    ''' rows of the applied XML. It returns the updated DataSet, or Nothing on any exception.
+    ''' rows of the applied XML. It returns the updated DataSet, and any exception is passed on.
     ''' </summary>
     Public Function FnAppendChrgsForAJAX1(ByVal StrUnqID As String, ByVal DsChrg As DataSet, ByVal intChrg As Integer, ByVal GetActualApp As String, ByVal GetPrdID As String) As DataSet
         Try
@@ -530,7 +530,7 @@ Partial Public Class TTBusnOptions
 
             Return dsT
         Catch ex As Exception
-
+            Throw
         End Try
 
         Return Nothing
