@@ -29,7 +29,7 @@ Partial Public Class TTBusnOptions
         End Try
     End Function
     Private Function FnCheckComposite()
-        Dim sep() As String
+        Dim sep() As String = New String() {}
         Try
             Dim dsActualtable As New DataSet
             dsActualtable = New DataSet
