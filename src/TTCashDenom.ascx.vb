@@ -46,6 +46,7 @@ Public MustInherit Class TTCashDenom
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim lsConName As String
+        Dim lbConOpen As Boolean = False
         ''Procedure to Initialise Page's InnetHtml and Load Values
         Try
             ' The same session-keyed name must be used to open, query and close the connection.
@@ -57,6 +58,7 @@ Public MustInherit Class TTCashDenom
                 Currency = CyID
                 ObjColln.Add(Currency, Nothing, Nothing, Nothing)
                 objTxn.FuncCreateConnection(lsConName, objBConfg.GetCnStr)
+                lbConOpen = True
                 StrRet = objTTDenom.FnGetDenomValues(lsConName, ObjColln)
                 ' For any status other than "-1" the dataset stays empty, and the screen shows
                 ' only the headers, totals and buttons with no value rows.
@@ -66,6 +68,7 @@ Public MustInherit Class TTCashDenom
                 End If
                 ' Rendering below reads only loDataSet, so the connection is not needed past this
                 ' point.
+                lbConOpen = False
                 objTxn.FuncCloseConnection(lsConName)
                 ' The total row count across all tables must be known before rendering, because
                 ' every row's tab index and client handlers use it.
@@ -119,6 +122,10 @@ Public MustInherit Class TTCashDenom
                 Response.Write(lsTable)
             End If
         Catch
+            If lbConOpen Then
+                lbConOpen = False
+                objTxn.FuncCloseConnection(lsConName)
+            End If
             Throw
         End Try
     End Sub
