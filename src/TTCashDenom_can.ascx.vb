@@ -57,13 +57,16 @@ Partial Class TTCashDenom_can
                 Currency = CyID
                 ObjColln.Add(Currency)
                 objTxn.FuncCreateConnection(lsSession, objBConfg.GetCnStr)
-                StrRet = objTTDenom.FnGetDenomValues(lsSession, ObjColln)
-                ' Only when the first element is "-1" is the XML turned into a DataSet. Otherwise
-                ' loDataSet stays empty and only the captions, totals and buttons are written.
-                If StrRet(0) = "-1" Then
-                    loDataSet = objTdll.FnXMLToDS(StrRet(1), "")
-                End If
-                objTxn.FuncCloseConnection(lsSession)
+                Try
+                    StrRet = objTTDenom.FnGetDenomValues(lsSession, ObjColln)
+                    ' Only when the first element is "-1" is the XML turned into a DataSet. Otherwise
+                    ' loDataSet stays empty and only the captions, totals and buttons are written.
+                    If StrRet(0) = "-1" Then
+                        loDataSet = objTdll.FnXMLToDS(StrRet(1), "")
+                    End If
+                Finally
+                    objTxn.FuncCloseConnection(lsSession)
+                End Try
 
                 ' Rows are counted across all tables first, because every row's key handlers
                 ' receive the total count, and it must be known before the first row is written.
