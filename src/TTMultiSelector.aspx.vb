@@ -66,6 +66,7 @@ Partial Public Class UI_TTMultiSelector
                 HdnErrMsgvalue.Value = "1"
             End If
         Catch ex As Exception
+            HdnErrMsgvalue.Value = "1"
         End Try
     End Sub
 
@@ -98,6 +99,7 @@ Partial Public Class UI_TTMultiSelector
                 HdnErrMsgvalue.Value = "1"
             End If
         Catch ex As Exception
+            HdnErrMsgvalue.Value = "1"
         End Try
     End Sub
 
