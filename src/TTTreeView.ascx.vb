@@ -265,18 +265,17 @@ Public Class TTTreeView
 
 						For i = 0 To drTopLwl.Length - 1
 							M_StrXML = M_StrXML & "<root>"
-							M_StrXML = M_StrXML & "<rootId>" & drTopLwl(i)(CurrentId) & "</rootId>"
-							M_StrXML = M_StrXML & "<rootCaption>" & drTopLwl(i)(Captions(0)) & "</rootCaption>"
+							M_StrXML = M_StrXML & "<rootId>" & XmlText(drTopLwl(i)(CurrentId)) & "</rootId>"
+							M_StrXML = M_StrXML & "<rootCaption>" & XmlText(drTopLwl(i)(Captions(0))) & "</rootCaption>"
 							M_StrXML = M_StrXML & "<rootValue>"
 							For j = 0 To Values.Length - 1
-								M_StrXML = M_StrXML & drTopLwl(i)(Values(j)) & "#"
+								M_StrXML = M_StrXML & XmlText(drTopLwl(i)(Values(j))) & "#"
 							Next
 							M_StrXML = M_StrXML & "</rootValue>"
 							M_StrXML = M_StrXML & FuncAppendChildNodes(drTopLwl(i)(Relations(0)))
 							M_StrXML = M_StrXML & "</root>"
 						Next
 						M_StrXML = M_StrXML & "</tree>"
-						M_StrXML = Replace(M_StrXML, "&", "")
 					End If
 				End If
 				Return M_StrXML
@@ -301,22 +300,22 @@ Public Class TTTreeView
 					drLeafChild = dsHeadCode.Tables(1).Select(Relations(1) & "='" & drChilds(j)(Relations(0)) & "'")
 					If drLeafChild.Length > 0 Then
 						strNodes = strNodes & "<root>"
-						strNodes = strNodes & "<rootId>" & drChilds(j)(CurrentId) & "</rootId>"
-						strNodes = strNodes & "<rootCaption>" & drChilds(j)(Captions(0)) & "</rootCaption>"
+						strNodes = strNodes & "<rootId>" & XmlText(drChilds(j)(CurrentId)) & "</rootId>"
+						strNodes = strNodes & "<rootCaption>" & XmlText(drChilds(j)(Captions(0))) & "</rootCaption>"
 						strNodes = strNodes & "<rootValue>"
 						For i = 0 To Values.Length - 1
-							strNodes = strNodes & drChilds(j)(Values(i)) & "#"
+							strNodes = strNodes & XmlText(drChilds(j)(Values(i))) & "#"
 						Next
 						strNodes = strNodes & "</rootValue>"
 						strNodes = strNodes & FuncAppendChildNodes(drChilds(j)(Relations(0)))
 						strNodes = strNodes & "</root>"
 					Else
 						strNodes = strNodes & "<node>"
-						strNodes = strNodes & "<nodeId>" & drChilds(j)(CurrentId) & "</nodeId>"
-						strNodes = strNodes & "<nodeCaption>" & drChilds(j)(Captions(0)) & "</nodeCaption>"
+						strNodes = strNodes & "<nodeId>" & XmlText(drChilds(j)(CurrentId)) & "</nodeId>"
+						strNodes = strNodes & "<nodeCaption>" & XmlText(drChilds(j)(Captions(0))) & "</nodeCaption>"
 						strNodes = strNodes & "<nodeValue>"
 						For i = 0 To Values.Length - 1
-							strNodes = strNodes & drChilds(j)(Values(i)) & "#"
+							strNodes = strNodes & XmlText(drChilds(j)(Values(i))) & "#"
 						Next
 						strNodes = strNodes & "</nodeValue>"
 						strNodes = strNodes & "</node>"
@@ -327,6 +326,10 @@ Public Class TTTreeView
 		Catch ex As Exception
 			Throw
 		End Try
+	End Function
+
+	Private Function XmlText(ByVal value As Object) As String
+		Return System.Security.SecurityElement.Escape(Convert.ToString(value))
 	End Function
 
 	Private Function FnBuildXMLWithoutRecursive(M_StrXML As String, M_RelationFields As String, M_IdField As String, M_CaptionField As String, M_ValueFields As String) As String
