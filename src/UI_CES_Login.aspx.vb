@@ -62,7 +62,7 @@ Partial Class UI_CES_Login
                 VerifyUser(Username, Password)
             End If
         Catch ex As Exception
-
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
         End Try
 
     End Function
@@ -156,7 +156,7 @@ Partial Class UI_CES_Login
 
             Session("evLogDt") = Now.ToShortDateString
             Session("evLogTime") = Now.ToShortTimeString
-            Session("evUsrBrwLang") = Request.UserLanguages(0)
+            If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0 Then Session("evUsrBrwLang") = Request.UserLanguages(0)
             Session("evPrdDesc") = Application("PrdDesc") & " - [" & Application("Version") & "]"
             Session("evBnkName") = ds.Tables(0).Rows(0).Item("BnkName")
             Session("evBusnsDt") = CDate(ds.Tables(0).Rows(0).Item("BussDt")).ToString("dd-MM-yyyy")
