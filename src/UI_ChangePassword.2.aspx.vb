@@ -132,11 +132,13 @@ Partial Class UI_ChangePassword
             Dim UseIdArr As String = ""
             Dim UserFlag As Boolean = False
 
-            Dim entry As New DirectoryServices.DirectoryEntry(ServerLocation)
-            Dim user As DirectoryServices.DirectoryEntry = entry.Children.Find(UserName)
-            user.Invoke("SetPassword", New Object() {NewPassword})
-            user.CommitChanges()
-            UserFlag = True
+            Using entry As New DirectoryServices.DirectoryEntry(ServerLocation)
+                Using user As DirectoryServices.DirectoryEntry = entry.Children.Find(UserName)
+                    user.Invoke("SetPassword", New Object() {NewPassword})
+                    user.CommitChanges()
+                    UserFlag = True
+                End Using
+            End Using
 
         Catch ex As Exception
             Throw
