@@ -104,12 +104,12 @@ Partial Class UI_CESChangePassword
 
                 ElseIf ChangePassword(connUniqueId, CusId, NewPassword) = True Then
 
-                    ObjAudit.InsertAudit(connUniqueId, "Admin", Session("evCusId"), "UI_CESChangePassword.aspx", Now, "Succesfully changed Password")
+                    ObjAudit.InsertAudit(connUniqueId, "Admin", CusId, "UI_CESChangePassword.aspx", Now, "Succesfully changed Password")
 
                     lblErrorMsg.Text = "Password Changed"
                 Else
 
-                    ObjAudit.InsertAudit(connUniqueId, "Admin", Session("evCusId"), "UI_CESChangePassword.aspx", Now, "Error - Password Not Changed")
+                    ObjAudit.InsertAudit(connUniqueId, "Admin", CusId, "UI_CESChangePassword.aspx", Now, "Error - Password Not Changed")
 
                     lblErrorMsg.Text = " Error - Password Not Changed"
 
@@ -118,7 +118,7 @@ Partial Class UI_CESChangePassword
             Else
 
                 lblErrorMsg.Text = " Password Not Matched"
-                ObjAudit.InsertAudit(connUniqueId, "Admin", Session("evCusId"), "UI_CESChangePassword.aspx", Now, "Confirm password failed")
+                ObjAudit.InsertAudit(connUniqueId, "Admin", CusId, "UI_CESChangePassword.aspx", Now, "Confirm password failed")
 
             End If
 
@@ -219,6 +219,8 @@ Partial Class UI_CESChangePassword
             End If
 
         Catch ex As Exception
+
+            Throw
 
         End Try
 
