@@ -27,9 +27,11 @@ Public Class UI_CshLogin
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' Runs on every request, postbacks included, so the box is reset to the CSHID query value
-        ' each time; when CSHID is absent the box is left empty.
-        txtUsrName.Text = Request.QueryString("CSHID")
+        ' Runs on the first request only, so the box is set to the CSHID query value
+        ' once; when CSHID is absent the box is left empty.
+        If Not IsPostBack Then
+            txtUsrName.Text = Request.QueryString("CSHID")
+        End If
     End Sub
 
 End Class
