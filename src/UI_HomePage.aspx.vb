@@ -580,6 +580,7 @@ Public Class UL_HomePage
             ' close the reader   
             xmlReader.Close()
         Catch err As Exception
+            If Not xmlReader Is Nothing Then xmlReader.Close()
             lblXMLFile.Text = "The following error occurred: " & err.Message
         End Try
     End Sub
@@ -640,8 +641,11 @@ Public Class UL_HomePage
             LstrCmd.Parameters.AddWithValue("@UsrId", If(CStr(Session.Item("evUsrId")), ""))
             LstrCmd.Parameters.AddWithValue("@UsrBrwLang", If(CStr(Session.Item("evUsrBrwLang")), ""))
             LstrCmd.Connection.Open()
-            LstrCmd.ExecuteNonQuery()
-            LstrCmd.Connection.Close()
+            Try
+                LstrCmd.ExecuteNonQuery()
+            Finally
+                LstrCmd.Connection.Close()
+            End Try
 
             ' Reloading renders the captions and the language list again in the new language.
             Response.Redirect("UL_HomePage.aspx")
