@@ -77,8 +77,6 @@ Partial Public Class UI_Logout
             ' evUsrId and evJobRole; clearing earlier would leave those values empty.
             Session.Clear()
 
-            strRedirect = "<SCRIPT language='javascript'>RedirectToIPM();</SCRIPT>"
-
             RegisterStartupScript("Login", strRedirect)
 
         Catch ex As Exception

@@ -106,6 +106,10 @@ Public Class SessionTests
         Assert.True(CInt(Browser.Scalar("SELECT COUNT(*) FROM SAM_tAudit WHERE Oprn = 'Session Verification' AND UserId LIKE 'admin/ADMIN/%'")) > 0)
         web.Open("/UI_ChangePassword.aspx")
         Assert.Contains("FnLinkUp('/UI_login.aspx')", web.Page)
+        ' Logging out from a window of its own closes it.
+        web.LogIn("admin", "Welnono@1")
+        web.Open("/UI_Logout.aspx?Close=1")
+        Assert.Contains("window.close()", web.Page)
     End Sub
 
     <Fact>
