@@ -255,7 +255,7 @@ Partial Public Class UI_MainPage
                 Session("evMnuPath") = Request.QueryString("MPT")
             End If
             If Request.QueryString("ACR") <> "" Then
-                Session("evRights") = Request.QueryString("ACR")
+                Session("evAccessRights") = Request.QueryString("ACR")
             End If
 
         Catch
