@@ -529,21 +529,24 @@ Public Class UL_AccountEnquiry
             CustomerID = objTdll.FnXMLToDS(arrstring(1), "").Tables(0).Rows(0).Item(0)
         End If
         oDAComCon.FuncCreateConnection(strrandom, oCBS_Config.GetCnStr)
-        arrstring = objImg.FunImgSel(strrandom, CustomerID, "CUS", "Photo")
-        If arrstring(0) <> 0 Then
-            strHTML = strHTML & "Photo:<br/><IMG alt='No Image' src='ImageFile.ashx?imageName=" & objTdll.FnXMLToDS(arrstring(1), "").Tables(0).Rows(0).Item("ImgPath") & "'><br/>"
-        End If
+        Try
+            arrstring = objImg.FunImgSel(strrandom, CustomerID, "CUS", "Photo")
+            If arrstring(0) <> 0 Then
+                strHTML = strHTML & "Photo:<br/><IMG alt='No Image' src='ImageFile.ashx?imageName=" & objTdll.FnXMLToDS(arrstring(1), "").Tables(0).Rows(0).Item("ImgPath") & "'><br/>"
+            End If
 
-        arrstring = objImg.FunImgSel(strrandom, CustomerID, "CUS", "signature")
-        If arrstring(0) <> 0 Then
-            strHTML = strHTML & "Signature:<br/><IMG alt='No Image' src='ImageFile.ashx?imageName=" & objTdll.FnXMLToDS(arrstring(1), "").Tables(0).Rows(0).Item("ImgPath") & "'><br/>"
-        End If
+            arrstring = objImg.FunImgSel(strrandom, CustomerID, "CUS", "signature")
+            If arrstring(0) <> 0 Then
+                strHTML = strHTML & "Signature:<br/><IMG alt='No Image' src='ImageFile.ashx?imageName=" & objTdll.FnXMLToDS(arrstring(1), "").Tables(0).Rows(0).Item("ImgPath") & "'><br/>"
+            End If
 
-        arrstring = objImg.FunImgSel(strrandom, CustomerID, "CUS", "Thump impression")
-        If arrstring(0) <> 0 Then
-            strHTML = strHTML & "Thump Impression:<br/><IMG alt='No Image' src='ImageFile.ashx?imageName=" & objTdll.FnXMLToDS(arrstring(1), "").Tables(0).Rows(0).Item("ImgPath") & "'><br/>"
-        End If
-        oDAComCon.FuncCloseConnection(strrandom)
+            arrstring = objImg.FunImgSel(strrandom, CustomerID, "CUS", "Thump impression")
+            If arrstring(0) <> 0 Then
+                strHTML = strHTML & "Thump Impression:<br/><IMG alt='No Image' src='ImageFile.ashx?imageName=" & objTdll.FnXMLToDS(arrstring(1), "").Tables(0).Rows(0).Item("ImgPath") & "'><br/>"
+            End If
+        Finally
+            oDAComCon.FuncCloseConnection(strrandom)
+        End Try
         If strHTML = "" Then
             Return "<p>No Images Found</p>"
         Else
