@@ -91,8 +91,11 @@ Public Class UL_Address
             ' from the form.
             If Not IsPostBack Then
                 objTxn.FuncCreateConnection(CurrentHandle, objBConfg.GetCnStr)
-                ds = objADD.FuncFetchAddtype(CurrentHandle, "AddressType")
-                objTxn.FuncCloseConnection(CurrentHandle)
+                Try
+                    ds = objADD.FuncFetchAddtype(CurrentHandle, "AddressType")
+                Finally
+                    objTxn.FuncCloseConnection(CurrentHandle)
+                End Try
                 Dim strdata As String = ObjTheDLL.FnDSToXML(ds)
                 Dim objXml As XmlDocument = New XmlDocument
                 Dim objNode As XmlNode
