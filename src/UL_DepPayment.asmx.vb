@@ -73,6 +73,7 @@ Imports System.Data
     ''' </summary>
     ''' <param name="PrdID"></param>
     ''' <returns>found status with a value or without a value</returns>
+    <WebMethod(EnableSession:=True)>
     Public Function FnWSPrdID(ByVal PrdID As String) As String
         Try
             Dim strArrDALPrid(2) As String
@@ -335,7 +336,7 @@ Imports System.Data
                 If (intCount = 1) Then
                     strDescription = DsInputXml.Tables(0).Rows(0).Item("OprtnName")
                     strProductid = DsInputXml.Tables(0).Rows(0).Item("PrdID")
-                    Return "<Data status='Suc'><prdid>" & strProductid & "</prdid><oprtnName>" & strDescription & "</oprtnName></Data>"
+                    Return "<Data status='Suc'><prdid>" & System.Security.SecurityElement.Escape(strProductid) & "</prdid><oprtnName>" & System.Security.SecurityElement.Escape(strDescription) & "</oprtnName></Data>"
                 ElseIf (intCount > 1) Then
                     Return "<Data status='Error'>" + objTdll.FNReadResource("V564", strlang, "MSG") + "</Data>"
                 End If
