@@ -173,17 +173,17 @@ Partial Public Class UL_QuerySelPage_View
             ds = New DataSet
             ds = ObjOmMgr.FnGetUpMenuDetl(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) + Session("evUsrId") + Now.TimeOfDay.ToString, FnRetPageHdnVal(HdnPageQryStrVal.Value, 1), Session("evUsrId"), Session("evJobRole"))
 
-            If ds.Tables.Count > 0 Then
+            If ds.Tables.Count > 0 AndAlso ds.Tables(0).Rows.Count > 0 Then
                 drMnuDet = ds.Tables(0).Rows(0)
-                HdnPageQryStrVal.Value = FnChkDBNull(drMnuDet("MId").Trim(), "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drMnuDet("ScrId").Trim(), "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drMnuDet("MenuPath").Trim(), "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(drMnuDet("AccessRights").Trim(), "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(drMnuDet("MId"), "String").Trim() + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drMnuDet("ScrId"), "String").Trim() + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drMnuDet("MenuPath"), "String").Trim() + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(drMnuDet("AccessRights"), "String").Trim()
 
                 Dim strForwardURL As String
                 Dim strMnuType As String
-                strForwardURL = FnChkDBNull(drMnuDet("link").Trim(), "String")
-                strMnuType = FnChkDBNull(drMnuDet("MnuType").Trim(), "String")
+                strForwardURL = FnChkDBNull(drMnuDet("link"), "String").Trim()
+                strMnuType = FnChkDBNull(drMnuDet("MnuType"), "String").Trim()
 
                 If strMnuType = "M" Then
                     strLink = strForwardURL
