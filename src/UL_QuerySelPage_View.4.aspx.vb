@@ -281,7 +281,7 @@ Partial Public Class UL_QuerySelPage_View
                 End Select
             End If
             StrMsg = "<SCRIPT language='javascript'>" & _
-                          "FnDispMsg('" & StrRtnErrMsg & "','','','" & BtnType & "', 'Alert',true,'" & DefFocus & "','" & DefEvent & "');"
+                          "FnDispMsg('" & Replace(Replace(Replace(Replace(StrRtnErrMsg, "\", "\\"), "'", "\'"), vbCr, "\r"), vbLf, "\n") & "','','','" & BtnType & "', 'Alert',true,'" & DefFocus & "','" & DefEvent & "');"
             If AfterTbAction And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process")) Then
                 If ViewState("ScrType") <> Nothing Then
                     StrScrType = ViewState("ScrType")
