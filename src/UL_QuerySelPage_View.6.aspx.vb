@@ -39,7 +39,7 @@ Partial Public Class UL_QuerySelPage_View
                 Me.HdnInpTyp.Value = CType(FnChkDBNull(.Item("InputType"), "String"), String)
                 Me.HdnQry.Value = CType(FnChkDBNull(.Item("Query"), "String"), String)
                 Me.HdnRslt.Value = CType(FnChkDBNull(.Item("Result"), "String"), String)
-                Me.HdnRsltSchma.Value = CType(FnChkDBNull(.Item("Result"), "String"), String)
+                Me.HdnRsltSchma.Value = CType(FnChkDBNull(.Item("RsltSchma"), "String"), String)
 
             End With
             If dsFlds.Tables("TBLOMTASK").Rows.Count <= 0 Then
