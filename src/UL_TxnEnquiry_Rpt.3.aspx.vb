@@ -128,22 +128,22 @@ Partial Public Class UL_TxnEnquiry_Rpt
             ' The first argument joins the screen id, the user id and the time of day, so its
             ' value differs from one call to the next.
             ds = ObjOmMgr.FnGetUpMenuDetl(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) + Session("evUsrId") + Now.TimeOfDay.ToString, FnRetPageHdnVal(HdnPageQryStrVal.Value, 1), Session("evUsrId"), Session("evJobRole"))
-            If ds.Tables.Count > 0 Then
-                ' Only the table count is checked. If the first table has no rows, reading Rows(0)
-                ' raises an error, which is rethrown.
+            If ds.Tables.Count > 0 AndAlso ds.Tables(0).Rows.Count > 0 Then
+                ' Both the table count and the row count of the first table are checked before
+                ' Rows(0) is read.
                 dr = ds.Tables(0).Rows(0)
                 ' The current hidden value is saved here because the next lines overwrite it with
                 ' the target menu's fields, so that FnRetPageHdnVal can read them when building
                 ' the link. It is restored after the link is built, so the page keeps its own menu
                 ' and screen ids.
                 AccrRNg = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights").Trim, "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId").ToString.Trim, "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId").ToString.Trim, "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath").ToString.Trim, "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights").ToString.Trim, "String")
 
-                UpMenuPath = FnChkDBNull(dr("link").Trim, "String")
-                MnuTyp = FnChkDBNull(dr("MnuType").Trim, "String")
+                UpMenuPath = FnChkDBNull(dr("link").ToString.Trim, "String")
+                MnuTyp = FnChkDBNull(dr("MnuType").ToString.Trim, "String")
                 If MnuTyp = "M" Then
                     LnkUpMenuPath = UpMenuPath
                 Else
@@ -176,13 +176,13 @@ Partial Public Class UL_TxnEnquiry_Rpt
                 ' This is the same save, rebuild and restore sequence as the up handler, but it
                 ' reads the top menu entry instead of the parent.
                 AccrRNg = HdnPageQryStrVal.Value
-                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath").Trim, "String") + "|"
-                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights").Trim, "String")
+                HdnPageQryStrVal.Value = FnChkDBNull(dr("MId").ToString.Trim, "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("ScrId").ToString.Trim, "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("MenuPath").ToString.Trim, "String") + "|"
+                HdnPageQryStrVal.Value += FnChkDBNull(dr("AccessRights").ToString.Trim, "String")
 
-                UpMenuPath = FnChkDBNull(dr("link").Trim, "String")
-                MnuTyp = FnChkDBNull(dr("MnuType").Trim, "String")
+                UpMenuPath = FnChkDBNull(dr("link").ToString.Trim, "String")
+                MnuTyp = FnChkDBNull(dr("MnuType").ToString.Trim, "String")
                 If MnuTyp = "M" Then
                     LnkUpMenuPath = UpMenuPath
                 Else
