@@ -223,7 +223,7 @@ Partial Class UL_TxnEnquiry_Rpt
                         strdefEvent = "ok"
                 End Select
             End If
-            StrMsgXML = "<SCRIPT language='javascript'>FnDispMsg('" & StrRtnErrMsg & "','','','" & strbtnType & "', 'Alert',true,'" & strdefFocus & "','" & strdefEvent & "');"
+            StrMsgXML = "<SCRIPT language='javascript'>FnDispMsg('" & Replace(Replace(Replace(Replace(StrRtnErrMsg, "\", "\\"), "'", "\'"), vbCr, "\r"), vbLf, "\n") & "','','','" & strbtnType & "', 'Alert',true,'" & strdefFocus & "','" & strdefEvent & "');"
 
             If AfterTbAction And FnIsMsgTypeExist(UCase(StrRtnErrMsg), UCase("Process")) Then
                 Dim strScrType As String
