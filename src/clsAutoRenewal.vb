@@ -214,7 +214,7 @@ Public Class clsAutoRenewal
 
             Else
 
-                PostArr(0) = "-1"
+                PostArr(0) = RetArr(0)
 
             End If
 
@@ -311,7 +311,7 @@ Public Class clsAutoRenewal
     ''' The posting methods below share one shape. They read session values from strXML, fetch
     ''' ledger detail, build ledger XML with FnSetPLLdgrPost and FAS XML with FnSetPLFASPost from
     ''' separate copies, then post under source "SEI" with override True. They return the posting
-    ''' array itself, not the fetch result.
+    ''' array, or the fetch's "0" in element 0 when it finds nothing.
     ''' </summary>
     Public Function FnJLPosting_DIV(ByVal strUnqID As String, ByVal StrLoginID As String, ByVal ValueDt As String, ByVal StrBrID As String, ByVal strXML As String, ByVal AllowOverride As String) As String()
 
@@ -369,7 +369,7 @@ Public Class clsAutoRenewal
 
             Else
 
-                PostArr(0) = "-1"
+                PostArr(0) = RetArr(0)
 
             End If
 
@@ -437,7 +437,7 @@ Public Class clsAutoRenewal
 
             Else
 
-                PostArr(0) = "-1"
+                PostArr(0) = RetArr(0)
 
             End If
 
@@ -506,7 +506,7 @@ Public Class clsAutoRenewal
 
             Else
 
-                PostArr(0) = "-1"
+                PostArr(0) = RetArr(0)
 
             End If
 
@@ -578,7 +578,7 @@ Public Class clsAutoRenewal
 
             Else
 
-                PostArr(0) = "-1"
+                PostArr(0) = RetArr(0)
 
             End If
 
@@ -639,7 +639,7 @@ Public Class clsAutoRenewal
 
             Else
 
-                PostArr(0) = "-1"
+                PostArr(0) = RetArr(0)
 
             End If
 
@@ -739,9 +739,11 @@ Public Class clsAutoRenewal
 
             Else
 
-                PostArr(0) = "-1"
+                PostArr(0) = RetArr(0)
 
             End If
+
+            Return PostArr
 
         Catch ex As Exception
             Throw
