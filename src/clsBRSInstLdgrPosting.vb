@@ -527,7 +527,7 @@ Partial Public Class clsBRSInstLdgrPosting
                                 With dsInsLdgrDet.Tables(0).Rows(Count)
                                     .Item("OptnType") = dsInslLdgrGLHead.Tables(0).Rows(j).Item("OptnType")
                                     .Item("OptnTypeID") = dsInslLdgrGLHead.Tables(0).Rows(j).Item("OptnTypeID")
-                                    .Item("OptnName") = dsInslLdgrGLHead.Tables(0).Rows(j).Item("OptnTypeID")
+                                    .Item("OptnName") = dsInslLdgrGLHead.Tables(0).Rows(j).Item("GLHeadName")
                                     .Item("OptnID") = dsInslLdgrGLHead.Tables(0).Rows(j).Item("GLHeadID")
                                     .Item("TxnType") = dsInslLdgrGLHead.Tables(0).Rows(j).Item("GLHeadIdCD")
                                     .Item("SetlmntID") = dsInsLdgrBsns.Tables(0).Rows(i).Item("Option")
