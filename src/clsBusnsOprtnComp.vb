@@ -153,7 +153,7 @@ Public Class clsBusnsOprtnComp
                                 End If
                                 .Item("TxnType") = dsGLHD.Tables(0).Rows(intj)("GLHeadIDCD")
                                 ' A head code other than "D" or "C" gets 0 on both sides. Its
-                                ' amount still goes into the settlement total below.
+                                ' amount is left out of the settlement total below.
                                 If dsGLHD.Tables(0).Rows(intj)("GLHeadIDCD") = "D" Then
                                     .Item("DrAmt") = dsBsns.Tables(0).Rows(inti).Item(dsGLHD.Tables(0).Rows(intj)("GLHeadName"))
                                 Else
@@ -167,10 +167,14 @@ Public Class clsBusnsOprtnComp
                                 .Item("CyId") = ""
                                 .Item("Narration") = dsBsns.Tables(0).Rows(inti)("Narration")
                                 .Item("InitFrom") = ""
-                                ' The settlement total adds every head's amount whatever its D or
-                                ' C code, so heads D 100 and C 40 give a settlement of 140. CDbl
+                                ' The settlement total is the net of the heads: D amounts add and
+                                ' C amounts subtract, so heads D 100 and C 40 give a net of 60. CDbl
                                 ' fails on DBNull or on text that is not a number.
-                                dblBsnsAmt(inti) = dblBsnsAmt(inti) + CDbl(dsBsns.Tables(0).Rows(inti).Item(dsGLHD.Tables(0).Rows(intj)("GLHeadName")))
+                                If dsGLHD.Tables(0).Rows(intj)("GLHeadIDCD") = "D" Then
+                                    dblBsnsAmt(inti) = dblBsnsAmt(inti) + CDbl(dsBsns.Tables(0).Rows(inti).Item(dsGLHD.Tables(0).Rows(intj)("GLHeadName")))
+                                ElseIf dsGLHD.Tables(0).Rows(intj)("GLHeadIDCD") = "C" Then
+                                    dblBsnsAmt(inti) = dblBsnsAmt(inti) - CDbl(dsBsns.Tables(0).Rows(inti).Item(dsGLHD.Tables(0).Rows(intj)("GLHeadName")))
+                                End If
                             End With
                             intcnt = intcnt + 1
                         Next
@@ -213,7 +217,8 @@ Public Class clsBusnsOprtnComp
                                 .Item("CrAmt") = 0
                             End If
                             If dsBsns.Tables(0).Rows(inti)("GLType") = "D" Then
-                                .Item("DrAmt") = dblBsnsAmt(inti)
+                                ' The net is debits minus credits, so the debit side takes its negation.
+                                .Item("DrAmt") = -dblBsnsAmt(inti)
                             Else
                                 .Item("DrAmt") = 0
                             End If
