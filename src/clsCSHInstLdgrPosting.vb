@@ -103,6 +103,7 @@ Partial Public Class clsCSHInstLdgrPosting
             StrLclLang = dsBsns.Tables(0).Rows(0)("Lang")
             strIDHFetch = dsBsns.Tables(0).Rows(0)("FrmIDH")
             strUniqueID = StrUnqID
+            StrOppApprXML = ""
             ' IntFn is still 0 here, so JVNo and the group id come from the first row and are
             ' shared by every header in the batch.
             strJVNo = dsBsns.Tables(0).Rows(IntFn)("JVNo")
@@ -135,7 +136,8 @@ Partial Public Class clsCSHInstLdgrPosting
                 ' A transaction number is taken only when both FuncGetTxnID and FuncSetTxnID
                 ' return "-1" in element 0. Element 2 of the first result goes into the second
                 ' call, and element 1 of the second result is the number. Any other result leaves
-                ' strTxnID with its earlier value.
+                ' strTxnID empty.
+                strTxnID = ""
                 StrLclResult = objBnkSys.FuncGetTxnID(StrUnqID, "CSHTXN", strOprBrID, strBusnDt)
                 If StrLclResult(0) = "-1" Then
                     StrLclResult = objBnkSys.FuncSetTxnID(StrUnqID, "CSHTXN", strOprBrID, StrLclResult(2), strBusnDt)
@@ -253,6 +255,8 @@ Partial Public Class clsCSHInstLdgrPosting
             StrLogDt = dsBsns.Tables(0).Rows(0)("CrtdDt")
             StrLclLang = dsBsns.Tables(0).Rows(0)("Lang")
             strUniqueID = StrUnqID
+            StrOppApprXML = ""
+            strJVNo = dsBsns.Tables(0).Rows(0)("JVNo")
             ' IntFn is still 0, so the group id comes from the first row.
             If dsBsns.Tables(0).Rows(IntFn)("InsGrpID") = 0 Then
                 IntInsGrp = FnSetAutoNum("IGRP", strOprBrID)
@@ -398,6 +402,7 @@ Partial Public Class clsCSHInstLdgrPosting
 
             StrLclLang = dsBsns.Tables(0).Rows(0)("Lang")
             strUniqueID = StrUnqID
+            StrOppApprXML = ""
 
             dsResult = New DataSet()
             Dim strFinalHdr As String
@@ -491,7 +496,7 @@ Partial Public Class clsCSHInstLdgrPosting
                 .Item("TxnID") = strTxnID
                 .Item("FASTxnID") = strFASTxnID
                 .Item("InsGrpID") = IntInsGrpID
-                .Item("GrdRecStatus") = dsHdr.Tables(0).Rows(0)("GrdRecStatus")
+                .Item("GrdRecStatus") = dsHdr.Tables(0).Rows(introwcnt)("GrdRecStatus")
                 .Item("JVNo") = strJVNo
                 .Item("OprID") = strOprID
                 .Item("TxnSrc") = dsHdr.Tables(0).Rows(introwcnt)("TxnSrc")
@@ -1033,14 +1038,14 @@ Partial Public Class clsCSHInstLdgrPosting
                             ' columns of the first head decide the schema for every later head. A
                             ' column name first seen on a later head raises an ArgumentException.
                             ' Empty values are not written.
-                            Call FnAssignToDS(dsGLHD, DsTest.Tables(0).Columns(j).ToString, DsTest.Tables(0).Rows(intGLHD)(j), htPos)
+                            Call FnAssignToDS(dsGLHD, DsTest.Tables(0).Columns(j).ToString, DsTest.Tables(0).Rows(intGLHD)(j).ToString, htPos)
                         Next j
                         '************************************settlement idh**************************************************
                         For k = 0 To DsSetlmnt.Tables(0).Columns.Count - 1
                             ' Settlement columns are written after the GL head columns. Where both
                             ' tables have a column of the same name, the settlement value wins
                             ' unless it is empty.
-                            Call FnAssignToDS(dsGLHD, DsSetlmnt.Tables(0).Columns(k).ToString, DsSetlmnt.Tables(0).Rows(intCnt)(k), htPos)
+                            Call FnAssignToDS(dsGLHD, DsSetlmnt.Tables(0).Columns(k).ToString, DsSetlmnt.Tables(0).Rows(intCnt)(k).ToString, htPos)
                         Next k
                         ' TxnAmount is forced to "0" after the settlement columns are copied, so
                         ' the settlement row's own TxnAmount never reaches dsGLHD. Only an
