@@ -147,6 +147,7 @@ Partial Public Class clsCUSInstLdgrPosting
             Dim StrLg As String
             StrLg = dsBsns.Tables(0).Rows(0).Item("Lang")
             strUniqueID = StrUnqID
+            StrOppApprXML = ""
 
 
             'make the strJVNo the same as that passed by HO
@@ -261,11 +262,11 @@ Partial Public Class clsCUSInstLdgrPosting
                         End If
                     End If
 
-                    ' The serial is rebuilt from the first row's LstIGrpSlNo on every pass, so
-                    ' each header row hands the same starting value to the purpose call. With
-                    ' LstIGrpSlNo 7, every pass passes 8 and then holds 9. Only the value left
-                    ' after the last pass reaches element 3 of the result.
-                    IntIGrpSlNo = dsBsns.Tables(0).Rows(0).Item("LstIGrpSlNo") + 1
+                    ' The serial starts from the first row's LstIGrpSlNo on the first pass and
+                    ' then advances by one per header row. With LstIGrpSlNo 7, the passes hand
+                    ' 8, 9 and so on. Only the value left after the last pass reaches element 3
+                    ' of the result.
+                    If IntHdr = 0 Then IntIGrpSlNo = dsBsns.Tables(0).Rows(0).Item("LstIGrpSlNo") + 1
                     StrLclRet = objBnkSys.Fn_SAM_sGetIntCalcPurpose(StrUnqID, StrOprType, DsBsnsLdgr.Tables() _
                         (0).Rows(0).Item("BrID"), DsBsnsLdgr.Tables(0).Rows(0).Item("PrdID"), DsBsnsLdgr.Tables() _
                                 (0).Rows(0).Item("AcctID"), strBusnDt, DsChkSetlmnt.Tables("DetailLdgr").Rows() _
@@ -366,6 +367,7 @@ FnRtn:
             StrLg = dsBsns.Tables(0).Rows(0).Item("Lang")
             Dim StrRet(2) As String
             strUniqueID = StrUnqID
+            StrOppApprXML = ""
 
             Dim i As Integer
 
@@ -391,6 +393,7 @@ FnRtn:
                 ' transaction number below, so the header built next carries an empty TxnID.
                 strTxnID = ""
                 strFASTxnID = dsBsns.Tables(0).Rows(i).Item("FASTxnID")
+                strJVNo = dsBsns.Tables(0).Rows(i).Item("JVNo")
                 Call FnInitHdrDS(DsHdr)
                 Call FnInitDetlDS(dsResult)
                 StrXMLBsns = FnAssignHdrDS(Apprv, i)
@@ -510,6 +513,7 @@ FnRtn:
             Dim StrLg As String
             StrLg = dsBsns.Tables(0).Rows(0).Item("Lang")
             strUniqueID = StrUnqID
+            StrOppApprXML = ""
 
             Dim i As Integer
             For i = 0 To dsBsns.Tables(0).Rows.Count - 1
@@ -585,9 +589,9 @@ FnRtn:
                 End If
 
 
-                ' The serial restarts from the first row's LstIGrpSlNo on every pass, so each
-                ' header row passes the same value, for example 8 when LstIGrpSlNo is 7.
-                IntIGrpSlNo = dsBsns.Tables(0).Rows(0).Item("LstIGrpSlNo") + 1
+                ' The serial starts from the first row's LstIGrpSlNo on the first pass and then
+                ' advances by one per header row, for example 8, 9 when LstIGrpSlNo is 7.
+                If i = 0 Then IntIGrpSlNo = dsBsns.Tables(0).Rows(0).Item("LstIGrpSlNo") + 1
 
                 StrLclRet = objBnkSys.Fn_SAM_sGetIntCalcPurpose(StrUnqID, StrOprType, DsBsnsLdgr.Tables(0).Rows() _
                     (0).Item("BrID"), DsBsnsLdgr.Tables(0).Rows(0).Item("PrdID"), DsBsnsLdgr.Tables() _
@@ -671,8 +675,8 @@ FnRtn:
                 .Tables(0).Rows(0).Item("TxnID") = strTxnID
                 .Tables(0).Rows(0).Item("FASTxnID") = strFASTxnID
                 .Tables(0).Rows(0).Item("InsGrpID") = IntInsGrpID
-                ' GrdRecStatus is read from row 0 whatever introwcnt is.
-                .Tables(0).Rows(0).Item("GrdRecStatus") = dsHdr.Tables(0).Rows(0).Item("GrdRecStatus")
+                ' GrdRecStatus is read from row introwcnt.
+                .Tables(0).Rows(0).Item("GrdRecStatus") = dsHdr.Tables(0).Rows(introwcnt).Item("GrdRecStatus")
                 .Tables(0).Rows(0).Item("JVNo") = strJVNo
                 .Tables(0).Rows(0).Item("OprID") = strOprID
                 .Tables(0).Rows(0).Item("TxnSrc") = dsHdr.Tables(0).Rows(introwcnt).Item("TxnSrc")
@@ -992,8 +996,8 @@ FnRtn:
                 If dsBsns.Tables(0).Rows(HdrID).Item("HdrUnqID") = DsSetlmnt.Tables(0).Rows(RwCnt).Item("HdrUnqID") Then
                     dsTXNAmt = objTdll.FnXMLToDS(ObjApprptn.FnGetODAmt(strUniqueID, dsBsns.Tables(0).Rows(HdrID).Item("AcctID"), dsBsns.Tables(0).Rows(HdrID).Item("PrdID"), dsBsns.Tables(0).Rows(HdrID).Item("BrID"), DsSetlmnt.Tables(0).Rows(RwCnt).Item("TxnAmount"), dsBsns.Tables(0).Rows(HdrID).Item("OprID"), strBusnDt, DsSetlmnt.Tables(0).Rows(RwCnt).Item("ValueDt")))
 
-                    ' StrOppApprXML is an instance field that nothing in this class clears, so it
-                    ' keeps collecting across header rows and across calls on the same instance.
+                    ' StrOppApprXML is cleared at the start of each public posting call, and it
+                    ' keeps collecting across that call's header rows.
                     If StrOppApprXML = "" Then
                         StrOppApprXML = objTdll.FnXMLInAttrFrmt(dsTXNAmt)
                     Else
@@ -1365,9 +1369,8 @@ FnRtn:
                             .Item("Narration") = objEncodr.Encode(dsGLHD.Tables(0).Rows(IntHead).Item("Narration"))
                         End If
                         .Item("TxnBrID") = dsGLHD.Tables(0).Rows(IntHead).Item("TxnBrID")
-                        ' TxnJVNo comes from the strJVNo field, which only the insert and approval
-                        ' paths set from input; the update path uses whatever the field already
-                        ' holds.
+                        ' TxnJVNo comes from the strJVNo field, which each posting path sets from
+                        ' input.
                         .Item("TxnJVNo") = strJVNo
                         .Item("TxnBrID") = dsGLHD.Tables(0).Rows(IntHead).Item("TxnBrID")
                         .Item("TxnPrdID") = dsGLHD.Tables(0).Rows(IntHead).Item("TxnPrdID")
