@@ -240,7 +240,7 @@ Partial Public Class clsCommonToLdgr
                                 ' example, Curr 100, Prev 30 and due 50 give 100 - (50 - 30) = 80.
                                 ' This line must run before PrevPendingAmt is reduced below,
                                 ' because it reads the old value.
-                                DsApp.Tables(0).Rows(intCnt)("CurrPendingAmt") = Math.Round(CDbl(DsApp.Tables(0).Rows(intCnt)("CurrPendingAmt")) - (CDbl(dblPnlAmtDue) - CDbl(DsApp.Tables(0).Rows(intCnt)("PrevPendingAmt"))), 2)
+                                DsApp.Tables(0).Rows(intCnt)("CurrPendingAmt") = Math.Round(CDbl(DsApp.Tables(0).Rows(intCnt)("CurrPendingAmt")) - Math.Max(0, CDbl(dblPnlAmtDue) - CDbl(DsApp.Tables(0).Rows(intCnt)("PrevPendingAmt"))), 2)
                             Else
                                 ' When the penalty covers all of the current pending, it is set to
                                 ' 0 and not left negative.
