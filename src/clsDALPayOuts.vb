@@ -321,7 +321,7 @@ Partial Public Class clsDALPayOuts
             ElseIf strAmtLdgr = "D" Then
                 ' A CreditPercentage of 0 is replaced by 100 in the payout row itself, so the
                 ' opposite leg, which reads the same row, also sees 100.
-                If dsPayOut.Tables(0).Rows(intPayCnt).Item("CreditPercentage") = "0" Or dsPayOut.Tables(0).Rows(intPayCnt).IsNull("CreditPercentage") Then
+                If dsPayOut.Tables(0).Rows(intPayCnt).IsNull("CreditPercentage") OrElse dsPayOut.Tables(0).Rows(intPayCnt).Item("CreditPercentage") = "0" Then
                     dsPayOut.Tables(0).Rows(intPayCnt).Item("CreditPercentage") = 100
                 End If
                 ' For example, a TxnAmount of 5000 with CreditPercentage 40 passes 2000 to
@@ -404,6 +404,8 @@ Partial Public Class clsDALPayOuts
                     End If
                 End If
             End If
+            strRet(1) = "0"
+            Return strRet
         Catch
             Throw
         End Try
@@ -901,6 +903,7 @@ Partial Public Class clsDALPayOuts
                                 intDetCnt = 0
                                 strRet = FnBuildOppLdgrDet(strUniqueID, strBusnsDt, strPayOutTypeID)
                                 If strRet(1) = "0" Then
+                                    strFASXML = ""
                                     GoTo SkipAccProc
                                 End If
                                 ' A header row with no TxnID is dropped before the opposite leg is
@@ -1148,8 +1151,9 @@ SkipAccProc:
                                         For intj = 0 To dsLdgrXML.Tables(0).Rows.Count - 1
                                             If dsLdgrXML.Tables(0).Rows(intj).Item("TxnID") Is DBNull.Value Then
                                                 dsLdgrXML.Tables(0).Rows.RemoveAt(intj)
+                                            Else
+                                                dsLdgrXML.Tables(0).Rows(intj).Item("MnLdgrInsGrpSlNo") = intInsGrpSlNo
                                             End If
-                                            dsLdgrXML.Tables(0).Rows(intj).Item("MnLdgrInsGrpSlNo") = intInsGrpSlNo
                                         Next
                                         ' Every opposite detail line gets the main leg's
                                         ' InsGrpSlNo, which replaces the per-position value set by
