@@ -74,6 +74,7 @@ Partial Public Class clsIBRInstLdgrPosting
             Dim StrOprType(2), strSFinal, Loopparams As String
             Dim dtMulti As New DataTable
             dtMulti = New DataTable("Table")
+            StrOppApprXML = ""
             DsLdgr = New DataSet
             DsLdgr.Tables.Add("DTbl")
             DsLdgr.Tables(0).Columns.Add("DSet", System.Type.GetType("System.String"))
@@ -207,6 +208,7 @@ Partial Public Class clsIBRInstLdgrPosting
             Dim StrOprType(2), strSFinal, Loopparams As String
             Dim dsVch As New DataSet, dsCat As New DataSet
             Dim dtMulti As New DataTable
+            StrOppApprXML = ""
 
             dtMulti = New DataTable("Table")
             DsLdgr = New DataSet
@@ -323,6 +325,7 @@ Partial Public Class clsIBRInstLdgrPosting
             Dim dtMulti As New DataTable
             Dim dsVch As New DataSet, dsCat As New DataSet
             Dim StrOprType(2), strSFinal, Loopparams As String
+            StrOppApprXML = ""
 
             DsLdgr = New DataSet
             DsLdgr.Tables.Add("DTbl")
@@ -423,7 +426,7 @@ Partial Public Class clsIBRInstLdgrPosting
                 .Item("TxnID") = strTxnID
                 .Item("FASTxnID") = strFASTxnID
                 .Item("InsGrpID") = IntInsGrpID
-                .Item("GrdRecStatus") = dsHdr.Tables(0).Rows(0).Item("GrdRecStatus")
+                .Item("GrdRecStatus") = dsHdr.Tables(0).Rows(introwcnt).Item("GrdRecStatus")
                 .Item("JVNo") = strJVNo
                 .Item("OprID") = strOprID
                 .Item("TxnSrc") = dsHdr.Tables(0).Rows(introwcnt).Item("TxnSrc")
@@ -769,6 +772,7 @@ Partial Public Class clsIBRInstLdgrPosting
             strVchEntry = objTdll.FnXMLInAttrFrmt(DsFas)
             Return strVchEntry
         Catch ex As Exception
+            Throw
         End Try
     End Function
 
