@@ -170,6 +170,7 @@ Partial Public Class clsIDHInstLdgrPosting
                 ' The ledger code plus "TXN" names the sequence, for example "IDHTXN" for the IDH
                 ' ledger. strTxnID is only assigned when both the get and the set calls return
                 ' "-1".
+                strTxnID = ""
                 StrRetOpr = objBnkSys.FuncGetTxnID(StrUnqID, strOLdgr & "TXN", strOprBrID, strBusnDt)
                 If StrRetOpr(0) = "-1" Then
                     StrRetOpr = objBnkSys.FuncSetTxnID(StrUnqID, strOLdgr & "TXN", strOprBrID, StrRetOpr(2), strBusnDt)
@@ -247,11 +248,11 @@ Partial Public Class clsIDHInstLdgrPosting
                         End If
 
                     End If
-                    ' This is recomputed from the first row on every pass, so each header sends
-                    ' the same serial to the interest-purpose call. The increment at the end of
-                    ' the loop only shows in the value returned in element 3. With a LstIGrpSlNo
-                    ' of 4, every call gets 5 and the method returns 6.
-                    IntIGrpSlNo = dsBsns.Tables(0).Rows(0).Item("LstIGrpSlNo") + 1
+                    ' This is taken from the first row on the first pass only, and the increment
+                    ' at the end of the loop gives each header its own serial for the
+                    ' interest-purpose call. With a LstIGrpSlNo of 4 and two headers, the calls
+                    ' get 5 and 6 and the method returns 7.
+                    If f = 0 Then IntIGrpSlNo = dsBsns.Tables(0).Rows(0).Item("LstIGrpSlNo") + 1
                     ' dblTotal is the sum of this header's non-zero detail amounts, set by
                     ' FnAssignDetlDS above. For example, details of 1500 and 250 pass 1750.
                     StrLclRet = objBnkSys.Fn_SAM_sGetIntCalcPurpose(StrUnqID, strOprTyp, dsTotXML.Tables(0).Rows(0).Item("BrID"), dsTotXML.Tables(0).Rows(0).Item("PrdID"), dsTotXML.Tables(0).Rows(0).Item("AcctID"), strBusnDt, DsGLHdXML.Tables("DetailLdgr").Rows(0).Item("ValueDt"), strUsrID, dblTotal, strLang, IntInsGrp, IntIGrpSlNo)
@@ -625,9 +626,9 @@ Partial Public Class clsIDHInstLdgrPosting
                         End If
 
                     End If
-                    ' Same per-pass value as in the insert path: every header gets LstIGrpSlNo +
-                    ' 1.
-                    IntIGrpSlNo = dsBsns.Tables(0).Rows(0).Item("LstIGrpSlNo") + 1
+                    ' As in the insert path, taken on the first pass only, so each header gets its
+                    ' own serial.
+                    If f = 0 Then IntIGrpSlNo = dsBsns.Tables(0).Rows(0).Item("LstIGrpSlNo") + 1
                     StrLclRet = objBnkSys.Fn_SAM_sGetIntCalcPurpose(StrUnqID, strOprTyp, dsTotXML.Tables(0).Rows(0).Item("BrID"), dsTotXML.Tables(0).Rows(0).Item("PrdID"), dsTotXML.Tables(0).Rows(0).Item("AcctID"), strBusnDt, DsGLHdXML.Tables("DetailLdgr").Rows(0).Item("ValueDt"), strUsrID, dblTotal, strLang, IntInsGrp, IntIGrpSlNo)
                     If StrLclRet(0) = "0" Then
                         strVchMsg = StrLclRet(1)
@@ -708,9 +709,8 @@ Partial Public Class clsIDHInstLdgrPosting
                 .Item("TxnID") = strTxnID
                 .Item("FASTxnID") = strFASTxnID
                 .Item("InsGrpID") = IntInsGrpID
-                ' This is taken from row 0, not introwcnt, so every header built from dsHdr gets
-                ' the first row's status.
-                .Item("GrdRecStatus") = dsHdr.Tables(0).Rows(0).Item("GrdRecStatus")
+                ' This is taken from row introwcnt, so each header carries its own row's status.
+                .Item("GrdRecStatus") = dsHdr.Tables(0).Rows(introwcnt).Item("GrdRecStatus")
                 .Item("JVNo") = strJVNo
                 .Item("OprID") = strOprID
                 .Item("TxnSrc") = dsHdr.Tables(0).Rows(introwcnt).Item("TxnSrc")
@@ -1078,7 +1078,7 @@ Partial Public Class clsIDHInstLdgrPosting
                         ' settlements take the OptnAmt whose OptnTypeID matches, and the last
                         ' match wins.
                         If DsSetlmnt.Tables(0).Rows(intrtsetl).Item("SetlmntID") = "BCSH" Or DsSetlmnt.Tables(0).Rows(intrtsetl).Item("SetlmntID") = "TCSH" Then
-                            dsGLHD.Tables(0).Rows(intTest).Item("TxnAmount") = dsTXNAmt.Tables(0).Rows(SmCnt).Item("OptnAmt")
+                            dsGLHD.Tables(0).Rows(intTest).Item("TxnAmount") = dsTXNAmt.Tables(0).Rows(0).Item("OptnAmt")
                         Else
                             For SmCnt = 0 To dsTXNAmt.Tables(0).Rows.Count - 1
                                 If dsTXNAmt.Tables(0).Rows(SmCnt).Item("OptnTypeID") = dsGLHD.Tables(0).Rows(intTest).Item("OptnTypeID") Then
@@ -1417,10 +1417,9 @@ Partial Public Class clsIDHInstLdgrPosting
                         .Item("TxnType") = dsGLHD.Tables(0).Rows(rtGLHd).Item("TxnType")
                         .Item("Amount") = dsGLHD.Tables(0).Rows(rtGLHd).Item("Amount")
                         dblTotal = dblTotal + dsGLHD.Tables(0).Rows(rtGLHd).Item("Amount")
-                        ' The sub-serial is the row's position in dsGLHD, not its position within
-                        ' this header. If rows 0 and 1 belong to another header, this header's
-                        ' rows get 3 and 4.
-                        .Item("TxnIDSubSlNo") = rtGLHd + 1
+                        ' The sub-serial is the row's position within this header. If rows 0 and 1
+                        ' belong to another header, this header's rows still get 1 and 2.
+                        .Item("TxnIDSubSlNo") = intSlno + 1
                         .Item("SetlmntID") = dsGLHD.Tables(0).Rows(rtGLHd).Item("SetlmntID")
                         .Item("SetlmntOptnName") = dsGLHD.Tables(0).Rows(rtGLHd).Item("SetlmntOptnName")
                         .Item("TxnID") = strTxnID
