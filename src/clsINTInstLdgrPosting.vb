@@ -170,9 +170,10 @@ Partial Public Class clsINTInstLdgrPosting
                 dtGLHD = New DataTable
                 dsGLHD.Tables.Add(dtGLHD)
 
-                ' strTxnID is changed only when both calls return "-1". Otherwise it keeps
-                ' whatever value an earlier row or call left. It must be set before FnAssignHdrDS
+                ' strTxnID is set only when both calls return "-1". Otherwise it stays empty
+                ' for this row. It must be set before FnAssignHdrDS
                 ' and FnAssignDetlDS, which both read the field.
+                strTxnID = String.Empty
                 StrTxnRet = objBnkSys.FuncGetTxnID(StrUnqID, "INTTXN", strOprBrID, strBusnDt)
                 If StrTxnRet(0) = "-1" Then
 
@@ -263,10 +264,13 @@ Partial Public Class clsINTInstLdgrPosting
                         End If
                     End If
 
-                    ' This is recomputed from row 0 on every pass. The increment in the Else
-                    ' branch therefore lasts only past the final row, and that value is returned
-                    ' in element 3. Example: LstIGrpSlNo 4 passes 5, and a non-"0" reply leaves 6.
-                    IntIGrpSlNo = dsBsns.Tables(0).Rows(0).Item("LstIGrpSlNo") + 1
+                    ' This is taken from row 0 on the first pass only. The increment in the Else
+                    ' branch gives each later row the next number, and the value after the final
+                    ' row is returned in element 3. Example: LstIGrpSlNo 4 with two rows passes
+                    ' 5 and 6, and non-"0" replies leave 7.
+                    If intcnt = 0 Then
+                        IntIGrpSlNo = dsBsns.Tables(0).Rows(0).Item("LstIGrpSlNo") + 1
+                    End If
 
                     ' dblTotal is the sum that FnAssignDetlDS just computed for this row's
                     ' non-zero lines.
@@ -400,6 +404,7 @@ Partial Public Class clsINTInstLdgrPosting
                 ' instead of the previous row's ID.
                 strTxnID = String.Empty
                 strFASTxnID = dsBsns.Tables(0).Rows(intcnt)("FASTxnID")
+                strJVNo = dsBsns.Tables(0).Rows(intcnt)("JVNo")
 
                 'Initializing header ds
                 FnInitHdrDS(DsHdr)
@@ -626,7 +631,9 @@ Partial Public Class clsINTInstLdgrPosting
                 End If
 
 
-                IntIGrpSlNo = dsBsns.Tables(0).Rows(0).Item("LstIGrpSlNo") + 1
+                If intcnt = 0 Then
+                    IntIGrpSlNo = dsBsns.Tables(0).Rows(0).Item("LstIGrpSlNo") + 1
+                End If
 
                 StrLclRet = objBnkSys.Fn_SAM_sGetIntCalcPurpose(StrUnqID, strOprtnType, dsLocal.Tables(0).Rows(0).Item("BrID"), dsLocal.Tables(0).Rows(0).Item("PrdID"), dsLocal.Tables(0).Rows(0).Item("AcctID"), strBusnDt, DsDetlXML.Tables("DetailLdgr").Rows(0).Item("ValueDt"), strUsrID, dblTotal, StrLang, IntInsGrp, IntIGrpSlNo)
 
@@ -681,8 +688,8 @@ Partial Public Class clsINTInstLdgrPosting
     End Function
 
     ''' <summary>
-    ''' Builds the XML for one header row from row introwcnt of dsHdr. GrdRecStatus, however, always
-    ''' comes from row 0. OprType is element 1 of FnSAM_sSelOprtnType.
+    ''' Builds the XML for one header row from row introwcnt of dsHdr. GrdRecStatus also
+    ''' comes from that row. OprType is element 1 of FnSAM_sSelOprtnType.
     ''' </summary>
     Public Function FnRtnHdrXmlString(ByVal strUnqID As String, ByVal introwcnt As Integer, ByVal dsHdr As DataSet, ByVal IntInsGrpID As String, ByVal strAppTag As String, ByVal strTxnID As String, ByVal strFASTxnID As String, ByVal strOprBrID As String, ByVal strJVNo As String, ByVal strOprID As String, ByVal strBusnDt As String, ByVal strLogDt As String, ByVal strUserID As String, ByVal strCyID As String, ByVal strLedgr As String) As String
         Try
@@ -705,7 +712,7 @@ Partial Public Class clsINTInstLdgrPosting
                 .Item("TxnID") = strTxnID
                 .Item("FASTxnID") = strFASTxnID
                 .Item("InsGrpID") = IntInsGrpID
-                .Item("GrdRecStatus") = dsHdr.Tables(0).Rows(0).Item("GrdRecStatus")
+                .Item("GrdRecStatus") = dsHdr.Tables(0).Rows(introwcnt).Item("GrdRecStatus")
                 .Item("JVNo") = strJVNo
 
                 .Item("OprID") = strOprID
@@ -803,7 +810,7 @@ Partial Public Class clsINTInstLdgrPosting
 
                                         .Item("OptnType") = dsGLHD.Tables(0).Rows(intDsLdgrCnt).Item("OptnType")
                                         .Item("OptnTypeID") = dsGLHD.Tables(0).Rows(intDsLdgrCnt).Item("OptnTypeID")
-                                        .Item("OptnName") = dsGLHD.Tables(0).Rows(intDsLdgrCnt).Item("OptnType")
+                                        .Item("OptnName") = dsGLHD.Tables(0).Rows(intDsLdgrCnt).Item("GLHeadName")
                                         .Item("OptnID") = dsGLHD.Tables(0).Rows(intDsLdgrCnt).Item("GLHeadID")
                                         .Item("TxnType") = dsGLHD.Tables(0).Rows(intDsLdgrCnt).Item("GLHeadIdCD")
                                         .Item("SetlmntID") = dsBsns.Tables(0).Rows(intrwcnt).Item("Option")
@@ -1047,12 +1054,12 @@ Partial Public Class clsINTInstLdgrPosting
                         drGLDetly = dsGLHD.Tables(0).NewRow()
                         dsGLHD.Tables(0).Rows.Add(drGLDetly)
                         For intCnt1 = 0 To DsTest.Tables(0).Columns.Count - 1
-                            FnAssignToDS(dsGLHD, DsTest.Tables(0).Columns(intCnt1).ToString(), DsTest.Tables(0).Rows(intGLDet).Item(intCnt1), introwcnt)
+                            FnAssignValToDS(dsGLHD, DsTest.Tables(0).Columns(intCnt1).ToString(), DsTest.Tables(0).Rows(intGLDet).Item(intCnt1), introwcnt)
                         Next
                         ' Settlement columns are copied after the GL head columns, so a column
                         ' present in both ends up with the settlement value.
                         For intCnt1 = 0 To DsSetlmnt.Tables(0).Columns.Count - 1
-                            FnAssignToDS(dsGLHD, DsSetlmnt.Tables(0).Columns(intCnt1).ToString(), DsSetlmnt.Tables(0).Rows(intcnt).Item(intCnt1), introwcnt)
+                            FnAssignValToDS(dsGLHD, DsSetlmnt.Tables(0).Columns(intCnt1).ToString(), DsSetlmnt.Tables(0).Rows(intcnt).Item(intCnt1), introwcnt)
                         Next
                         ' TxnAmount is reset and then taken from the appropriation row whose
                         ' OptnTypeID matches; if several match, the last one wins. A head with no
@@ -1460,6 +1467,18 @@ Partial Public Class clsINTInstLdgrPosting
             Throw
         End Try
     End Function
+
+    'Assigns one value to the dataset row, keeping null values as DBNull
+    Private Sub FnAssignValToDS(ByRef DSet As DataSet, ByVal ItmName As String, ByVal ItmVal As Object, ByVal RowID As Integer)
+        If IsDBNull(ItmVal) Then
+            If RowID = 0 AndAlso Not DSet.Tables(0).Columns.Contains(ItmName) Then
+                DSet.Tables(0).Columns.Add(ItmName, Type.GetType("System.String"))
+            End If
+            DSet.Tables(0).Rows(RowID).Item(ItmName) = DBNull.Value
+        Else
+            FnAssignToDS(DSet, ItmName, ItmVal, RowID)
+        End If
+    End Sub
 
     ''' <summary>
     ''' Takes the next sequence value for the purpose and branch and then confirms it with
