@@ -1,5 +1,6 @@
 Imports System
 Imports System.Xml.Serialization
+Imports System.Text.RegularExpressions
 Imports System.Data.SqlClient
 Imports WELNONOFRW
 Imports WELNONOFRW.FRW.WELNONOBase
@@ -103,6 +104,7 @@ Public Class clsIRC_IntRoutine
         StrLoanLdgr = StrLoanLdgr.Replace(vbLf, "")
         StrLoanLdgr = StrLoanLdgr.Replace("<NewDataSet>", "")
         StrLoanLdgr = StrLoanLdgr.Replace("</NewDataSet>", "")
+        StrLoanLdgr = Regex.Replace(StrLoanLdgr, "(<HeaderLdgr[^>]*/>)", "$1</HeaderLdgr>")
         StrLoanLdgr = StrLoanLdgr.Replace("</HeaderLdgr>", "</NewDataSet></Ledger>")
         StrLoanLdgr = StrLoanLdgr.Replace("<HeaderLdgr", "<Ledger><NewDataSet><HeaderLdgr")
 
