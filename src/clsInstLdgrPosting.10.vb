@@ -103,7 +103,7 @@ Partial Public Class clsInstLdgrPosting
                             ' does, 20000 does not. When nothing is built, the caller's strFASXML
                             ' is left unchanged.
                             If dblTranAmt > 20000 Then
-                                strFASXML = clsXMLMessage.GetTagValue(ObjCSHilp.FnGenFASInsLdgrDet_Csh(strBOXml, strGLHeadXML, dsHdrDet.Tables(0).Rows(intHdrRws).Item("HdrUnqID"), strOprBrID, strJVNo, dblTxnAmt), "NewDataSet")
+                                strFASXML = clsXMLMessage.GetTagValue(ObjCSHilp.FnGenFASInsLdgrDet_Csh(strBOXml, strGLHeadXML, dsHdrDet.Tables(0).Rows(intHdrRws).Item("HdrUnqID"), strOprBrID, strJVNo, dblTranAmt), "NewDataSet")
                             End If
                         End If
                     End If
