@@ -282,7 +282,7 @@ Partial Public Class clsInstLdgrPosting
                                 .Rows(DsTxnHdr(Indx).Tables(0).Rows.Count - 1)("BrID") = strOppBrID
                             End If
                             If Indx = 1 Then
-                                If strOldMnLdgr = "VAULT" Then
+                                If strOldMnLdgr = "VAULT" And DsHdr.Tables(0).Columns.Contains("CshrID") Then
                                     strApprovDetl = DsHdr.Tables(0).Rows(0)("CshrID")
                                 Else
                                     strApprovDetl = strUserID
