@@ -64,6 +64,7 @@ Partial Public Class clsInstLdgrPosting
                 ' form.
                 .Item("InsGrpID") = intInsGrpID
                 .Item("BusnDt") = strBusnDt
+                .Item("TxnSrc") = strTxnSrc
                 .Item("CrtdDt") = strLogDt
                 .Item("CrtdBy") = strUserID
             End With
