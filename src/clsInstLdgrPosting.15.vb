@@ -835,12 +835,11 @@ Partial Public Class clsInstLdgrPosting
 
                     End If
 
-                    ' Only the header and the first and last detail rows get the
-                    ' opposite-branch number. With three or more detail rows, the middle rows
-                    ' keep the number assigned at the start of the method.
+                    ' The header and every detail row get the opposite-branch number.
                     DsLdgr.Tables("HeaderLdgr").Rows(0)("TxnID") = strIBTxnID
-                    DsLdgr.Tables("DetailLdgr").Rows(0)("TxnID") = strIBTxnID
-                    DsLdgr.Tables("DetailLdgr").Rows(DsLdgr.Tables("DetailLdgr").Rows.Count() - 1)("TxnID") = strIBTxnID
+                    For n = 0 To DsLdgr.Tables("DetailLdgr").Rows.Count - 1
+                        DsLdgr.Tables("DetailLdgr").Rows(n)("TxnID") = strIBTxnID
+                    Next
 
 
                     If strMnuID = "DM401_ABB" Or strMnuID = "DM410_ABB" Then
@@ -1038,7 +1037,7 @@ Partial Public Class clsInstLdgrPosting
 
                         Next
 
-                    ElseIf strMnuID = "HM4_ABB" And (DsMnLgr.Tables("HeaderLdgr").Rows(0).Item("OprID") = "20" Or DsMnLgr.Tables("HeaderLdgr").Rows(0).Item("OprID") = "46") Then
+                    ElseIf strMnuID = "HM4_ABB" And DsMnLgr.Tables("HeaderLdgr").Rows(0).Item("OprType") = "Receipts" Then
 
 
                         For i = 0 To DsMnLgr.Tables("DetailLdgr").Rows.Count - 1
