@@ -171,9 +171,9 @@ Partial Public Class clsInstLdgrPosting
                             .Item("LstApprvdDt") = strLogDt
                             .Item("LstApprvdBy") = strUserID
                             .Item("OrgOptnType") = DsMnLgr.Tables("DetailLdgr").Rows(0).Item("TxnType")
+                            strIBTReg = objTdll.FnXMLInAttrFrmt(DsIBT)
+                            StrRet = FnIBT_sOppRegister_INS(StrUnqID, strIBTReg, "N")
                         End If
-                        strIBTReg = objTdll.FnXMLInAttrFrmt(DsIBT)
-                        StrRet = FnIBT_sOppRegister_INS(StrUnqID, strIBTReg, "N")
                     Next
                 Else
                     ' Reaching here means DetailLdgr has at most one row. With no rows at all,
@@ -221,9 +221,9 @@ Partial Public Class clsInstLdgrPosting
                         .Item("LstApprvdDt") = strLogDt
                         .Item("LstApprvdBy") = strUserID
                         .Item("OrgOptnType") = DsMnLgr.Tables("DetailLdgr").Rows(0).Item("TxnType")
+                        strIBTReg = objTdll.FnXMLInAttrFrmt(DsIBT)
+                        StrRet = FnIBT_sOppRegister_INS(StrUnqID, strIBTReg, "N")
                     End If
-                    strIBTReg = objTdll.FnXMLInAttrFrmt(DsIBT)
-                    StrRet = FnIBT_sOppRegister_INS(StrUnqID, strIBTReg, "N")
                 End If
             End With
             ' The ByRef strIBTReg returned to the caller is the XML of the row as it was last
@@ -312,9 +312,9 @@ Partial Public Class clsInstLdgrPosting
                                 .Item("LstApprvdDt") = strLogDt
                                 .Item("LstApprvdBy") = strUserID
                                 .Item("OrgOptnType") = DsMnLgr.Tables("DetailLdgr").Rows(0).Item("TxnType")
+                                strIBTReg = objTdll.FnXMLInAttrFrmt(DsIBT)
+                                StrRet = FnIBT_sOppRegister_INS(StrUnqID, strIBTReg, "N")
                             End If
-                            strIBTReg = objTdll.FnXMLInAttrFrmt(DsIBT)
-                            StrRet = FnIBT_sOppRegister_INS(StrUnqID, strIBTReg, "N")
                         Next
                     Else
 
@@ -375,9 +375,9 @@ Partial Public Class clsInstLdgrPosting
                                 .Item("LstApprvdDt") = strLogDt
                                 .Item("LstApprvdBy") = strUserID
                                 .Item("OrgOptnType") = DsMnLgr.Tables("DetailLdgr").Rows(0).Item("TxnType")
+                                strIBTReg = objTdll.FnXMLInAttrFrmt(DsIBT)
+                                StrRet = FnIBT_sOppRegister_INS(StrUnqID, strIBTReg, "N")
                             End If
-                            strIBTReg = objTdll.FnXMLInAttrFrmt(DsIBT)
-                            StrRet = FnIBT_sOppRegister_INS(StrUnqID, strIBTReg, "N")
                         Next
                     End If
 
