@@ -262,18 +262,16 @@ Partial Public Class clsInstLdgrPosting
                             .Item("OrgOptnType") = DsMnLgr.Tables("DetailLdgr").Rows(0).Item("TxnType")
 
 
+                            ' This runs only for matching rows. Each call overwrites StrRet.
+                            strIBTReg = objTdll.FnXMLInAttrFrmt(DsIBT)
+                            StrRet = FnIBT_sOppRegister_INS(StrUnqID, strIBTReg, "N")
                         End If
-                        ' This runs for every detail row, not only matching ones. A non-matching
-                        ' row re-sends the register row as last filled, or blank if nothing has
-                        ' matched yet. Each call overwrites StrRet.
-                        strIBTReg = objTdll.FnXMLInAttrFrmt(DsIBT)
-                        StrRet = FnIBT_sOppRegister_INS(StrUnqID, strIBTReg, "N")
                     Next
 
 
                 Else
-                    ' A single non-"738" row leaves the register row blank, yet it is still
-                    ' serialized and sent below.
+                    ' A single non-"738" row leaves the register row blank, and nothing is
+                    ' sent.
                     If DsMnLgr.Tables("DetailLdgr").Rows(0).Item("TxnPrdID") = "738" Then
                         If strPurp <> "RSAPP" Then
                             StrRet = objBnkSys.FuncGetTxnID(StrUnqID, "IBTID", "", strBusnDt)
@@ -333,10 +331,9 @@ Partial Public Class clsInstLdgrPosting
                         .Item("OrgOptnType") = DsMnLgr.Tables("DetailLdgr").Rows(0).Item("TxnType")
 
 
+                        strIBTReg = objTdll.FnXMLInAttrFrmt(DsIBT)
+                        StrRet = FnIBT_sOppRegister_INS(StrUnqID, strIBTReg, "N")
                     End If
-
-                    strIBTReg = objTdll.FnXMLInAttrFrmt(DsIBT)
-                    StrRet = FnIBT_sOppRegister_INS(StrUnqID, strIBTReg, "N")
                 End If
 
 
