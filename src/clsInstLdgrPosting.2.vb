@@ -85,6 +85,10 @@ Partial Public Class clsInstLdgrPosting
             If Rst(0) <> "0" Then
                 StrRtnMsgXml = StrRtnMsgXml + Rst(1)
                 strFASXML = strFASXML + Rst(2)
+            Else
+                StrRtnILP(0) = Rst(0)
+                StrRtnILP(1) = Rst(1)
+                Return StrRtnILP
             End If
 
             If StrRtnMsgXml <> "" Then
