@@ -352,7 +352,9 @@ Partial Public Class clsInstLdgrPosting
                     End If
                 End If
                 ' The FAS XML is rebuilt here so the voucher edits made above are kept.
-                strFASXML = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.GetTagValue(objTdll.FnXMLInAttrFrmt(DsFas), "NewDS")
+                If strFASXML <> "" Then
+                    strFASXML = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.GetTagValue(objTdll.FnXMLInAttrFrmt(DsFas), "NewDS")
+                End If
                 'End of added For VAULT 23May2014
                 DsML.Tables.Add(DtCHDR)
 
