@@ -139,6 +139,8 @@ Partial Public Class clsInstLdgrPosting
                         strCshDet = FnCSH_sSelVaultAcctDetl(strUnqID, strOprBrID, strCyID)
                     ElseIf UCase(strPurp) = "CSH" And UCase(strMnLdgr) = "CSH" Then
                         strCshDet = FnCSH_sSelCashAcctDetl(strUnqID, strOprBrID, dsDelHdr.Tables(0).Rows(intHdrRws).Item("CshrID"), strCyID)
+                    Else
+                        ReDim strCshDet(2)
                     End If
                     ' "-1" is the success code of these calls. Only then are branch, account and
                     ' product replaced.
@@ -330,6 +332,8 @@ Partial Public Class clsInstLdgrPosting
                 If strFASXML <> "" Then
                     strTFas = "<NewDS>" & strFASXML & "</NewDS>"
                     DsFas = objTdll.FnXMLToDS(strTFas, "")
+                Else
+                    DsFas = New DataSet
                 End If
                 If strDetXML <> "" Then
                     DsDet = objTdll.FnXMLToDS(strDetXML, "")
@@ -493,7 +497,9 @@ Partial Public Class clsInstLdgrPosting
                         End If
 
                     End If
-                    strFASXML = TTXMLMessage.clsXMLMessage.GetTagValue(objTdll.FnXMLInAttrFrmt(DsFas), "NewDS")
+                    If strFASXML <> "" Then
+                        strFASXML = TTXMLMessage.clsXMLMessage.GetTagValue(objTdll.FnXMLInAttrFrmt(DsFas), "NewDS")
+                    End If
 
                     DsML.Tables.Add(DTblDDEL)
 
@@ -740,6 +746,7 @@ Partial Public Class clsInstLdgrPosting
                     TmpXml = "<NewLdgrDS>" & TmpXml & "</NewLdgrDS>"
                     strODelXML = "<NewLdgrDS>" & strODelXML & "</NewLdgrDS>"
                     StrRet = FnSAM_sInstLdgrPost(strUnqID, TmpXml, strODelXML, AllowOverride)
+                    strODelXML = "<Ledger><NewDataSet><HeaderLdgr></HeaderLdgr></NewDataSet></Ledger>"
                     ' On "0" the message is added as a BRExceptions entry, using the resource text
                     ' in strLang.
                     If StrRet(0) = "0" Then
