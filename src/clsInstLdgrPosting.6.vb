@@ -309,6 +309,8 @@ Partial Public Class clsInstLdgrPosting ''13 Aug 2012
                     StrCshDet = FnCSH_sSelVaultAcctDetl(strUnqID, strOprBrID, strCyID) ''22 Aug 2011
                 ElseIf UCase(strPurp) = "CSH" And UCase(strMnLdgr) = "CSH" Then
                     StrCshDet = FnCSH_sSelCashAcctDetl(strUnqID, strOprBrID, dsHdrDet.Tables(0).Rows(intHdrRws)("CshrID"), strCyID) ''22 Aug 2011
+                Else
+                    StrCshDet = New String() {"0", "", ""}
                 End If
                 ' For vault or cash purpose, the main ledger and the first voucher row are
                 ' repointed to the branch's vault or cashier account.
@@ -405,7 +407,9 @@ Partial Public Class clsInstLdgrPosting ''13 Aug 2012
                         End If
                     End If
                 End If
-                strFASXML = FRW.TTXMLMessage.clsXMLMessage.GetTagValue(objTdll.FnXMLInAttrFrmt(DsFas), "NewDS")
+                If strFASXML <> "" Then
+                    strFASXML = FRW.TTXMLMessage.clsXMLMessage.GetTagValue(objTdll.FnXMLInAttrFrmt(DsFas), "NewDS")
+                End If
 
                 DsML.Tables.Add(OMLdgr)
 
@@ -1608,14 +1612,14 @@ Partial Public Class clsInstLdgrPosting ''13 Aug 2012
                                 DsOppML = New DataSet
                                 DsOppML = objTdll.FnXMLToDS(FRW.TTXMLMessage.clsXMLMessage.GetTagValue(StrRst(1), "Ledger"), "")
                                 Call FnFrameIBTRegister_CSH(strUnqID, DsML, strIBTXml, strIBTFAS, strIBTReg, strResApp, strPurp)
-                                StrRet = FnIBT_sOppRegister_INS(strUnqID, strIBTReg, "N")
+                                If StrRet(0) = "-1" Then StrRet = FnIBT_sOppRegister_INS(strUnqID, strIBTReg, "N")
                             End If
                         ElseIf DsBO.Tables(0).Rows(0)("Option") = "TTFR" And DsBO.Tables(0).Rows(0)("OprID") = "336" Then
                             If FnIsIBTLedger(strUnqID, DsBO.Tables(0).Rows(0)("OprID")) And IsIBT <> "Y" Then 'OPPIBT: So change the Opp BO(Grdsave In Calc Level)
                                 DsOppML = New DataSet
                                 DsOppML = objTdll.FnXMLToDS(FRW.TTXMLMessage.clsXMLMessage.GetTagValue(StrRst(1), "Ledger"), "")
                                 Call FnFrameIBTRegister_INT(strUnqID, DsML, strIBTXml, strIBTFAS, strIBTReg, strResApp, strPurp)
-                                StrRet = FnIBT_sOppRegister_INS(strUnqID, strIBTReg, "N")
+                                If StrRet(0) = "-1" Then StrRet = FnIBT_sOppRegister_INS(strUnqID, strIBTReg, "N")
                             End If
                         ElseIf DsBO.Tables(0).Rows(0)("Option") = "TCHK" And strMnuId = "AM5" Then 'Option="TCHK" And BycashThpytn 'Cms 5
                             If FnIsIBTLedger(strUnqID, DsBO.Tables(0).Rows(0)("AOprtnID")) And IsIBT <> "Y" Then
@@ -1630,14 +1634,14 @@ Partial Public Class clsInstLdgrPosting ''13 Aug 2012
                                 DsOppML = New DataSet
                                 DsOppML = objTdll.FnXMLToDS(FRW.TTXMLMessage.clsXMLMessage.GetTagValue(StrRst(1), "Ledger"), "")
                                 Call FnFrameIBTRegister(strUnqID, DsML, strIBTXml, strIBTFAS, strIBTReg, strResApp, strPurp)
-                                StrRet = FnIBT_sOppRegister_INS(strUnqID, strIBTReg, "N")
+                                If StrRet(0) = "-1" Then StrRet = FnIBT_sOppRegister_INS(strUnqID, strIBTReg, "N")
                             End If
                         End If
                     End If
 
                     ' A TCHK option is also registered here when approval is not "N", except under
-                    ' AM5.
-                    If strResApp <> "N" And strMnuId <> "AM5" Then
+                    ' AM5 and except for a single BO row already registered above.
+                    If strResApp <> "N" And strMnuId <> "AM5" And (DsBO.Tables(0).Rows.Count > 1 Or strMnuId = "INDUS") Then
                         If DsBO.Tables(0).Rows(0)("Option") = "TCHK" Then
                             If FnIsIBTLedger(strUnqID, DsBO.Tables(0).Rows(0)("AOprtnID")) And IsIBT <> "Y" Then
                                 DsOppML = New DataSet
