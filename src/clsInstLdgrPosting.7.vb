@@ -267,11 +267,11 @@ Partial Public Class clsInstLdgrPosting
             End If
 
             ' The cash ledger keeps its approval flag in AcctApprvl, and every other ledger uses
-            ' Approve. Both columns receive strIsApprove.
+            ' Approve. Both columns receive strApprove.
             If Indx = 1 Then
-                Call FnAssignToDS(DsHdr(Indx), "AcctApprvl", strIsApprove, 1, "N")
+                Call FnAssignToDS(DsHdr(Indx), "AcctApprvl", strApprove, 1, "N")
             Else
-                Call FnAssignToDS(DsHdr(Indx), "Approve", strIsApprove, 1, "N")
+                Call FnAssignToDS(DsHdr(Indx), "Approve", strApprove, 1, "N")
             End If
             ' Outside an approval transaction the entry is marked as approved by Auto and dated
             ' with strLogDt.
