@@ -234,6 +234,7 @@ Partial Public Class clsInstLdgrPosting
             End If
 
             If strEntAlwd = "Y" Then
+                strErr(1) = ""
 
                 ' An empty header set produces no <Ledger> blocks.
                 For CntRow = 0 To DsHdr(Indx).Tables(0).Rows.Count - 1
