@@ -262,12 +262,13 @@ Partial Public Class clsInstLdgrPosting
                                 StrRtnsILP = FnInsertInstLdgrEntry(strUnqID, strOppFAS, "", strOppML, strOppdet, "SEI", strLang, StrErrMsg, True)
                                 ' A failed offset posting empties strLdgrXml, so this entry is
                                 ' not saved. The "0" also reaches StrLclRet, so the failure is
-                                ' returned. The loop itself keeps running.
+                                ' returned. The loop stops there.
                                 If StrRtnsILP(0) = "0" Then
                                     strLdgrXml = ""
                                     StrRets(0) = StrRtnsILP(0)
                                     StrLclRet(0) = StrRets(0)
                                     StrRets(1) = StrRtnsILP(1)
+                                    Exit For
                                 End If
                                 ' Puts back the group ID that the recursive call's own save
                                 ' step overwrote, so the entry being posted keeps its group.
@@ -347,10 +348,10 @@ Partial Public Class clsInstLdgrPosting
             '--------------------------------IBT Part Added -----------------------------------''
 
             If StrRets(0) = "-1" Then
-                ' dsNewLdgr is filled only from the ledger XML, so this check needs that XML
-                ' to have been supplied. strAppTag holds the value from the last ledger row
+                ' dsNewLdgr is filled only from the ledger XML, so this check runs only when
+                ' that XML was supplied. strAppTag holds the value from the last ledger row
                 ' processed, or from a recursive call if one ran last.
-                If FnIsIBTLedger(strUnqID, dsNewLdgr.Tables("DetailLdgr").Rows(0)("ContraOprtnID")) And strAppTag = "Y" Then
+                If dsNewLdgr.Tables.Contains("DetailLdgr") AndAlso FnIsIBTLedger(strUnqID, dsNewLdgr.Tables("DetailLdgr").Rows(0)("ContraOprtnID")) And strAppTag = "Y" Then
                     ''--Defaultly at Updation in this function IBT flag
                     '' being update to Delivery Flag.When we combined Insert
                     ''and updation this functionality gets stopped.So this 
