@@ -82,8 +82,10 @@ Public Class clsIntRateDetl
             End If
             Return StrLclRet
         Catch ex As Exception
-            ' StrLclRet is a field shared across calls, so on error it returns whatever an earlier
-            ' call left in it.
+            ' StrLclRet is a field shared across calls, so on error it is reset to the
+            ' no-result values before it is returned.
+            StrLclRet(0) = "0"
+            StrLclRet(1) = "Nothing"
             Return StrLclRet
         Finally
             ' Each call opens a new connection, so the one used here is closed and released
@@ -102,8 +104,7 @@ Public Class clsIntRateDetl
 #Region "FncheckPrdid"
     ''' <summary>
     ''' Slot 0 is "-1" when LON_SPchkIntPrdid returns at least one row for the product, and "0" for
-    ''' no table or no rows. Slot 1 is never set here. After a caught error the function returns
-    ''' Nothing.
+    ''' no table or no rows, or after a caught error. Slot 1 is never set here.
     ''' </summary>
     Public Function FncheckPrdid(ByVal prdid As String) As String()
         Try
@@ -135,6 +136,8 @@ Public Class clsIntRateDetl
             End If
             Return StrLclRet
         Catch ex As Exception
+            StrLclRet(0) = "0"
+            Return StrLclRet
         Finally
             If P_strType = 0 Then
                 cnSQL.Close()
