@@ -106,6 +106,7 @@ Partial Public Class clsLONInstLdgrPosting
             DsSetlmnt = New DataSet
             DsSetl = New DataSet
             DsTest = New DataSet
+            StrOppApprXML = ""
             Dim StrTxnRet(2) As String
             Dim dtDetlLdgr As New DataTable("Table")
             Dim DtLdgr As DataTable
@@ -238,10 +239,10 @@ Partial Public Class clsLONInstLdgrPosting
                         End If
 
                     End If
-                    ' The serial restarts from the first row's LstIGrpSlNo on every header.
-                    ' Example: with LstIGrpSlNo 4, the interest call gets 5 and index 3 of the
-                    ' result returns 6.
-                    IntIGrpSlNo = dsBsns.Tables(0).Rows(0).Item("LstIGrpSlNo") + 1
+                    ' The serial starts from the first row's LstIGrpSlNo on the first header and
+                    ' then advances by one per header. Example: with LstIGrpSlNo 4, the interest
+                    ' calls get 5, 6 and so on.
+                    If intCnt1 = 0 Then IntIGrpSlNo = dsBsns.Tables(0).Rows(0).Item("LstIGrpSlNo") + 1
                     StrLclRet = objBnkSys.Fn_SAM_sGetIntCalcPurpose(StrUnqID, strOprtnName, DsHdr1.Tables(0).Rows(0).Item("BrID"), DsHdr1.Tables(0).Rows(0).Item("PrdID"), DsHdr1.Tables(0).Rows(0).Item("AcctID"), strBusnDt, DsDtls1.Tables("DetailLdgr").Rows(0).Item("ValueDt"), strUsrID, dblTotal, strLang, IntInsGrp, IntIGrpSlNo)
                     If (StrLclRet(0) = "0") Then
                         StrSetlmnt = StrLclRet(1)
@@ -297,6 +298,7 @@ Partial Public Class clsLONInstLdgrPosting
             DsSetlmnt = New DataSet
             DsSetl = New DataSet
             DsTest = New DataSet
+            StrOppApprXML = ""
             Dim StrTxnRet(2) As String
             Dim DsHdr1 As New DataSet
             Dim DsDtls1 As New DataSet
@@ -429,6 +431,7 @@ Partial Public Class clsLONInstLdgrPosting
             DsSetlmnt = New DataSet
             DsSetl = New DataSet
             DsTest = New DataSet
+            StrOppApprXML = ""
             Dim dtDetlLdgr As New DataTable
             Dim DsHdr1 As New DataSet
             Dim DsDtls1 As New DataSet
@@ -528,7 +531,7 @@ Partial Public Class clsLONInstLdgrPosting
                     End If
                 End If
 
-                IntIGrpSlNo = dsBsns.Tables(0).Rows(0).Item("LstIGrpSlNo") + 1
+                If intCnt1 = 0 Then IntIGrpSlNo = dsBsns.Tables(0).Rows(0).Item("LstIGrpSlNo") + 1
                 StrLclRet = objBnkSys.Fn_SAM_sGetIntCalcPurpose(StrUnqID, strOprtnName, DsHdr1.Tables(0).Rows(0).Item("BrID"), DsHdr1.Tables(0).Rows(0).Item("PrdID"), DsHdr1.Tables(0).Rows(0).Item("AcctID"), strBusnDt, DsDtls1.Tables("DetailLdgr").Rows(0).Item("ValueDt"), strUsrID, dblTotal, strLang, IntInsGrp, IntIGrpSlNo)
                 If (StrLclRet(0) = "0") Then
                     StrSetlmnt = StrLclRet(1)
@@ -712,7 +715,7 @@ Partial Public Class clsLONInstLdgrPosting
                 .Item("TxnID") = strTxnID
                 .Item("FASTxnID") = strFASTxnID
                 .Item("InsGrpID") = IntInsGrpID
-                .Item("GrdRecStatus") = dsHdr.Tables(0).Rows(0).Item("GrdRecStatus")
+                .Item("GrdRecStatus") = dsHdr.Tables(0).Rows(introwcnt).Item("GrdRecStatus")
                 .Item("JVNo") = strJVNo
                 .Item("OprID") = strOprID
                 .Item("TxnSrc") = dsHdr.Tables(0).Rows(introwcnt).Item("TxnSrc")
@@ -1037,7 +1040,7 @@ Partial Public Class clsLONInstLdgrPosting
             FnBuildFASRecs = strVchEntry
             FnBuildFASRecs = FnBuildFASRecs
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Function
