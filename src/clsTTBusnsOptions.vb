@@ -94,8 +94,8 @@ Public Class clsTTBusnsOptions
     Public Function Fn_BOCtrlXML(ByVal StrBOCtrl As String, ByVal StrBusnsColmns As String, ByVal StrDataSrc As String, Optional ByVal strUsrid As String = Nothing, Optional ByVal strLang As String = Nothing, Optional ByVal strCmnGrdHdng As Collection = Nothing) As String
 
 
-        ' Any error inside this block falls into the empty Catch, so the caller gets Nothing
-        ' instead of an exception. An empty column list also gives Nothing.
+        ' Any error inside this block is passed on to the caller as an exception.
+        ' An empty column list gives Nothing.
         Try
             Dim i As Integer
             Dim objstr As New StrManip
@@ -185,7 +185,7 @@ Public Class clsTTBusnsOptions
 
             Return strTbl
         Catch
-
+            Throw
         End Try
 
     End Function
