@@ -306,6 +306,7 @@ Public Class clsUIFunctions
             End If
             Return arrGtPrdCon
         Catch
+            Throw
         Finally
             ' This runs on every exit, so the connection opened under rndId is closed.
             objTxn.FuncCloseConnection(rndId)
@@ -334,6 +335,7 @@ Public Class clsUIFunctions
             End If
             Return arrGtPrdCon
         Catch
+            Throw
         Finally
             objTxn.FuncCloseConnection(rndId)
         End Try
