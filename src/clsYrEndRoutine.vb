@@ -57,6 +57,7 @@ Partial Public Class clsYrEndRoutine
         Catch ex As Exception
             objTskSc.FnInsertTaskStatus("", "AccruPosting", "PRD", "UniqueId|BrID|Busndt|LoginId|Purpose", UniqueId & "|" & BrID & "|" & Busndt & "|" & LoginId & "|" & Purpose, 0, 0, Busndt, "Failed", "", LoginId)
             objTxn.FuncRollbackTransaction(UniqueId)
+            FnAccruEODTask = New String() {"0", "AccruPosting Not Completed", ""}
         End Try
 
     End Function
