@@ -34,7 +34,7 @@ Public Class login
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            If IsPostBack Then
+            If IsPostBack AndAlso Request.Form(ImageButton3.UniqueID & ".x") Is Nothing Then
                 FnGetUser()
             End If
 
@@ -72,7 +72,7 @@ Public Class login
 
         Dim strip As String
         strip = Request.UserHostAddress
-        strip = System.Web.HttpContext.Current.Request.Url.AbsoluteUri
+        strip = strip & " - " & System.Web.HttpContext.Current.Request.Url.AbsoluteUri
 
         Dim strHostName As String
         Dim iPAddress As String
@@ -118,7 +118,8 @@ Public Class login
             Dim TTUserType As String
             TTUserType = System.Configuration.ConfigurationSettings.AppSettings.Get("UserType")
             If Username = TTUserType Then
-                Response.Redirect("/UI_CES_Login.aspx")
+                Response.Redirect("/UI_CES_Login.aspx", False)
+                Context.ApplicationInstance.CompleteRequest()
             Else
                 If ds.Tables.Count > 0 Then
                     If ds.Tables(0).Rows.Count > 0 Then
@@ -179,7 +180,9 @@ Public Class login
             Session("evLogDt") = Now.ToShortDateString
             Session("evLogTime") = Now.ToShortTimeString
 
-            Session("evUsrBrwLang") = Request.UserLanguages(0)
+            If Not Request.UserLanguages Is Nothing AndAlso Request.UserLanguages.Length > 0 Then
+                Session("evUsrBrwLang") = Request.UserLanguages(0)
+            End If
             Session("evPrdDesc") = Application("PrdDesc") & " - [" & Application("Version") & "]"
             Session("evBnkName") = ds.Tables(0).Rows(0).Item("BnkName")
 

@@ -30,8 +30,11 @@ Public Class LoginTests
         web.LogIn("admin", "not-the-password")
         Assert.Equal("Invalid User Name or Password", web.Text("lblErrorMsg"))
         Assert.DoesNotContain("UL_HomePage.aspx", web.Page)
+        ' The login runs once per click, so it is audited once.
+        Dim audited As Long = CLng(Browser.Scalar("SELECT COUNT(*) FROM SAM_tAudit WHERE UserId = 'nobody'"))
         web.LogIn("nobody", "Welnono@1")
         Assert.Equal("Invalid User Name or Password", web.Text("lblErrorMsg"))
+        Assert.Equal(audited + 1, CLng(Browser.Scalar("SELECT COUNT(*) FROM SAM_tAudit WHERE UserId = 'nobody'")))
     End Sub
 
     <Fact>
