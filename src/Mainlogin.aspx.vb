@@ -214,9 +214,10 @@ Partial Public Class Mainlogin
             Session("evBrDefLangId") = ds.Tables(0).Rows(0).Item("Lang")
             Session("evLogDt") = Now.ToShortDateString
             Session("evLogTime") = Now.ToShortTimeString
-            ' This takes the first Accept-Language entry. A request without that header throws
-            ' here and the login ends with V122.
-            Session("evUsrBrwLang") = Request.UserLanguages(0)
+            ' This takes the first Accept-Language entry, where the request has one.
+            If Not Request.UserLanguages Is Nothing AndAlso Request.UserLanguages.Length > 0 Then
+                Session("evUsrBrwLang") = Request.UserLanguages(0)
+            End If
             Session("evPrdDesc") = Application("PrdDesc") & " - [" & Application("Version") & "]"
             Session("evBnkName") = ds.Tables(0).Rows(0).Item("BnkName")
             ' The day and month are zero-padded, e.g. day 5 of month 3 gives "05-03-" followed by
