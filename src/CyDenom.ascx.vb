@@ -221,7 +221,7 @@ Public Class CyDenom
             End If
             If lsTable <> "" Then
                 divCSH.InnerHtml = lsTable
-                divCSH.Attributes.Add("Style", "HEIGHT: " & 32 * (dsDen.Tables(0).Rows.Count - 1) & "px")
+                divCSH.Attributes.Add("Style", "HEIGHT: " & 32 * dsDen.Tables(0).Rows.Count & "px")
             End If
         Catch
             Throw
