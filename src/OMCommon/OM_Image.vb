@@ -268,7 +268,10 @@ Public Class OM_Image
                         Dim strImgFile As String = imgFolderPath & "\" & ds.Tables("CUS_tImgDetl").Rows(0)("ImgPath")
                         Dim objdirimgtodb As New FileInfo(strImgFile)
                         If FnIsInFolder(imgFolderPath, strImgFile) AndAlso objdirimgtodb.Exists Then
-                            objdirimgtodb.Delete()
+                            StrLclRet = objdal.FnDelImg(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
+                            If StrLclRet(0) = "-1" Then
+                                objdirimgtodb.Delete()
+                            End If
                             Result = True
                         End If
                     Finally
@@ -278,16 +281,18 @@ Public Class OM_Image
                     Dim strImgFile As String = imgFolderPath & "\" & ds.Tables("CUS_tImgDetl").Rows(0)("ImgPath")
                     Dim objdirimgtodb As New FileInfo(strImgFile)
                     If FnIsInFolder(imgFolderPath, strImgFile) AndAlso objdirimgtodb.Exists Then
-                        objdirimgtodb.Delete()
+                        StrLclRet = objdal.FnDelImg(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
+                        If StrLclRet(0) = "-1" Then
+                            objdirimgtodb.Delete()
+                        End If
                         Result = True
                     End If
                 End If
 
-                ' The record is deleted only after the file was found inside the upload folder and
-                ' removed. If the file is missing or resolves outside the folder, Result stays
-                ' False and FnDelImg is not called.
+                ' The record is deleted first, and the file only once that succeeded. If the file is
+                ' missing or resolves outside the folder, Result stays False and FnDelImg is not
+                ' called.
                 If Result Then
-                    StrLclRet = objdal.FnDelImg(strUnqID, objXMLMsg.FuncSetXMLString(ColnEntVar, ds, strerrmsg))
                     If StrLclRet(0) = "-1" Then
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "P002", "PROCESS", objTDll.FNReadResource("P002", strlang, "MSG"), "")
 
