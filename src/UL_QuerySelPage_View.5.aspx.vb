@@ -770,7 +770,7 @@ Partial Public Class UL_QuerySelPage_View
                 .Item("Query") = HdnQry.Value.ToString
                 .Item("HDU_PK_ID") = HDN_HDU_PK_ID.Value.ToString
                 .Item("Result") = HdnRslt.Value.ToString
-                .Item("RsltSchma") = HdnRslt.Value.ToString
+                .Item("RsltSchma") = HdnRsltSchma.Value.ToString
             End With
 
             ' TBLOMTASK is given a row before ProcClearOMTaskDS runs, so that call always sees at
