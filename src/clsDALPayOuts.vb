@@ -495,7 +495,7 @@ Partial Public Class clsDALPayOuts
                                        dsPayOut.Tables(0).Rows(intPayCnt).Item("CrAcctID"), dblTxnAmount), "")
             ElseIf strAmtLdgr = "D" Then
 
-                If dsPayOut.Tables(0).Rows(intPayCnt).Item("CreditPercentage") = "0" Or dsPayOut.Tables(0).Rows(intPayCnt).IsNull("CreditPercentage") Then
+                If dsPayOut.Tables(0).Rows(intPayCnt).IsNull("CreditPercentage") OrElse dsPayOut.Tables(0).Rows(intPayCnt).Item("CreditPercentage") = "0" Then
                     dsPayOut.Tables(0).Rows(intPayCnt).Item("CreditPercentage") = 100
                 End If
                 dblPerAmount = dblTxnAmount * (dsPayOut.Tables(0).Rows(intPayCnt).Item("CreditPercentage") / 100)
@@ -579,6 +579,8 @@ Partial Public Class clsDALPayOuts
                     End If
                 End If
             End If
+            strRet(1) = "0"
+            Return strRet
         Catch
             Throw
         End Try
@@ -1145,6 +1147,7 @@ SkipAccProc:
                                         intDetCnt = 0
                                         strRet = FnBuildOppLdgrDet(strUniqueID, strBusnsDt, strPayOutTypeID)
                                         If strRet(1) = "0" Then
+                                            strFASXML = ""
                                             GoTo next1
 
                                         End If
@@ -1336,6 +1339,7 @@ next1:
                                     intDetCnt = 0
                                     strRet = FnBuildOppLdgrDet(strUniqueID, strBusnsDt, strPayOutTypeID)
                                     If strRet(1) = "0" Then
+                                        strFASXML = ""
                                         GoTo next2
 
                                     End If
