@@ -503,7 +503,9 @@ Public Class OM_AccountEnquiry
 
                     FnAssignToDS(dstmp, "CRTDBY", strUsrID)
                     FnAssignToDS(dstmp, "CRTDDT", strLogDt)
-                    StrErrMsg = ArrSetToDB(1)
+                    If ArrSetToDB(0) = "-1" Then
+                        StrErrMsg = ArrSetToDB(1)
+                    End If
 
 
                     If strOPRTN = "GC" And ArrSetToDB(0) = "-1" Then

@@ -466,9 +466,7 @@ Partial Public Class OM_TransactionEnquiry
             ' value read from XMLStr.
             Select Case strOPRTN
                 Case "V", "M"
-                    If ViewMessage(0) = "-1" Then
-                        ViewMessage = FnFetchDetls(strUnqID, XMLStr)
-                    End If
+                    ViewMessage = FnFetchDetls(strUnqID, XMLStr)
                 Case "G", "U", "H"
                     ViewMessage = FnFetchHDU(strUnqID, XMLStr)
             End Select
@@ -749,7 +747,7 @@ Partial Public Class OM_TransactionEnquiry
             Dim dsapprov As New DataSet
             Dim CheckerMessage(2) As String
             Dim UnAuthMessage(2) As String
-            Dim ErrMsg As String
+            Dim ErrMsg As String = "Err014"
             objXMLMsg.FuncGetXMLString(Xmlstr, ColnEntVar, dsOM, StrErrMsg, XMLSchema)
             strUnqID = strUsrID & strMnuID & strLogDt
             strScrMVal = CStr(dsOM.Tables("SAM_tSlabInfo").Rows(0).Item("SlabID"))
@@ -772,8 +770,7 @@ Partial Public Class OM_TransactionEnquiry
                     FnAssignToDS(dsapprov, dsRcd.Tables(0).Columns(i).ToString, dsRcd.Tables(0).Rows(0).Item(i))
                 Next
                 ' An "Approve" column may already have been copied in from the queued record.
-                ' FnAssignToDS would then throw on the duplicate, so the existing column is
-                ' written directly instead.
+                ' The existing column is then written directly.
                 If dsapprov.Tables(0).Columns.Contains("Approve") = False Then
                     FnAssignToDS(dsapprov, "APPROVE", "Y")
                     FnAssignToDS(dsapprov, "SENDTOEDIT", "N")
@@ -1149,13 +1146,12 @@ Partial Public Class OM_TransactionEnquiry
     End Function
 
     ''' <summary>
-    ''' Adds ItmName as a new string column on the first table, then fills every row with ItmVal.
-    ''' Adding a name the table already has throws, so each name can be assigned only once per
-    ''' DataSet. An empty ItmVal still adds the column but leaves every row DBNull.
+    ''' Adds ItmName as a new string column on the first table unless it has one, then fills every
+    ''' row with ItmVal. An empty ItmVal still adds the column but leaves every row as it was.
     ''' </summary>
     Private Function FnAssignToDS(ByRef DSet As DataSet, ByVal ItmName As String, ByVal ItmVal As String)
         Try
-            DSet.Tables(0).Columns.Add(ItmName, System.Type.GetType("System.String"))
+            If Not DSet.Tables(0).Columns.Contains(ItmName) Then DSet.Tables(0).Columns.Add(ItmName, System.Type.GetType("System.String"))
             For iRow As Integer = 0 To DSet.Tables(0).Rows.Count - 1
 
                 If ItmVal <> "" Then DSet.Tables(0).Rows(iRow).Item(ItmName) = ItmVal.ToString
