@@ -171,7 +171,7 @@ Partial Public Class UL_TxnEnquiry_Rpt
         Dim UpMenuPath, LnkUpMenuPath, MnuTyp, AccrRNg As String
         Try
             ds = ObjOmMgr.FnGetTopMenuDetl(FnRetPageHdnVal(HdnPageQryStrVal.Value, 2) + Session("evUsrId") + Now.TimeOfDay.ToString, FnRetPageHdnVal(HdnPageQryStrVal.Value, 1), Session("evUsrId"), Session("evJobRole"))
-            If ds.Tables.Count > 0 Then
+            If ds.Tables.Count > 0 AndAlso ds.Tables(0).Rows.Count > 0 Then
                 dr = ds.Tables(0).Rows(0)
                 ' This is the same save, rebuild and restore sequence as the up handler, but it
                 ' reads the top menu entry instead of the parent.
