@@ -425,9 +425,8 @@ Partial Public Class clsBRSInstLdgrPosting
 
     ''' <summary>
     ''' Builds a single header row from the passed values in its own DataSet, without touching
-    ''' DsHdr or the other class DataSets. Fields come from row introwcnt of dsHdr, except
-    ''' GrdRecStatus, which is read from row 0. OprType is element 1 of the FnSAM_sSelOprtnType
-    ''' result.
+    ''' DsHdr or the other class DataSets. Fields come from row introwcnt of dsHdr. OprType is
+    ''' element 1 of the FnSAM_sSelOprtnType result.
     ''' </summary>
     Public Function FnRtnHdrXmlString(ByVal strUnqID As String, ByVal introwcnt As Integer, ByVal dsHdr As DataSet, ByVal IntInsGrpID As Integer,
                                       ByVal strAppTag As String, ByVal strTxnID As String, ByVal strFASTxnID As String,
@@ -451,7 +450,7 @@ Partial Public Class clsBRSInstLdgrPosting
                 .Item("TxnID") = strTxnID
                 .Item("FASTxnID") = strFASTxnID
                 .Item("InsGrpID") = IntInsGrpID
-                .Item("GrdRecStatus") = dsHdr.Tables(0).Rows(0).Item("GrdRecStatus")
+                .Item("GrdRecStatus") = dsHdr.Tables(0).Rows(introwcnt).Item("GrdRecStatus")
                 .Item("JVNo") = strJVNo
                 .Item("OprID") = strOprID
                 .Item("TxnSrc") = dsHdr.Tables(0).Rows(introwcnt).Item("TxnSrc")
