@@ -123,6 +123,7 @@ Partial Public Class clsDEPInstLdgrPosting
             StrLogDt = dsBsns.Tables(0).Rows(0)("CrtdDt")
             strDataSetName = dsBsns.Tables(0).Rows(0)("Lang")
             strUniqueID = StrUnqID
+            StrOppApprXML = ""
             ' intBsns is still 0 here, so the JV number and group below come from row 0 and apply
             ' to every row in the batch.
             strJVNo = dsBsns.Tables(0).Rows(intBsns)("JVNo")
@@ -319,6 +320,7 @@ Partial Public Class clsDEPInstLdgrPosting
             StrLogDt = dsBsns.Tables(0).Rows(0)("CrtdDt")
             strDataSetName = dsBsns.Tables(0).Rows(0)("Lang")
             strUniqueID = StrUnqID
+            StrOppApprXML = ""
 
             ' intBsns is 0 here, so row 0 decides whether a new "IGRP" group number is taken for
             ' the whole batch.
@@ -457,6 +459,7 @@ Partial Public Class clsDEPInstLdgrPosting
             strFASTxnID = dsBsns.Tables(0).Rows(0)("FASTxnID")
             strDataSetName = dsBsns.Tables(0).Rows(0)("Lang")
             strUniqueID = StrUnqID
+            StrOppApprXML = ""
 
             For intBsns = 0 To dsBsns.Tables(0).Rows.Count - 1
                 strOprID = dsBsns.Tables(0).Rows(intBsns)("OprID")
@@ -1584,9 +1587,9 @@ l1:
                                                 dsBsns.Tables(0).Rows(HdrID).Item("BrID"), DsSetlmnt.Tables(0).Rows(intCntSetl)("TxnAmount"), _
                                                 dsBsns.Tables(0).Rows(HdrID).Item("OprID"), strBusnDt, DsSetlmnt.Tables(0).Rows(intCntSetl)("ValueDt"), OprtnType, ""), "")
 
-                    ' StrOppApprXML is a class field and keeps growing across every header row and
-                    ' settlement processed by this instance. The callers hand the whole string on
-                    ' as strAppropXml.
+                    ' StrOppApprXML is cleared at the start of each posting call and keeps growing
+                    ' across that call's header rows and settlements. The callers hand the whole
+                    ' string on as strAppropXml.
                     If StrOppApprXML = "" Then
                         StrOppApprXML = objTdll.FnXMLInAttrFrmt(dsTXNAmt)
                     Else

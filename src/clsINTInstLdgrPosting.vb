@@ -131,6 +131,7 @@ Partial Public Class clsINTInstLdgrPosting
             Dim StrLang As String = dsBsns.Tables(0).Rows(0)("Lang")
 
             strUniqueID = StrUnqID
+            StrOppApprXML = ""
 
             strJVNo = dsBsns.Tables(0).Rows(intcnt)("JVNo")
 
@@ -379,6 +380,7 @@ Partial Public Class clsINTInstLdgrPosting
             Dim StrLang As String = dsBsns.Tables(0).Rows(0)("Lang")
 
             strUniqueID = StrUnqID
+            StrOppApprXML = ""
 
             If dsBsns.Tables(0).Rows(intcnt)("InsGrpID") = 0 Then
                 IntInsGrp = FnSetAutoNum("IGRP", strOprBrID)
@@ -537,6 +539,7 @@ Partial Public Class clsINTInstLdgrPosting
             Dim StrLang As String = dsBsns.Tables(0).Rows(0)("Lang")
 
             strUniqueID = StrUnqID
+            StrOppApprXML = ""
 
             For intcnt = 0 To dsBsns.Tables(0).Rows.Count - 1
 
