@@ -224,9 +224,9 @@ Partial Public Class clsDEPInstLdgrPosting
                         End If
                     End If
 
-                    ' The group serial number always starts from row 0's LstIGrpSlNo plus 1,
-                    ' whichever row is being processed.
-                    IntIGrpSlNo = dsBsns.Tables(0).Rows(0)("LstIGrpSlNo") + 1
+                    ' The group serial number starts from row 0's LstIGrpSlNo plus 1 on the first
+                    ' row and advances by one per row.
+                    If intBsns = 0 Then IntIGrpSlNo = dsBsns.Tables(0).Rows(0)("LstIGrpSlNo") + 1
                     ' A "0" result also ends the loop and skips the ledger posting below. Only a
                     ' different result lets the next row be processed.
                     StrLclRet = objBnkSys.Fn_SAM_sGetIntCalcPurpose(StrUnqID, StrOprType, dsXml.Tables(0).Rows(0)("BrID"), dsXml.Tables(0).Rows(0)("PrdID"), dsXml.Tables(0).Rows(0)("AcctID"), strBusnDt, dsDtl.Tables("DetailLdgr").Rows(0)("ValueDt"), strUsrID, dblTotal, strDataSetName, IntInsGrp, IntIGrpSlNo)
@@ -234,8 +234,8 @@ Partial Public Class clsDEPInstLdgrPosting
                         strHdrAssignLdgr = StrLclRet(1)
                         Exit For
                     Else
-                        ' The next row recomputes the serial number from LstIGrpSlNo, so this
-                        ' increment is seen only in element 3 of the result.
+                        ' The next row takes the next serial number, and the last one is returned
+                        ' in element 3 of the result.
                         IntIGrpSlNo = IntIGrpSlNo + 1
                     End If
                 End If
@@ -516,7 +516,7 @@ Partial Public Class clsDEPInstLdgrPosting
                         End If
                     End If
                 End If
-                IntIGrpSlNo = dsBsns.Tables(0).Rows(0)("LstIGrpSlNo") + 1
+                If intBsns = 0 Then IntIGrpSlNo = dsBsns.Tables(0).Rows(0)("LstIGrpSlNo") + 1
                 ' As in the insert path, a "0" result here ends the loop and skips FnCallFrmILP.
                 StrLclRet = objBnkSys.Fn_SAM_sGetIntCalcPurpose(StrUnqID, StrOprType, dsXml.Tables(0).Rows(0)("BrID"), dsXml.Tables(0).Rows(0)("PrdID"), dsXml.Tables(0).Rows(0)("AcctID"), strBusnDt, dsDtl.Tables("DetailLdgr").Rows(0)("ValueDt"), strUsrID, dblTotal, strDataSetName, IntInsGrp, IntIGrpSlNo)
                 If StrLclRet(0) = "0" Then
