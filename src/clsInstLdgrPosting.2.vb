@@ -81,7 +81,7 @@ Partial Public Class clsInstLdgrPosting
                 StrRst = Rst
             End If
 
-            ' If the own side failed, Rst still holds that failure, so nothing is appended here.
+            ' If either side failed, its failure is returned here.
             If Rst(0) <> "0" Then
                 StrRtnMsgXml = StrRtnMsgXml + Rst(1)
                 strFASXML = strFASXML + Rst(2)
@@ -128,7 +128,7 @@ Partial Public Class clsInstLdgrPosting
                     FnFrameIBTRegister(strUnqID, DsML, strIBTXml, strIBTFAS, strIBTReg, strResApp, strPurp)
 
                     'Insert in Register
-                    StrRet = FnIBT_sOppRegister_INS(strUnqID, strIBTReg, "Y")
+                    If StrRet(0) = "-1" Then StrRet = FnIBT_sOppRegister_INS(strUnqID, strIBTReg, "Y")
 
                 End If
 

@@ -204,6 +204,8 @@ Partial Public Class clsInstLdgrPosting
                     ' GetTagValue strips the wrapper again when the XML is rebuilt.
                     strTFas = "<NewDS>" & strFASXML & "</NewDS>"
                     DsFas = objTdll.FnXMLToDS(strTFas, "")
+                Else
+                    DsFas = New DataSet
                 End If
 
                 DsML = New DataSet
@@ -234,6 +236,8 @@ Partial Public Class clsInstLdgrPosting
                     strCshDet = FnCSH_sSelVaultAcctDetl(strUnqID, strOprBrID, strCyID)
                 ElseIf UCase(strPurp) = "CSH" And UCase(strMnLdgr) = "CSH" Then
                     strCshDet = FnCSH_sSelCashAcctDetl(strUnqID, strOprBrID, dsHdrDet.Tables(0).Rows(intHdrRws).Item("CshrID"), strCyID)
+                Else
+                    ReDim strCshDet(2)
                 End If
 
                 'Added on 22Aug2014 For Teller Forex Req

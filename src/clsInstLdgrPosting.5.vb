@@ -377,6 +377,8 @@ Partial Public Class clsInstLdgrPosting
                     ElseIf UCase(strPurp) = "CSH" And UCase(strMnLdgr) = "CSH" Then
                         strCshDet = FnCSH_sSelCashAcctDetl(strUnqID, strOprBrID, dsHdrDet.Tables(0).Rows(intHdrRws).Item("CshrID"), strCyID)
 
+                    Else
+                        ReDim strCshDet(2)
                     End If
 
                     If strCshDet(0) = "-1" Then

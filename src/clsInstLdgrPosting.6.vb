@@ -264,6 +264,8 @@ Partial Public Class clsInstLdgrPosting ''13 Aug 2012
                     ''19 Feb 2012
                     strTFas = "<NewDS>" & strFASXML & "</NewDS>"
                     DsFas = objTdll.FnXMLToDS(strTFas, "")
+                Else
+                    DsFas = New DataSet
                 End If
 
                 If strDetXML <> "" Then
@@ -310,7 +312,7 @@ Partial Public Class clsInstLdgrPosting ''13 Aug 2012
                 ElseIf UCase(strPurp) = "CSH" And UCase(strMnLdgr) = "CSH" Then
                     StrCshDet = FnCSH_sSelCashAcctDetl(strUnqID, strOprBrID, dsHdrDet.Tables(0).Rows(intHdrRws)("CshrID"), strCyID) ''22 Aug 2011
                 Else
-                    StrCshDet = New String() {"0", "", ""}
+                    ReDim StrCshDet(2)
                 End If
                 ' For vault or cash purpose, the main ledger and the first voucher row are
                 ' repointed to the branch's vault or cashier account.
@@ -1647,7 +1649,7 @@ Partial Public Class clsInstLdgrPosting ''13 Aug 2012
                                 DsOppML = New DataSet
                                 DsOppML = objTdll.FnXMLToDS(FRW.TTXMLMessage.clsXMLMessage.GetTagValue(StrRst(1), "Ledger"), "")
                                 Call FnFrameIBTRegister(strUnqID, DsML, strIBTXml, strIBTFAS, strIBTReg, strResApp, strPurp)
-                                StrRet = FnIBT_sOppRegister_INS(strUnqID, strIBTReg, "N")
+                                If StrRet(0) = "-1" Then StrRet = FnIBT_sOppRegister_INS(strUnqID, strIBTReg, "N")
                             End If
                         End If
                     End If
