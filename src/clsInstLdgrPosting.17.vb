@@ -113,14 +113,10 @@ Partial Public Class clsInstLdgrPosting
                             .Item("LstApprvdDt") = strLogDt
                             .Item("LstApprvdBy") = strUserID
                             .Item("OrgOptnType") = DsMnLgr.Tables("DetailLdgr").Rows(0).Item("TxnType")
+                            strIBTReg = objTdll.FnXMLInAttrFrmt(dsIBTRegD)
+                            StrRet = FnIBT_sOppRegister_INS(StrUnqID, strIBTReg, "N")
 
                         End If
-
-                        ' Runs for every detail row from index 2, matched or not, so a row that is
-                        ' not 738 saves the register row again as the last match left it, or
-                        ' unfilled if nothing has matched yet.
-                        strIBTReg = objTdll.FnXMLInAttrFrmt(dsIBTRegD)
-                        StrRet = FnIBT_sOppRegister_INS(StrUnqID, strIBTReg, "N")
 
                     Next
 
@@ -263,14 +259,11 @@ Partial Public Class clsInstLdgrPosting
                         .Item("LstApprvdDt") = strLogDt
                         .Item("LstApprvdBy") = strUserID
                         .Item("OrgOptnType") = DsMnLgr.Tables("DetailLdgr").Rows(0).Item("TxnType")
+                        strIBTReg = objTdll.FnXMLInAttrFrmt(dsIBTRegD)
+                        StrRet = FnIBT_sOppRegister_INS(StrUnqID, strIBTReg, "N")
 
                     End If
 
-
-                    strIBTReg = objTdll.FnXMLInAttrFrmt(dsIBTRegD)
-                    ' Saves once per detail row, matched or not, reusing the same single register
-                    ' row.
-                    StrRet = FnIBT_sOppRegister_INS(StrUnqID, strIBTReg, "N")
 
                 Next
 
