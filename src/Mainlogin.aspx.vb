@@ -90,6 +90,7 @@ Partial Public Class Mainlogin
             End If
 
         Catch ex As Exception
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
         End Try
 
     End Function

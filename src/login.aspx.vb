@@ -64,7 +64,7 @@ Public Class login
             End If
 
         Catch ex As Exception
-
+            WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
         End Try
     End Function
     Public Function GetIPAddress()
