@@ -2,8 +2,8 @@ Imports System.Net
 Imports Xunit
 
 ''' <summary>
-''' The account enquiry tabs of UL_AccountEnquiry.asmx (jobs 21, 22, 23) for the seeded accounts
-''' of customer CUS001, and the image handler (72).
+''' The account enquiry tabs of UL_AccountEnquiry.asmx for the seeded accounts of customer CUS001,
+''' and the image handler.
 ''' </summary>
 Public Class AccountEnquiryTests
     ''' <summary>

@@ -3,8 +3,8 @@ Imports System.Net
 Imports Xunit
 
 ''' <summary>
-''' The business-options control (job 39), the appropriation of a receipt (40) and its web service
-''' (41), on the seeded loan repayment (LNREC) and write-off recovery (LNWO) of menu LNRCPT.
+''' The business-options control, the appropriation of a receipt and its web service, on the seeded
+''' loan repayment (LNREC) and write-off recovery (LNWO) of menu LNRCPT.
 ''' </summary>
 Public Class BusnOptionsTests
     ''' <summary>

@@ -1,7 +1,7 @@
 Imports Xunit
 
 ''' <summary>
-''' The generic user controls (job 78) on the example page: GRID, TTAssignValue, TTMultiControl and
+''' The generic user controls on the example page: GRID, TTAssignValue, TTMultiControl and
 ''' TTTreeView.
 ''' </summary>
 Public Class ControlsTests

@@ -3,7 +3,7 @@ Imports System.Text.RegularExpressions
 Imports Xunit
 
 ''' <summary>
-''' Cash denominations (job 37) and the currency-wise denomination summary (38).
+''' Cash denominations and the currency-wise denomination summary.
 ''' </summary>
 Public Class DenominationTests
     ' The denomination rows of the popup, as "id=text:value".

@@ -1,7 +1,7 @@
 Imports Xunit
 
 ''' <summary>
-''' Directory login (job 2), look-up popups (25), directory user pick (26) and address types (27).
+''' Directory login, look-up popups, directory user pick and address types.
 ''' </summary>
 Public Class DirectoryTests
     Private Shared Function DirectoryLogIn(ByVal web As Browser, ByVal user As String, ByVal password As String) As String

@@ -2,8 +2,8 @@ Imports System.IO
 Imports Xunit
 
 ''' <summary>
-''' The end-of-day tasks (jobs 61–69), called as the scheduler would. They purge shared tables, so
-''' they run alone, after the other classes.
+''' The end-of-day tasks, called as the scheduler would. They purge shared tables, so they run
+''' alone, after the other classes.
 ''' </summary>
 <CollectionDefinition("EOD", DisableParallelization:=True)>
 Public Class EODCollection

@@ -4,9 +4,9 @@ Imports WELNONOFRW.FRW.TTXMLMessage
 Imports Xunit
 
 ''' <summary>
-''' The repayment schedule report (job 70), the data export (71) and the customer images: upload
-''' (73), delete (74), approval (75) and the photo of an account (76). The classes that no page
-''' calls are called as their screen would: with the screen XML of its entity variables and tables.
+''' The repayment schedule report, the data export and the customer images: upload, delete, approval
+''' and the photo of an account. The classes that no page calls are called as their screen would:
+''' with the screen XML of its entity variables and tables.
 ''' </summary>
 Public Class ImageExportTests
     Private Const Caption As String = "<CAPTION><CUS_tCusMst><BrId>Branch</BrId><CusID>Customer</CusID></CUS_tCusMst><CUS_tImgDetl><ImgType>Image type</ImgType></CUS_tImgDetl></CAPTION>"

@@ -1,8 +1,8 @@
 Imports Xunit
 
 ''' <summary>
-''' Instrument ledger posting (jobs 47 to 60), called directly as the screens and end-of-day tasks
-''' would, on the savings accounts ILP0001 to ILP0003 of tests/data.sql.
+''' Instrument ledger posting, called directly as the screens and end-of-day tasks would, on the
+''' savings accounts ILP0001 to ILP0003 of tests/data.sql.
 ''' </summary>
 Public Class LedgerPostingTests
     Private Shared Function UnqID() As String

@@ -1,7 +1,7 @@
 Imports Xunit
 
 ''' <summary>
-''' Job 1, log in with a database password, and job 8, the application's start and sessions.
+''' Logging in with a database password, and the application's start and sessions.
 ''' </summary>
 Public Class LoginTests
     <Fact>

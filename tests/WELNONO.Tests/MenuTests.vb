@@ -1,8 +1,7 @@
 Imports Xunit
 
 ''' <summary>
-''' The home page (job 11), role switch (12), screen shortcuts (14), module menu (15) and personal
-''' menu names (16).
+''' The home page, role switch, screen shortcuts, module menu and personal menu names.
 ''' </summary>
 Public Class MenuTests
     Private Shared Function HomeOf(ByVal user As String) As Browser

@@ -5,8 +5,8 @@ Imports System.Text.RegularExpressions
 Imports Xunit
 
 ''' <summary>
-''' Product configuration (jobs 28-32), the interest-rate and interest parameter popups (33, 34),
-''' the interest of a new instrument (35) and the interest and repayment calculators (36).
+''' Product configuration, the interest-rate and interest parameter popups, the interest of a new
+''' instrument and the interest and repayment calculators.
 ''' </summary>
 Public Class PrdConfigTests
     Private Shared ReadOnly Client As New HttpClient

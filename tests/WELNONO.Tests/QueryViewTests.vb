@@ -6,8 +6,8 @@ Imports WELNONO.SAM.OM
 Imports WELNONOFRW.FRW.TTXMLMessage
 
 ''' <summary>
-''' The query view (job 24) and its shortcut box (14), the business look-ups (79) and clsWELNONO's
-''' helpers for the screens (77).
+''' The query view and its shortcut box, the business look-ups and clsWELNONO's helpers for the
+''' screens.
 ''' </summary>
 Public Class QueryViewTests
     Private Const QueryView As String = "/UL_QuerySelPage_View.aspx?ACR=V&MID=SAMQRYVW&SCR=SAMQRYVW&MPT=Security > Enquiry > Query View&CHILD=N"

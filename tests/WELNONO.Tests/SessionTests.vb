@@ -1,8 +1,8 @@
 Imports Xunit
 
 ''' <summary>
-''' The session jobs: customer login (3), password changes (4, 5), business date (6), logout (7),
-''' hand-off (9), cashier popup (10) and the exit and help pages (17).
+''' The session jobs: customer login, password changes, business date, logout, hand-off, cashier
+''' popup and the exit and help pages.
 ''' </summary>
 Public Class SessionTests
     Private Shared Function CustomerLogIn(ByVal web As Browser, ByVal customer As String, ByVal password As String) As String

@@ -3,8 +3,8 @@ Imports System.Xml.Linq
 Imports Xunit
 
 ''' <summary>
-''' The transaction look-up web services: outward clearing (job 42), deposit payment (43), MICR
-''' (44), demand-draft numbers (45) and clearing types (46), called by a logged-in screen.
+''' The transaction look-up web services: outward clearing, deposit payment, MICR, demand-draft
+''' numbers and clearing types, called by a logged-in screen.
 ''' </summary>
 Public Class TransactionLookupTests
     ''' <summary>

@@ -4,7 +4,7 @@ Imports WELNONO
 Imports WELNONOFRW.FRW.TTXMLMessage
 
 ''' <summary>
-''' The transaction enquiry screen (jobs 18, 19) and the account enquiry's server part (20).
+''' The transaction enquiry screen and the account enquiry's server part.
 ''' </summary>
 Public Class TxnEnquiryTests
     Private Const TxnEnquiry As String = "/UL_TxnEnquiry_Rpt.aspx?ACR=EPL&MID=TXNENQ&SCR=TXNENQ&MPT=Security > Enquiry > Transaction Enquiry&CHILD=N"
