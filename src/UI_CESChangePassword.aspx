@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="UI_ChangePassword.aspx.vb" Inherits="WELNONO.UI_CESChangePassword" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="UI_CESChangePassword.aspx.vb" Inherits="WELNONO.UI_CESChangePassword" %>
 <%@ Register TagPrefix="tt" Namespace="TTtext.FRW" Assembly="WELNONO" %>
 <!DOCTYPE html>
 <html>

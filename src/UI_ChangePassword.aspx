@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="UI_ChangePassword.2.aspx.vb" Inherits="WELNONO.UI_ChangePassword" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="UI_ChangePassword.aspx.vb" Inherits="WELNONO.UI_ChangePassword" %>
 <%@ Register TagPrefix="tt" Namespace="TTtext.FRW" Assembly="WELNONO" %>
 <!DOCTYPE html>
 <html>

@@ -1,231 +1,148 @@
-Imports WELNONOFRW.FRW.TTDeveloper
-Imports TTDataAccess.FRW.TTDataAccess
-Imports WELNONOFRW.FRW.TTAuditTrail
-Imports System.Data
-Imports System.Collections.ObjectModel
-Imports WELNONOFRW.FRW.TTDirectoryServices
-Imports System.DirectoryServices
-Imports WELNONOFRW.FRW.CBS_Config
+Imports WELNONOFRW.FRW
+Imports WELNONO.SAM.OM
+Imports TTDataAccess
 
-Partial Class UI_CESChangePassword
+Partial Class UI_ChangePassword
     Inherits System.Web.UI.Page
 
-#Region "Constructor/Variable(s)/Object(s) Declaration"
+    Dim ObjIMP As New WELNONO.SAM.ClsSecurity
+    Dim ObjAudit As New TTAuditTrail.DAL_AuditTrial()
 
-    Dim ObjIMP As New SAM.ClsSecurity
-    Dim ObjStrManip As New StrManip
-    Dim ObjDb As New DAComCon
+    Private Sub Page_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
+        '
+        ' CODEGEN: This method call is required by the Web Form Designer
+        ' Do not modify it using the code editor.
+        '
+        InitializeComponent()
+    End Sub
 
-    Dim ObjAudit As New DAL_AuditTrial
-
-    Private ReadOnly ServerName As Object = "WinNT://" & System.Environment.MachineName & ",computer"
-
-#End Region
-
-#Region "Web Form Designer Generated Code"
+#Region " Web Form Designer Generated Code "
 
     'This call is required by the Web Form Designer.
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
 
     End Sub
 
-    Protected WithEvents UsrCaption As System.Web.UI.WebControls.Label
-    Protected WithEvents UserName As System.Web.UI.WebControls.Label
-    Protected WithEvents TXTOldPwd As TTtext.FRW.TTtext
-    Protected WithEvents TXTNewPwd As TTtext.FRW.TTtext
-    Protected WithEvents TXTCnfPwd As TTtext.FRW.TTtext
-
     'NOTE: The following placeholder declaration is required by the Web Form Designer.
     'Do not delete or move it.
     Private designerPlaceholderDeclaration As System.Object
 
 #End Region
-
-#Region "Page Event Handlers"
-
-    Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
-        '
-        ' CODEGEN: This call is required by the ASP.NET Web Form Designer.
-        '
-        InitializeComponent()
-    End Sub
-
+    Private ReadOnly ServerName = "WinNT://" + Environment.MachineName + ",computer"
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-
-        txtUsrName.Text = Session("evCusId")
-
-        If txtUsrName.Text = "" Or txtUsrName.Text = Nothing Then
-
-            txtUsrName.Text = Request.QueryString("UName")
-
+        ' Session.Timeout is in minutes and setTimeout wants milliseconds, so a 20-minute session
+        ' fires FnSessionEnded after 1,200,000 ms.
+        Dim SessionIdle As String = "<script language=javascript> window.setTimeout ('FnSessionEnded()'," & Session.Timeout * 60 * 1000 & ")</script>"
+        RegisterStartupScript("SessionExp", SessionIdle)
+        ' With no signed-in user id, a client script sends the browser to the login page and
+        ' nothing else on the page is set up.
+        If Session("evUsrId") = "" Then
+            Dim tScript As String
+            tScript = "<SCRIPT language='javascript'>FnLinkUp('/UI_login.aspx')</SCRIPT>"
+            RegisterStartupScript("Login", tScript)
+            Exit Sub
+        Else
+            ' The box only shows the session's user; the change itself reads the user name from
+            ' the session again, not from this box.
+            txtUsrName.Text = CStr(Session("evUsrId"))
+            txtUsrName.ReadOnly = True
         End If
-
-        txtUsrName.Enabled = False
     End Sub
 
-#End Region
-
-#Region "Buttons EventHandlers"
-
-    Private Sub BtnSubmit_ServerClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSubmit.ServerClick
-
-
+  
+    Private Sub BtnSubmit_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnSubmit.ServerClick
+        Dim dst As New TTDirectoryServices.TTDirectoryServicesComponent
+        Dim oDS As New DataSet
+        Dim col As New Collection()
+        Dim PassStat As String
+        Dim ObjStrManip As New TTDeveloper.StrManip()
+        Dim ObjLogin As New OM_Login
+        Dim ErrMsg, Password As String
+        Dim AuditKey As String
+        Dim tda As TTDataAccess.FRW.TTDataAccess.DAComCon
+        tda = New TTDataAccess.FRW.TTDataAccess.DAComCon
+        Dim cbsConfig As New CBS_Config.CBS_Config
+        Dim cbsEnv As String = Global_asax.strserver
+        Dim strkey As String = Global_asax.Salt
+        Dim OSPassStatus As String
         Try
+            If txtUsrName.Text = "" Then
+                Me.lblErrorMsg.Text = "Unknown User - Contact SysAdmin"
+                Exit Sub
+            End If
+            ' One key per session names the connection, is passed to ChangePwd and the audit
+            ' writes, and is closed in Finally.
+            AuditKey = "CHPWD_" & Session.SessionID
 
-            Dim ObjDataComp As New TTDirectoryServicesComponent
+            tda.FuncCreateConnection(AuditKey, cbsConfig.GetCnStr)
 
-            Dim ObjDsDetails As New DataSet
-            Dim collection As New Collection
-            Dim oOM_Login As New SAM.OM.OM_Login
-            Dim OMCBSConfig As New CBS_Config
-            Dim connUniqueId As String = ("CHPWD_" + Session.SessionID)
-
-
-            ObjDb.FuncCreateConnection(connUniqueId, OMCBSConfig.GetCnStr)
-
-
-            Dim OldPassword As String = TXTOldPwd.Text
-            Dim NewPassword As String = TXTNewPwd.Text
-            Dim cnfPassword As String = TXTCnfPwd.Text
-            Dim CusId As String = Session("evCusId")
-
-            If CusId = "" Or CusId = Nothing Then
-
-                CusId = Request.QueryString("UName")
-
+            Dim NewPassword As String
+            Dim OldPassword As String
+            OldPassword = TXTOldPwd.Text
+            NewPassword = TXTNewPwd.Text
+            Password = TXTCnfPwd.Text
+            Dim UserName As String
+            UserName = CStr(Session("evUsrId"))
+            ' Anything shorter than 7 characters is rejected before the login service is called.
+            If NewPassword.Length() < 7 Then
+                Me.lblErrorMsg.Text = "Password length should be atleast 6 char."
+                Exit Sub
             End If
 
-            If NewPassword = cnfPassword Then
+            ' A mismatched confirmation never reaches the login service, and the mismatch is
+            ' audited.
+            If (NewPassword = Password) Then
+                OSPassStatus = ObjLogin.ChangePwd(AuditKey, UserName, OldPassword, NewPassword)
 
-                If FindUser(connUniqueId, CusId, OldPassword) = False Then
 
-                    lblErrorMsg.Text = "Invalid Password"
-                    ObjAudit.InsertAudit(connUniqueId, "Admin", CusId, "UI_ChangePassword.aspx", Now, "Invalid Password")
-
-                ElseIf ChangePassword(connUniqueId, CusId, NewPassword) = True Then
-
-                    ObjAudit.InsertAudit(connUniqueId, "Admin", CusId, "UI_CESChangePassword.aspx", Now, "Succesfully changed Password")
-
-                    lblErrorMsg.Text = "Password Changed"
+                ' Only the status "1" counts as success; any other status shows the history
+                ' message and leaves without an audit entry.
+                If OSPassStatus = "1" Then
+                    ObjAudit.InsertAudit(AuditKey, "Admin", CStr(Session("evUsrId")), "UI_ChangePassword.aspx", Now, "Succesfully changed Password")
+                    Me.lblErrorMsg.Text = "Password Changed"
+                ElseIf OSPassStatus <> "1" Then
+                    Me.lblErrorMsg.Text = "Present Password Exist in the Password History.Provide Another Password"
+                    Exit Sub
                 Else
-
-                    ObjAudit.InsertAudit(connUniqueId, "Admin", CusId, "UI_CESChangePassword.aspx", Now, "Error - Password Not Changed")
-
-                    lblErrorMsg.Text = " Error - Password Not Changed"
-
+                    ObjAudit.InsertAudit(AuditKey, "Admin", CStr(Session("evUsrId")), "UI_ChangePassword.aspx", Now, "Invalid Password")
+                    Me.lblErrorMsg.Text = "Invalid Password"
                 End If
-
             Else
-
-                lblErrorMsg.Text = " Password Not Matched"
-                ObjAudit.InsertAudit(connUniqueId, "Admin", CusId, "UI_CESChangePassword.aspx", Now, "Confirm password failed")
-
+                Me.lblErrorMsg.Text = " Password Not Matched"
+                ObjAudit.InsertAudit(AuditKey, "Admin", CStr(Session("evUsrId")), "UI_ChangePassword.aspx", Now, "Confirm password failed")
             End If
-
         Catch ex As Exception
-
-            ObjAudit.InsertAudit(UniqueID, "Admin", Session("evCusId"), "UI_CESChangePassword.aspx", Now, "Unknown Error - While changing password")
-            lblErrorMsg.Text = "Unknown Error - Contact SysAdmin"
-
+            ' The exception text is not shown to the user; only a generic audit entry and message
+            ' are produced.
+            ObjAudit.InsertAudit(AuditKey, "Admin", CStr(Session("evUsrId")), "UI_ChangePassword.aspx", Now, "Unknown Error - While changing password")
+            Me.lblErrorMsg.Text = "Unknown Error - Contact SysAdmin"
+        Finally
+            tda.FuncCloseConnection(AuditKey)
         End Try
-
     End Sub
 
-#End Region
-
-#Region "User Defined Functions"
-
-    ''Changes the user password
-    Function ChangePassword(ByVal UniqueId As String, ByVal UserName As String, ByVal NewPassword As String) As Boolean
-
+    ''' <summary>
+    ''' Sets a local machine account's password through the WinNT provider without the old password.
+    ''' It returns True or rethrows, and Find throws if the account does not exist.
+    ''' </summary>
+    Public Function ChangePassword(ByVal UserName As String, ByVal NewPassword As String) As Boolean
         Try
 
-            Dim collection As New Collection
-            Dim ObjDsDetails As New DataSet
+            Dim ServerLocation = "WinNT://" + Environment.MachineName + ",computer"
+            Dim UseIdArr As String = ""
+            Dim UserFlag As Boolean = False
 
-            Dim eNewPWD As String = ObjStrManip.Encrypt(NewPassword)
-
-            'adds the username and password as params to the sp
-            collection.Add(UserName)
-            collection.Add(eNewPWD)
-
-            'calls the sp to change the password
-            ObjDsDetails = ObjDb.FuncSPRtnDS(UniqueId, "CES_sUpdateUserPass", collection)
-
-            If ObjDsDetails.Tables.Count > 0 Then
-
-                If (ObjDsDetails.Tables(0).Rows.Count > 0) Then
-                    Return True
-
-                Else
-                    Return False
-
-                End If
-
-            Else
-                Return False
-
-            End If
+            Using entry As New DirectoryServices.DirectoryEntry(ServerLocation)
+                Using user As DirectoryServices.DirectoryEntry = entry.Children.Find(UserName)
+                    user.Invoke("SetPassword", New Object() {NewPassword})
+                    user.CommitChanges()
+                    UserFlag = True
+                End Using
+            End Using
 
         Catch ex As Exception
-
             Throw
-
         End Try
-
+        Return True
     End Function
-
-    ''Finds whether the credentioal is valid or not
-    Function FindUser(ByVal UniqueId As String, ByVal UserName As String, ByVal OldPassword As String)
-
-        Try
-
-            Dim eOldPwd As String
-
-            'checks if the password is blank and takes diffrent path for blank passwords
-            If OldPassword = "" Then
-
-                eOldPwd = OldPassword
-            Else
-
-                eOldPwd = ObjStrManip.Encrypt(OldPassword)
-
-            End If
-
-            Dim collection As New Collection
-            Dim ObjDsDetails As New DataSet
-
-            'adds the username and password as params to the sp
-            collection.Add(UserName)
-            collection.Add(eOldPwd)
-
-            'calls the sp to find if the credentials are correct
-            ObjDsDetails = ObjDb.FuncSPRtnDS(UniqueId, "CES_sPassVerifyUser", collection)
-
-            'checks the return to see if the user and pass is correct
-            If ObjDsDetails.Tables.Count > 0 Then
-
-                If (ObjDsDetails.Tables(0).Rows.Count > 0) Then
-
-                    Return True
-
-                Else
-                    Return False
-
-                End If
-
-            Else
-                Return False
-            End If
-
-        Catch ex As Exception
-
-            Throw
-
-        End Try
-
-    End Function
-#End Region
-
-
 End Class
