@@ -75,18 +75,18 @@ Partial Public Class Mainlogin
     ''' The user id is checked before the password, so only one message shows at a time.
     ''' </summary>
     Function FnGetUser()
-        Dim strClientname As String
-        Dim strrealtty As String
+        Dim strUserName As String
+        Dim strPassword As String
 
         Try
-            strClientname = TXTUserName.Text
-            strrealtty = TXTPassword.Text
-            If Len(strClientname) < 1 Then
+            strUserName = TXTUserName.Text
+            strPassword = TXTPassword.Text
+            If Len(strUserName) < 1 Then
                 lblErrorMsg.Text = " Enter Valid UserId "
-            ElseIf Len(strrealtty) < 1 Then
+            ElseIf Len(strPassword) < 1 Then
                 lblErrorMsg.Text = " Enter Valid Password"
             Else
-                VerifyUser(strClientname, strrealtty)
+                VerifyUser(strUserName, strPassword)
             End If
 
         Catch ex As Exception
@@ -105,9 +105,9 @@ Partial Public Class Mainlogin
 
         Dim strAudit As String
         Dim testVal As String
-        Dim strdf As String
+        Dim strDirServer As String
 
-        strdf = Global_asax.strserver
+        strDirServer = Global_asax.strserver
 
         Dim strClient As String
         Dim strRedirect As String
@@ -131,12 +131,12 @@ Partial Public Class Mainlogin
                     If ObjIMP.IsImpersonation(System.Security.Principal.WindowsIdentity.GetCurrent.Name) = True Then
                         ObjIMP.Logon(Global_asax.MachineName)
                         Try
-                            ADSResult = LgIn.FindUser(strdf, Username, Password, "")
+                            ADSResult = LgIn.FindUser(strDirServer, Username, Password, "")
                         Finally
                             ObjIMP.Logoff()
                         End Try
                     Else
-                        ADSResult = LgIn.FindUser(strdf, Username, Password, "")
+                        ADSResult = LgIn.FindUser(strDirServer, Username, Password, "")
                     End If
                 Catch ex As Exception
                     lblErrorMsg.Text = ReadErrorMessage("V117")

@@ -35,7 +35,7 @@ Public Class OM_CESLogin
 
                 strMsgKey = "<ERRMSG></ERRMSG>"
 
-                Dim abc As String = Global_asax.strserver
+                Dim strDirServer As String = Global_asax.strserver
                 ' For example, "ABC" becomes "ChUser_ABC". That prefixed id opens the connection,
                 ' tags the audit rows and is used to close the connection in Finally.
                 UniqueId = "ChUser_" & UniqueId
@@ -49,12 +49,12 @@ Public Class OM_CESLogin
                     If retval Then
                         ObjSec.Logon(Global_asax.MachineName)
                         Try
-                            success = ADObj.FindUser(abc, Username, password, "")
+                            success = ADObj.FindUser(strDirServer, Username, password, "")
                         Finally
                             ObjSec.Logoff()
                         End Try
                     Else
-                        success = ADObj.FindUser(abc, Username, password, "")
+                        success = ADObj.FindUser(strDirServer, Username, password, "")
                     End If
                 Catch ex As Exception
                     WELNONOFRW.FRW.TTErrorHandler.ExceptionManager.Publish(ex)
