@@ -125,7 +125,7 @@ Public Class OM_Image
 
 
                 'Transaction 1
-                tranmode2 = objtxn.FuncBeginTransaction(strUnqID, 4096)
+                tranmode2 = objtxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.ReadCommitted)
                 ' "Y" marks an open transaction. The Finally block rolls back only while it is
                 ' still "Y", which after this point means an exception was thrown.
                 strtxnflag = "Y"
@@ -249,7 +249,7 @@ Public Class OM_Image
                 ' Resets the message buffer so that text from the earlier parse and validation
                 ' does not carry into the delete result.
                 strerrmsg = "<ERRMSG></ERRMSG>"
-                tranmode2 = objtxn.FuncBeginTransaction(strUnqID, 4096)
+                tranmode2 = objtxn.FuncBeginTransaction(strUnqID, DAComCon.UdtTransactionLevel.ReadCommitted)
                 strtxnflag = "Y"
 
                 objdal.ScrXmlSchema = Me._ScrXmlSchema
