@@ -101,7 +101,7 @@ Public Class DAL_Image
 #Region "SendSignature"
 
     Public Function SendSignature(ByVal UniqueID As String, Optional ByVal File() As Byte = Nothing, Optional ByVal FilePath As String = "") As Boolean
-        Dim Fs As FileStream
+        Dim Fs As FileStream = Nothing
         Dim Fi As FileInfo
 
         Try
@@ -113,11 +113,7 @@ Public Class DAL_Image
                         Fi.Delete()
                     End If
                     Fs = New FileStream(FilePath, FileMode.CreateNew)
-                    Try
-                        Fs.Write(File, 0, File.Length)
-                    Finally
-                        Fs.Close()
-                    End Try
+                    Fs.Write(File, 0, File.Length)
                 Finally
                     ObjIMP.Logoff()
                 End Try
@@ -127,18 +123,14 @@ Public Class DAL_Image
                     Fi.Delete()
                 End If
                 Fs = New FileStream(FilePath, FileMode.CreateNew)
-                Try
-                    Fs.Write(File, 0, File.Length)
-                Finally
-                    Fs.Close()
-                End Try
+                Fs.Write(File, 0, File.Length)
             End If
 
             Return True
         Catch
             Return False
         Finally
-
+            If Fs IsNot Nothing Then Fs.Close()
         End Try
     End Function
 

@@ -66,7 +66,7 @@ Public Class DAL_ImageDetl
 #Region "SendSignature"
 
     Public Function SendSignature(ByVal UniqueID As String, Optional ByVal File() As Byte = Nothing, Optional ByVal FilePath As String = "") As Boolean
-        Dim Fs As FileStream
+        Dim Fs As FileStream = Nothing
         Dim Fi As FileInfo
 
         Try
@@ -80,7 +80,6 @@ Public Class DAL_ImageDetl
                     Fs = New FileStream(FilePath, FileMode.CreateNew)
                     Fs.Write(File, 0, File.Length)
                 Finally
-                    If Fs IsNot Nothing Then Fs.Close()
                     ObjIMP.Logoff()
                 End Try
             Else
@@ -89,17 +88,13 @@ Public Class DAL_ImageDetl
                     Fi.Delete()
                 End If
                 Fs = New FileStream(FilePath, FileMode.CreateNew)
-                Try
-                    Fs.Write(File, 0, File.Length)
-                Finally
-                    Fs.Close()
-                End Try
+                Fs.Write(File, 0, File.Length)
             End If
             Return True
         Catch
             Return False
         Finally
-
+            If Fs IsNot Nothing Then Fs.Close()
         End Try
     End Function
 

@@ -114,7 +114,6 @@ Public Class DAL_Image_Approve
                     Fs = New FileStream(FilePath, FileMode.CreateNew)
                     Fs.Write(File, 0, File.Length)
                 Finally
-                    If Not Fs Is Nothing Then Fs.Close()
                     ObjIMP.Logoff()
                 End Try
             Else
@@ -123,18 +122,14 @@ Public Class DAL_Image_Approve
                     Fi.Delete()
                 End If
                 Fs = New FileStream(FilePath, FileMode.CreateNew)
-                Try
-                    Fs.Write(File, 0, File.Length)
-                Finally
-                    Fs.Close()
-                End Try
+                Fs.Write(File, 0, File.Length)
             End If
 
             Return True
         Catch
             Return False
         Finally
-
+            If Fs IsNot Nothing Then Fs.Close()
         End Try
     End Function
 
