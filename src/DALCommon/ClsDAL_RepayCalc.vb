@@ -317,19 +317,16 @@ Public Class ClsDAL_RepayCalc
         Dim DTCollection As DataColumnCollection
         If strIntFrequency = "MLY" Then
             IntFrqDur = 12
-            dblduration = dblduration
         ElseIf strIntFrequency = "QLY" Then
             IntFrqDur = 4
-            dblduration = CDbl(dblduration / 3)
         ElseIf strIntFrequency = "HLY" Then
             IntFrqDur = 2
-            dblduration = CDbl(dblduration / 6)
         ElseIf strIntFrequency = "YLY" Then
             IntFrqDur = 1
-            dblduration = CDbl(dblduration / 12)
         ElseIf strIntFrequency = "DLY" Then
 
         End If
+        dblduration = FnPeriodCount(dblduration, strIntFrequency)
         Try
             dsEMIDet.DataSetName = "DETAIL"
             dsEMIDet.Tables.Add("TBLRPYDET")
@@ -511,6 +508,10 @@ Public Class ClsDAL_RepayCalc
             Throw
         End Try
     End Function
+    ''' <summary>
+    ''' A duration in months as a number of quarterly, half-yearly or yearly periods; for any other
+    ''' frequency it stays as it is.
+    ''' </summary>
     Private Function FnPeriodCount(ByVal dblDuration As Double, ByVal strIntFrequency As String) As Double
         If strIntFrequency = "QLY" Then
             Return dblDuration / 3
