@@ -46,7 +46,6 @@ Public MustInherit Class TTCashDenom
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim lsConName As String
-        Dim lbConOpen As Boolean = False
         ''Procedure to Initialise Page's InnetHtml and Load Values
         Try
             ' The same session-keyed name must be used to open, query and close the connection.
@@ -58,18 +57,19 @@ Public MustInherit Class TTCashDenom
                 Currency = CyID
                 ObjColln.Add(Currency, Nothing, Nothing, Nothing)
                 objTxn.FuncCreateConnection(lsConName, objBConfg.GetCnStr)
-                lbConOpen = True
-                StrRet = objTTDenom.FnGetDenomValues(lsConName, ObjColln)
-                ' For any status other than "-1" the dataset stays empty, and the screen shows
-                ' only the headers, totals and buttons with no value rows.
-                If StrRet(0) = "-1" Then
-                    ''Convert to the dataSet
-                    loDataSet = objTdll.FnXMLToDS(StrRet(1), "")
-                End If
-                ' Rendering below reads only loDataSet, so the connection is not needed past this
-                ' point.
-                lbConOpen = False
-                objTxn.FuncCloseConnection(lsConName)
+                Try
+                    StrRet = objTTDenom.FnGetDenomValues(lsConName, ObjColln)
+                    ' For any status other than "-1" the dataset stays empty, and the screen shows
+                    ' only the headers, totals and buttons with no value rows.
+                    If StrRet(0) = "-1" Then
+                        ''Convert to the dataSet
+                        loDataSet = objTdll.FnXMLToDS(StrRet(1), "")
+                    End If
+                Finally
+                    ' Rendering below reads only loDataSet, so the connection is not needed past
+                    ' this point.
+                    objTxn.FuncCloseConnection(lsConName)
+                End Try
                 ' The total row count across all tables must be known before rendering, because
                 ' every row's tab index and client handlers use it.
                 For i = 0 To loDataSet.Tables.Count - 1
@@ -122,10 +122,6 @@ Public MustInherit Class TTCashDenom
                 Response.Write(lsTable)
             End If
         Catch
-            If lbConOpen Then
-                lbConOpen = False
-                objTxn.FuncCloseConnection(lsConName)
-            End If
             Throw
         End Try
     End Sub
