@@ -599,6 +599,7 @@ Partial Public Class UL_QuerySelPage_View
             Dim StrRes() As String
             FnAssignToDataset()
             FnChangeColValues("evDateTime", Format(Date.Now.Date, Global_asax.DateFormat) & "  " & Date.Now.TimeOfDay.ToString, False)
+            StrRes = objOMan.FnFetchFrmDB(objXmlMsg.FuncSetXMLString(ColnEntVar, dsFlds, StrErrMsg), blnAllowOverride)
             objXmlMsg.FuncGetXMLString(StrRes(1), ColnEntVar, dsFlds, StrRtnErrMsg, StrDetXmlSchema)
             FnGetUnauthorised = StrRes(0)
             FnExecuteTask(False)
@@ -619,6 +620,7 @@ Partial Public Class UL_QuerySelPage_View
             Dim StrRes() As String
             FnAssignToDataset()
             FnChangeColValues("evDateTime", Format(Date.Now.Date, Global_asax.DateFormat) & "  " & Date.Now.TimeOfDay.ToString, False)
+            StrRes = objOMan.FnFetchFrmDB(objXmlMsg.FuncSetXMLString(ColnEntVar, dsFlds, StrErrMsg), blnAllowOverride)
             objXmlMsg.FuncGetXMLString(StrRes(1), ColnEntVar, dsFlds, StrRtnErrMsg, StrDetXmlSchema)
             FnGetHistoryValues = StrRes(0)
             FnExecuteTask(False)
@@ -639,6 +641,7 @@ Partial Public Class UL_QuerySelPage_View
             Dim StrRes() As String
             FnAssignToDataset()
             FnChangeColValues("evDateTime", Format(Date.Now.Date, Global_asax.DateFormat) & "  " & Date.Now.TimeOfDay.ToString, False)
+            StrRes = objOMan.FnFetchFrmDB(objXmlMsg.FuncSetXMLString(ColnEntVar, dsFlds, StrErrMsg), blnAllowOverride)
             objXmlMsg.FuncGetXMLString(StrRes(1), ColnEntVar, dsFlds, StrRtnErrMsg, StrDetXmlSchema)
             FnGetDraftValues = StrRes(0)
 
@@ -662,6 +665,7 @@ Partial Public Class UL_QuerySelPage_View
             Dim StrRes() As String
             FnAssignToDataset()
             FnChangeColValues("evDateTime", Format(Date.Now.Date, Global_asax.DateFormat) & "  " & Date.Now.TimeOfDay.ToString, False)
+            StrRes = objOMan.FnDeleteFrmDB(objXmlMsg.FuncSetXMLString(ColnEntVar, dsFlds, StrErrMsg))
             objXmlMsg.FuncGetXMLString(StrRes(1), ColnEntVar, dsFlds, StrRtnErrMsg, StrDetXmlSchema)
             FnDeleteValues = StrRes(0)
             FnExecuteTask(False)

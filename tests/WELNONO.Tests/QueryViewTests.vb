@@ -66,6 +66,14 @@ Public Class QueryViewTests
     End Sub
 
     <Fact>
+    Public Sub HistoryOnTheQueryViewStaysOnThePage()
+        Dim web As Browser = QueryViewOf("admin")
+        web.Submit("TXTCboBr", "1", "TXTCboSel", "BRLST", "ToolTxt", "H", "__EVENTTARGET", "btnToolHidden")
+        Assert.Null(web.Location)
+        Assert.Contains("<title>WELNONO - Query View</title>", web.Page)
+    End Sub
+
+    <Fact>
     Public Sub QueryWithNoPurposeIsRefusedWithV002()
         Dim objXMLMsg As New clsXMLMessage
         Dim ColnEntVar(3) As Collection
