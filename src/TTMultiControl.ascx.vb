@@ -88,9 +88,9 @@ Partial Class TTMultiControl
                     ' mandatory flag. Only the first table is used.
                     For LoopI = 0 To ds.Tables(0).Rows.Count - 1
                         strCtrlXmlData = strCtrlXmlData & "<Item>"
-                        strCtrlXmlData = strCtrlXmlData & "<Id>" & ds.Tables(0).Rows(LoopI).Item(0) & "</Id>"
-                        strCtrlXmlData = strCtrlXmlData & "<Caption>" & ds.Tables(0).Rows(LoopI).Item(1) & "</Caption>"
-                        Dim strControlCaption As String = "<Caption>" & ds.Tables(0).Rows(LoopI).Item(1) & "</Caption><Value>"
+                        strCtrlXmlData = strCtrlXmlData & "<Id>" & HttpUtility.HtmlEncode(ds.Tables(0).Rows(LoopI).Item(0)) & "</Id>"
+                        strCtrlXmlData = strCtrlXmlData & "<Caption>" & HttpUtility.HtmlEncode(ds.Tables(0).Rows(LoopI).Item(1)) & "</Caption>"
+                        Dim strControlCaption As String = "<Caption>" & HttpUtility.HtmlEncode(ds.Tables(0).Rows(LoopI).Item(1)) & "</Caption><Value>"
                         Dim strCaption As String
                         Dim strLableTableRowObj As New HtmlTableRow
                         Dim strLableTableCellObj As New HtmlTableCell
@@ -108,7 +108,7 @@ Partial Class TTMultiControl
                         strLableTableCellObj.BgColor = "#ffefd5"
                         If ds.Tables(0).Columns.Count > 2 Then
                             TXT.Text = ds.Tables(0).Rows(LoopI).Item(2)
-                            strCtrlXmlData = strCtrlXmlData & "<Value>" & ds.Tables(0).Rows(LoopI).Item(2) & "</Value>"
+                            strCtrlXmlData = strCtrlXmlData & "<Value>" & HttpUtility.HtmlEncode(ds.Tables(0).Rows(LoopI).Item(2)) & "</Value>"
                         Else
                             strCtrlXmlData += "<Value></Value>"
                         End If
@@ -117,7 +117,7 @@ Partial Class TTMultiControl
                         ' single-quoted script arguments.
                         TXT.Attributes("onBlur") += "fnOnLostFocusTTDynCtrl(this,'" & HttpUtility.JavaScriptStringEncode(strCtrlHdnObj) & "','" & HttpUtility.JavaScriptStringEncode(strControlCaption) & "'); "
                         TXT.CssClass = "textfocusout"
-                        If ds.Tables(0).Columns.Count > 2 Then
+                        If ds.Tables(0).Columns.Count > 3 Then
                             Dim strControlType As String
                             strControlType = ds.Tables(0).Rows(LoopI).Item(3)
                             ' The letter picks the TTTxtType number; "D" and unknown letters keep
@@ -150,7 +150,7 @@ Partial Class TTMultiControl
                         strControlTableCellObj.Controls(1).ID = strErrLabelID
                         strControlTableCellObj.BgColor = "#ffefd5"
                         strControlTableCellObj.Width = "80%"
-                        If ds.Tables(0).Columns.Count > 3 Then
+                        If ds.Tables(0).Columns.Count > 4 Then
                             Dim strMandatory As String
                             strMandatory = ds.Tables(0).Rows(LoopI).Item(4)
                             If strMandatory = "Y" Then

@@ -29,4 +29,18 @@ Public Class ControlsTests
         Assert.Contains("data-id=""121""", web.Page)
         Assert.Contains("restoreStructure('1/12')", web.Page)
     End Sub
+
+    <Fact>
+    Public Sub MultiControlTakesRowsWithoutTypeOrMandatoryAndTextWithMarkup()
+        Dim web As New Browser
+        web.Open("/Examples/Controls.aspx")
+        For Each item As String In {"<Value>x</Value>", "<Value>x</Value><Type>A</Type>"}
+            web.Submit("MultiCtrl1$HdnMultiCtrlXmlString", "<Control><Item><Id>1</Id><Caption>Name</Caption>" & item & "</Item></Control>", "CtrlWidth", "400")
+            Assert.Equal("x", web.Text("MultiCtrl1_MultiCtrl1_Ctrl0"))
+        Next
+        web.Submit("MultiCtrl1$HdnMultiCtrlXmlString", "<Control><Item><Id>1</Id><Caption>R&amp;D</Caption><Value>A &lt; B</Value></Item></Control>", "CtrlWidth", "400")
+        web.Submit("MultiCtrl1$HdnMultiCtrlXmlString", web.Text("MultiCtrl1_HdnMultiCtrlXmlString"), "CtrlWidth", "400")
+        Assert.Equal("A < B", web.Text("MultiCtrl1_MultiCtrl1_Ctrl0"))
+        Assert.Contains("<span class=""TDNameAdd"">R&amp;D</span>", web.Page)
+    End Sub
 End Class
