@@ -269,7 +269,8 @@ Public Class ClsDAL_RepayCalc
             IntFrqDur = 2
         ElseIf IntFrequency = "YLY" Then
             IntFrqDur = 1
-
+        ElseIf IntFrequency = "DLY" Then
+            IntFrqDur = 365
         End If
         Try
             ROI = ROI / 100
@@ -324,7 +325,7 @@ Public Class ClsDAL_RepayCalc
         ElseIf strIntFrequency = "YLY" Then
             IntFrqDur = 1
         ElseIf strIntFrequency = "DLY" Then
-
+            IntFrqDur = 365
         End If
         dblduration = FnPeriodCount(dblduration, strIntFrequency)
         Try

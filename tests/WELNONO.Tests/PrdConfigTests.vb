@@ -226,5 +226,7 @@ Public Class PrdConfigTests
         rows = calc.EmiDbmList(3000, 6, 12, "QLY", "DBM", 2026, 3).Tables(0).Rows
         Assert.Equal({"1590", "1545"}, rows.Cast(Of DataRow).Select(Function(r) CStr(r("EMI"))).ToArray())
         Assert.Contains("<IstRpyMntAmt>1500</IstRpyMntAmt>", calc.FnCalcRepayments("DBM", 3000, 0, 6, 0, 12, "QLY")(1))
+        ' Daily over 10 days at 36.5 %: 0.1 % a day, so 3650 x 0.001 x 1.001^10 / (1.001^10 - 1) = 367.01.
+        Assert.Contains("<IstRpyMntAmt>367</IstRpyMntAmt>", calc.FnCalcRepayments("EFI", 3650, 0, 0, 10, 36.5, "DLY")(1))
     End Sub
 End Class
