@@ -400,7 +400,7 @@ Partial Public Class UL_TxnEnquiry_Rpt
         End Try
     End Sub
     Private Sub ProcAsgnCaptn(ByRef xmlDoc As XmlDocument, ByVal DView As DataView)
-        Dim strPrefix As String
+        Dim strPrefix As String = "LS09"
         Try
             Dim intCnt As Integer
             Dim Nod As XmlNode
